@@ -1,0 +1,30 @@
+using System;
+
+namespace Galtarix.RENLETEC.Login.LoginCommon 
+{
+    [CLSCompliant(true)]
+    public interface ILogin
+    {
+        void Login(string strUserID, string strPassword, string strModuleUniqueId);
+        void Logout(string strModuleUniqueId);
+        int LoginStatus(string strModuleUniqueId);
+        bool IsProfilesFeatureEnabled();
+        void ChangePassword(string strUserID, string strCurrentPassword, 
+                            string strNewPassword, string strModuleUniqueId);
+        void SetLocale(string strLocale);
+    }
+
+    [CLSCompliant(true)]
+    public interface ILoginFactory
+    {
+        ILogin MakeLogin(string strURL, string strLocale);
+    }
+
+    [CLSCompliant(true)]
+    public interface IUserInfo 
+    {
+        string UserId { get;}
+        string UserName { get;}
+        string UserDescription { get;}
+    }
+}

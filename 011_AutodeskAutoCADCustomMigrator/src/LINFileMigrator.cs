@@ -1,0 +1,7 @@
+namespace Autodesk.AutoCAD.CustomMigrator
+{
+    public class LINFileMigrator : FileMigrator
+    {
+        public LINFileMigrator() { }
+    }
+}

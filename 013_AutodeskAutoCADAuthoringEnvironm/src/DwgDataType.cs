@@ -1,0 +1,23 @@
+namespace Autodesk.AutoCAD.AuthoringEnvironment
+{
+    /// <summary>
+    /// Values are fixed codes, so 7 and 14 to 18 are deliberately absent.
+    /// </summary>
+    internal enum DwgDataType
+    {
+        DwgNull = 0,
+        DwgReal = 1,
+        DwgInt32 = 2,
+        DwgInt16 = 3,
+        DwgInt8 = 4,
+        DwgText = 5,
+        DwgBChunk = 6,
+        DwgHardOwnershipId = 8,
+        DwgSoftOwnershipId = 9,
+        DwgHardPointerId = 10,
+        DwgSoftPointerId = 11,
+        Dwg3Real = 12,
+        DwgBool = 13,
+        DwgNotRecognized = 19
+    }
+}

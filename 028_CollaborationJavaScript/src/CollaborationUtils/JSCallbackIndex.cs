@@ -1,0 +1,11 @@
+namespace CollaborationUtils
+{
+    public enum JSCallbackIndex
+    {
+        /// <summary>
+        /// The value is explicit so adding entries does not renumber it.
+        /// </summary>
+        HomePageActivated = 0
+    }
+
+}

@@ -1,0 +1,11 @@
+using Autodesk.AutoCAD.DatabaseServices;
+
+namespace Autodesk.AutoCAD.ExportLayout.Wrappers
+{
+    /// <summary>
+    /// Has no members yet and exposes nothing.
+    /// </summary>
+    public sealed class TableStyleHelper
+    {
+    }
+}

@@ -1,0 +1,15 @@
+using Autodesk.AutoCAD.ApplicationServices;
+
+namespace Autodesk.AutoCAD.MacroRecorderUi
+{
+    /// <summary>
+    /// The per-document recorder mode. Idle is the default value.
+    /// </summary>
+    public enum RecordingMode
+    {
+        Idle,
+        Recording,
+        Playback
+    }
+
+}
