@@ -547,7 +547,7 @@ namespace Galtarix.RENLETEC.Configuration
         /// (<c>true</c>) or HKLM (<c>false</c>) root registry key will
         /// be used.</param>
         public static void SetRegistrySetting(String strSetting, Object oValue,
-            bool bCurrentUserKey)
+            bool bCurrentUserKey = false)
         {
             String strSubKey = null;
             SetSubKeyValue(strSubKey, strSetting, oValue, bCurrentUserKey);
@@ -1436,7 +1436,16 @@ namespace Galtarix.RENLETEC.Configuration
             // The buffer holds 1024 characters. GetShortPathName returns 0 and leaves the buffer
             // empty when the path does not exist, so the result is then an empty string.
             StringBuilder strShortPath = new StringBuilder(1024);
-            GetShortPathName(strPath, strShortPath, strShortPath.Capacity);
+            try
+            {
+                GetShortPathName(strPath, strShortPath, strShortPath.Capacity);
+            }
+            catch (TypeLoadException)
+            {
+                // No kernel32 (Mono off Windows): there are no short names, so an existing path
+                // is its own short form and a missing one gives an empty string, as above.
+                return (File.Exists(strPath) || Directory.Exists(strPath)) ? strPath : "";
+            }
             return strShortPath.ToString();
         }
 

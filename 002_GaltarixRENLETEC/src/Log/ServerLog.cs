@@ -5,6 +5,7 @@ using System.Threading;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Diagnostics;
+using Galtarix.RENLETEC.IO;
 
 namespace Galtarix.RENLETEC.Log
 {
@@ -37,8 +38,6 @@ namespace Galtarix.RENLETEC.Log
 		protected internal static bool sm_bLogProcessInformation = true;
 		protected internal static string sm_strProcessName = "";
 		protected internal static int sm_nProcessId = 0;
-		[System.Runtime.InteropServices.DllImport("Kernel32.dll", EntryPoint = "GetProfileString", CharSet = System.Runtime.InteropServices.CharSet.Auto)]
-		private static extern int GetProfileString(string strAppName, string strKeyName, string strDefault, string strReturn, int nSize);
 
 		protected internal string m_strFunctionName;
 		protected internal bool m_bDisposed = false;
@@ -268,7 +267,7 @@ namespace Galtarix.RENLETEC.Log
 				// The settings come from the [KDB] section of win.ini, located next to the system
 				// directory. Comparing the file's write time means the file is only parsed again
 				// after it has been edited.
-				string strWinIni = Environment.SystemDirectory + "\\..\\win.ini";
+				string strWinIni = WinIniPath;
 				if (sm_dtWinIniUpdate == File.GetLastWriteTime(strWinIni))
 					return;
 				sm_bEnable = string.Compare(GetWinINISetting("FILE"), "ON", StringComparison.OrdinalIgnoreCase) == 0;
@@ -302,13 +301,16 @@ namespace Galtarix.RENLETEC.Log
 			}
 		}
 
+		private static string WinIniPath
+		{
+			get { return Environment.SystemDirectory + "\\..\\win.ini"; }
+		}
+
 		private static string GetWinINISetting(string strKey)
 		{
-			// GetProfileString writes into a 512-character buffer. The returned count is the
-			// length of the value actually copied.
-			string strBuffer = new StringBuilder().AppendFormat("{0,512}", " ").ToString();
-			int nLength = GetProfileString("KDB", strKey, "", strBuffer, strBuffer.Length);
-			return strBuffer.Substring(0, nLength);
+			// Reads win.ini's [KDB] section from the file itself, so it works where there is no
+			// kernel32 profile API (Mono).
+			return new INIFile(WinIniPath).GetSetting("KDB", strKey);
 		}
 	}
 

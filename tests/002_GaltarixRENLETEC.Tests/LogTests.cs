@@ -1,0 +1,92 @@
+using System;
+using System.IO;
+using Galtarix.RENLETEC.Log;
+using Microsoft.Win32;
+using Xunit;
+
+namespace Galtarix.RENLETEC.Tests
+{
+	public class LogTests
+	{
+		public LogTests()
+		{
+			Install.Ensure();
+		}
+
+		private static void Trace(string strMessage)
+		{
+			using (KdbLog oLog = new KdbLog())
+				oLog.Log(strMessage);
+		}
+
+		[Fact]
+		public void KdbLogTracesOnlyWhileWinIniTurnsItOn()
+		{
+			// The path that KdbLog itself computes.
+			string strWinIni = Environment.SystemDirectory + "\\..\\win.ini";
+			string strTrace = Path.Combine(Install.Root, "kdb.log");
+			try
+			{
+				File.WriteAllText(strWinIni, "[Other]\nFILE=OFF\n[KDB]\nFILE=on\nFILENAME=" + strTrace + "\n");
+				File.SetLastWriteTime(strWinIni, DateTime.Now.AddMinutes(-2));
+				Trace("first");
+				string strLog = File.ReadAllText(strTrace);
+				Assert.Matches("(?s)--> .*\\) +first.*<-- ", strLog);
+
+				File.WriteAllText(strWinIni, "[KDB]\nFILE=OFF\nFILENAME=" + strTrace + "\n");
+				File.SetLastWriteTime(strWinIni, DateTime.Now.AddMinutes(-1));
+				Trace("second");
+				Assert.Equal(strLog, File.ReadAllText(strTrace));
+			}
+			finally
+			{
+				File.Delete(strWinIni);
+			}
+		}
+
+		[Fact]
+		public void ServerLogWritesRequiredAndConfiguredVerbosity()
+		{
+			ServerLog oLog = new ServerLog(Install.Server, Install.Local, "srv");
+			oLog.LogString("started");
+			oLog.LogString("retrying", VerbosityENUM.Retries);
+			oLog.LogException(new InvalidOperationException("broken"));
+
+			using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey("Software\\002Tests\\Log"))
+				oKey.SetValue("Verbosity", "2");
+			oLog.VerbosityRegPath = "Software\\002Tests\\Log";
+			oLog.VerbosityPropertyName = "Verbosity";
+			oLog.LogString("retry 2", VerbosityENUM.Retries);
+			oLog.LogString("timeout", VerbosityENUM.Timeout);
+
+			string strLog = File.ReadAllText(Path.Combine(Install.Server, "Logs", "srv.txt"));
+			Assert.Contains("): started", strLog);
+			Assert.DoesNotContain("retrying", strLog);
+			Assert.Contains("InvalidOperationException: broken", strLog);
+			Assert.Contains("retry 2", strLog);
+			Assert.DoesNotContain("timeout", strLog);
+		}
+
+		[Fact]
+		public void ServerLogFallsBackToTheLocalPath()
+		{
+			string strNoFolder = Path.Combine(Install.Root, "file");
+			File.WriteAllText(strNoFolder, "");
+			new ServerLog(strNoFolder, Install.Local, "fallback").LogString("local");
+			Assert.Contains("local", File.ReadAllText(Path.Combine(Install.Local, "Logs", "fallback.txt")));
+		}
+
+		[Fact]
+		public void CaptureLogWritesErrorLines()
+		{
+			ICaptureLog oLog = new CaptureLog();
+			oLog.SetAppInfo("DBUtil", "10.0");
+			oLog.LogError("SetCustomKey", 12, 1, 2, 3, 4, "Invalid key.", "", "");
+			new CaptureLog().LogError("Report", 0, 0, 105, 0, 0, "Cannot load.");
+
+			string[] strLines = File.ReadAllLines(Path.Combine(Install.Server, "Logs", "err.txt"));
+			Assert.EndsWith("DBUtil 10.0: SetCustomKey(12) [1: 2, 3, 4] Invalid key.", strLines[strLines.Length - 2]);
+			Assert.EndsWith(": Report(0) [0: 105, 0, 0] Cannot load.", strLines[strLines.Length - 1]);
+		}
+	}
+}

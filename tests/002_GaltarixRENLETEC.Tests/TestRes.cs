@@ -1,0 +1,11 @@
+using Galtarix.RENLETEC.Error;
+
+namespace Galtarix.RENLETEC.Tests
+{
+	class TestRes : DorvolinResourceManager
+	{
+		public TestRes() : base("Galtarix.RENLETEC.Tests.TestRes")
+		{
+		}
+	}
+}
