@@ -17,7 +17,7 @@ namespace Autodesk.Windows.Forms
                 form.WorkaroundInitialSize();
 
 #pragma warning disable CA1062 // The parameter is validated by the namespace function.
-            form.EnableDefaultAutoScale(mode);
+            ContainerExtensions.EnableDefaultAutoScale(form, mode);
 #pragma warning restore CA1062 // The parameter is validated by the namespace function.
         }
 

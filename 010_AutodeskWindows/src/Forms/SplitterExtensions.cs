@@ -1,3 +1,6 @@
+using System;
+using System.Windows.Forms;
+
 namespace Autodesk.Windows.Forms;
 
 public static class SplitterExtensions

@@ -1,3 +1,8 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Media;
+using System.Windows.Media.Imaging;
+
 namespace Autodesk.Windows.Media;
 
 /// <summary>

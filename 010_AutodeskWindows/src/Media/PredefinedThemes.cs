@@ -1,3 +1,5 @@
+using System;
+
 namespace Autodesk.Windows.Media;
 
 internal static class PredefinedThemes
