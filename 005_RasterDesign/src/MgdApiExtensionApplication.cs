@@ -1,6 +1,4 @@
-using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
-using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.RasterDesign.Utilities;
 using System.Reflection;using System;
 [assembly: AssemblyVersion("25.1.0.0")]
@@ -12,15 +10,17 @@ using System.Reflection;using System;
 [assembly: AssemblyTrademark("")]
 [assembly: AssemblyCulture("")]
 /// <summary>
-/// Both members are empty, so loading and unloading run through MgdApiArx instead.
+/// The host starts and stops the add-on here; loading and unloading run through MgdApiArx.
 /// </summary>
 public class MgdApiExtensionApplication : Autodesk.AutoCAD.Runtime.IExtensionApplication
 {
     virtual public void Initialize()
     {
+        Autodesk.RasterDesign.ApplicationServices.MgdApiArx.Initialize();
     }
 
     virtual public void Terminate()
     {
+        Autodesk.RasterDesign.ApplicationServices.MgdApiArx.Terminate();
     }
 }

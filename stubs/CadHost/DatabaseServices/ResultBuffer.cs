@@ -1,0 +1,36 @@
+// Stand-in for the CAD system: a list of typed values (LISP arguments and results, xdata).
+using System.Collections;
+using System.Collections.Generic;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public sealed class ResultBuffer : IEnumerable<TypedValue>
+    {
+        private readonly List<TypedValue> values = new List<TypedValue>();
+
+        public ResultBuffer(params TypedValue[] values)
+        {
+            this.values.AddRange(values);
+        }
+
+        public void Add(TypedValue value)
+        {
+            values.Add(value);
+        }
+
+        public TypedValue[] AsArray()
+        {
+            return values.ToArray();
+        }
+
+        public IEnumerator<TypedValue> GetEnumerator()
+        {
+            return values.GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
+        }
+    }
+}

@@ -1,0 +1,232 @@
+// Stand-in for the CAD system: the host's start. It opens one drawing, loads the plug-ins, starts them
+// through IExtensionApplication.Initialize, runs the named commands and LISP calls in turn, stops the
+// plug-ins with Terminate and, with --save, writes the drawing back.
+//   mono CadHost.exe [--drawing FILE] [--save FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using Autodesk.AutoCAD.ApplicationServices;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+using Autodesk.AutoCAD.Runtime;
+
+namespace CadHost
+{
+    public static class Runner
+    {
+        [STAThread]
+        public static int Main(string[] args)
+        {
+            return Run(args, Console.In, Console.Out);
+        }
+
+        /// <summary>Runs the host as Main does, with the given input (prompt answers) and output (messages).</summary>
+        public static int Run(string[] args, TextReader input, TextWriter output)
+        {
+            string drawing = null, save = null;
+            var plugins = new List<string>();
+            var calls = new List<string>();
+            for (int i = 0; i < args.Length; i++)
+            {
+                if ((args[i] == "--drawing" || args[i] == "--save") && i + 1 < args.Length)
+                {
+                    if (args[i] == "--drawing") drawing = args[++i]; else save = args[++i];
+                }
+                else if (args[i].EndsWith(".dll", StringComparison.OrdinalIgnoreCase))
+                    plugins.Add(Path.GetFullPath(args[i]));
+                else
+                    calls.Add(args[i]);
+            }
+            if (plugins.Count == 0)
+            {
+                output.WriteLine("usage: CadHost.exe [--drawing FILE] [--save FILE] <plugin.dll>... <COMMAND or (lispfunction args)>...");
+                return 2;
+            }
+
+            var editor = new Editor(input, output);
+            Database database;
+            try
+            {
+                database = drawing == null ? new Database() : Database.Read(drawing);
+            }
+            catch (System.Exception ex) when (ex is IOException || ex is FormatException || ex is ArgumentException || ex is InvalidOperationException)
+            {
+                output.WriteLine("; error: cannot open the drawing: " + ex.Message);
+                return 2;
+            }
+            bool readOnly = drawing != null && new FileInfo(drawing).IsReadOnly;
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument =
+                new Document(drawing == null ? "Drawing1.dwg" : Path.GetFileName(drawing), database, editor, readOnly);
+
+            ResolveEventHandler resolve = (s, e) => FindBeside(plugins, e.Name);
+            AppDomain.CurrentDomain.AssemblyResolve += resolve;
+            int status = 0;
+            try
+            {
+                var apps = new List<IExtensionApplication>();
+                var commands = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
+                var lisp = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
+                foreach (string path in plugins)
+                {
+                    Type[] types;
+                    try
+                    {
+                        types = Assembly.LoadFrom(path).GetTypes();
+                    }
+                    catch (ReflectionTypeLoadException ex)
+                    {
+                        types = ex.Types.Where(t => t != null).ToArray();
+                    }
+                    foreach (Type type in types)
+                    {
+                        foreach (MethodInfo method in type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static))
+                        {
+                            foreach (CommandMethodAttribute a in method.GetCustomAttributes(typeof(CommandMethodAttribute), false))
+                                commands[a.GlobalName] = method;
+                            foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
+                                lisp[a.GlobalName] = method;
+                        }
+                    }
+                    foreach (Type type in types.Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract))
+                    {
+                        var app = (IExtensionApplication)Activator.CreateInstance(type);
+                        apps.Add(app);
+                        if (!Guard(output, () => app.Initialize()))
+                            status = 1;
+                    }
+                }
+
+                var instances = new Dictionary<Type, object>();
+                foreach (string call in calls)
+                {
+                    output.WriteLine("Command: " + call);
+                    bool ok;
+                    if (call.TrimStart().StartsWith("("))
+                        ok = CallLisp(call, lisp, instances, output);
+                    else if (commands.TryGetValue(call, out MethodInfo method))
+                        ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
+                    else
+                    {
+                        output.WriteLine("Unknown command \"" + call + "\".");
+                        ok = false;
+                    }
+                    if (!ok)
+                        status = 1;
+                }
+
+                foreach (var app in apps)
+                    Guard(output, () => app.Terminate());
+                if (save != null)
+                    database.Write(save);
+            }
+            finally
+            {
+                AppDomain.CurrentDomain.AssemblyResolve -= resolve;
+                output.Flush();
+            }
+            return status;
+        }
+
+        private static bool CallLisp(string call, Dictionary<string, MethodInfo> lisp, Dictionary<Type, object> instances, TextWriter output)
+        {
+            List<string> tokens = Tokenize(call.Trim().TrimStart('(').TrimEnd(')'));
+            if (tokens.Count == 0 || !lisp.TryGetValue(tokens[0], out MethodInfo method))
+            {
+                output.WriteLine("; error: no function definition: " + (tokens.Count == 0 ? "" : tokens[0]));
+                return false;
+            }
+            var args = new ResultBuffer(tokens.Skip(1).Select(ToTypedValue).ToArray());
+            object result = null;
+            bool ok = Guard(output, () => result = method.Invoke(InstanceFor(method, instances), new object[] { args }));
+            if (ok)
+                output.WriteLine(ToLisp(result));
+            return ok;
+        }
+
+        private static List<string> Tokenize(string text)
+        {
+            var tokens = new List<string>();
+            int i = 0;
+            while (i < text.Length)
+            {
+                if (char.IsWhiteSpace(text[i])) { i++; continue; }
+                int start = i;
+                if (text[i] == '"')
+                {
+                    i = text.IndexOf('"', i + 1);
+                    i = i < 0 ? text.Length : i + 1;
+                }
+                else
+                    while (i < text.Length && !char.IsWhiteSpace(text[i])) i++;
+                tokens.Add(text.Substring(start, i - start));
+            }
+            return tokens;
+        }
+
+        private static TypedValue ToTypedValue(string token)
+        {
+            if (token.StartsWith("\""))
+                return new TypedValue((int)LispDataType.Text, token.Trim('"'));
+            if (token.Equals("T", StringComparison.OrdinalIgnoreCase))
+                return new TypedValue((int)LispDataType.T_atom, true);
+            if (token.Equals("nil", StringComparison.OrdinalIgnoreCase))
+                return new TypedValue((int)LispDataType.Nil, null);
+            if (int.TryParse(token, NumberStyles.Integer, CultureInfo.InvariantCulture, out int n))
+                return new TypedValue((int)LispDataType.Int32, n);
+            if (double.TryParse(token, NumberStyles.Float, CultureInfo.InvariantCulture, out double d))
+                return new TypedValue((int)LispDataType.Double, d);
+            return new TypedValue((int)LispDataType.Text, token);
+        }
+
+        private static string ToLisp(object value)
+        {
+            switch (value)
+            {
+                case null: return "nil";
+                case bool b: return b ? "T" : "nil";
+                case string s: return "\"" + s + "\"";
+                case TypedValue tv: return tv.TypeCode == (short)LispDataType.ListBegin ? "(" : tv.TypeCode == (short)LispDataType.ListEnd ? ")" : ToLisp(tv.Value);
+                case ResultBuffer rb: return "(" + string.Join(" ", rb.Select(v => ToLisp(v))).Replace("( ", "(").Replace(" )", ")") + ")";
+                default: return Convert.ToString(value, CultureInfo.InvariantCulture);
+            }
+        }
+
+        private static object InstanceFor(MethodInfo method, Dictionary<Type, object> instances)
+        {
+            if (method.IsStatic)
+                return null;
+            if (!instances.TryGetValue(method.DeclaringType, out object instance))
+                instances[method.DeclaringType] = instance = Activator.CreateInstance(method.DeclaringType);
+            return instance;
+        }
+
+        /// <summary>Runs a plug-in call; an exception is reported on the command line and the host goes on.</summary>
+        private static bool Guard(TextWriter output, Action action)
+        {
+            try
+            {
+                action();
+                return true;
+            }
+            catch (System.Exception ex)
+            {
+                if (ex is TargetInvocationException && ex.InnerException != null)
+                    ex = ex.InnerException;
+                output.WriteLine("; error: " + ex.GetType().Name + ": " + ex.Message);
+                return false;
+            }
+        }
+
+        private static Assembly FindBeside(List<string> plugins, string name)
+        {
+            string file = new AssemblyName(name).Name + ".dll";
+            foreach (string dir in plugins.Select(Path.GetDirectoryName).Distinct())
+                if (File.Exists(Path.Combine(dir, file)))
+                    return Assembly.LoadFrom(Path.Combine(dir, file));
+            return null;
+        }
+    }
+}

@@ -1,0 +1,30 @@
+// Stand-in for the CAD system: marks a plug-in method as a command; the runner finds it by GlobalName.
+using System;
+
+namespace Autodesk.AutoCAD.Runtime
+{
+    [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
+    public sealed class CommandMethodAttribute : Attribute
+    {
+        public CommandMethodAttribute(string globalName)
+        {
+            GlobalName = globalName;
+        }
+
+        public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags)
+        {
+            GroupName = groupName;
+            GlobalName = globalName;
+            LocalizedNameId = localizedNameId;
+            Flags = flags;
+        }
+
+        public string GroupName { get; }
+
+        public string GlobalName { get; }
+
+        public string LocalizedNameId { get; }
+
+        public CommandFlags Flags { get; }
+    }
+}

@@ -1,0 +1,16 @@
+// Stand-in for the CAD system: marks a plug-in method as a LISP function; the runner calls it as (name args...).
+using System;
+
+namespace Autodesk.AutoCAD.Runtime
+{
+    [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
+    public sealed class LispFunctionAttribute : Attribute
+    {
+        public LispFunctionAttribute(string globalName)
+        {
+            GlobalName = globalName;
+        }
+
+        public string GlobalName { get; }
+    }
+}

@@ -1,0 +1,8 @@
+// Stand-in for the CAD system: the host's global objects.
+namespace Autodesk.AutoCAD.Runtime
+{
+    public static class SystemObjects
+    {
+        public static DynamicLinker DynamicLinker { get; } = new DynamicLinker();
+    }
+}
