@@ -8,10 +8,6 @@ using System.Net.Sockets;
 using System.Security.AccessControl;
 
 using Galtarix.RENLETEC.Error;
-using Galtarix.RENLETEC.Utilities;
-using Galtarix.RENLETEC.Setup;
-using Galtarix.RENLETEC.Reports;
-using Galtarix.RENLETEC.Security;
 using Galtarix.SAL;
 using Galtarix.SAL.Server;
 using Galtarix.ACService;

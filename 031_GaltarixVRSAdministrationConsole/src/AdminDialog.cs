@@ -28,7 +28,7 @@ namespace Galtarix.VRS.Administration.Console
     public class AdminDialog : XtraForm
     {
         private AppStartupOptions m_StartupOptions;
-        private VRSRepository.InstallationType m_InstallType;
+        private InstallationType m_InstallType;
         private HelpManager m_helpManager;
         private OEMResourceManager m_OEMResourceManager;
         VRSRepositoryServiceProxy m_TheServiceProxy;
@@ -94,7 +94,7 @@ namespace Galtarix.VRS.Administration.Console
             HelpManager.Initialize(this.OEMResourceManager);
 
             // Check VRS Repository Installation level
-            m_InstallType = VRSRepositoryUtilities.GetInstallationType();
+            m_InstallType = Utilities.GetInstallationType();
 
             // Initialize the VRS Repository service
             this.TheServiceProxy = VRSRepositoryServiceProxy.CreateInstance();
@@ -405,7 +405,7 @@ namespace Galtarix.VRS.Administration.Console
 
             // An OEM-only install or a CLIENT installation also forces publishing off. The value
             // is read later when the profile manager panel is initialized in LayoutForm.
-            if (this.userControlLicensing.OEMOnlyInstall || (this.m_InstallType == VRSRepository.InstallationType.CLIENT)) m_DisablePublish = true;
+            if (this.userControlLicensing.OEMOnlyInstall || (this.m_InstallType == InstallationType.Workstation)) m_DisablePublish = true;
 
             // Scanner configuration is refused while VRS is running, or when the console was
             // opened from VRS exceptions or profiles; see VRSIsRunning.
@@ -1134,6 +1134,18 @@ namespace Galtarix.VRS.Administration.Console
 
         private void LoadSettings()
         {
+            // The window opens where the last run closed it. The width follows from the sections
+            // (ResizeForm), so only the place and height are taken over.
+            using (AdminConfigUtility adminUtility = new AdminConfigUtility())
+            {
+                FormSettings windowSettings = adminUtility.Load().MainWindowSettings;
+                if (windowSettings != null)
+                {
+                    this.StartPosition = FormStartPosition.Manual;
+                    this.SetBounds(windowSettings.Left, windowSettings.Top, this.Width, windowSettings.Height);
+                }
+            }
+
             this.userControlVrsExceptions.LoadSettings();
             this.userControlProfileManager.LoadSettings();
             this.userControlDeviceHealth.LoadSettings();
@@ -1155,6 +1167,13 @@ namespace Galtarix.VRS.Administration.Console
             this.userControlVrsPreferences.SaveSettings();
             this.userControlAutoProfiling.SaveSettings();
             this.userControlScannerConfiguration.SaveSettings();
+
+            using (AdminConfigUtility adminUtility = new AdminConfigUtility())
+            {
+                AdminConfig adminConfig = adminUtility.Load();
+                adminConfig.MainWindowSettings = new FormSettings { WindowState = this.WindowState.ToString(), Left = this.Left, Top = this.Top, Width = this.Width, Height = this.Height };
+                adminUtility.Save(adminConfig);
+            }
 
             SaveLastUsedTab();
         }

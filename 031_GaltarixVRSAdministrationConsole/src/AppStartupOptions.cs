@@ -3,7 +3,7 @@ using System.Windows.Forms;
 using Galtarix.CondorCentral;
 using Galtarix.TrapSettings;
 using Galtarix.VRS.Administration.Console.Tools;
-using Galtarix.VRS.Administration.Console.Tools.Utilities;
+using static Galtarix.VRS.Administration.Console.Tools.Utilities;
 
 namespace Galtarix.VRS.Administration.Console
 {

@@ -5,7 +5,6 @@ using System.Data;
 using System.IO;
 
 using Microsoft.Win32;
-using Galtarix.ObroVia.OleDbProvider;
 
 
 

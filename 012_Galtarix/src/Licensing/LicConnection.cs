@@ -116,9 +116,9 @@ namespace Galtarix.Licensing
         }
 
         /// <summary>Gets a value indicating whether this instance is disposed.</summary>
-        public bool IsDisposed
+        public bool IsConnInvalid()
         {
-            get { return m_bDisposed; }
+            return m_bDisposed;
         }
 
         /// <summary>Converts this object to a <code>String</code>.</summary>
@@ -138,7 +138,7 @@ namespace Galtarix.Licensing
             else
             {
                 strbuilder.Append(" [");
-                strbuilder.Append(GetLastUseTime());
+                strbuilder.Append(GetLastAccess());
                 strbuilder.Append("] created: ");
                 strbuilder.Append(m_tmCreate);
             }
@@ -147,7 +147,7 @@ namespace Galtarix.Licensing
         }
         /// <summary>Determines the time of the last client contact.</summary>
         /// <returns>The time of the last client contact.</returns>
-        public DateTime GetLastUseTime()
+        public DateTime GetLastAccess()
         {
             int lastContact = 0;
             // Reads m_lLastContact atomically into the local; the exchange only overwrites the
@@ -168,7 +168,7 @@ namespace Galtarix.Licensing
             return new DateTime(DateTime.Now.Ticks);
         }
 
-		public static string GetAssemblyVersion()
+		public static string GetServerVersion()
 		{
 			 return s_strVersion;
 		}
@@ -936,7 +936,7 @@ namespace Galtarix.Licensing
         {
             try 
             {
-                m_oImp.GetRemoteClientFeature(strFingerprint, strOemCode, nIndex, ref nFeature, ref nCurrentCount);
+                m_oImp.GetRemoteClientFeature(strFingerprint, strOemCode, nIndex, out nFeature, out nCurrentCount);
             } 
             catch (Exception e) 
             {
@@ -1119,10 +1119,10 @@ namespace Galtarix.Licensing
             return strValue;
         }
 
-        public byte[] ExecuteOperation(ACLicInf.LicOperationEnum oper, object[] args, ref object retVal, ref object[] outArgs)
+        public byte[] Execute(ACLicInf.LicOperationEnum oper, object[] args, ref object retVal, ref object[] outArgs)
         {
             // Stores the last contact as whole seconds since creation. An int field lets
-            // Interlocked.Exchange publish it atomically for GetLastUseTime on other threads. For
+            // Interlocked.Exchange publish it atomically for GetLastAccess on other threads. For
             // example, created at 10:00:00 and called at 10:05:30.7 stores 330.
             var delta = (int)(DateTime.Now - m_tmCreate).TotalSeconds;
             Interlocked.Exchange(ref m_lLastContact, delta);
@@ -1150,7 +1150,7 @@ namespace Galtarix.Licensing
 
                     case ACLicInf.LicOperationEnum.GetCreateTime:
                         retVal = GetNow();
-                        outArgs = new object[] { GetAssemblyVersion() };
+                        outArgs = new object[] { GetServerVersion() };
                         break;
 
                     case ACLicInf.LicOperationEnum.GetVersion:
@@ -1538,20 +1538,20 @@ namespace Galtarix.Licensing
 
         /// <summary>Gets the host name.</summary>
         /// <returns>The host name.</returns>
-        internal string GetHostName()
+        internal string GetConnectedStationName()
         {
             // After Dispose m_oHost is null, and this yields an empty string.
             return m_oHost == null ? String.Empty : m_oHost.ToString();
         }
 
-        internal SALicSession LicenseSession
+        internal SALicSession GetOwnerData()
         {
-            get { return m_oSession; }
+            return m_oSession;
         }
 
         /// <summary>Gets the count of features in use.</summary>
         /// <returns>The count of features in use.</returns>
-        internal int GetActiveLicenseCount()
+        internal int GetFeatureCountConnectionMaxUses()
         {
             return m_oFeatureTable.Keys.Count;
         }

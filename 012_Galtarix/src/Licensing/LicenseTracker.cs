@@ -1,4 +1,5 @@
 using Galtarix.SAL.Inf;
+using Galtarix.SAL.Common;
 using ACLicInf;
 using Galtarix.SAL.SALicImpLib;
 using System;
@@ -31,6 +32,16 @@ namespace Galtarix.Licensing
 		public override string ToString()
 		{
 			return this.hostName;
+		}
+
+		internal string HostKey
+		{
+			get { return this.hostName; }
+		}
+
+		internal string MachineName
+		{
+			get { return new SALicSession(this.hostName).MachineName; }
 		}
 
 		internal ACLicInf.IConnectedStationLicense[] GetConnectedStationLicenses(string stationName)

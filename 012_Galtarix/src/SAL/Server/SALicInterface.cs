@@ -61,7 +61,7 @@ namespace Galtarix.SAL.Server
                 m_oActivator = new ManifestActivateLicInterfaceImp();
 
                 // create the object reference
-                m_oImp = (CLicInterfaceImp)(Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid(StringDecoder.Decode("ᒯᒪᒬᒮᒯᒠᒭᒝᒖᒭᒢᒛᒯᒖᒝᒞᒪᒙᒖᒢᒠᒫᒞᒖᒞᒛᒭᒙᒭᒠᒫᒝᒚᒭᒯᒪ")))));
+                m_oImp = new CLicInterfaceImp();
             } catch ( Exception oException ) {
                 WrapLicSrvException(this, oException, m_oImp, 9002);
             }
@@ -85,6 +85,17 @@ namespace Galtarix.SAL.Server
                 if(m_oImp != null)
                     m_oFlusher = new LicBackgroundFlushWorker(m_oImp, TimeSpan.FromMinutes(5));
             }
+        }
+
+        /// <summary>Initializes the server state without the background flusher: a new boot guid, the server kind and
+        /// session limit, the idle-connection cleanup and the volume-usage report.</summary>
+        public void InitWithoutFlusher(Boolean bIsStandaloneServer, int nMaxSessionNonEnterprise)
+        {
+            m_oBootGuid = Guid.NewGuid();
+            m_bIsStandaloneServer = bIsStandaloneServer;
+            m_nMaxSessionsNonEnterprise = nMaxSessionNonEnterprise;
+            m_oLicConnCleanup = new LicConnectionCleanupWorker(this, TimeSpan.FromMinutes(5));
+            SALicBackgroundDataReport.Start(m_oImp);
         }
         #endregion Init
 
@@ -113,7 +124,8 @@ namespace Galtarix.SAL.Server
                 // Dispose is called before the COM reference is released, and the activator is
                 // disposed last, after the object it activated.
                 m_oImp.Dispose();
-                Marshal.ReleaseComObject(m_oImp);
+                if (Marshal.IsComObject(m_oImp))
+                    Marshal.ReleaseComObject(m_oImp);
                 m_oImp = null;
                 m_oActivator.Dispose();
                 m_oActivator = null;
@@ -289,7 +301,7 @@ namespace Galtarix.SAL.Server
             // Either license alone lifts the session limit; only when both checks return false is
             // the session refused with error 9006.
             if (!CheckLicense(SALicenseIds.Enterprise) && !CheckLicense(SALicenseIds.StandardEditionUpgrade)) {
-                throw new SALicSrvException(this, 9006, SALicClientErrResponseEnum.selerRestartSALicServer);
+                throw new SALicSrvException(this, 9006, SALicClientErrResponseEnum.RetryNextServer);
             }
         }
 
@@ -313,7 +325,7 @@ namespace Galtarix.SAL.Server
 
             try {
                 // Throws an exception if no standard license is available, call should be ignored.
-                m_oImp.CheckFeatureLicense((int)eLicense, out nLicenseHandle);
+                m_oImp.CheckFeatureLicense((int)eLicense, ref nLicenseHandle);
                 return true;
             }
             catch (Exception exception) {
@@ -415,7 +427,7 @@ namespace Galtarix.SAL.Server
                         fullDnsHostName = Dns.GetHostName();
                     }
                     if (!oSession.MachineName.Equals(fullDnsHostName, StringComparison.OrdinalIgnoreCase)) {
-                        throw new SALicSrvException(this, 9003, SALicClientErrResponseEnum.selerRestartSALicServer);
+                        throw new SALicSrvException(this, 9003, SALicClientErrResponseEnum.RetryNextServer);
                     }
                 }
                 //use the session attribute machine, instance and sessionid to share
@@ -435,7 +447,7 @@ namespace Galtarix.SAL.Server
                     // was created, so an information entry is written to the event log only once.
                     if (0 == m_lLicConnHashKey) {
                         SALicSrvException oException;
-                        oException = new SALicSrvException(this, 9005, SALicClientErrResponseEnum.selerNone);
+                        oException = new SALicSrvException(this, 9005, SALicClientErrResponseEnum.Retry);
                         SAEventLogger.WriteToEventLog(oException.Message, System.Diagnostics.EventLogEntryType.Information);
                     }
                     // Hashtable.Add throws on a duplicate key; the key must therefore never repeat
@@ -474,7 +486,7 @@ namespace Galtarix.SAL.Server
             // A boot guid from an earlier server run means the client's key belongs to an old
             // connection table, so the client is told to reconnect before any lookup.
             if (oBootGuid.CompareTo(m_oBootGuid) != 0) {
-                return SALicObjectSerializer.SerializeObject(new SALicSrvException(this, 9004, SALicClientErrResponseEnum.selerReconnect));
+                return SALicObjectSerializer.SerializeObject(new SALicSrvException(this, 9004, SALicClientErrResponseEnum.Reconnect));
             }
             try {
                 // These two operations need no connection and are answered before the key lookup,
@@ -526,7 +538,7 @@ namespace Galtarix.SAL.Server
             }
             else {
                 // Internal Server Error
-                return SALicObjectSerializer.SerializeObject(new SALicSrvException(this, 9004, SALicClientErrResponseEnum.selerReconnect));
+                return SALicObjectSerializer.SerializeObject(new SALicSrvException(this, 9004, SALicClientErrResponseEnum.Reconnect));
             }
         }
 
@@ -786,7 +798,7 @@ namespace Galtarix.SAL.Server
                 // a restart-client response, so WCF always gets a SALicSrvExceptionWcf.
                 if(! (excep is SALicSrvException))
                 {
-                    retExcep = new SALicSrvException(this, 7002, SALicClientErrResponseEnum.selerRestartSales, (Exception)excep);
+                    retExcep = new SALicSrvException(this, 7002, SALicClientErrResponseEnum.Throw, (Exception)excep);
                 }else
                 {                    
                     retExcep = (SALicSrvException)excep;
@@ -983,16 +995,16 @@ namespace Galtarix.SAL.Server
         {
             // The default response is to restart the client application; it is raised to a license
             // server restart only if the implementation reports a background failure.
-            SALicClientErrResponseEnum eClientResponse = SALicClientErrResponseEnum.selerRestartSales;
+            SALicClientErrResponseEnum eClientResponse = SALicClientErrResponseEnum.Throw;
 
             // If Error is unknown, ask the implentation.
-            if (eClientResponse == SALicClientErrResponseEnum.selerRestartSales) {
+            if (eClientResponse == SALicClientErrResponseEnum.Throw) {
                 try {
                     // ask the imp for a background exception flagged during the poller process...
                     oImp.CheckForBackgroundException();
                 }
                 catch {
-                    eClientResponse = SALicClientErrResponseEnum.selerRestartSALicServer;
+                    eClientResponse = SALicClientErrResponseEnum.RetryNextServer;
                 }
             }
 
@@ -1042,10 +1054,10 @@ namespace Galtarix.SAL.Server
                     SALicClientErrResponseEnum eClientResponse = DetermineClientResponse(oImp, nError);
                     return new SALicSrvException(oSource, nError, eClientResponse, oCOMException.Message, String.Empty);
                 } else {
-                    return new SALicSrvException(oSource, 9000, SALicClientErrResponseEnum.selerRestartSALicServer, nError.ToString() + StringDecoder.Decode("ᒉ") + oCOMException.Message);
+                    return new SALicSrvException(oSource, 9000, SALicClientErrResponseEnum.RetryNextServer, nError.ToString() + StringDecoder.Decode("ᒉ") + oCOMException.Message);
                 }
             } else
-                return new SALicSrvException(oSource, 9001, SALicClientErrResponseEnum.selerRestartSALicServer, oException);
+                return new SALicSrvException(oSource, 9001, SALicClientErrResponseEnum.RetryNextServer, oException);
         }
 
         /// <summary>
@@ -1068,7 +1080,7 @@ namespace Galtarix.SAL.Server
             string strMessage;
             SALicClientErrResponseEnum eClientResponse;
             
-            eClientResponse = SALicClientErrResponseEnum.selerRestartSALicServer;
+            eClientResponse = SALicClientErrResponseEnum.RetryNextServer;
 
             if (oException is SALicSrvException) {
                 // unchanged past through 

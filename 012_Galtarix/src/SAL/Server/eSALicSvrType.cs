@@ -8,6 +8,10 @@ namespace Galtarix.SAL.Server
 		STANDALONE,
 
 		ALLOWREMOTE,
+
+		eSALicSvrStandalone = STANDALONE,
+
+		eSALicSvrVirtual = ALLOWREMOTE,
 	}
 
 	public enum eSALLicSvrWcfType
@@ -17,6 +21,12 @@ namespace Galtarix.SAL.Server
 		// Host both, SDK and WCF
 		BOTH,
 		// Host standalone, publish as WCF only
-		WCFONLY
+		WCFONLY,
+
+		eSALLicSvrLocalOnly = LEGACYONLY,
+
+		eSALLicSvrWcfBoth = BOTH,
+
+		eSALLicSvrWcfOnly = WCFONLY
 	}
 }

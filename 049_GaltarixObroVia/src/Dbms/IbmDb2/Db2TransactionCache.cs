@@ -1,7 +1,6 @@
 using System.Data;
 
 using Galtarix.IObroVia;
-using Galtarix.AutoCapture.Log;
 
 namespace Galtarix.ObroVia.Dbms.IbmDb2
 {

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 
-using Galtarix.RENLETEC.Txt;
 using Galtarix.RENLETEC.Xml;
 
 namespace Galtarix.ObroVia.Dbms.IbmDb2

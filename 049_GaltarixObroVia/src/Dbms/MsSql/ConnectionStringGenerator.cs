@@ -158,7 +158,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
             // database for the login applies.
             strDatabase = (strDatabase != null && strDatabase.Length > 0) ? ";Database=" + strDatabase + ";" : "";
 
-            Galtarix.RENLETEC.Application.Application o = new Galtarix.RENLETEC.Application.Application();
+            Galtarix.ObroVia.Application o = new Galtarix.ObroVia.Application();
 
 
             // Pooling is turned off, so each open makes a new physical connection. Example:
@@ -187,7 +187,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
             strDatabase = (strDatabase != null && strDatabase.Length > 0) ? ";Database=" + strDatabase + ";" : "";
 
 
-            Galtarix.RENLETEC.Application.Application o = new Galtarix.RENLETEC.Application.Application();
+            Galtarix.ObroVia.Application o = new Galtarix.ObroVia.Application();
             string strConnectionString = "Application Name=" + o.Name +
                                             ";Pooling=false; server=" + strServer + ";" + strSecurity + strDatabase;
 

@@ -1,6 +1,5 @@
 using System;
 using Galtarix.IObroVia;
-using ACConfig;
 
 namespace Galtarix.ObroVia.Dbms.Oracle
 {

@@ -16,7 +16,18 @@ namespace Galtarix.VRS.Administration.Console.Tools
         PreferencesPanel,
         AutoProfilePanel,
         RegisterPanel,
-        AboutPanel
+        AboutPanel,
+
+        // The names the console core uses for the same panels.
+        VRS_Settings = VrsExceptionsPanel,
+        ProfileManager = ProfilesPanel,
+        ScannerConfiguration = ScannerConfigurationPanel,
+        DeviceHealth = DeviceHealthPanel,
+        Licensing = LicensingPanel,
+        Preferences = PreferencesPanel,
+        AutoProfiling = AutoProfilePanel,
+        Registration = RegisterPanel,
+        About = AboutPanel
     }
 
     /// <summary>
@@ -68,7 +79,10 @@ namespace Galtarix.VRS.Administration.Console.Tools
     {
         Server,
         Workstation,
-        Standalone
+        Standalone,
+
+        // The name the console core uses.
+        SOLO = Standalone
     }
 
     public enum StartupSource
@@ -82,5 +96,24 @@ namespace Galtarix.VRS.Administration.Console.Tools
         Desktop,
         VRSInfo,
         VRS,
+
+        // The sources the console core uses. The start options set a launch under one name and
+        // the main window reads it under another, so both names of a launch share one value.
+        DesktopIcon = Desktop,
+        VRSAdminUtility = Desktop,
+        Deactivate = Desktop,
+        CommandLine = Installer,
+        App = Installer,
+        KC10 = Capture,
+        App_Copy = Capture,
+        KC10FromAnnotationManager = KCScanAdmin,
+        ScannerSetup = KCScanAdmin,
+        RegisterFromCommandLine = VRS,
+        VRS_Menu = VRS,
+        Internal,
+        VRS_Profiles = Internal,
+        ConsolidatedSettings,
+        VRS_Exceptions = ConsolidatedSettings,
+        Upgrade
     }
 }

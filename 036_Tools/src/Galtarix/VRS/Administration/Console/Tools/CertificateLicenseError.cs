@@ -47,7 +47,21 @@ namespace Galtarix.VRS.Administration.Console.Tools
         SourceProperties,
         HelpTabIndex,
         HelpTabSearch,
-        RunFromCapture
+        RunFromCapture,
+
+        // The names the console core uses for the same topics.
+        Preferences = PreferencesTab,
+        VrsExceptions = ExceptionsTab,
+        ProfileManager = ProfilesTab,
+        AutoProfiling = AutoProfileTab,
+        Licensing = LicenseTab,
+        ScannerConfiguration = ScannerConfigTab,
+        Registration = RegisterTab,
+        DeviceHealth = DeviceHealthTab,
+        About = AboutTab,
+        ConfigurePaperSources = ConfigureSources,
+        PaperSourceProperties = SourceProperties,
+        HelpTopics = HelpTabIndex
     }
 
     /// <summary>

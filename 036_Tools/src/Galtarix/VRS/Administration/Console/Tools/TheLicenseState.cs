@@ -18,6 +18,7 @@ namespace Galtarix.VRS.Administration.Console.Tools
         Error,
         HVRS,
         Capture,        
-        OEM
+        OEM,
+        UNKNOWN
     }
 }
