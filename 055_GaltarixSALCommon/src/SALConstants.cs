@@ -1,0 +1,7 @@
+namespace Galtarix.SAL.Common
+{
+    public static class SALConstants
+    {
+        public const string strEmpty = "";
+    }
+}
