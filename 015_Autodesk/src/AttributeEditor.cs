@@ -1,4 +1,3 @@
-using Autodesk.AutoCAD.Runtime;
 using Autodesk.Interop.ConnectionPoint;
 using System;
 using System.Collections.Generic;
@@ -41,8 +40,8 @@ public partial class  AttributeEditor : Form
                 // Only the imperial resource string picks inch sizes. Any other unit, or no Pipe
                 // Units property, falls back to millimetre sizes.
                 return ConnectorUtils.LoadNominalSizes(_uint == LocalResources.IDS_ABC_IMPERIAL
-                    ? DatabaseService.Unit.Inches
-                    : DatabaseService.Unit.Millimeters);
+                    ? DatabaseService.Unit.English
+                    : DatabaseService.Unit.Metric);
             case PIPE_UNIT:
                 return ConnectorUtils.LoadUints();
             case END_TYPE:

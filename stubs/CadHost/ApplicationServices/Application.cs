@@ -8,6 +8,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
 
+        /// <summary>The application's data that its user interface binds to (system variables).</summary>
+        public static Autodesk.AutoCAD.Windows.Data.DataBindings UIBindings { get; } = new Autodesk.AutoCAD.Windows.Data.DataBindings();
+
         /// <summary>Shows the form as a modal WinForms dialog over the host.</summary>
         public static DialogResult ShowModalDialog(Form formToShow)
         {

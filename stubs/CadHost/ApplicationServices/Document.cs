@@ -21,6 +21,17 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Editor Editor { get; }
 
+        public TransactionManager TransactionManager => Database.TransactionManager;
+
+        /// <summary>
+        /// Puts the text on the command line as if typed. The stand-in runs only the commands of its own
+        /// command line, so the text is shown there and not run.
+        /// </summary>
+        public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
+        {
+            Editor.WriteMessage("\nCommand: " + command + "\n");
+        }
+
         /// <summary>True when the drawing was opened from a file that may not be written.</summary>
         public bool IsReadOnly { get; }
     }

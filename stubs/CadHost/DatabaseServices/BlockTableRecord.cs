@@ -1,12 +1,43 @@
-// Stand-in for the CAD system: a space of the drawing (model space), which lists its entities.
+// Stand-in for the CAD system: a block: model space or a block definition, which lists its entities.
+// A block marked as an external reference holds the referenced drawing's entities in this drawing.
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class BlockTableRecord : DBObject, IEnumerable<ObjectId>
+    public sealed class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>
     {
-        internal List<ObjectId> Entities { get; } = new List<ObjectId>();
+        public const string ModelSpace = "*Model_Space";
+
+        internal List<ObjectId> Entities { get; private set; } = new List<ObjectId>();
+
+        public bool IsFromExternalReference { get; internal set; }
+
+        /// <summary>Adds the entity to this block of the drawing.</summary>
+        public ObjectId AppendEntity(Entity entity)
+        {
+            if (Database == null)
+                throw new System.InvalidOperationException("eNoDatabase: the block is not in a drawing");
+            entity.OwnerId = ObjectId;
+            ObjectId id = Database.AddObject(entity, 0);
+            Entities.Add(id);
+            return id;
+        }
+
+        /// <summary>The block references (inserts) of this block anywhere in the drawing.</summary>
+        public ObjectIdCollection GetBlockReferenceIds(bool directOnly, bool forceValidity)
+        {
+            var ids = new ObjectIdCollection();
+            foreach (BlockReference r in Database.Objects.OfType<BlockReference>().Where(r => r.BlockTableRecord == ObjectId))
+                ids.Add(r.ObjectId);
+            return ids;
+        }
+
+        internal override void CopyCollections()
+        {
+            Entities = new List<ObjectId>(Entities);
+        }
 
         public IEnumerator<ObjectId> GetEnumerator()
         {

@@ -1,14 +1,24 @@
 // Stand-in for the CAD system: the drawing database. It holds the system variables in a table that
-// starts from the usual defaults, and the objects by handle (model space and its entities). Its
-// drawing file is a plain text form that can be written by hand:
+// starts from the usual defaults, and the objects by handle: the block table (model space and the
+// block definitions, with their entities), the regapp table, and each object's xdata. Its drawing
+// file is a plain text form that can be written by hand, one record a line (handles in hexadecimal):
 //   ; comment
 //   SYSVAR <name> <value>
-//   IMAGE <handle> <name>       a raster image in model space (handle in hexadecimal)
+//   IMAGE <handle> <name>                    a raster image in model space
+//   REGAPP <name>                            an application registered for xdata
+//   BLOCK <handle> <name> [XREF]             a block definition; XREF marks one from an external reference
+//   INSERT <handle> <block> <x,y,z> [<rotation degrees> [<normal x,y,z> [<in block>]]]
+//                                            a block reference, in model space or in the named block
+//   SOLID <handle> <in block> <colour r,g,b or -> <min x,y,z> <max x,y,z> <shape>
+//                                            a 3D solid (its extents and the shapes it was made from)
+//   XDATA <handle> <code> <value>            one xdata value of the object, in order; code 1001 starts
+//                                            an application's group, 1000 is a string
 using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
@@ -20,38 +30,80 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTENABLE", (short)3 },
             { "VTDURATION", (short)750 },
             { "VTFPS", 7.0 },
+            { "INSUNITS", (short)1 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
-        private readonly BlockTableRecord modelSpace;
+        private readonly BlockTable blockTable = new BlockTable();
+        private readonly RegAppTable regAppTable = new RegAppTable();
+        private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
 
         internal Database()
         {
-            modelSpace = (BlockTableRecord)Add(new BlockTableRecord(), 0x1F);
+            AddObject(blockTable, 1);
+            AddObject(regAppTable, 9);
+            blockTable.Enter(modelSpace, 0x1F);
+            TransactionManager = new TransactionManager(this);
         }
 
         /// <summary>The space that commands work in: model space.</summary>
         public ObjectId CurrentSpaceId => modelSpace.ObjectId;
 
+        public ObjectId BlockTableId => blockTable.ObjectId;
+
+        public ObjectId RegAppTableId => regAppTable.ObjectId;
+
+        public TransactionManager TransactionManager { get; }
+
+        public UnitsValue Insunits => (UnitsValue)(short)GetSystemVariable("INSUNITS");
+
+        internal IEnumerable<DBObject> Objects => objects.Values;
+
+        internal bool HasRegApp(string name) => regAppTable.Has(name);
+
+        /// <summary>The id of the object with the handle; an unknown handle throws eUnknownHandle.</summary>
+        public ObjectId GetObjectId(bool createIfNotFound, Handle objHandle, int identifier)
+        {
+            if (!objects.ContainsKey(objHandle.Value))
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.UnknownHandle);
+            return new ObjectId(this, objHandle.Value);
+        }
+
         internal DBObject GetObject(ObjectId id)
         {
             DBObject obj;
-            if (id.Database != this || !objects.TryGetValue(id.Handle, out obj))
+            if (id.Database != this || !objects.TryGetValue(id.Handle.Value, out obj))
                 throw new InvalidOperationException("eInvalidObjectId " + id);
             return obj;
         }
 
-        private DBObject Add(DBObject obj, long handle)
+        /// <summary>Makes the object part of the drawing under the handle (0: the next free one).</summary>
+        internal ObjectId AddObject(DBObject obj, long handle)
         {
+            if (handle == 0)
+                handle = Math.Max(0x100, objects.Count == 0 ? 0 : objects.Keys.Max() + 1);
             if (objects.ContainsKey(handle))
                 throw new InvalidOperationException("Duplicate handle " + handle.ToString("X"));
             obj.ObjectId = new ObjectId(this, handle);
             objects.Add(handle, obj);
-            if (obj is Entity)
-                modelSpace.Entities.Add(obj.ObjectId);
-            return obj;
+            return obj.ObjectId;
+        }
+
+        /// <summary>Takes a new object out again (an aborted transaction).</summary>
+        internal void RemoveObject(DBObject obj)
+        {
+            objects.Remove(obj.ObjectId.Handle.Value);
+            if (obj is Entity e && !e.OwnerId.IsNull && objects.TryGetValue(e.OwnerId.Handle.Value, out DBObject owner))
+                ((BlockTableRecord)owner).Entities.Remove(obj.ObjectId);
+        }
+
+        private void AddEntity(Entity entity, long handle, string owner)
+        {
+            BlockTableRecord space = owner == null ? modelSpace : (BlockTableRecord)GetObject(blockTable[owner]);
+            entity.OwnerId = space.ObjectId;
+            space.Entities.Add(AddObject(entity, handle));
         }
 
         internal object GetSystemVariable(string name)
@@ -68,9 +120,23 @@ namespace Autodesk.AutoCAD.DatabaseServices
             systemVariables[name] = Convert.ChangeType(value, current.GetType(), CultureInfo.InvariantCulture);
         }
 
+        private static Point3d ReadPoint(string text)
+        {
+            if (!Point3d.TryParse(text, out Point3d p))
+                throw new FormatException("not a point: " + text);
+            return p;
+        }
+
+        private static long ReadHandle(string text) => long.Parse(text, NumberStyles.HexNumber);
+
+        private static string Num(double d) => d.ToString("R", CultureInfo.InvariantCulture);
+
+        private static string Pt(double x, double y, double z) => Num(x) + "," + Num(y) + "," + Num(z);
+
         internal static Database Read(string path)
         {
             var db = new Database();
+            var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
             {
@@ -78,14 +144,64 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 string line = raw.Trim();
                 if (line.Length == 0 || line.StartsWith(";"))
                     continue;
-                string[] parts = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries);
-                if (parts.Length == 3 && parts[0].Equals("SYSVAR", StringComparison.OrdinalIgnoreCase))
-                    db.SetSystemVariable(parts[1], parts[2].Trim());
-                else if (parts.Length == 3 && parts[0].Equals("IMAGE", StringComparison.OrdinalIgnoreCase))
-                    db.Add(new RasterImage { Name = parts[2].Trim() }, long.Parse(parts[1], NumberStyles.HexNumber));
-                else
-                    throw new FormatException(path + "(" + lineNo + "): expected SYSVAR <name> <value> or IMAGE <handle> <name>");
+                string[] parts = line.Split(new[] { ' ', '\t' }, StringSplitOptions.RemoveEmptyEntries);
+                string kind = parts[0].ToUpperInvariant();
+                try
+                {
+                    if (kind == "SYSVAR" && parts.Length >= 3)
+                        db.SetSystemVariable(parts[1], line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
+                    else if (kind == "IMAGE" && parts.Length >= 3)
+                        db.AddEntity(new RasterImage { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
+                    else if (kind == "REGAPP" && parts.Length == 2)
+                        db.regAppTable.Enter(new RegAppTableRecord { Name = parts[1] }, 0);
+                    else if (kind == "BLOCK" && (parts.Length == 3 || parts.Length == 4 && parts[3].Equals("XREF", StringComparison.OrdinalIgnoreCase)))
+                        db.blockTable.Enter(new BlockTableRecord { Name = parts[2], IsFromExternalReference = parts.Length == 4 }, ReadHandle(parts[1]));
+                    else if (kind == "INSERT" && parts.Length >= 4 && parts.Length <= 7)
+                    {
+                        var r = new BlockReference(ReadPoint(parts[3]), db.blockTable[parts[2]]);
+                        if (parts.Length > 4)
+                            r.Rotation = double.Parse(parts[4], CultureInfo.InvariantCulture) * Math.PI / 180;
+                        if (parts.Length > 5)
+                        {
+                            Point3d n = ReadPoint(parts[5]);
+                            r.Normal = new Vector3d(n.X, n.Y, n.Z).GetNormal();
+                        }
+                        db.AddEntity(r, ReadHandle(parts[1]), parts.Length > 6 ? parts[6] : null);
+                    }
+                    else if (kind == "SOLID" && parts.Length >= 7)
+                    {
+                        var s = new Solid3d { Min = ReadPoint(parts[4]), Max = ReadPoint(parts[5]), Shape = string.Join(" ", parts.Skip(6)) };
+                        if (parts[3] != "-")
+                        {
+                            int[] c = parts[3].Split(',').Select(int.Parse).ToArray();
+                            s.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.FromArgb(c[0], c[1], c[2]));
+                        }
+                        db.AddEntity(s, ReadHandle(parts[1]), parts[2]);
+                    }
+                    else if (kind == "XDATA" && parts.Length >= 4)
+                    {
+                        DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        short code = short.Parse(parts[2], CultureInfo.InvariantCulture);
+                        string text = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3];
+                        object value = code >= 1040 && code <= 1042 ? double.Parse(text, CultureInfo.InvariantCulture)
+                            : code == 1070 ? short.Parse(text, CultureInfo.InvariantCulture)
+                            : code == 1071 ? (object)int.Parse(text, CultureInfo.InvariantCulture) : text;
+                        if (!xdata.ContainsKey(obj))
+                            xdata[obj] = new List<TypedValue>();
+                        xdata[obj].Add(new TypedValue(code, value));
+                    }
+                    else
+                        throw new FormatException("unknown record");
+                }
+                catch (System.Exception ex) when (!(ex is IOException))
+                {
+                    throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
+                        + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
+                        + "SOLID <handle> <in block> <colour> <min> <max> <shape> or XDATA <handle> <code> <value>");
+                }
             }
+            foreach (var pair in xdata)
+                pair.Key.XData = new ResultBuffer(pair.Value.ToArray());
             return db;
         }
 
@@ -96,8 +212,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 w.WriteLine("; CadHost drawing");
                 foreach (var pair in systemVariables)
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
-                foreach (var image in objects.Values.OfType<RasterImage>())
-                    w.WriteLine("IMAGE " + image.ObjectId.Handle.ToString("X") + " " + image.Name);
+                foreach (ObjectId id in regAppTable)
+                    w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
+                var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();
+                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace))
+                    w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
+                foreach (BlockTableRecord b in blocks)
+                    foreach (Entity e in b.Entities.Select(GetObject))
+                    {
+                        string owner = b == modelSpace ? null : b.Name;
+                        if (e is RasterImage image)
+                            w.WriteLine("IMAGE " + image.ObjectId.Handle + " " + image.Name);
+                        else if (e is BlockReference r)
+                            w.WriteLine("INSERT " + r.ObjectId.Handle + " " + r.Name + " " + Pt(r.Position.X, r.Position.Y, r.Position.Z) + " "
+                                + Num(r.Rotation * 180 / Math.PI) + " " + Pt(r.Normal.X, r.Normal.Y, r.Normal.Z) + (owner == null ? "" : " " + owner));
+                        else if (e is Solid3d s)
+                            w.WriteLine("SOLID " + s.ObjectId.Handle + " " + b.Name + " " + (s.Color?.ToString() ?? "-") + " "
+                                + Pt(s.Min.X, s.Min.Y, s.Min.Z) + " " + Pt(s.Max.X, s.Max.Y, s.Max.Z) + " " + s.Shape);
+                        foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
+                            w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
+                    }
             }
         }
     }

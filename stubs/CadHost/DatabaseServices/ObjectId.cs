@@ -6,7 +6,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal ObjectId(Database database, long handle)
         {
             Database = database;
-            Handle = handle;
+            Handle = new Handle(handle);
         }
 
         public static ObjectId Null => default(ObjectId);
@@ -15,16 +15,36 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Database Database { get; }
 
-        internal long Handle { get; }
+        public Handle Handle { get; }
 
         public DBObject GetObject(OpenMode mode)
         {
             return Database.GetObject(this);
         }
 
+        public static bool operator ==(ObjectId a, ObjectId b)
+        {
+            return a.Database == b.Database && a.Handle.Value == b.Handle.Value;
+        }
+
+        public static bool operator !=(ObjectId a, ObjectId b)
+        {
+            return !(a == b);
+        }
+
+        public override bool Equals(object obj)
+        {
+            return obj is ObjectId && this == (ObjectId)obj;
+        }
+
+        public override int GetHashCode()
+        {
+            return Handle.Value.GetHashCode();
+        }
+
         public override string ToString()
         {
-            return "(" + Handle.ToString("X") + ")";
+            return "(" + Handle + ")";
         }
     }
 }

@@ -1,10 +1,11 @@
 // Stand-in for the CAD system: a list of typed values (LISP arguments and results, xdata).
+using System;
 using System.Collections;
 using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class ResultBuffer : IEnumerable<TypedValue>
+    public sealed class ResultBuffer : IEnumerable<TypedValue>, IDisposable
     {
         private readonly List<TypedValue> values = new List<TypedValue>();
 
@@ -31,6 +32,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         IEnumerator IEnumerable.GetEnumerator()
         {
             return GetEnumerator();
+        }
+
+        public void Dispose()
+        {
         }
     }
 }

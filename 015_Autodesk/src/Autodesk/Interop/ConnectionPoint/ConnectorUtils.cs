@@ -280,7 +280,7 @@ namespace Autodesk.Interop.ConnectionPoint
                 System.Xml.XmlNode node = doc.SelectSingleNode(xpath);
                 if (node != null)
                 {
-                    foreach (string itemValue in node.InnerText.Split(',', StringSplitOptions.None))
+                    foreach (string itemValue in node.InnerText.Split(new[] { ',' }, StringSplitOptions.None))
                     {
                         BindingObject bindingObj = new BindingObject();
 

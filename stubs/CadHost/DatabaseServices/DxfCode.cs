@@ -1,0 +1,9 @@
+// Stand-in for the CAD system: the type codes of xdata values.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public enum DxfCode
+    {
+        ExtendedDataAsciiString = 1000,
+        ExtendedDataRegAppName = 1001
+    }
+}

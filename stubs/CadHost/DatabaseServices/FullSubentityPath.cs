@@ -1,0 +1,19 @@
+// Stand-in for the CAD system: the path to an entity through the block references that hold it,
+// outermost first.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public struct FullSubentityPath
+    {
+        private readonly ObjectId[] ids;
+
+        public FullSubentityPath(ObjectId[] objectIds, SubentityId subentId)
+        {
+            ids = (ObjectId[])objectIds.Clone();
+        }
+
+        public ObjectId[] GetObjectIds()
+        {
+            return (ObjectId[])(ids ?? new ObjectId[0]).Clone();
+        }
+    }
+}

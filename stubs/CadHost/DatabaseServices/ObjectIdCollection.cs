@@ -1,0 +1,29 @@
+// Stand-in for the CAD system: a list of object ids.
+using System.Collections;
+using System.Collections.Generic;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public sealed class ObjectIdCollection : IEnumerable<ObjectId>
+    {
+        private readonly List<ObjectId> ids = new List<ObjectId>();
+
+        internal int Count => ids.Count;
+
+        public int Add(ObjectId value)
+        {
+            ids.Add(value);
+            return ids.Count - 1;
+        }
+
+        public IEnumerator<ObjectId> GetEnumerator()
+        {
+            return ids.GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
+        }
+    }
+}

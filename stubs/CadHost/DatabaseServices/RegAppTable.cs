@@ -1,0 +1,7 @@
+// Stand-in for the CAD system: the table of the applications registered for xdata.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public sealed class RegAppTable : SymbolTable
+    {
+    }
+}

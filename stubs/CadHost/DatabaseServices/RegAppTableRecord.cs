@@ -1,0 +1,7 @@
+// Stand-in for the CAD system: an application registered for xdata.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public sealed class RegAppTableRecord : SymbolTableRecord
+    {
+    }
+}

@@ -1,0 +1,7 @@
+// Stand-in for the CAD system: a part (face, edge) of an entity; the stand-in only has whole entities.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public struct SubentityId
+    {
+    }
+}
