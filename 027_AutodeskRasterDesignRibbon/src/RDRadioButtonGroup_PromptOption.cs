@@ -1,6 +1,7 @@
 using System;
 
 using Autodesk.RasterDesign.Constants;
+using Autodesk.RasterDesign.ApplicationServices;
 
 namespace Autodesk.RasterDesign.Ribbon
 {

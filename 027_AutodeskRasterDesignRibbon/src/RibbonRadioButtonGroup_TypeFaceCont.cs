@@ -1,5 +1,6 @@
 using System.Collections.ObjectModel;
 using Autodesk.RasterDesign.Constants;
+using Autodesk.RasterDesign.ApplicationServices;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;

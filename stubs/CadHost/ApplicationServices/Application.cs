@@ -17,6 +17,11 @@ namespace Autodesk.AutoCAD.ApplicationServices
             return formToShow.ShowDialog();
         }
 
+        public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow)
+        {
+            return formToShow.ShowDialog(owner);
+        }
+
         /// <summary>There is no help viewer here: the topic asked for is written to the command line.</summary>
         public static void InvokeHelp(string helpFile, string helpTopic)
         {

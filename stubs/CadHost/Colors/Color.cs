@@ -8,7 +8,13 @@ namespace Autodesk.AutoCAD.Colors
             ColorValue = value;
         }
 
-        public System.Drawing.Color ColorValue { get; }
+        /// <summary>Black, until the host fills it in.</summary>
+        public Color()
+        {
+            ColorValue = System.Drawing.Color.Black;
+        }
+
+        public System.Drawing.Color ColorValue { get; internal set; }
 
         public static Color FromColor(System.Drawing.Color value)
         {

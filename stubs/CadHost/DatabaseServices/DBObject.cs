@@ -73,6 +73,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
         }
 
+        public bool IsErased { get; private set; }
+
+        /// <summary>Marks the object erased (undone with the transaction that opened it for write).</summary>
+        public void Erase(bool erasing)
+        {
+            IsErased = erasing;
+        }
+
         public void Dispose()
         {
         }

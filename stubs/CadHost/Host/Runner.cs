@@ -84,10 +84,17 @@ namespace CadHost
                     {
                         foreach (MethodInfo method in type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static))
                         {
-                            foreach (CommandMethodAttribute a in method.GetCustomAttributes(typeof(CommandMethodAttribute), false))
-                                commands[a.GlobalName] = method;
-                            foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
-                                lisp[a.GlobalName] = method;
+                            try
+                            {
+                                foreach (CommandMethodAttribute a in method.GetCustomAttributes(typeof(CommandMethodAttribute), false))
+                                    commands[a.GlobalName] = method;
+                                foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
+                                    lisp[a.GlobalName] = method;
+                            }
+                            catch (System.Exception ex) when (ex is IOException || ex is TypeLoadException)
+                            {
+                                // Its signature names a type that can't be loaded here (WPF under Mono): no command.
+                            }
                         }
                     }
                     foreach (Type type in types.Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract))

@@ -24,6 +24,12 @@ namespace Autodesk.AutoCAD.Internal
             return new ResourceManager(type).GetString(key, CultureInfo.CurrentUICulture);
         }
 
+        /// <summary>The culture of the host's user interface.</summary>
+        public static CultureInfo GetCultureInfo()
+        {
+            return CultureInfo.CurrentUICulture;
+        }
+
         public static string FormatByLocale(Type type, string key, params object[] args)
         {
             return string.Format(CultureInfo.CurrentCulture, GetString(type, key), args);
