@@ -1,0 +1,13 @@
+// Stand-in for the DevExpress WinForms control library (not served by any registry): plain WinForms behaviour, called members only.
+namespace DevExpress.XtraBars
+{
+    public enum BarDockStyle
+    {
+        None,
+        Left,
+        Top,
+        Right,
+        Bottom,
+        Standalone
+    }
+}

@@ -1,0 +1,15 @@
+// Stand-in for the DevExpress WinForms control library (not served by any registry): plain WinForms behaviour, called members only.
+namespace DevExpress.XtraEditors.Controls
+{
+    public enum BorderStyles
+    {
+        Default,
+        NoBorder,
+        Simple,
+        Flat,
+        HotFlat,
+        UltraFlat,
+        Style3D,
+        Office2003
+    }
+}

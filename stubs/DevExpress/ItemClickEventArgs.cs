@@ -1,0 +1,15 @@
+// Stand-in for the DevExpress WinForms control library (not served by any registry): plain WinForms behaviour, called members only.
+using System;
+
+namespace DevExpress.XtraBars
+{
+    public class ItemClickEventArgs : EventArgs
+    {
+        public ItemClickEventArgs(BarItem item)
+        {
+            Item = item;
+        }
+
+        public BarItem Item { get; private set; }
+    }
+}

@@ -1,0 +1,5 @@
+// Stand-in for the DevExpress WinForms control library (not served by any registry): plain WinForms behaviour, called members only.
+namespace DevExpress.XtraBars
+{
+    public delegate void ItemClickEventHandler(object sender, ItemClickEventArgs e);
+}

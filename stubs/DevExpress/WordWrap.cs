@@ -1,0 +1,10 @@
+// Stand-in for the DevExpress WinForms control library (not served by any registry): plain WinForms behaviour, called members only.
+namespace DevExpress.Utils
+{
+    public enum WordWrap
+    {
+        Default,
+        Wrap,
+        NoWrap
+    }
+}
