@@ -21,6 +21,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Editor Editor { get; }
 
+        public Autodesk.AutoCAD.Windows.Window Window => new Autodesk.AutoCAD.Windows.Window(Name);
+
         public TransactionManager TransactionManager => Database.TransactionManager;
 
         /// <summary>

@@ -11,8 +11,11 @@
 //                                            a block reference, in model space or in the named block
 //   SOLID <handle> <in block> <colour r,g,b or -> <min x,y,z> <max x,y,z> <shape>
 //                                            a 3D solid (its extents and the shapes it was made from)
+//   ATTDEF <handle> <in block> <tag>         an attribute definition in a block definition
 //   XDATA <handle> <code> <value>            one xdata value of the object, in order; code 1001 starts
 //                                            an application's group, 1000 is a string
+//   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
+//                                            a style named STANDARD takes the place of the default one
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -31,6 +34,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTDURATION", (short)750 },
             { "VTFPS", 7.0 },
             { "INSUNITS", (short)1 },
+            { "CMLSTYLE", "STANDARD" },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -39,12 +43,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly BlockTable blockTable = new BlockTable();
         private readonly RegAppTable regAppTable = new RegAppTable();
         private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
+        private readonly DBDictionary mlineStyles = new DBDictionary();
+        private ObjectId cmlstyle;
 
         internal Database()
         {
             AddObject(blockTable, 1);
             AddObject(regAppTable, 9);
             blockTable.Enter(modelSpace, 0x1F);
+            AddObject(mlineStyles, 0x17);
+            EnterStyle(new MlineStyle { Name = "STANDARD", Elements = { { new MlineStyleElement(0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false },
+                { new MlineStyleElement(-0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false } } }, 0x18);
             TransactionManager = new TransactionManager(this);
         }
 
@@ -56,6 +65,34 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId RegAppTableId => regAppTable.ObjectId;
 
         public TransactionManager TransactionManager { get; }
+
+        public ObjectId MLStyleDictionaryId => mlineStyles.ObjectId;
+
+        /// <summary>The current multiline style (CMLSTYLE); one that is gone falls back to the style that CMLSTYLE names, or STANDARD.</summary>
+        public ObjectId CmlstyleID
+        {
+            get
+            {
+                if (!mlineStyles.Any(e => e.Value == cmlstyle))
+                    cmlstyle = mlineStyles.GetAt(mlineStyles.Contains((string)systemVariables["CMLSTYLE"]) ? (string)systemVariables["CMLSTYLE"] : "STANDARD");
+                systemVariables["CMLSTYLE"] = mlineStyles.NameAt(cmlstyle);
+                return cmlstyle;
+            }
+            set
+            {
+                systemVariables["CMLSTYLE"] = mlineStyles.NameAt(value);
+                cmlstyle = value;
+            }
+        }
+
+        /// <summary>Puts a style read from the file into the style dictionary, in place of one of the same name.</summary>
+        private void EnterStyle(MlineStyle style, long handle)
+        {
+            if (mlineStyles.Contains(style.Name))
+                RemoveObject(GetObject(mlineStyles.Remove(style.Name)));
+            AddObject(style, handle);
+            mlineStyles.SetAt(style.Name, style);
+        }
 
         public UnitsValue Insunits => (UnitsValue)(short)GetSystemVariable("INSUNITS");
 
@@ -178,6 +215,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         }
                         db.AddEntity(s, ReadHandle(parts[1]), parts[2]);
                     }
+                    else if (kind == "MLSTYLE" && parts.Length >= 6)
+                        db.EnterStyle(MlineStyle.FromRecord(line), ReadHandle(parts[1]));
+                    else if (kind == "MLELEMENT" && parts.Length == 4)
+                    {
+                        int[] c = parts[3].Split(',').Select(int.Parse).ToArray();
+                        ((MlineStyle)db.GetObject(new ObjectId(db, ReadHandle(parts[1])))).Elements.Add(new MlineStyleElement(double.Parse(parts[2], CultureInfo.InvariantCulture),
+                            Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.FromArgb(c[0], c[1], c[2]))), false);
+                    }
+                    else if (kind == "MLINE" && parts.Length >= 5)
+                    {
+                        var m = new Mline { Style = db.GetObject(new ObjectId(db, ReadHandle(parts[2]))).ObjectId };
+                        m.Vertices.AddRange(parts.Skip(3).Select(ReadPoint));
+                        db.AddEntity(m, ReadHandle(parts[1]), null);
+                    }
+                    else if (kind == "ATTDEF" && parts.Length == 4)
+                        db.AddEntity(new AttributeDefinition { Tag = parts[3].ToUpperInvariant() }, ReadHandle(parts[1]), parts[2]);
                     else if (kind == "XDATA" && parts.Length >= 4)
                     {
                         DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
@@ -197,7 +250,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
-                        + "SOLID <handle> <in block> <colour> <min> <max> <shape> or XDATA <handle> <code> <value>");
+                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT or MLINE");
                 }
             }
             foreach (var pair in xdata)
@@ -210,6 +263,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             using (var w = new StreamWriter(path))
             {
                 w.WriteLine("; CadHost drawing");
+                _ = CmlstyleID; // brings CMLSTYLE up to date with a renamed or removed style
                 foreach (var pair in systemVariables)
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
                 foreach (ObjectId id in regAppTable)
@@ -217,6 +271,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();
                 foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace))
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
+                foreach (DBDictionaryEntry style in mlineStyles)
+                    w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
                 foreach (BlockTableRecord b in blocks)
                     foreach (Entity e in b.Entities.Select(GetObject))
                     {
@@ -226,9 +282,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         else if (e is BlockReference r)
                             w.WriteLine("INSERT " + r.ObjectId.Handle + " " + r.Name + " " + Pt(r.Position.X, r.Position.Y, r.Position.Z) + " "
                                 + Num(r.Rotation * 180 / Math.PI) + " " + Pt(r.Normal.X, r.Normal.Y, r.Normal.Z) + (owner == null ? "" : " " + owner));
+                        else if (e is Mline m)
+                            w.WriteLine(m.ToRecord());
                         else if (e is Solid3d s)
                             w.WriteLine("SOLID " + s.ObjectId.Handle + " " + b.Name + " " + (s.Color?.ToString() ?? "-") + " "
                                 + Pt(s.Min.X, s.Min.Y, s.Min.Z) + " " + Pt(s.Max.X, s.Max.Y, s.Max.Z) + " " + s.Shape);
+                        else if (e is AttributeDefinition a)
+                            w.WriteLine(a.Write(b.Name));
                         foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }

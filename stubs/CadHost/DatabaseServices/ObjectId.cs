@@ -1,4 +1,6 @@
 // Stand-in for the CAD system: the id of an object of an open drawing database (its handle there).
+using System.Linq;
+
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public struct ObjectId
@@ -12,6 +14,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public static ObjectId Null => default(ObjectId);
 
         public bool IsNull => Database == null;
+
+        /// <summary>True when the id names an object of its drawing that is not erased.</summary>
+        public bool IsValid
+        {
+            get
+            {
+                ObjectId id = this;
+                return !IsNull && Database.Objects.Any(o => o.ObjectId == id && !o.IsErased);
+            }
+        }
 
         public Database Database { get; }
 

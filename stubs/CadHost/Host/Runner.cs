@@ -69,6 +69,10 @@ namespace CadHost
                 var apps = new List<IExtensionApplication>();
                 var commands = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
                 var lisp = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
+                // The host's own LISP functions (those of its services), then the plug-ins' commands and functions.
+                foreach (MethodInfo method in typeof(Runner).Assembly.GetTypes().SelectMany(t => t.GetMethods(BindingFlags.Public | BindingFlags.Static)))
+                    foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
+                        lisp[a.GlobalName] = method;
                 foreach (string path in plugins)
                 {
                     Type[] types;

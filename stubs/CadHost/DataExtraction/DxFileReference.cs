@@ -1,0 +1,34 @@
+// Stand-in for the CAD system: a drawing named in a template: relative to the template's folder when
+// it lies there or below, else by its full path.
+using System;
+using System.IO;
+
+namespace Autodesk.AutoCAD.DataExtraction
+{
+    public sealed class DxFileReference : IDxFileReference
+    {
+        private readonly string path;
+
+        public DxFileReference(string rootPath, string filePath)
+        {
+            RootPath = rootPath ?? "";
+            string full = Path.GetFullPath(Path.Combine(RootPath, filePath));
+            string root = RootPath.Length == 0 ? "" : Path.GetFullPath(RootPath).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
+            path = root.Length > 1 && full.StartsWith(root, StringComparison.OrdinalIgnoreCase) ? full.Substring(root.Length) : full;
+        }
+
+        /// <summary>The folder that the reference was made from.</summary>
+        internal string RootPath { get; }
+
+        public string Resolve(string rootPath)
+        {
+            return Path.GetFullPath(Path.Combine(rootPath ?? "", path));
+        }
+
+        /// <summary>The reference as the template holds it.</summary>
+        public override string ToString()
+        {
+            return path;
+        }
+    }
+}

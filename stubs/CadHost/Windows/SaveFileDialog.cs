@@ -1,0 +1,36 @@
+// Stand-in for the CAD system: its file save dialog, shown as the WinForms one: the title, the
+// default file name, the file type's extension.
+using System.Windows.Forms;
+
+namespace Autodesk.AutoCAD.Windows
+{
+    public class SaveFileDialog
+    {
+        private readonly System.Windows.Forms.SaveFileDialog dialog;
+
+        public SaveFileDialog(string title, string defaultName, string extension, string dialogName, SaveFileDialogFlags flags)
+        {
+            dialog = new System.Windows.Forms.SaveFileDialog
+            {
+                Title = title,
+                FileName = defaultName,
+                DefaultExt = extension,
+                Filter = "*." + extension + "|*." + extension,
+                AddExtension = true
+            };
+        }
+
+        [System.Flags]
+        public enum SaveFileDialogFlags
+        {
+            None = 0
+        }
+
+        public string Filename => dialog.FileName;
+
+        public DialogResult ShowDialog()
+        {
+            return dialog.ShowDialog();
+        }
+    }
+}

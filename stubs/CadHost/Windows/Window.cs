@@ -1,0 +1,13 @@
+// Stand-in for the CAD system: a document's window; its title is the drawing's name.
+namespace Autodesk.AutoCAD.Windows
+{
+    public class Window
+    {
+        internal Window(string text)
+        {
+            Text = text;
+        }
+
+        public string Text { get; }
+    }
+}
