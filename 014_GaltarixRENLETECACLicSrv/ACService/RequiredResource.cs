@@ -1,0 +1,18 @@
+namespace Galtarix.ACService
+{
+    /// <summary>
+    /// A file or folder that a service needs, with the access it needs to it.
+    /// </summary>
+    public class RequiredResource
+    {
+        public RequiredResource(string strPath, AccessTypeEnum eAccessType)
+        {
+            Path = strPath;
+            AccessType = eAccessType;
+        }
+
+        public string Path { get; }
+
+        public AccessTypeEnum AccessType { get; }
+    }
+}
