@@ -6,8 +6,6 @@ using System.Reflection;
 
 using Galtarix.RENLETEC.Forms;
 using Galtarix.RENLETEC.Error;
-using Galtarix.RENLETEC.Logging;
-using Galtarix.AscentCapture.ACLicClnt;
 using Galtarix.RENLETEC.Configuration;
 
 using Galtarix.KHelpFinder;
@@ -59,7 +57,9 @@ namespace Galtarix.AscentCapture.UserInterface
 			}
 			finally
 			{
-				Marshal.ReleaseComObject(oHelpSystem);
+				// Only a COM object can be released; the help finder may be a plain .NET object.
+				if (Marshal.IsComObject(oHelpSystem))
+					Marshal.ReleaseComObject(oHelpSystem);
 			}
 		}
 

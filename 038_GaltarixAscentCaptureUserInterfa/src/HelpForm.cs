@@ -65,7 +65,9 @@ namespace Galtarix.AscentCapture.UserInterface
 			}
 			finally
 			{
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oHelpSystem);
+                // Only a COM object can be released; the help finder may be a plain .NET object.
+                if (System.Runtime.InteropServices.Marshal.IsComObject(oHelpSystem))
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oHelpSystem);
 			}
 		}
 		

@@ -59,8 +59,15 @@ namespace Galtarix.AscentCapture.UserInterface
 			m_oPrintDoc.PrintPage += new PrintPageEventHandler(OnPrintPage);
 		
 			m_oPageSetupDlg.Document	= m_oPrintDoc;
-			// The starting margins are kept so OnPrintPage can detect a change.
-			m_oPageMargins = m_oPageSetupDlg.PageSettings.Margins;
+			// The starting margins are kept so OnPrintPage can detect a change. Mono gives them only
+			// from an installed printer; without one they are first taken when a page is printed.
+			try
+			{
+				m_oPageMargins = m_oPageSetupDlg.PageSettings.Margins;
+			}
+			catch (InvalidPrinterException)
+			{
+			}
 
 			m_oPrintPreviewDlg.Document	= m_oPrintDoc;
 

@@ -1,0 +1,22 @@
+using System.IO;
+using System.Windows.Forms;
+
+namespace Galtarix.KHelpFinder
+{
+	/// <summary>
+	/// The product's help finder (a COM class on Windows, a plain class here): finds the compiled
+	/// help file of an application, named after it beside it (Program.exe gives Program.chm), and
+	/// opens it at a topic. An application without a help file shows nothing.
+	/// </summary>
+	public class KChmHlpClass
+	{
+		public void ShowHelp(string strApplication, int nTopicID)
+		{
+			if (string.IsNullOrEmpty(strApplication))
+				return;
+			string strHelpFile = Path.ChangeExtension(strApplication, ".chm");
+			if (File.Exists(strHelpFile))
+				Help.ShowHelp(null, strHelpFile, HelpNavigator.TopicId, nTopicID.ToString());
+		}
+	}
+}

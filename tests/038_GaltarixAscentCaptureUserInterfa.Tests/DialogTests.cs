@@ -1,0 +1,100 @@
+using System;
+using System.Drawing;
+using System.Runtime.InteropServices;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+
+namespace Galtarix.AscentCapture.UserInterface.Tests
+{
+	public class DialogTests
+	{
+		[Fact]
+		public void WaitDialogRunsTheWorkOnItsThreadShowsProgressAndClosesWhenItEnds()
+		{
+			using (WaitForm oWait = new WaitForm())
+			{
+				oWait.CancelEvent += (s, e) => { };
+				oWait.MaxValue = 4;
+				int nUiThread = Thread.CurrentThread.ManagedThreadId, nWorkThread = 0, nShownValue = -1;
+				bool bCancelShown = false;
+				ProgressBar oBar = Install.Find<ProgressBar>(oWait, "prgWaitProgress");
+				ManualResetEvent oHalfway = new ManualResetEvent(false);
+				oWait.Shown += (s, e) => bCancelShown = Install.Find<Button>(oWait, "cmdCancel").Bottom <= oWait.ClientSize.Height;
+				oWait.ShowDialog(null, () =>
+				{
+					nWorkThread = Thread.CurrentThread.ManagedThreadId;
+					for (int i = 1; i <= 2; i++)
+					{
+						Thread.Sleep(200);
+						oWait.Invoke(new WaitForm.UpdateProgressEventHandler(oWait.OnUpdateProgress), i);
+					}
+					oWait.Invoke(new Action(() => nShownValue = oBar.Value));
+					Thread.Sleep(200);
+				});
+
+				Assert.False(oWait.Visible);
+				Assert.NotEqual(nUiThread, nWorkThread);
+				Assert.Equal(2, nShownValue);
+				Assert.Equal(4, oWait.CurrentValue);
+				Assert.True(bCancelShown);
+				Assert.InRange(oWait.ElapsedTime.TotalMilliseconds, 500, 20000);
+			}
+		}
+
+		[Fact]
+		public void WaitDialogWithoutACancelHandlerShowsTheTimeButNoCancel()
+		{
+			using (WaitForm oWait = new WaitForm())
+			{
+				oWait.ShowTiming = true;
+				string strShown = null;
+				oWait.Shown += (s, e) => strShown = (Install.Find<Label>(oWait, "lblTime").Bottom <= oWait.ClientSize.Height) + "|"
+					+ (Install.Find<Button>(oWait, "cmdCancel").Top < oWait.ClientSize.Height);
+				oWait.ShowDialog(null, () => Thread.Sleep(300));
+				Assert.Equal("True|False", strShown);
+			}
+		}
+
+		[Fact]
+		public void InsertMediaDialogShowsTitleAndMessageAndRetryOrCancelClosesIt()
+		{
+			foreach (string strButton in new[] { "cmdRetry", "cmdCancel" })
+			{
+				using (InsertInstallMediaForm oDialog = new InsertInstallMediaForm("Insert Disk 2", "Insert the second installation disk."))
+				{
+					string strShown = null;
+					DialogResult eResult = Install.Show(oDialog, oDialog.ShowDialog, () => true, () =>
+					{
+						Label oMessage = Install.Find<Label>(oDialog, "lblMessage");
+						strShown = oDialog.Text + "|" + oMessage.Text + "|" + (oMessage.Visible && oMessage.Width > 0);
+						Install.Find<Button>(oDialog, strButton).PerformClick();
+					});
+					Assert.Equal("Insert Disk 2|Insert the second installation disk.|True", strShown);
+					Assert.Equal(strButton == "cmdRetry" ? DialogResult.Retry : DialogResult.Cancel, eResult);
+					Assert.Equal("", oDialog.NewVolume);
+				}
+			}
+		}
+
+		[Fact]
+		public void ANewVolumeClosesTheInsertMediaDialogWithRetryAndItsRoot()
+		{
+			using (InsertInstallMediaForm oDialog = new InsertInstallMediaForm("Insert Disk", "Insert the disk."))
+			{
+				DialogResult eResult = Install.Show(oDialog, oDialog.ShowDialog, () => true, () =>
+				{
+					// A device-arrival broadcast for a volume whose unit mask holds drive E (bit 4).
+					IntPtr pVolume = Marshal.AllocHGlobal(16);
+					Marshal.StructureToPtr(new InsertInstallMediaForm.DEV_BROADCAST_VOLUME { dbcv_size = 16, dbcv_devicetype = 2, dbcv_unitmask = 0x10 | 0x40 }, pVolume, false);
+					Message oMessage = Message.Create(oDialog.Handle, 0x219, new IntPtr(0x8000), pVolume);
+					typeof(Form).GetMethod("WndProc", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+						.Invoke(oDialog, new object[] { oMessage });
+					Marshal.FreeHGlobal(pVolume);
+				});
+				Assert.Equal(DialogResult.Retry, eResult);
+				Assert.Equal(@"E:\", oDialog.NewVolume);
+			}
+		}
+	}
+}
