@@ -233,9 +233,11 @@ namespace Galtarix.ObroVia
 			get { return ReadString(cm_strDatabase, "DBMS"); }
 		}
 
+		/// <summary>A database system is configured and its installation was not marked as undone.</summary>
 		public bool IsDatabaseInstalled
 		{
-			get { return DataArchitecture.Length > 0; }
+			get { return DataArchitecture.Length > 0 && ReadConfigStringValue(cm_strDatabase, "Installed", "1") != "0"; }
+			set { UpdateConfigValue(cm_strDatabase, "Installed", value); }
 		}
 
 		public bool IsStandardArchitecture
@@ -503,16 +505,52 @@ namespace Galtarix.ObroVia
 		public string StatsSqlUserID
 		{
 			get { return ReadString("StatsSqlServer", "UserID"); }
+			set { UpdateConfigValue("StatsSqlServer", "UserID", value); }
 		}
 
 		public string StatsSqlPassword
 		{
 			get { return ReadPassword("StatsSqlServer"); }
+			set { WritePassword("StatsSqlServer", value); }
 		}
 
 		public bool StatsSqlAuthentication
 		{
 			get { return ReadConfigStringValue("StatsSqlServer", "Authentication", Constants.AuthenticationWindows) == Constants.AuthenticationSqlServer; }
+			set { UpdateConfigValue("StatsSqlServer", "Authentication", value ? Constants.AuthenticationSqlServer : Constants.AuthenticationWindows); }
+		}
+
+		/// <summary>Keeps the statistics in a separate SQL Server database.</summary>
+		public void SetStatsDbmsSqlServer(string strServer, string strDatabase, bool bSqlAuthentication, string strUserID, string strPassword)
+		{
+			UpdateConfigValue(cm_strStats, "DBMS", Constants.DbmsSqlServer);
+			UpdateConfigValue("StatsSqlServer", "Server", strServer);
+			UpdateConfigValue("StatsSqlServer", "Database", strDatabase);
+			StatsSqlAuthentication = bSqlAuthentication;
+			StatsSqlUserID = strUserID;
+			StatsSqlPassword = strPassword;
+			StatsUseSeparateDB = true;
+		}
+
+		/// <summary>Keeps the statistics in a separate Oracle schema.</summary>
+		public void SetStatsDbmsOracle(string strServiceName, string strUserID, string strPassword)
+		{
+			UpdateConfigValue(cm_strStats, "DBMS", Constants.DbmsOracle);
+			UpdateConfigValue("StatsOracle", "ServiceName", strServiceName);
+			UpdateConfigValue("StatsOracle", "UserID", strUserID);
+			WritePassword("StatsOracle", strPassword);
+			StatsUseSeparateDB = true;
+		}
+
+		/// <summary>Keeps the statistics in a separate DB2 database.</summary>
+		public void SetStatsDbmsIbmDb2(string strServer, string strDatabase, string strUserID, string strPassword)
+		{
+			UpdateConfigValue(cm_strStats, "DBMS", Constants.DbmsIbmDb2);
+			UpdateConfigValue("StatsIbmDb2", "Server", strServer);
+			UpdateConfigValue("StatsIbmDb2", "Database", strDatabase);
+			UpdateConfigValue("StatsIbmDb2", "UserID", strUserID);
+			WritePassword("StatsIbmDb2", strPassword);
+			StatsUseSeparateDB = true;
 		}
 
 		public string StatsOracleServiceName

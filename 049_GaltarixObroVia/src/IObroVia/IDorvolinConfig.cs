@@ -13,7 +13,7 @@ namespace Galtarix.IObroVia
 		string DataArchitecture { get; }
 		string DatabaseServer { get; }
 		string DatabaseName { get; }
-		bool IsDatabaseInstalled { get; }
+		bool IsDatabaseInstalled { get; set; }
 		bool IsAscentCaptureInstance { get; }
 		bool IsCreatedDatabase { get; set; }
 		bool BatchStorageOption { get; set; }
@@ -47,9 +47,9 @@ namespace Galtarix.IObroVia
 		bool StatsIsDBMSIbmDb2 { get; }
 		string StatsSqlServerInstance { get; }
 		string StatsSqlDatabase { get; }
-		string StatsSqlUserID { get; }
-		string StatsSqlPassword { get; }
-		bool StatsSqlAuthentication { get; }
+		string StatsSqlUserID { get; set; }
+		string StatsSqlPassword { get; set; }
+		bool StatsSqlAuthentication { get; set; }
 		string StatsOracleServiceName { get; }
 		string StatsOracleUserID { get; }
 		string StatsIbmDb2Server { get; }

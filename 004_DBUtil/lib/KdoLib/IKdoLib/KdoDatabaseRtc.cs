@@ -1,0 +1,166 @@
+using System;
+using Galtarix.ObroVia;
+
+namespace Galtarix.IKdoLib
+{
+	/// <summary>
+	/// The administrative face of the capture database: creates it with the library's schema,
+	/// installs the schema into an existing database, writes the default values and keeps the
+	/// USGCB password compliance flag (KGlobal.USGCBCompliant).
+	/// </summary>
+	public class KdoDatabaseRtc : KdoDatabase
+	{
+		/// <summary>Written into KGlobal by Create and InitializeExistingDatabase; set it before them.</summary>
+		public bool USGCBPasswordCompliant { get; set; }
+
+		/// <summary>The tables of the system schema and those of the statistics, in the order that a move copies them.</summary>
+		public static string[] SystemTables
+		{
+			get { return KdoConnections.SchemaTables(KdoConnections.CaptureSchema); }
+		}
+
+		public static string[] StatsTables
+		{
+			get { return KdoConnections.SchemaTables(KdoConnections.StatsSchema); }
+		}
+
+		/// <summary>Creates the configured database with the schema and closes it again.</summary>
+		public void Create()
+		{
+			Attach(KdoErrors.Wrap(() => KdoConnections.CreateMain()));
+			try
+			{
+				InstallSchemas();
+			}
+			finally
+			{
+				Close();
+			}
+		}
+
+		/// <summary>Installs the schema into the configured existing database, unless it holds it already.</summary>
+		public void InitializeExistingDatabase()
+		{
+			Open();
+			try
+			{
+				if (!TableExists("KGlobal"))
+				{
+					InstallSchemas();
+				}
+				else
+				{
+					ExecuteParameters("UPDATE KGlobal SET USGCBCompliant = @p0", USGCBPasswordCompliant ? 1 : 0);
+				}
+			}
+			finally
+			{
+				Close();
+			}
+		}
+
+		private void InstallSchemas()
+		{
+			InstallSchema(KdoConnections.CaptureSchema);
+			InstallSchema(KdoConnections.StatsSchema);
+			ExecuteParameters("INSERT INTO KGlobal (KGlobalID, ServicePack, USGCBCompliant) VALUES (1, @p0, @p1)",
+				(int)DorvolinServicePackNum.DorvolinServicePack1, USGCBPasswordCompliant ? 1 : 0);
+		}
+
+		/// <summary>On the open database: the site of this machine, the modules and the administrator profile, where they are missing.</summary>
+		public void InitDefaultValues()
+		{
+			if (QueryParameters("SELECT COUNT(*) FROM SiteInfo").FieldValueLong(0) == 0)
+			{
+				ExecuteParameters("INSERT INTO SiteInfo (SiteInfoID, SiteID, SiteName, SiteGUID) VALUES (1, 1, @p0, @p1)",
+					Environment.MachineName, Guid.NewGuid().ToString("B").ToUpperInvariant());
+			}
+			string[,] astrProcesses = { { "1", "Administration", "admin.exe" }, { "2", "Scan", "scan.exe" }, { "3", "Validation", "index.exe" },
+				{ "4", "Recognition Server", "fp.exe" }, { "5", "Export", "release.exe" }, { "6", "Database Utility", "dbutil.exe" }, { "7", "Report Viewer", "reportviewer.exe" } };
+			for (int i = 0; i < astrProcesses.GetLength(0); i++)
+			{
+				if (QueryParameters("SELECT COUNT(*) FROM Process WHERE ProcessID = @p0", int.Parse(astrProcesses[i, 0])).FieldValueLong(0) == 0)
+				{
+					ExecuteParameters("INSERT INTO Process (ProcessID, Name, UniqueID) VALUES (@p0, @p1, @p2)", int.Parse(astrProcesses[i, 0]), astrProcesses[i, 1], astrProcesses[i, 2]);
+				}
+			}
+			if (QueryParameters("SELECT COUNT(*) FROM UserProfile WHERE ProfilePrimaryKey = 1").FieldValueLong(0) == 0)
+			{
+				ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Description, Pwd, IsGroup) VALUES (1, @p0, @p1, @p2, @p3, 0)",
+					"Admin", "Administrator", "Built-in administrator", string.Empty);
+				ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (1, 3, 1)");
+				for (int i = 0; i < astrProcesses.GetLength(0); i++)
+				{
+					ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (1, 1, @p0)", int.Parse(astrProcesses[i, 0]));
+				}
+			}
+		}
+
+		/// <summary>KGlobal.USGCBCompliant of the configured database (opened for the read when closed).</summary>
+		public bool IsUSGCBCompliant
+		{
+			get
+			{
+				return WithOpen(() => QueryParameters("SELECT USGCBCompliant FROM KGlobal").FieldValueLong(0) != 0);
+			}
+		}
+
+		/// <summary>Records whether the database's users and roles follow the USGCB password rules.</summary>
+		public void InitCreateUsersRolesForUpgrade(bool bUSGCBCompliant)
+		{
+			USGCBPasswordCompliant = bUSGCBCompliant;
+			WithOpen(() => ExecuteParameters("UPDATE KGlobal SET USGCBCompliant = @p0", bUSGCBCompliant ? 1 : 0));
+		}
+
+		/// <summary>
+		/// Compacts a file database (a batch's own, or one that is no batch's when nBatchID is 0)
+		/// at strLocation; a location that is no file is the configured system database.
+		/// </summary>
+		public void CompactDatabase(string strLocation, int nBatchID)
+		{
+			if (!string.IsNullOrEmpty(strLocation) && System.IO.File.Exists(strLocation))
+			{
+				Attach(KdoErrors.Wrap(() => new DorvolinWorkspace().OpenFileDatabase(strLocation, string.Empty)));
+			}
+			else
+			{
+				OpenExclusive();
+			}
+			try
+			{
+				Compact();
+			}
+			finally
+			{
+				Close();
+			}
+		}
+
+		/// <summary>KGlobal.ServicePack: the schema level of the open database.</summary>
+		public DorvolinServicePackNum ServicePack
+		{
+			get { return (DorvolinServicePackNum)QueryParameters("SELECT ServicePack FROM KGlobal").FieldValueLong(0); }
+			set { ExecuteParameters("UPDATE KGlobal SET ServicePack = @p0", (int)value); }
+		}
+
+		private T WithOpen<T>(Func<T> oAction)
+		{
+			bool bOpened = !IsOpen;
+			if (bOpened)
+			{
+				Open();
+			}
+			try
+			{
+				return oAction();
+			}
+			finally
+			{
+				if (bOpened)
+				{
+					Close();
+				}
+			}
+		}
+	}
+}
