@@ -10,7 +10,6 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.DataExtraction;
 using Autodesk.AutoCAD.DataExtraction.Integration;
-using Autodesk.AutoCAD.DataLinks;
 using Autodesk.AutoCAD.Internal;
 
 namespace Autodesk.AutoCAD.AcDxPublishUi

@@ -1391,6 +1391,12 @@ public class ExColumnHeaderCollection : System.Windows.Forms.ListView.ColumnHead
 		return this [index];
 	}
 
+	// The dialog adds its columns by text alone: they are made as ExColumnHeader too, 60 wide as a
+	// plain header is.
+	public override System.Windows.Forms.ColumnHeader Add (string str) {
+		return Add (str, 60, HorizontalAlignment.Left);
+	}
+
 	public virtual void Insert (int index, ExColumnHeader val) {
 		m_columns.Insert (index, val);
 	}

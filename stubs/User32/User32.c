@@ -1,0 +1,38 @@
+/* Stand-in for the Windows user interface library user32.dll: the calls that part 006's list view
+   makes. Mono's WinForms controls are no native Windows controls: they have no native header or
+   list view that messages could reach, so a message sent to one is answered 0 (no header, no item)
+   and a posted one is not delivered (FALSE). Window message names are registered for real: each
+   name gets its own id from 0xC000 up, the same id each time it is asked for. */
+#include <stdint.h>
+#include <stdlib.h>
+#include <string.h>
+#include <strings.h>
+
+#define MAX_MESSAGES 256
+
+static char *names[MAX_MESSAGES];
+static int count;
+
+int RegisterWindowMessage(const char *name)
+{
+    int i;
+    if (name == NULL || *name == '\0')
+        return 0;
+    for (i = 0; i < count; i++)
+        if (strcasecmp(names[i], name) == 0)
+            return 0xC000 + i;
+    if (count == MAX_MESSAGES)
+        return 0;
+    names[count] = strdup(name);
+    return 0xC000 + count++;
+}
+
+intptr_t SendMessage(void *hwnd, int msg, intptr_t wParam, intptr_t lParam)
+{
+    return 0;
+}
+
+int PostMessage(void *hwnd, int msg, intptr_t wParam, intptr_t lParam)
+{
+    return 0;
+}
