@@ -370,7 +370,7 @@ namespace Galtarix.ObroVia
 
 		public virtual IDorvolinDataReader GetDataReaderFromFunction(string strName, IDorvolinParameterList oParameterList)
 		{
-			return GetDataReader(FormatFunction(strName, oParameterList));
+			return ConnectionGetDataReader(FormatFunctionCall(strName, oParameterList), oParameterList);
 		}
 
 		public virtual int ConnectionExecute(string strSQL, bool bWantReturn)
@@ -424,6 +424,12 @@ namespace Galtarix.ObroVia
 
 		public virtual IDorvolinDataReader ConnectionGetDataReader(string strSQL)
 		{
+			return ConnectionGetDataReader(strSQL, null);
+		}
+
+		/// <summary>Reads statement text whose parameter markers take the values of the list.</summary>
+		protected IDorvolinDataReader ConnectionGetDataReader(string strSQL, IDorvolinParameterList oParameterList)
+		{
 			if (!IsOpen())
 			{
 				Open();
@@ -432,6 +438,7 @@ namespace Galtarix.ObroVia
 			{
 				try
 				{
+					AddParameters(oCommand, oParameterList);
 					return new DorvolinDataReader(oCommand.ExecuteReader());
 				}
 				catch (Exception oException)
@@ -485,6 +492,17 @@ namespace Galtarix.ObroVia
 		public virtual string FormatFunction(string strName, IDorvolinParameterList oParameterList)
 		{
 			return "SELECT " + strName + "(" + FormatArguments(oParameterList) + ")";
+		}
+
+		/// <summary>A query of the function's result with a parameter per value: SELECT name(@a, ...)</summary>
+		protected virtual string FormatFunctionCall(string strName, IDorvolinParameterList oParameterList)
+		{
+			StringBuilder oCall = new StringBuilder("SELECT ").Append(strName).Append('(');
+			for (int i = 0; oParameterList != null && i < oParameterList.Count; i++)
+			{
+				oCall.Append(i > 0 ? ", " : "").Append(ParameterName(oParameterList[i].Name));
+			}
+			return oCall.Append(')').ToString();
 		}
 
 		public virtual string FormatDataReader(string strSql)

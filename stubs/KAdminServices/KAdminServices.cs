@@ -1,5 +1,5 @@
 // Stand-in for the licensing administration library KAdminServices (native, not available). It
-// reports no licence and refuses every activation, deactivation and registration.
+// reports no licence and refuses every activation, deactivation, registration and demo mode.
 namespace Galtarix.GaltarixLicensing.KLC
 {
     /// <summary>
@@ -8,9 +8,6 @@ namespace Galtarix.GaltarixLicensing.KLC
     /// </summary>
     public static class KAdminServices
     {
-        /// <summary>The request succeeded.</summary>
-        public const int KLC_OK = 0;
-
         /// <summary>The request was refused by the licensing service.</summary>
         public const int KLC_REFUSED = 1;
 
@@ -48,6 +45,12 @@ namespace Galtarix.GaltarixLicensing.KLC
 
         /// <summary>Asks to register the OEM installation under a name and code: refused.</summary>
         public static int RegisterOEM(string registrationName, string registrationCode)
+        {
+            return KLC_REFUSED;
+        }
+
+        /// <summary>Asks the licensing service to allow the demo mode: refused.</summary>
+        public static int RequestDemoMode()
         {
             return KLC_REFUSED;
         }

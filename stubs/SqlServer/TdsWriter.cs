@@ -23,13 +23,6 @@ namespace SqlServer
             W.Write(Encoding.Unicode.GetBytes(s));
         }
 
-        public void UsVarChar(string s)
-        {
-            s = s ?? "";
-            W.Write((ushort)s.Length);
-            W.Write(Encoding.Unicode.GetBytes(s));
-        }
-
         // One ENVCHANGE token whose new and old values are strings.
         public void EnvChange(byte type, string newValue, string oldValue)
         {

@@ -178,8 +178,13 @@ namespace AdministrationConsole.Tests
             Action restore = SetMachineValue(@"Software\Galtarix\Condor", Utilities.c_VRSEliteDemo, null);
             try
             {
-                Assert.Equal(0, RunProcess("/toggledemomode"));
-                Assert.True(Utilities.VRSEliteDemoMode);
+                // Demo mode is a trial gate: the licensing library refuses it, and the setting stays off.
+                Assert.Equal(1, RunProcess("/toggledemomode"));
+                Assert.Contains("Unable to toggle", LogText);
+                Assert.False(Utilities.VRSEliteDemoMode);
+
+                // Switching it off needs no permission.
+                Utilities.VRSEliteDemoMode = true;
                 Assert.Equal(0, RunProcess("-toggledemomode"));
                 Assert.False(Utilities.VRSEliteDemoMode);
             }

@@ -59,6 +59,11 @@ namespace Galtarix.ObroVia.Tests
             Assert.False(oReader.MoveNextRow());
             oReader.CloseReader();
 
+            oReader = oConnection.GetDataReaderFromFunction("UPPER", Parameters(
+                new DorvolinParameter("Text", "O'Brien", ObroViaDataTypeEnum.DorvolinTypeChar, DorvolinParameterDirection.DorvolinParamInput, 50)));
+            Assert.Equal("O'BRIEN", oReader.GetFieldValue(0));
+            oReader.CloseReader();
+
             oConnection.Execute("CREATE PROCEDURE CountBatches @Count INT OUTPUT AS SELECT @Count = COUNT(*) FROM Batch", false);
             DorvolinParameterList oOutput = Parameters(
                 new DorvolinParameter("Count", null, ObroViaDataTypeEnum.dorvolinInt32, DorvolinParameterDirection.DorvolinParamOutput, 0));

@@ -194,6 +194,7 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
             this.okButton_.AccessibleName = resources.GetString("okButton_.AccessibleName");
             this.okButton_.Anchor = ((System.Windows.Forms.AnchorStyles)(resources.GetObject("okButton_.Anchor")));
             this.okButton_.BackgroundImage = ((System.Drawing.Image)(resources.GetObject("okButton_.BackgroundImage")));
+            this.okButton_.DialogResult = System.Windows.Forms.DialogResult.OK;
             this.okButton_.Dock = ((System.Windows.Forms.DockStyle)(resources.GetObject("okButton_.Dock")));
             this.okButton_.Enabled = ((bool)(resources.GetObject("okButton_.Enabled")));
             this.okButton_.FlatStyle = ((System.Windows.Forms.FlatStyle)(resources.GetObject("okButton_.FlatStyle")));

@@ -22,5 +22,10 @@ namespace Galtarix.VRS.Administration.Console.Licensing
         {
             return KAdminServices.RegisterOEM(registrationName, registrationCode);
         }
+
+        public int RequestDemoMode()
+        {
+            return KAdminServices.RequestDemoMode();
+        }
     }
 }

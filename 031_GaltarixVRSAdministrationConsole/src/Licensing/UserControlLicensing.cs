@@ -167,9 +167,21 @@ namespace Galtarix.VRS.Administration.Console.Licensing
             return result;
         }
 
-        /// <summary>Switches the Elite demo mode setting on or off.</summary>
+        /// <summary>
+        /// Switches the Elite demo mode setting off, or on when the licensing library allows it;
+        /// the library's status code, 0 for success.
+        /// </summary>
         public int ToggleDemoMode()
         {
+            if (!Utilities.VRSEliteDemoMode)
+            {
+                int result = m_LicenseManager.RequestDemoMode();
+                if (result != 0)
+                {
+                    return result;
+                }
+            }
+
             Utilities.VRSEliteDemoMode = !Utilities.VRSEliteDemoMode;
             return 0;
         }

@@ -14,12 +14,31 @@ namespace Autodesk.AutoCAD.ApplicationServices
         /// <summary>Shows the form as a modal WinForms dialog over the host.</summary>
         public static DialogResult ShowModalDialog(Form formToShow)
         {
-            return formToShow.ShowDialog();
+            return ShowModalDialog(null, formToShow);
         }
 
         public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow)
         {
+            DeferButtonResults(formToShow, formToShow);
             return formToShow.ShowDialog(owner);
+        }
+
+        /// <summary>
+        /// As on .NET, a button's DialogResult closes the dialog only after the button's Click handlers
+        /// have run; Mono would raise Closing and close it before them.
+        /// </summary>
+        private static void DeferButtonResults(Form form, Control parent)
+        {
+            foreach (Control control in parent.Controls)
+            {
+                if (control is Button button && button.DialogResult != DialogResult.None)
+                {
+                    DialogResult result = button.DialogResult;
+                    button.DialogResult = DialogResult.None;
+                    button.Click += (s, e) => form.DialogResult = result;
+                }
+                DeferButtonResults(form, control);
+            }
         }
 
         /// <summary>There is no help viewer here: the topic asked for is written to the command line.</summary>

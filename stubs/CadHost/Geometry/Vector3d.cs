@@ -13,8 +13,6 @@ namespace Autodesk.AutoCAD.Geometry
             Z = z;
         }
 
-        internal static Vector3d XAxis => new Vector3d(1, 0, 0);
-
         internal static Vector3d YAxis => new Vector3d(0, 1, 0);
 
         public static Vector3d ZAxis => new Vector3d(0, 0, 1);

@@ -16,8 +16,6 @@ namespace Autodesk.AutoCAD.Runtime
         /// <summary>The language of the product: the stand-in is the English (United States) one.</summary>
         public int ProductLcid => 1033;
 
-        internal IList<string> LoadedApps => loaded.AsReadOnly();
-
         public bool LoadApp(string fileName, bool printErrors, bool asCommand)
         {
             if (!loaded.Exists(n => string.Equals(n, fileName, StringComparison.OrdinalIgnoreCase)))

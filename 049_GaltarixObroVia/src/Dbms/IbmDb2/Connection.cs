@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Linq;
 using Galtarix.IObroVia;
 
 namespace Galtarix.ObroVia.Dbms.IbmDb2
@@ -70,6 +71,13 @@ namespace Galtarix.ObroVia.Dbms.IbmDb2
 		public override string FormatFunction(string strName, IDorvolinParameterList oParameterList)
 		{
 			return "VALUES " + strName + "(" + FormatArguments(oParameterList) + ")";
+		}
+
+		/// <summary>VALUES name(?, ...): the values are bound in list order.</summary>
+		protected override string FormatFunctionCall(string strName, IDorvolinParameterList oParameterList)
+		{
+			int nCount = oParameterList == null ? 0 : oParameterList.Count;
+			return "VALUES " + strName + "(" + string.Join(", ", Enumerable.Repeat("?", nCount)) + ")";
 		}
 
 		public override string[] GetSchema()

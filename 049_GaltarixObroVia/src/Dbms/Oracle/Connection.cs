@@ -86,6 +86,12 @@ namespace Galtarix.ObroVia.Dbms.Oracle
 			return "SELECT " + strName + "(" + FormatArguments(oParameterList) + ") FROM DUAL";
 		}
 
+		/// <summary>SELECT name(:a, ...) FROM DUAL</summary>
+		protected override string FormatFunctionCall(string strName, IDorvolinParameterList oParameterList)
+		{
+			return base.FormatFunctionCall(strName, oParameterList) + " FROM DUAL";
+		}
+
 		public override string[] GetSchema()
 		{
 			return new SchemaGetter(this).GetSchema();
