@@ -227,6 +227,10 @@ Partial Friend Class BatchInfoEditor
 
     End Function
 
+    Private Sub UnlockBatch(ByVal oBatch As Galtarix.AbsDB.AbsBatch)
+        m_oAbsOps.UnlockBatch(oBatch)
+    End Sub
+
     Private Function ReadStringFromFile(ByRef hFile As Short, ByRef StartByte As Short, ByRef DataLen As Short) As String
         Dim Result As String
         Dim TempString As String
@@ -256,7 +260,7 @@ Partial Friend Class BatchInfoEditor
             If disposing Then
                 If m_oAbsOps IsNot Nothing Then
                     m_oAbsOps.CloseBatchCatDb()
-                    Marshal.ReleaseComObject(m_oAbsOps)
+                    If Marshal.IsComObject(m_oAbsOps) Then Marshal.ReleaseComObject(m_oAbsOps)
                 End If
             End If
         End If

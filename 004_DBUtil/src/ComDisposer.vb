@@ -19,7 +19,8 @@ Friend Class ComDisposer
 
     Public Sub Dispose() Implements System.IDisposable.Dispose
         If Me.comObject IsNot Nothing Then
-            Marshal.ReleaseComObject(comObject)
+            ' Only a COM object has a reference count to release; a plain .NET object is left to the GC.
+            If Marshal.IsComObject(comObject) Then Marshal.ReleaseComObject(comObject)
             Me.comObject = Nothing
         End If
     End Sub

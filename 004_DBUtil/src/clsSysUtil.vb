@@ -12,18 +12,23 @@ Friend Class clsSysUtil
 
         strComputer = ADSI_WINNT & strComputer
 
-        Using AdsiEntry As New DirectoryEntry(strComputer)
-            Dim AdsiChildren As DirectoryEntries = AdsiEntry.Children
-            For Each Child As DirectoryEntry In AdsiChildren
-                Try
-                    If Child.SchemaClassName = "User" Then
-                        usersList.Add(Child.Name)
-                    End If
-                Finally
-                    Child.Dispose()
-                End Try
-            Next
-        End Using
+        ' A computer or domain whose directory cannot be read (or a system without the WinNT
+        ' provider) gives no users, which the caller reports.
+        Try
+            Using AdsiEntry As New DirectoryEntry(strComputer)
+                Dim AdsiChildren As DirectoryEntries = AdsiEntry.Children
+                For Each Child As DirectoryEntry In AdsiChildren
+                    Try
+                        If Child.SchemaClassName = "User" Then
+                            usersList.Add(Child.Name)
+                        End If
+                    Finally
+                        Child.Dispose()
+                    End Try
+                Next
+            End Using
+        Catch ex As Exception When TypeOf ex Is System.Runtime.InteropServices.COMException OrElse TypeOf ex Is UriFormatException
+        End Try
         Return usersList
     End Function
 End Class

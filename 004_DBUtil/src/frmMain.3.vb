@@ -125,7 +125,7 @@ Partial Friend Class frmMain
 			Return BCDb.UniqueDocID
 		Finally
 			BCDb.CloseBatchCatDb()
-			Marshal.ReleaseComObject(BCDb)
+			If Marshal.IsComObject(BCDb) Then Marshal.ReleaseComObject(BCDb)
 		End Try
 	End Function
 

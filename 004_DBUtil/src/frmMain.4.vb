@@ -16,7 +16,7 @@ Partial Friend Class frmMain
 
 #Region "Database Functions"
 
-    Private Sub DoTheWork(ByRef eType As Constants.DatabaseRepairTypes)
+    Private Sub DoTheWork(ByRef eType As Constants_Renamed.DatabaseRepairTypes)
         Dim oItem As ListViewItem
 
         Try
@@ -28,9 +28,9 @@ Partial Friend Class frmMain
             End If
             nProcessedCount = 0
             frmStatus.Show()
-            If eType = Constants.DatabaseRepairTypes.Compact Then
+            If eType = Constants_Renamed.DatabaseRepairTypes.Compact Then
                 frmStatus.Text = My.Resources.Resources.Compact
-            ElseIf eType = Constants.DatabaseRepairTypes.Repair Then
+            ElseIf eType = Constants_Renamed.DatabaseRepairTypes.Repair Then
                 frmStatus.Text = My.Resources.Resources.Repair
             End If
             ' The form stays disabled while DoEvents pumps messages, so the user cannot start
@@ -48,9 +48,9 @@ Partial Friend Class frmMain
                     ' catalog compact or repair. Every other row is passed to CompactDB for
                     ' both Compact and Repair.
                     If oItem.SubItems.Item(1).Text = "S" And oItem.Text <> "PubTypeTemplate" Then
-                        If eType = Constants.DatabaseRepairTypes.Compact Then
+                        If eType = Constants_Renamed.DatabaseRepairTypes.Compact Then
                             Utilities.CompactBCDB()
-                        ElseIf eType = Constants.DatabaseRepairTypes.Repair Then
+                        ElseIf eType = Constants_Renamed.DatabaseRepairTypes.Repair Then
                             Utilities.RepairBCDB()
                         End If
                     Else
@@ -190,7 +190,7 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub btnRepair_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btnRepair.Click
-        DoTheWork(Constants.DatabaseRepairTypes.Repair)
+        DoTheWork(Constants_Renamed.DatabaseRepairTypes.Repair)
         lstDBInfo.Focus()
     End Sub
 #End Region
@@ -266,7 +266,7 @@ Partial Friend Class frmMain
                         oOpsSess.UniqueDocID = nID
                     Finally
                         oOpsSess.CloseBatchCatDb()
-                        Runtime.InteropServices.Marshal.ReleaseComObject(oOpsSess)
+                        If Marshal.IsComObject(oOpsSess) Then Marshal.ReleaseComObject(oOpsSess)
                     End Try
                 End If
                 ShowMsgBox(My.Resources.Resources.UniqueDocIDChanged, MsgBoxStyle.Information)
@@ -624,6 +624,8 @@ Partial Friend Class frmMain
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         Dim oDorvolinConfig As Galtarix.IObroVia.IDorvolinConfig
         MyBase.OnLoad(e)
+        ' The main window takes the splash screen's place.
+        My.Application.CloseSplashScreen()
 
         ' Don't set the BCDB name when we are installing the database because we are
         ' going to have to set the company first

@@ -1,0 +1,144 @@
+Imports Galtarix.RENLETEC.Configuration
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The capture directory of the tests (its ServerFiles folder is ServerPath in the registry) and one
+''' stubs/SqlServer on a free port, with a database that the program's own install code creates.
+''' </summary>
+Friend Module TestEnvironment
+    Friend Const User As String = "sa"
+    Friend Const Password As String = "StandIn#1"
+    Private m_oServer As SqlServer.Server
+    Private m_oStandard As SqlServer.Server
+
+    Friend ReadOnly ServerPath As String = CreateServerPath()
+
+    Private Function CreateServerPath() As String
+        Dim strRoot As String = Path.Combine(Path.GetTempPath(), "dbutil-tests-" & Guid.NewGuid().ToString("N"))
+        Dim strServerPath As String = Path.Combine(strRoot, "ServerFiles")
+        Directory.CreateDirectory(strServerPath)
+        AscentInfo.SetRegistrySetting("ServerPath", strServerPath, True)
+        AddHandler AppDomain.CurrentDomain.DomainUnload,
+            Sub(oSender, oArgs)
+                If m_oServer IsNot Nothing Then m_oServer.Stop()
+                If m_oStandard IsNot Nothing Then m_oStandard.Stop()
+                Try
+                    Directory.Delete(strRoot, True)
+                Catch ex As IOException
+                End Try
+            End Sub
+        Return strServerPath
+    End Function
+
+    Friend ReadOnly Property ServerName As String
+        Get
+            If m_oServer Is Nothing Then
+                m_oServer = SqlServer.Program.Start(0, Path.Combine(ServerPath, "Data"), User, Password)
+            End If
+            Return "127.0.0.1," & m_oServer.Port
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The product's own instance (the Standard configuration), which takes the configuration's own login.
+    ''' </summary>
+    Friend ReadOnly Property StandardName As String
+        Get
+            If m_oStandard Is Nothing Then
+                m_oStandard = SqlServer.Program.Start(0, Path.Combine(ServerPath, "Standard"), User, "<msde-password>")
+            End If
+            Return "127.0.0.1," & m_oStandard.Port
+        End Get
+    End Property
+
+    Friend ReadOnly Property ConfigFile As String
+        Get
+            Return Path.Combine(ServerPath, Galtarix.ObroVia.DorvolinConfig.ConfigFileName)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' No database configured: the state of a new installation.
+    ''' </summary>
+    Friend Sub ResetConfig()
+        File.Delete(ConfigFile)
+    End Sub
+
+    ''' <summary>
+    ''' Creates a new database on the stand-in server through the SQL Server control's install, as
+    ''' the database tab does, and returns its name.
+    ''' </summary>
+    Friend Function InstallDatabase() As String
+        ResetConfig()
+        Dim strName As String = "Capture" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using oControl As New ctlSqlServer
+            FillSqlServer(oControl, strName, True)
+            oControl.Install(GetIDorvolinConfig(), False)
+        End Using
+        Return strName
+    End Function
+
+    Friend Sub FillSqlServer(ByVal oControl As ctlSqlServer, ByVal strDatabase As String, ByVal bCreate As Boolean)
+        oControl.cboDBServerName.Text = ServerName
+        oControl.txtDBDatabaseName.Text = strDatabase
+        oControl.optDBSqlServerAuth.Checked = True
+        oControl.txtDBAuthLoginID.Text = User
+        oControl.txtDBAuthPassword.Text = Password
+        oControl.chkCreateNewDatabase.Checked = bCreate
+    End Sub
+
+    ''' <summary>
+    ''' A value read from the configured database.
+    ''' </summary>
+    Friend Function QueryValue(ByVal strSql As String) As Object
+        Using oDb As New Galtarix.IKdoLib.KdoDatabaseRtc
+            oDb.Open()
+            Return oDb.OpenRecordset(strSql).FieldValue(0)
+        End Using
+    End Function
+End Module
+
+''' <summary>
+''' Answers the program's dialogs while a test runs on the form's thread: message boxes (their texts
+''' are kept, the answer is the next queued one, else Yes or OK) and, through Handle, any other form.
+''' </summary>
+Friend NotInheritable Class DialogAnswerer
+    Implements IDisposable
+
+    Private ReadOnly m_oTimer As New Timer With {.Interval = 50}
+    Friend ReadOnly Messages As New List(Of String)
+    Friend ReadOnly Answers As New Queue(Of DialogResult)
+    Friend Handle As Action(Of Form)
+
+    Public Sub New()
+        AddHandler m_oTimer.Tick, AddressOf OnTick
+        m_oTimer.Start()
+    End Sub
+
+    Private Sub OnTick(ByVal oSender As Object, ByVal oArgs As EventArgs)
+        For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not oForm.Visible Then Continue For
+            If oForm.GetType().Name = "MessageBoxForm" Then
+                Dim strText As String = CStr(oForm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oForm))
+                If oForm.Tag IsNot Nothing Then Continue For
+                oForm.Tag = "answered"
+                Messages.Add(strText)
+                Dim eButtons As MessageBoxButtons = CType(oForm.GetType().GetField("msgbox_buttons", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oForm), MessageBoxButtons)
+                If Answers.Count > 0 Then
+                    oForm.DialogResult = Answers.Dequeue()
+                ElseIf eButtons = MessageBoxButtons.YesNo OrElse eButtons = MessageBoxButtons.YesNoCancel Then
+                    oForm.DialogResult = DialogResult.Yes
+                Else
+                    oForm.DialogResult = DialogResult.OK
+                End If
+            ElseIf Handle IsNot Nothing Then
+                Handle(oForm)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_oTimer.Dispose()
+    End Sub
+End Class
