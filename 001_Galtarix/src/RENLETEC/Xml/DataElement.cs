@@ -232,6 +232,7 @@ namespace Galtarix.RENLETEC.Xml {
                 try
                 {
                     m_oXmlDoc.Save(strXmlFile);
+                    bNeedsRetry = false;
                 }
                 catch
                 {

@@ -1,0 +1,146 @@
+using System;
+using System.IO;
+using System.Threading;
+using System.Threading.Tasks;
+using System.Xml;
+using Galtarix.RENLETEC.Xml;
+using Xunit;
+
+namespace Galtarix.Tests
+{
+    public class DataElementTests : IDisposable
+    {
+        const string Dtd =
+            "<!ELEMENT Catalog (Item*)>\n" +
+            "<!ELEMENT Item (#PCDATA)>\n" +
+            "<!ATTLIST Item Id CDATA #REQUIRED Count CDATA #IMPLIED Done CDATA #IMPLIED>\n";
+        const string Header = "<?xml version=\"1.0\"?>\n<!DOCTYPE Catalog SYSTEM \"catalog.dtd\">\n";
+
+        readonly string m_strDir = Path.Combine(Path.GetTempPath(), "001tests_" + Guid.NewGuid().ToString("N"));
+
+        public DataElementTests()
+        {
+            Directory.CreateDirectory(m_strDir);
+            File.WriteAllText(Path.Combine(m_strDir, "catalog.dtd"), Dtd);
+        }
+
+        public void Dispose() => Directory.Delete(m_strDir, true);
+
+        string Write(string strName, string strBody)
+        {
+            string strPath = Path.Combine(m_strDir, strName);
+            File.WriteAllText(strPath, Header + strBody);
+            return strPath;
+        }
+
+        static DataElement Load(string strPath)
+        {
+            var oDoc = new DataElement();
+            oDoc.LoadFromFile(strPath);
+            return oDoc;
+        }
+
+        [Fact]
+        public void LoadFromFileChecksTheDtd()
+        {
+            var oDoc = Load(Write("good.xml", "<Catalog><Item Id=\"a\">first</Item><Item Id=\"b\"/></Catalog>"));
+            Assert.Equal("Catalog", oDoc.GetElementName());
+            Assert.Equal("first", oDoc.FindChildElementByAttribute("Item", "Id", "a").ElementText);
+
+            // An element that the DTD does not declare, and an Item without its required Id.
+            Assert.ThrowsAny<XmlException>(() => Load(Write("bad1.xml", "<Catalog><Other/></Catalog>")));
+            Assert.ThrowsAny<XmlException>(() => Load(Write("bad2.xml", "<Catalog><Item/></Catalog>")));
+
+            // Without validation the same file loads, and the DTD is not even read.
+            File.Delete(Path.Combine(m_strDir, "catalog.dtd"));
+            var oLoose = new DataElement();
+            oLoose.LoadFromFile(Path.Combine(m_strDir, "bad1.xml"), ValidationType.None);
+            Assert.NotNull(oLoose.FindChildElementByName("Other"));
+        }
+
+        [Fact]
+        public void FindCreateEditSaveRoundTrip()
+        {
+            string strPath = Write("catalog.xml", "<Catalog><Item Id=\"a\" Count=\"3\">first</Item></Catalog>");
+            var oDoc = Load(strPath);
+
+            DataElement oItem = oDoc.FindChildElementByName("Item");
+            oItem.SetLongAttribute("Count", oItem.GetLongAttribute("Count") + 1);
+            oItem.ElementText = "changed";
+            DataElement oNew = oDoc.CreateChildElement("Item");
+            oNew.SetStringAttribute("Id", "b");
+            oNew.SetBooleanAttribute("Done", true);
+            oDoc.Save(strPath);
+
+            var oReread = Load(strPath);
+            Assert.Equal(4, oReread.FindChildElementByAttribute("Item", "Id", "a").GetIntAttribute("Count"));
+            Assert.Equal("changed", oReread.FindChildElementByAttribute("Item", "Id", "a").ElementText);
+            Assert.True(oReread.FindChildElementByAttribute("Item", "Id", "b").GetBooleanAttribute("Done"));
+            var oItems = oReread.FindChildElementsByName("Item");
+            int nCount = 0;
+            while (oItems.MoveNext()) nCount++;
+            Assert.Equal(2, nCount);
+        }
+
+        [Fact]
+        public void MissingRequiredChildThrowsWithItsName()
+        {
+            var oDoc = new DataElement("Catalog");
+            Assert.Null(oDoc.FindChildElementByName("Item"));
+            Assert.Null(oDoc.FindChildElementByAttribute("Item", "Id", "a"));
+            var oExc = Assert.Throws<ChildNotFoundException>(() => oDoc.FindChildElementByName("Item", true));
+            Assert.Contains("Item", oExc.Message);
+            Assert.Throws<ChildNotFoundException>(() => oDoc.FindChildElementsByName("Item", true));
+            Assert.True(oDoc.FindSingleChildElementByName("Item").IsNull());
+        }
+
+        [Fact]
+        public void BooleanAttributeAcceptsNumbersAndWords()
+        {
+            var oElem = new DataElement();
+            oElem.SetXmlString("<E a=\"1\" b=\"0\" c=\"true\" d=\"False\" e=\"maybe\" f=\"7\"/>");
+            Assert.True(oElem.GetBooleanAttribute("a"));
+            Assert.False(oElem.GetBooleanAttribute("b", true));
+            Assert.True(oElem.GetBooleanAttribute("c"));
+            Assert.False(oElem.GetBooleanAttribute("d", true));
+            Assert.True(oElem.GetBooleanAttribute("e", true));
+            Assert.True(oElem.GetBooleanAttribute("f"));
+            Assert.True(oElem.GetBooleanAttribute("missing", true));
+        }
+
+        [Fact]
+        public void BinaryAttributeIsHexAndRejectsBadText()
+        {
+            var oElem = new DataElement("E");
+            oElem.SetBinaryAttribute("bin", new byte[] { 0x00, 0x0f, 0xab, 0xff });
+            Assert.Equal("000fabff", oElem.GetStringAttribute("bin"));
+            Assert.Equal(new byte[] { 0x00, 0x0f, 0xab, 0xff }, oElem.GetBinaryAttribute("bin"));
+            oElem.SetStringAttribute("odd", "abc");
+            oElem.SetStringAttribute("nothex", "zz");
+            Assert.Null(oElem.GetBinaryAttribute("odd"));
+            Assert.Null(oElem.GetBinaryAttribute("nothex"));
+            Assert.Empty(oElem.GetBinaryAttribute("missing"));
+        }
+
+        [Fact]
+        public void SaveWaitsWhileTheFileIsHeldElsewhere()
+        {
+            string strPath = Write("held.xml", "<Catalog/>");
+            var oDoc = Load(strPath);
+            oDoc.CreateChildElement("Item").SetStringAttribute("Id", "x");
+
+            var oHold = new FileStream(strPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None);
+            var oRelease = new Timer(_ => oHold.Dispose(), null, 600, Timeout.Infinite);
+            Assert.True(Task.Run(() => oDoc.Save(strPath)).Wait(10000), "Save did not finish");
+            oRelease.Dispose();
+
+            var oReread = Load(strPath);
+            Assert.NotNull(oReread.FindChildElementByAttribute("Item", "Id", "x"));
+
+            // A folder that does not exist is no contention: the error comes at once.
+            var oStart = DateTime.Now;
+            Assert.ThrowsAny<IOException>(() => oDoc.Save(Path.Combine(m_strDir, "nofolder", "x.xml")));
+            Assert.True(DateTime.Now - oStart < TimeSpan.FromSeconds(2));
+        }
+    }
+}
