@@ -23,13 +23,6 @@ Public Class JobTests
         Return oMain
     End Function
 
-    Private Shared Sub Execute(ByVal strSql As String)
-        Using oDb As New Galtarix.IKdoLib.KdoDatabaseRtc
-            oDb.Open()
-            oDb.Execute(strSql, False)
-        End Using
-    End Sub
-
     Private Shared Sub AddBatchClass()
         Execute("INSERT INTO BatchDef (BatchDefID, Name) VALUES (1, 'Invoices')")
         Execute("INSERT INTO DocumentDef (DocumentDefID, BatchDefID, Name) VALUES (1, 1, 'Invoice')")

@@ -89,6 +89,16 @@ Friend Module TestEnvironment
     End Sub
 
     ''' <summary>
+    ''' Runs a statement on the configured database.
+    ''' </summary>
+    Friend Sub Execute(ByVal strSql As String)
+        Using oDb As New Galtarix.IKdoLib.KdoDatabaseRtc
+            oDb.Open()
+            oDb.Execute(strSql, False)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A value read from the configured database.
     ''' </summary>
     Friend Function QueryValue(ByVal strSql As String) As Object

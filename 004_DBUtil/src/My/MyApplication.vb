@@ -310,6 +310,25 @@ Partial Friend Class MyApplication
             Return
         End Try
 
+        ' The key file is checked before ACConfig.xml changes, so that a missing or invalid file
+        ' leaves the stored password readable with the key it was written with.
+        Try
+            Using fs As StreamReader = New StreamReader(strPrivatekey)
+                Dim key As String = fs.ReadToEnd()
+                ' The file must hold Base64 for a 16- or 32-byte AES key, which is 24 or 44
+                ' characters. Surrounding whitespace such as a trailing newline is accepted.
+                Dim keyBytes As Byte() = Convert.FromBase64String(key)
+
+                If (keyBytes.Length = 16) OrElse (keyBytes.Length = 32) Then
+                Else
+                    Throw New Exception("Invalid private key length.")
+                End If
+            End Using
+        Catch ex As Exception
+            oLog.LogError("SetCustomKey Save File", 0, 0, 0, 0, 0, ex.Message, "", "")
+            Return
+        End Try
+
         ' 2) Write PasswordEncryptionAlgorithm and PasswordInitializationVector under \\Server\KCStore\ACConfig.xml - PasswordEncryptionAlgorithm and PasswordInitializationVector. 
         Try
             Dim pACConfig As Galtarix.ACConfiguration.IACConfig = New Galtarix.ACConfiguration.ACConfig()
@@ -335,8 +354,8 @@ Partial Friend Class MyApplication
             aesProvider.GenerateIV()
             dPasswordInitializationVector.ElementText = Convert.ToBase64String(aesProvider.IV)
 
-            ' Later failures do not undo this write. If step 3 fails, ACConfig.xml already holds
-            ' the new algorithm and IV.
+            ' Later failures do not undo this write. If the copy in step 3 fails, ACConfig.xml
+            ' already holds the new algorithm and IV.
             pACConfig.Write(dNode.GetXmlString(True))
         Catch ex As Exception
             oLog.LogError("SetCustomKey Write", 0, 0, 0, 0, 0, ex.Message, "", "")
@@ -346,18 +365,6 @@ Partial Friend Class MyApplication
 
         ' 3) Save GaltarixCapture.key in the Server Folder.
         Try
-            Using fs As StreamReader = New StreamReader(strPrivatekey)
-                Dim key As String = fs.ReadToEnd()
-                ' The file must hold Base64 for a 16- or 32-byte AES key, which is 24 or 44
-                ' characters. Surrounding whitespace such as a trailing newline is accepted.
-                Dim keyBytes As Byte() = Convert.FromBase64String(key)
-
-                If (keyBytes.Length = 16) OrElse (keyBytes.Length = 32) Then
-                Else
-                    Throw New Exception("Invalid private key length.")
-                End If
-            End Using
-
             ' The key file is copied unchanged and replaces any existing GaltarixCapture.key.
             File.Copy(strPrivatekey, Path.Combine(AscentInfo.ServerPath, "GaltarixCapture.key"), True)
         Catch ex As Exception

@@ -54,6 +54,26 @@ namespace Galtarix.IKdoLib
 			return new ObroViaSqlServer().Create(oConfig);
 		}
 
+		/// <summary>
+		/// The configured system (bStats: statistics) database through a connection that writes its
+		/// statements to PatchDB.sql (SQL Server and Oracle; reads still go to the database).
+		/// </summary>
+		internal static IDorvolinConnection Script(bool bStats)
+		{
+			DorvolinConfig oConfig = new DorvolinConfig();
+			IAcSystemWorkspace oWorkspace;
+			if (bStats ? oConfig.StatsUseSeparateDB && oConfig.StatsIsDBMSOracle : oConfig.IsDBMSOracle)
+			{
+				oWorkspace = new ObroVia.Dbms.Oracle.AcSystemWorkspace();
+			}
+			else
+			{
+				oWorkspace = new ObroVia.Dbms.MsSql.AcSystemWorkspace();
+			}
+			oWorkspace.OutputCommandToText = true;
+			return bStats ? oWorkspace.CreateStatsConnection() : oWorkspace.CreateConnection();
+		}
+
 		/// <summary>A connection to a SQL Server database; bCreate creates the database first (error 4015 when it exists).</summary>
 		internal static IDorvolinConnection SqlServer(string strServer, string strDatabase, bool bSqlAuthentication, string strUserID, string strPassword, bool bCreate)
 		{

@@ -240,6 +240,26 @@ namespace Galtarix.IKdoLib
 			m_oTables.Clear();
 		}
 
+		/// <summary>
+		/// Takes the schema of the open database (bStats: its statistics tables) from level eFrom to
+		/// eTo one level at a time, through the scripts shipped with the library: Schema/CapturePatch1.sql
+		/// raises the system database from level 0 to 1, Schema/CaptureUnPatch1.sql lowers it again
+		/// (StatsPatch1/StatsUnPatch1 for the statistics). The system scripts record the level in
+		/// KGlobal.ServicePack.
+		/// </summary>
+		public void ChangeSchemaLevel(bool bStats, DorvolinServicePackNum eFrom, DorvolinServicePackNum eTo)
+		{
+			string strSchema = bStats ? KdoConnections.StatsSchema : KdoConnections.CaptureSchema;
+			for (int n = (int)eFrom; n < (int)eTo; n++)
+			{
+				InstallSchema(strSchema + "Patch" + (n + 1));
+			}
+			for (int n = (int)eFrom; n > (int)eTo; n--)
+			{
+				InstallSchema(strSchema + "UnPatch" + n);
+			}
+		}
+
 		#region Statements with parameters
 
 		/// <summary>Runs SQL whose values are @p0, @p1... given in aoValues.</summary>

@@ -59,12 +59,61 @@ namespace Galtarix.IKdoLib
 			}
 		}
 
+		/// <summary>The schema level that this library's scripts install and the patch brings databases to.</summary>
+		public const DorvolinServicePackNum CurrentServicePack = DorvolinServicePackNum.DorvolinServicePack1;
+
 		private void InstallSchemas()
 		{
 			InstallSchema(KdoConnections.CaptureSchema);
 			InstallSchema(KdoConnections.StatsSchema);
-			ExecuteParameters("INSERT INTO KGlobal (KGlobalID, ServicePack, USGCBCompliant) VALUES (1, @p0, @p1)",
-				(int)DorvolinServicePackNum.DorvolinServicePack1, USGCBPasswordCompliant ? 1 : 0);
+			ExecuteParameters("INSERT INTO KGlobal (KGlobalID, ServicePack) VALUES (1, @p0)", (int)DorvolinServicePackNum.DorvolinServicePack0);
+			ChangeSchemaLevel(false, DorvolinServicePackNum.DorvolinServicePack0, CurrentServicePack);
+			ChangeSchemaLevel(true, DorvolinServicePackNum.DorvolinServicePack0, CurrentServicePack);
+			ExecuteParameters("UPDATE KGlobal SET USGCBCompliant = @p0", USGCBPasswordCompliant ? 1 : 0);
+		}
+
+		/// <summary>
+		/// Opens the configured system database (bStats: its statistics database) for a patch;
+		/// bToScript writes the patch's statements to PatchDB.sql in the temp folder instead of
+		/// running them, while reads still go to the database.
+		/// </summary>
+		public void OpenForPatch(bool bStats, bool bToScript)
+		{
+			if (!bToScript)
+			{
+				if (bStats)
+				{
+					OpenStatsDB();
+				}
+				else
+				{
+					Open();
+				}
+				return;
+			}
+			Attach(KdoErrors.Wrap(() => KdoConnections.Script(bStats)));
+		}
+
+		/// <summary>Drops the configured database (SQL Server, Standard included) from its server.</summary>
+		public void DeleteDatabase()
+		{
+			Open();
+			try
+			{
+				string strName = Name;
+				Execute("USE master", false);
+				Execute("DROP DATABASE [" + strName.Replace("]", "]]") + "]", false);
+			}
+			finally
+			{
+				Close();
+			}
+		}
+
+		/// <summary>The schema of the open database as text (part 049's schema dump: tables, columns, keys, procedures...).</summary>
+		public string[] GetSchema()
+		{
+			return KdoErrors.Wrap(() => Connection.GetSchema());
 		}
 
 		/// <summary>On the open database: the site of this machine, the modules and the administrator profile, where they are missing.</summary>

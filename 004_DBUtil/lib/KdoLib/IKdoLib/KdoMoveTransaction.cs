@@ -37,6 +37,8 @@ namespace Galtarix.IKdoLib
 			{
 				oTarget.InstallSchema(KdoConnections.CaptureSchema);
 				oTarget.InstallSchema(KdoConnections.StatsSchema);
+				oTarget.ChangeSchemaLevel(false, DorvolinServicePackNum.DorvolinServicePack0, KdoDatabaseRtc.CurrentServicePack);
+				oTarget.ChangeSchemaLevel(true, DorvolinServicePackNum.DorvolinServicePack0, KdoDatabaseRtc.CurrentServicePack);
 			}
 			else if (oTarget.QueryParameters("SELECT COUNT(*) FROM KGlobal").FieldValueLong(0) > 0)
 			{

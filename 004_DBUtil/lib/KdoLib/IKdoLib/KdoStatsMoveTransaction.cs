@@ -35,6 +35,7 @@ namespace Galtarix.IKdoLib
 			if (!m_oTarget.TableExists("StatsBatch"))
 			{
 				m_oTarget.InstallSchema(KdoConnections.StatsSchema);
+				m_oTarget.ChangeSchemaLevel(true, DorvolinServicePackNum.DorvolinServicePack0, KdoDatabaseRtc.CurrentServicePack);
 			}
 			m_oTarget.BeginTransaction();
 			return m_oTarget;

@@ -1,8 +1,9 @@
 -- The capture system database in its plainest working form: the KGlobal settings, the site, the
 -- modules (processes), the batch classes with their document classes and release setups, the batch
--- catalog and the user profiles. KdoDatabaseRtc.Create and InitializeExistingDatabase install it;
--- batches are separated by GO lines.
-CREATE TABLE KGlobal (KGlobalID INT NOT NULL PRIMARY KEY, ServicePack INT NOT NULL DEFAULT 0, EnableUserProfiles INT NOT NULL DEFAULT 0, AllowEditingLinkedUsersOnly INT NOT NULL DEFAULT 0, USGCBCompliant INT NOT NULL DEFAULT 0, UserTracking INT NOT NULL DEFAULT 0, NextExternalBatchID INT NOT NULL DEFAULT 1, NextSequenceNumber INT NOT NULL DEFAULT 1, UniqueDocID INT NOT NULL DEFAULT 1)
+-- catalog and the user profiles, at schema level 0 (CapturePatch1.sql adds level 1).
+-- KdoDatabaseRtc.Create and InitializeExistingDatabase install it with the patches up to the
+-- current level; batches are separated by GO lines.
+CREATE TABLE KGlobal (KGlobalID INT NOT NULL PRIMARY KEY, ServicePack INT NOT NULL DEFAULT 0, EnableUserProfiles INT NOT NULL DEFAULT 0, AllowEditingLinkedUsersOnly INT NOT NULL DEFAULT 0, UserTracking INT NOT NULL DEFAULT 0, NextExternalBatchID INT NOT NULL DEFAULT 1, NextSequenceNumber INT NOT NULL DEFAULT 1, UniqueDocID INT NOT NULL DEFAULT 1)
 GO
 CREATE TABLE SiteInfo (SiteInfoID INT NOT NULL PRIMARY KEY, SiteID INT NOT NULL, SiteName NVARCHAR(255) NOT NULL, SiteGUID NVARCHAR(38) NOT NULL)
 GO

@@ -1,4 +1,5 @@
--- The statistics tables and the procedures that delete them, in their plainest working form. They
+-- The statistics tables and the procedure that deletes them all, at schema level 0 in their plainest
+-- working form (StatsPatch1.sql adds level 1). They
 -- live in the system database unless the statistics are moved to a separate one
 -- (KdoStatsMoveTransaction); batches are separated by GO lines.
 CREATE TABLE StatsModuleLaunch (ModuleLaunchID NVARCHAR(38) NOT NULL PRIMARY KEY, ModuleName NVARCHAR(255) NULL, StationID NVARCHAR(255) NULL, UserID NVARCHAR(255) NULL, StartDateTime DATETIME NOT NULL, EndDateTime DATETIME NULL)
@@ -18,44 +19,5 @@ BEGIN
   DELETE FROM StatsBatch
   DELETE FROM StatsModuleLaunch
   DELETE FROM StatsAdministrative
-END
-GO
-CREATE PROCEDURE procCountStatsRecords @ThruDate DATETIME AS
-SELECT (SELECT COUNT(*) FROM StatsBatchModule WHERE StartDateTime <= @ThruDate) + (SELECT COUNT(*) FROM StatsBatch WHERE CreationDateTime <= @ThruDate) + (SELECT COUNT(*) FROM StatsModuleLaunch WHERE StartDateTime <= @ThruDate) + (SELECT COUNT(*) FROM StatsFormType WHERE EntryDateTime <= @ThruDate) + (SELECT COUNT(*) FROM StatsAdministrative WHERE ActionDateTime <= @ThruDate)
-GO
-CREATE PROCEDURE procDeleteStatsBatchModule @ThruDate DATETIME, @RowDelete INT, @DeletedRows INT OUTPUT AS
-BEGIN
-  DELETE FROM StatsBatchModule WHERE BatchModuleID IN (SELECT TOP (@RowDelete) BatchModuleID FROM StatsBatchModule WHERE StartDateTime <= @ThruDate AND BatchModuleID NOT IN (SELECT BatchModuleID FROM StatsFormType))
-  SET @DeletedRows = @@ROWCOUNT
-END
-GO
-CREATE PROCEDURE procDeleteStatsBatchModule2 @ThruDate DATETIME, @RowDelete INT, @DeletedRows INT OUTPUT AS
-BEGIN
-  DELETE FROM StatsBatchModule WHERE BatchModuleID IN (SELECT TOP (@RowDelete) BatchModuleID FROM StatsBatchModule WHERE StartDateTime <= @ThruDate)
-  SET @DeletedRows = @@ROWCOUNT
-END
-GO
-CREATE PROCEDURE procDeleteStatsBatch @ThruDate DATETIME, @RowDelete INT, @DeletedRows INT OUTPUT AS
-BEGIN
-  DELETE FROM StatsBatch WHERE ExternalBatchID IN (SELECT TOP (@RowDelete) ExternalBatchID FROM StatsBatch WHERE CreationDateTime <= @ThruDate)
-  SET @DeletedRows = @@ROWCOUNT
-END
-GO
-CREATE PROCEDURE procDeleteStatsModuleLaunch @ThruDate DATETIME, @RowDelete INT, @DeletedRows INT OUTPUT AS
-BEGIN
-  DELETE FROM StatsModuleLaunch WHERE ModuleLaunchID IN (SELECT TOP (@RowDelete) ModuleLaunchID FROM StatsModuleLaunch WHERE StartDateTime <= @ThruDate)
-  SET @DeletedRows = @@ROWCOUNT
-END
-GO
-CREATE PROCEDURE procDeleteStatsFormType @ThruDate DATETIME, @RowDelete INT, @DeletedRows INT OUTPUT AS
-BEGIN
-  DELETE FROM StatsFormType WHERE FormTypeEntryID IN (SELECT TOP (@RowDelete) FormTypeEntryID FROM StatsFormType WHERE EntryDateTime <= @ThruDate)
-  SET @DeletedRows = @@ROWCOUNT
-END
-GO
-CREATE PROCEDURE procDeleteStatsAdministrative @ThruDate DATETIME, @RowDelete INT, @DeletedRows INT OUTPUT AS
-BEGIN
-  DELETE FROM StatsAdministrative WHERE AdministrativeID IN (SELECT TOP (@RowDelete) AdministrativeID FROM StatsAdministrative WHERE ActionDateTime <= @ThruDate)
-  SET @DeletedRows = @@ROWCOUNT
 END
 GO
