@@ -7,53 +7,10 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The server folder (ServerPath) that holds GaltarixCapture.config, one stubs/SqlServer on a free
-''' port for the customer's databases and one for the product's own instance, and a capture
-''' database made by the program's own path (KdoDatabaseRtc.Create, InitDefaultValues).
+''' A capture database made by the program's own path (KdoDatabaseRtc.Create, InitDefaultValues) on
+''' the servers of TestServers (tests/004_DBUtil.Tests/TestServers.vb).
 ''' </summary>
 Friend Module TestEnvironment
-
-    Friend Const User As String = "sa"
-    Friend Const Password As String = "StandIn#1"
-    ''' <summary>The login of the product's own instance: the configuration's fixed placeholder.</summary>
-    Friend Const MsdePassword As String = "<msde-password>"
-
-    Friend ReadOnly ServerPath As String = CreateServerPath()
-    Private m_oServer As SqlServer.Server
-    Private m_oStandard As SqlServer.Server
-
-    Private Function CreateServerPath() As String
-        Dim strPath As String = Path.Combine(Path.GetTempPath(), "dbclasses-tests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(strPath)
-        AscentInfo.SetRegistrySetting("ServerPath", strPath, True)
-        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub()
-                                                             If m_oServer IsNot Nothing Then m_oServer.Stop()
-                                                             If m_oStandard IsNot Nothing Then m_oStandard.Stop()
-                                                             Try
-                                                                 Directory.Delete(strPath, True)
-                                                             Catch ex As IOException
-                                                             End Try
-                                                         End Sub
-        Return strPath
-    End Function
-
-    Friend ReadOnly Property ServerName As String
-        Get
-            If m_oServer Is Nothing Then
-                m_oServer = SqlServer.Program.Start(0, Path.Combine(ServerPath, "Data"), User, Password)
-            End If
-            Return "127.0.0.1," & m_oServer.Port
-        End Get
-    End Property
-
-    Friend ReadOnly Property StandardName As String
-        Get
-            If m_oStandard Is Nothing Then
-                m_oStandard = SqlServer.Program.Start(0, Path.Combine(ServerPath, "Standard"), User, MsdePassword)
-            End If
-            Return "127.0.0.1," & m_oStandard.Port
-        End Get
-    End Property
 
     Friend Function UniqueName(ByVal strPrefix As String) As String
         Return strPrefix & Guid.NewGuid().ToString("N").Substring(0, 8)

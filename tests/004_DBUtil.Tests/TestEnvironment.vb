@@ -3,55 +3,9 @@ Imports Galtarix.RENLETEC.Configuration
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The capture directory of the tests (its ServerFiles folder is ServerPath in the registry) and one
-''' stubs/SqlServer on a free port, with a database that the program's own install code creates.
+''' The configuration and the database of the tests, in the server folder of TestServers.
 ''' </summary>
 Friend Module TestEnvironment
-    Friend Const User As String = "sa"
-    Friend Const Password As String = "StandIn#1"
-    Private m_oServer As SqlServer.Server
-    Private m_oStandard As SqlServer.Server
-
-    Friend ReadOnly ServerPath As String = CreateServerPath()
-
-    Private Function CreateServerPath() As String
-        Dim strRoot As String = Path.Combine(Path.GetTempPath(), "dbutil-tests-" & Guid.NewGuid().ToString("N"))
-        Dim strServerPath As String = Path.Combine(strRoot, "ServerFiles")
-        Directory.CreateDirectory(strServerPath)
-        AscentInfo.SetRegistrySetting("ServerPath", strServerPath, True)
-        AddHandler AppDomain.CurrentDomain.DomainUnload,
-            Sub(oSender, oArgs)
-                If m_oServer IsNot Nothing Then m_oServer.Stop()
-                If m_oStandard IsNot Nothing Then m_oStandard.Stop()
-                Try
-                    Directory.Delete(strRoot, True)
-                Catch ex As IOException
-                End Try
-            End Sub
-        Return strServerPath
-    End Function
-
-    Friend ReadOnly Property ServerName As String
-        Get
-            If m_oServer Is Nothing Then
-                m_oServer = SqlServer.Program.Start(0, Path.Combine(ServerPath, "Data"), User, Password)
-            End If
-            Return "127.0.0.1," & m_oServer.Port
-        End Get
-    End Property
-
-    ''' <summary>
-    ''' The product's own instance (the Standard configuration), which takes the configuration's own login.
-    ''' </summary>
-    Friend ReadOnly Property StandardName As String
-        Get
-            If m_oStandard Is Nothing Then
-                m_oStandard = SqlServer.Program.Start(0, Path.Combine(ServerPath, "Standard"), User, "<msde-password>")
-            End If
-            Return "127.0.0.1," & m_oStandard.Port
-        End Get
-    End Property
-
     Friend ReadOnly Property ConfigFile As String
         Get
             Return Path.Combine(ServerPath, Galtarix.ObroVia.DorvolinConfig.ConfigFileName)

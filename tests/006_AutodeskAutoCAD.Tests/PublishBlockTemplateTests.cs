@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using Autodesk.AutoCAD.AcDxPublishUi;
+using CadHostTests;
 using Xunit;
 
 namespace AcDxPublishUi.Tests
@@ -55,27 +56,10 @@ namespace AcDxPublishUi.Tests
 
         static string Run(string[] args, bool allUsersAct, params Action<Form>[] users)
         {
-            var queue = new Queue<Action<Form>>(users);
-            var seen = new HashSet<Form>();
-            EventHandler idle = (s, e) =>
-            {
-                foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                    if (f.Visible && seen.Add(f) && queue.Count > 0)
-                        queue.Dequeue()(f);
-            };
-            Application.Idle += idle;
-            try
-            {
-                var output = new StringWriter();
-                int code = CadHost.Runner.Run(new[] { Plugin }.Concat(args).ToArray(), new StringReader(""), output);
-                Assert.True(code == 0, output.ToString());
-                Assert.True(!allUsersAct || queue.Count == 0, "a window did not open");
-                return output.ToString();
-            }
-            finally
-            {
-                Application.Idle -= idle;
-            }
+            var run = HostRun.Run(new[] { Plugin }.Concat(args).ToArray(), "", false, users);
+            Assert.True(run.code == 0, run.output);
+            Assert.True(!allUsersAct || run.unused == 0, "a window did not open");
+            return run.output;
         }
 
         static T Find<T>(Form form, string name) where T : Control

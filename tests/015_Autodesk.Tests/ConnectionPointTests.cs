@@ -6,6 +6,7 @@ using System.Linq;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
+using CadHostTests;
 using Xunit;
 
 namespace ConnectionPoint.Tests
@@ -24,29 +25,10 @@ namespace ConnectionPoint.Tests
         /// <summary>Runs the commands on the drawing with the input; each dialog that opens gets the next user action.</summary>
         static (string output, string drawing) Run(string drawing, string[] commands, string input, params Action<Form>[] users)
         {
-            var queue = new Queue<Action<Form>>(users);
-            var seen = new HashSet<Form>();
-            EventHandler idle = (s, e) =>
-            {
-                foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                    if (f.Visible && seen.Add(f) && queue.Count > 0)
-                        queue.Dequeue()(f);
-            };
-            string saved = Path.GetTempFileName();
-            Application.Idle += idle;
-            try
-            {
-                var output = new StringWriter();
-                int code = CadHost.Runner.Run(new[] { "--drawing", drawing, "--save", saved, Plugin }.Concat(commands).ToArray(), new StringReader(input), output);
-                Assert.Equal(0, code);
-                Assert.Empty(queue);
-                return (output.ToString(), File.ReadAllText(saved));
-            }
-            finally
-            {
-                Application.Idle -= idle;
-                File.Delete(saved);
-            }
+            var run = HostRun.Run(new[] { "--drawing", drawing, Plugin }.Concat(commands).ToArray(), input, true, users);
+            Assert.Equal(0, run.code);
+            Assert.Equal(0, run.unused);
+            return (run.output, run.drawing);
         }
 
         static string TempDrawing(string text)

@@ -7,6 +7,7 @@ using System.Reflection;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using Autodesk.AutoCAD.AltaTix;
+using CadHostTests;
 using Xunit;
 
 namespace AltaTix.Tests
@@ -24,30 +25,10 @@ namespace AltaTix.Tests
         /// <summary>Runs the commands; each window that opens gets the next action. Returns the saved drawing and the output.</summary>
         static (string drawing, string output) Run(string[] commands, string input, params Action<Form>[] users)
         {
-            var queue = new Queue<Action<Form>>(users);
-            var seen = new HashSet<Form>();
-            EventHandler idle = (s, e) =>
-            {
-                foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                    if (f.Visible && seen.Add(f) && queue.Count > 0)
-                        queue.Dequeue()(f);
-            };
-            string saved = Path.GetTempFileName();
-            Application.Idle += idle;
-            try
-            {
-                var output = new StringWriter();
-                int code = CadHost.Runner.Run(new[] { "--drawing", Path.Combine(Dir, "mlines.dwg.txt"), "--save", saved, Plugin }.Concat(commands).ToArray(),
-                    new StringReader(input), output);
-                Assert.True(code == 0, output.ToString());
-                Assert.Empty(queue);
-                return (File.ReadAllText(saved), output.ToString());
-            }
-            finally
-            {
-                Application.Idle -= idle;
-                File.Delete(saved);
-            }
+            var run = HostRun.Run(new[] { "--drawing", Path.Combine(Dir, "mlines.dwg.txt"), Plugin }.Concat(commands).ToArray(), input, true, users);
+            Assert.True(run.code == 0, run.output);
+            Assert.Equal(0, run.unused);
+            return (run.drawing, run.output);
         }
 
         static string MlStyle(params Action<Form>[] users) => Run(new[] { "MLSTYLE" }, "", users).drawing;

@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using CadHostTests;
 using Xunit;
 
 namespace AcViewTransitionsUi.Tests
@@ -19,29 +20,10 @@ namespace AcViewTransitionsUi.Tests
         /// <summary>Runs VTOPTIONS once per command given; each window that opens gets the next user action.</summary>
         static string Run(string[] commands, params Action<Form>[] users)
         {
-            var queue = new Queue<Action<Form>>(users);
-            var seen = new HashSet<Form>();
-            EventHandler idle = (s, e) =>
-            {
-                foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                    if (f.Visible && seen.Add(f) && queue.Count > 0)
-                        queue.Dequeue()(f);
-            };
-            string saved = Path.GetTempFileName();
-            Application.Idle += idle;
-            try
-            {
-                var output = new StringWriter();
-                int code = CadHost.Runner.Run(new[] { "--save", saved, Plugin }.Concat(commands).ToArray(), new StringReader(""), output);
-                Assert.Equal(0, code);
-                Assert.Empty(queue);
-                return File.ReadAllText(saved);
-            }
-            finally
-            {
-                Application.Idle -= idle;
-                File.Delete(saved);
-            }
+            var run = HostRun.Run(new[] { Plugin }.Concat(commands).ToArray(), "", true, users);
+            Assert.Equal(0, run.code);
+            Assert.Equal(0, run.unused);
+            return run.drawing;
         }
 
         static T Find<T>(Form form, string name) where T : Control
