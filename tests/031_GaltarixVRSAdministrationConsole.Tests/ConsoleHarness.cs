@@ -66,6 +66,8 @@ namespace AdministrationConsole.Tests
             return result;
         }
 
+        static readonly HashSet<Form> closed = new HashSet<Form>();
+
         /// <summary>Closes the open message boxes (from a timer thread, through their own), keeping their texts.</summary>
         static void CloseMessageBoxes(List<string> messages)
         {
@@ -76,7 +78,8 @@ namespace AdministrationConsole.Tests
             {
                 form.BeginInvoke((Action)(() =>
                 {
-                    if (form.IsDisposed) return;
+                    // A nested run's timer sees the same box: each box is read and closed once.
+                    lock (closed) if (form.IsDisposed || !closed.Add(form)) return;
                     string text = form.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic)
                         .Where(f => f.FieldType == typeof(string)).Select(f => (string)f.GetValue(form))
                         .FirstOrDefault(v => !string.IsNullOrEmpty(v) && v != form.Text);
