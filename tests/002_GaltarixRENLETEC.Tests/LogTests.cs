@@ -35,8 +35,11 @@ namespace Galtarix.RENLETEC.Tests
 
 				File.WriteAllText(strWinIni, "[KDB]\nFILE=OFF\nFILENAME=" + strTrace + "\n");
 				File.SetLastWriteTime(strWinIni, DateTime.Now.AddMinutes(-1));
-				Trace("second");
-				Assert.Equal(strLog, File.ReadAllText(strTrace));
+				// win.ini is one file for the machine, so the test projects running beside this one may
+				// trace into the same file while it is on: only this process's second entry is looked for.
+				string strSecond = "second " + Guid.NewGuid().ToString("N");
+				Trace(strSecond);
+				Assert.DoesNotContain(strSecond, File.ReadAllText(strTrace));
 			}
 			finally
 			{
