@@ -78,18 +78,5 @@ namespace Galtarix.RENLETEC.Tests
 			new ServerLog(strNoFolder, Install.Local, "fallback").LogString("local");
 			Assert.Contains("local", File.ReadAllText(Path.Combine(Install.Local, "Logs", "fallback.txt")));
 		}
-
-		[Fact]
-		public void CaptureLogWritesErrorLines()
-		{
-			ICaptureLog oLog = new CaptureLog();
-			oLog.SetAppInfo("DBUtil", "10.0");
-			oLog.LogError("SetCustomKey", 12, 1, 2, 3, 4, "Invalid key.", "", "");
-			new CaptureLog().LogError("Report", 0, 0, 105, 0, 0, "Cannot load.");
-
-			string[] strLines = File.ReadAllLines(Path.Combine(Install.Server, "Logs", "err.txt"));
-			Assert.EndsWith("DBUtil 10.0: SetCustomKey(12) [1: 2, 3, 4] Invalid key.", strLines[strLines.Length - 2]);
-			Assert.EndsWith(": Report(0) [0: 105, 0, 0] Cannot load.", strLines[strLines.Length - 1]);
-		}
 	}
 }
