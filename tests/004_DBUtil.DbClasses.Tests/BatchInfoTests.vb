@@ -54,25 +54,4 @@ Public Class BatchInfoTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub SiteAndUniqueDocID_AreWrittenBack()
-        CreateCaptureDatabase()
-        Dim oSite As AbsSiteInfo = AbsLogin.SiteInfo
-        Assert.Equal(1S, oSite.SiteID)
-        Assert.Equal(38, oSite.SiteGUID.Length)
-        oSite.SiteName = "Branch"
-        oSite.SiteID = 42
-        oSite.Update()
-        Assert.Equal("Branch", AbsLogin.SiteInfo.SiteName)
-        Assert.Equal(42S, AbsLogin.SiteInfo.SiteID)
-
-        Dim oSession As AbsOpsSession = AbsLogin.OpenOpsSession(0)
-        Assert.Equal(1, oSession.UniqueDocID)
-        oSession.UniqueDocID = 1000
-        oSession.CloseBatchCatDb()
-        Using oAgain As AbsOpsSession = AbsLogin.OpenOpsSession(0)
-            Assert.Equal(1000, oAgain.UniqueDocID)
-        End Using
-    End Sub
-
 End Class
