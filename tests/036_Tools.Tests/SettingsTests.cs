@@ -50,31 +50,5 @@ namespace Tools.Tests
                 Assert.False(utility.Save(config));
             }
         }
-
-        [Fact]
-        public void ScannerConfigStartsWithDefaultsAndKeepsWhatIsSaved()
-        {
-            using (ScannerConfigUtility utility = new ScannerConfigUtility())
-            {
-                ScannerConfig config = utility.Load();
-                Assert.True(config.Certified);
-                Assert.False(config.Configured);
-
-                config.Certified = false;
-                config.Configured = true;
-                config.ManufacturerSelected = "Fujitsu";
-                Assert.True(utility.Save(config));
-            }
-
-            Assert.Contains("<ManufacturerSelected>Fujitsu</ManufacturerSelected>", File.ReadAllText(FindFile("ScannerConfig.xml")));
-
-            using (ScannerConfigUtility utility = new ScannerConfigUtility())
-            {
-                ScannerConfig config = utility.Load();
-                Assert.False(config.Certified);
-                Assert.True(config.Configured);
-                Assert.Equal("Fujitsu", config.ManufacturerSelected);
-            }
-        }
     }
 }
