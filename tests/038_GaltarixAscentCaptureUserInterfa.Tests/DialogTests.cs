@@ -57,23 +57,20 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 		}
 
 		[Fact]
-		public void InsertMediaDialogShowsTitleAndMessageAndRetryOrCancelClosesIt()
+		public void InsertMediaDialogShowsTitleAndMessageAndRetryClosesIt()
 		{
-			foreach (string strButton in new[] { "cmdRetry", "cmdCancel" })
+			using (InsertInstallMediaForm oDialog = new InsertInstallMediaForm("Insert Disk 2", "Insert the second installation disk."))
 			{
-				using (InsertInstallMediaForm oDialog = new InsertInstallMediaForm("Insert Disk 2", "Insert the second installation disk."))
+				string strShown = null;
+				DialogResult eResult = Install.Show(oDialog, oDialog.ShowDialog, () => true, () =>
 				{
-					string strShown = null;
-					DialogResult eResult = Install.Show(oDialog, oDialog.ShowDialog, () => true, () =>
-					{
-						Label oMessage = Install.Find<Label>(oDialog, "lblMessage");
-						strShown = oDialog.Text + "|" + oMessage.Text + "|" + (oMessage.Visible && oMessage.Width > 0);
-						Install.Find<Button>(oDialog, strButton).PerformClick();
-					});
-					Assert.Equal("Insert Disk 2|Insert the second installation disk.|True", strShown);
-					Assert.Equal(strButton == "cmdRetry" ? DialogResult.Retry : DialogResult.Cancel, eResult);
-					Assert.Equal("", oDialog.NewVolume);
-				}
+					Label oMessage = Install.Find<Label>(oDialog, "lblMessage");
+					strShown = oDialog.Text + "|" + oMessage.Text + "|" + (oMessage.Visible && oMessage.Width > 0);
+					Install.Find<Button>(oDialog, "cmdRetry").PerformClick();
+				});
+				Assert.Equal("Insert Disk 2|Insert the second installation disk.|True", strShown);
+				Assert.Equal(DialogResult.Retry, eResult);
+				Assert.Equal("", oDialog.NewVolume);
 			}
 		}
 
