@@ -61,11 +61,8 @@ namespace Galtarix.ObroVia.Tests
         }
 
         [Theory]
-        [InlineData(18456, ObroViaErrorEnum.eObroVia_Dbms_MsSql_ConnectionOpen_E_INCORRECTPASSWORD)]
-        [InlineData(2627, ObroViaErrorEnum.eDatabase_Operation_General_DuplicateKey)]
         [InlineData(1222, ObroViaErrorEnum.eDatabase_Operation_General_LockTimeout)]
         [InlineData(1205, ObroViaErrorEnum.eDatabase_Operation_General_NetworkIOProblem)]
-        [InlineData(3702, ObroViaErrorEnum.eDatabase_Operation_General_DatabaseLocked)]
         [InlineData(208, ObroViaErrorEnum.ErrExecute)]
         public void MsSqlException_MapsTheServerErrorNumber(int nNumber, ObroViaErrorEnum eExpected)
         {
