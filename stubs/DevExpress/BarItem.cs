@@ -119,7 +119,7 @@ namespace DevExpress.XtraBars
 
             if (ItemClick != null)
             {
-                ItemClick(this, new ItemClickEventArgs(this));
+                ItemClick(this, new ItemClickEventArgs());
             }
         }
     }

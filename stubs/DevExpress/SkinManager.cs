@@ -27,16 +27,14 @@ namespace DevExpress.Skins
             get { return defaultManager; }
         }
 
-        public static bool FormSkinsEnabled { get; private set; }
-
         public List<SkinContainer> Skins
         {
             get { return skins; }
         }
 
+        /// <summary>Forms are drawn by WinForms here; there are no form skins to switch on.</summary>
         public static void EnableFormSkins()
         {
-            FormSkinsEnabled = true;
         }
 
         public void RegisterAssembly(Assembly assembly)

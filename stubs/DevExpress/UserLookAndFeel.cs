@@ -18,11 +18,6 @@ namespace DevExpress.LookAndFeel
             get { return defaultLookAndFeel; }
         }
 
-        public string SkinName
-        {
-            get { return skinName; }
-        }
-
         public BaseLookAndFeelPainters Painter
         {
             get { return new BaseLookAndFeelPainters(skinName); }
