@@ -311,7 +311,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 		return strValue == null ? null : strValue.Replace("'", "''");
 	}
 
-	private static string QuoteIdentifier(string strName)
+	internal static string QuoteIdentifier(string strName)
 	{
 		return "[" + (strName ?? string.Empty).Replace("]", "]]") + "]";
 	}

@@ -124,7 +124,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
 			string strDatabase = oBuilder.InitialCatalog;
 			oBuilder.InitialCatalog = "master";
 			using (SqlConnection oMaster = new SqlConnection(oBuilder.ConnectionString, m_oCredential))
-			using (SqlCommand oCommand = new SqlCommand("CREATE DATABASE " + QuoteIdentifier(strDatabase), oMaster))
+			using (SqlCommand oCommand = new SqlCommand("CREATE DATABASE " + AcSystemWorkspace.QuoteIdentifier(strDatabase), oMaster))
 			{
 				try
 				{
@@ -142,8 +142,8 @@ namespace Galtarix.ObroVia.Dbms.MsSql
 		/// <summary>On a connection to master: creates the configuration's database and changes to it.</summary>
 		internal void CreateInternal(IDorvolinConfig oConfig)
 		{
-			Execute("CREATE DATABASE " + QuoteIdentifier(oConfig.SqlDatabase), false);
-			Execute("USE " + QuoteIdentifier(oConfig.SqlDatabase), false);
+			Execute("CREATE DATABASE " + AcSystemWorkspace.QuoteIdentifier(oConfig.SqlDatabase), false);
+			Execute("USE " + AcSystemWorkspace.QuoteIdentifier(oConfig.SqlDatabase), false);
 		}
 
 		/// <summary>
@@ -247,11 +247,6 @@ namespace Galtarix.ObroVia.Dbms.MsSql
 			}
 			oSecure.MakeReadOnly();
 			return oSecure;
-		}
-
-		internal static string QuoteIdentifier(string strName)
-		{
-			return "[" + (strName ?? string.Empty).Replace("]", "]]") + "]";
 		}
 
 		protected override void Dispose(bool bIsDisposing)
