@@ -72,8 +72,6 @@ namespace Galtarix.RENLETEC.Error
 
 		public int Error { get { return m_nError; } }
 
-		public string ModuleID { get { return m_strModuleID; } }
-
 		public string MessageUnformatted { get { return base.Message; } }
 
 		public object[] MessageArguments { get { return m_oaMessageArguments; } }

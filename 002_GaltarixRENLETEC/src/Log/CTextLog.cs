@@ -28,12 +28,6 @@ namespace Galtarix.RENLETEC.Log
 			m_strPrefix = strPrefix;
 		}
 
-		/// <summary>The file that the server path gives.</summary>
-		public string LogFileName
-		{
-			get { return Path.Combine(Path.Combine(m_strServerLogPath ?? "", "Logs"), m_strPrefix + ".txt"); }
-		}
-
 		public void UpdateLog(string strMessage)
 		{
 			string strLine = MakeHeader() + strMessage + Environment.NewLine;

@@ -146,7 +146,6 @@ namespace Galtarix.IObroVia
 		DorvolinParamOutputCursor,
 		EMBEDEDOUTPUT,
 		EMBEDEDINPUTOUTPUT,
-		INPUT = DorvolinParamInput,
 		OUTPUT = DorvolinParamOutput,
 		INPUTOUTPUT = DorvolinParamInputOutput,
 	}
