@@ -4,7 +4,6 @@ namespace Autodesk.AutoCAD.DataExtraction
     [System.Flags]
     public enum PropertyFlags
     {
-        None = 0,
         Enabled = 1,
         UserSelected = 2,
         SystemSelected = 4

@@ -8,8 +8,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly List<ObjectId> ids = new List<ObjectId>();
 
-        internal int Count => ids.Count;
-
         public int Add(ObjectId value)
         {
             ids.Add(value);

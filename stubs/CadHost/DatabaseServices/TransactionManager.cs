@@ -32,7 +32,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             if (open.Count == 0)
                 throw new InvalidOperationException("eNoActiveTransactions");
-            return open[open.Count - 1].GetObject(id, mode, openErased);
+            return open[open.Count - 1].GetObject(id, mode);
         }
 
         /// <summary>Ends the innermost transaction, which must be t; returns the one around it.</summary>

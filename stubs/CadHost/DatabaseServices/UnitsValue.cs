@@ -3,8 +3,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum UnitsValue
     {
-        Undefined = 0,
-        Inches = 1,
         Millimeters = 4
     }
 }

@@ -6,17 +6,10 @@ namespace Autodesk.AutoCAD.Runtime
     [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
     public sealed class CommandMethodAttribute : Attribute
     {
-        public CommandMethodAttribute(string globalName)
-        {
-            GlobalName = globalName;
-        }
-
+        /// <summary>The group, the localized name and the flags are the host's business; the stand-in has no use for them.</summary>
         public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags)
         {
-            GroupName = groupName;
             GlobalName = globalName;
-            LocalizedNameId = localizedNameId;
-            Flags = flags;
         }
 
         /// <summary>With a context menu type and a help file and topic, which the stand-in has no use for.</summary>
@@ -25,12 +18,6 @@ namespace Autodesk.AutoCAD.Runtime
         {
         }
 
-        public string GroupName { get; }
-
         public string GlobalName { get; }
-
-        public string LocalizedNameId { get; }
-
-        public CommandFlags Flags { get; }
     }
 }

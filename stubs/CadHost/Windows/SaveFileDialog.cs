@@ -23,7 +23,6 @@ namespace Autodesk.AutoCAD.Windows
         [System.Flags]
         public enum SaveFileDialogFlags
         {
-            None = 0
         }
 
         public string Filename => dialog.FileName;

@@ -8,15 +8,12 @@ namespace Autodesk.AutoCAD.Windows.Data
     {
         private object value;
 
-        internal SystemVariable(string name, object value)
+        internal SystemVariable(object value)
         {
-            Name = name;
             this.value = value;
         }
 
         public event PropertyChangedEventHandler PropertyChanged;
-
-        public string Name { get; }
 
         public object Value
         {

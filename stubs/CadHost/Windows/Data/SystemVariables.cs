@@ -9,7 +9,7 @@ namespace Autodesk.AutoCAD.Windows.Data
     {
         private readonly Dictionary<string, SystemVariable> variables = new Dictionary<string, SystemVariable>(StringComparer.OrdinalIgnoreCase)
         {
-            { "COLORTHEME", new SystemVariable("COLORTHEME", (short)ColorThemeEnum.ColorThemeDark) },
+            { "COLORTHEME", new SystemVariable((short)ColorThemeEnum.ColorThemeDark) },
         };
 
         internal SystemVariables()
