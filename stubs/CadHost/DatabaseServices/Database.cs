@@ -235,10 +235,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     {
                         DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
                         short code = short.Parse(parts[2], CultureInfo.InvariantCulture);
-                        string text = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3];
-                        object value = code >= 1040 && code <= 1042 ? double.Parse(text, CultureInfo.InvariantCulture)
-                            : code == 1070 ? short.Parse(text, CultureInfo.InvariantCulture)
-                            : code == 1071 ? (object)int.Parse(text, CultureInfo.InvariantCulture) : text;
+                        string value = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3];
                         if (!xdata.ContainsKey(obj))
                             xdata[obj] = new List<TypedValue>();
                         xdata[obj].Add(new TypedValue(code, value));

@@ -4,7 +4,6 @@
 //   mono CadHost.exe [--drawing FILE] [--save FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
 using System;
 using System.Collections.Generic;
-using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -185,24 +184,13 @@ namespace CadHost
                 return new TypedValue((int)LispDataType.T_atom, true);
             if (token.Equals("nil", StringComparison.OrdinalIgnoreCase))
                 return new TypedValue((int)LispDataType.Nil, null);
-            if (int.TryParse(token, NumberStyles.Integer, CultureInfo.InvariantCulture, out int n))
-                return new TypedValue((int)LispDataType.Int32, n);
-            if (double.TryParse(token, NumberStyles.Float, CultureInfo.InvariantCulture, out double d))
-                return new TypedValue((int)LispDataType.Double, d);
             return new TypedValue((int)LispDataType.Text, token);
         }
 
+        /// <summary>The host's own function returns a file name or nothing.</summary>
         private static string ToLisp(object value)
         {
-            switch (value)
-            {
-                case null: return "nil";
-                case bool b: return b ? "T" : "nil";
-                case string s: return "\"" + s + "\"";
-                case TypedValue tv: return tv.TypeCode == (short)LispDataType.ListBegin ? "(" : tv.TypeCode == (short)LispDataType.ListEnd ? ")" : ToLisp(tv.Value);
-                case ResultBuffer rb: return "(" + string.Join(" ", rb.Select(v => ToLisp(v))).Replace("( ", "(").Replace(" )", ")") + ")";
-                default: return Convert.ToString(value, CultureInfo.InvariantCulture);
-            }
+            return value == null ? "nil" : "\"" + value + "\"";
         }
 
         private static object InstanceFor(MethodInfo method, Dictionary<Type, object> instances)
