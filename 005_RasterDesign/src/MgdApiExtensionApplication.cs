@@ -1,3 +1,4 @@
+using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.RasterDesign.Utilities;
 using System.Reflection;using System;
