@@ -62,7 +62,7 @@ namespace Galtarix.SAL.Server
 			this.m_WcfServerType = opts.WcfServerType;
 			this.m_nWcfServerPort = opts.WcfServerPort;
 			this.m_nLegacyServerPort = opts.LegacyServerPort;
-			this.m_oLicInterface.Init(opts.ServerType == eSALicSvrType.eSALicSvrStandalone, opts.MaxSessionsNonEnterprise);
+			this.m_oLicInterface.Init(opts.ServerType == eSALicSvrType.STANDALONE, opts.MaxSessionsNonEnterprise);
 		}
 
 		private static Assembly OnAssemblyResolve(object sender, ResolveEventArgs args)
@@ -144,7 +144,7 @@ namespace Galtarix.SAL.Server
 			Exception ex2 = null;
 			try
 			{
-				if (this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrWcfBoth || this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrLocalOnly)
+				if (this.m_WcfServerType == eSALLicSvrWcfType.BOTH || this.m_WcfServerType == eSALLicSvrWcfType.LEGACYONLY)
 				{
 					this.StartLegacyServer();
 				}
@@ -156,7 +156,7 @@ namespace Galtarix.SAL.Server
 			}
 			try
 			{
-				if (this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrWcfBoth || this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrWcfOnly)
+				if (this.m_WcfServerType == eSALLicSvrWcfType.BOTH || this.m_WcfServerType == eSALLicSvrWcfType.WCFONLY)
 				{
 					this.StartWcfServer();
 				}
@@ -173,7 +173,7 @@ namespace Galtarix.SAL.Server
 				}
 				SAEventLogger.WriteErrorToEventLog(string.Format(Galtarix.Licensing.StringDecoder.Decode("ᓤᒙᓦᓤᒚᓦ"), ex4.Message, format));
 			}
-			if (this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrWcfBoth)
+			if (this.m_WcfServerType == eSALLicSvrWcfType.BOTH)
 			{
 				if (ex2 != null && ex != null)
 				{
@@ -185,14 +185,14 @@ namespace Galtarix.SAL.Server
 					return;
 				}
 			}
-			else if (this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrWcfOnly)
+			else if (this.m_WcfServerType == eSALLicSvrWcfType.WCFONLY)
 			{
 				if (ex2 != null)
 				{
 					throw ex2;
 				}
 			}
-			else if (this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrLocalOnly && ex != null)
+			else if (this.m_WcfServerType == eSALLicSvrWcfType.LEGACYONLY && ex != null)
 			{
 				throw ex;
 			}
@@ -222,7 +222,7 @@ namespace Galtarix.SAL.Server
 				RemotingServices.Unmarshal(this.m_objRef);
 				this.m_objRef = null;
 			}
-			if (this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrWcfBoth || this.m_WcfServerType == eSALLicSvrWcfType.eSALLicSvrLocalOnly)
+			if (this.m_WcfServerType == eSALLicSvrWcfType.BOTH || this.m_WcfServerType == eSALLicSvrWcfType.LEGACYONLY)
 			{
 				RemotingServices.Disconnect(this.m_oLicInterface);
 			}
