@@ -16,10 +16,5 @@ namespace ACLicInf
         int PeriodicVolumeCurrent { get; }
         DateTime PeriodStart { get; }
         int AbsoluteVolumeCurrent { get; }
-
-        bool IsVolumeLicense();
-        bool IsFeatureLicense();
-        int GetAvailableVolume();
-        bool IsSystemLicense();
     }
 }
