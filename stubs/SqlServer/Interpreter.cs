@@ -52,13 +52,6 @@ namespace SqlServer
                     if (Condition(s.Tokens, f)) Run(s.Body[0], f);
                     else if (s.Else != null) Run(s.Else, f);
                     return;
-                case "WHILE":
-                    for (int n = 0; Condition(s.Tokens, f) && !f.Returned; n++)
-                    {
-                        if (n > 1000000) throw new SqlError(50000, "WHILE loop did not end.");
-                        Run(s.Body[0], f);
-                    }
-                    return;
             }
             Simple(s, f);
         }
@@ -100,25 +93,15 @@ namespace SqlServer
                     if (s.Tokens.Count > 2 && s.Tokens[1].Kind == 'v' && s.Tokens[2].Is("=")) { AssignSelect(s, f); return; }
                     break;
                 case "CREATE":
-                case "ALTER":
                     {
-                        bool orAlter = s.Word(1) == "OR";
-                        string what = s.Word(orAlter ? 3 : 1);
+                        string what = s.Word(1);
                         if (what == "PROC" || what == "PROCEDURE")
                         {
-                            Procedure.Save(S.Db, s.Text, s.First == "CREATE", s.First == "ALTER" || orAlter);
+                            Procedure.Save(S.Db, s.Text);
                             Done(f, 0, -1);
                             return;
                         }
-                        if (what == "DATABASE" && s.First == "CREATE") { CreateDatabase(NameAt(s, 2)); Done(f, 0, -1); return; }
-                        if (what == "DATABASE")
-                        {
-                            // ALTER DATABASE options (SINGLE_USER, ...) have no meaning here beyond the database's presence.
-                            if (S.Server.DatabaseFile(NameAt(s, 2)) == null) throw new SqlError(5011, "User does not have permission to alter database '" + NameAt(s, 2) + "', the database does not exist, or the database is not in a state that allows access checks.");
-                            Done(f, 0, -1);
-                            return;
-                        }
-                        if (what == "LOGIN" && s.First == "ALTER") { AlterLogin(s); Done(f, 0, -1); return; }
+                        if (what == "DATABASE") { CreateDatabase(NameAt(s, 2)); Done(f, 0, -1); return; }
                         if (what == "FUNCTION" || what == "TRIGGER") throw new SqlError(156, "CREATE " + what + " is not supported by this SQL Server stand-in.");
                         break;
                     }
@@ -162,23 +145,10 @@ namespace SqlServer
                     f.Status = s.Tokens.Count > 1 ? Convert.ToInt32(Scalar("SELECT ", s.Tokens.GetRange(1, s.Tokens.Count - 1), "", f) ?? 0) : 0;
                     f.Returned = true;
                     return;
-                case "PRINT":
-                    S.W.Message(false, 0, 1, 0, Convert.ToString(Scalar("SELECT ", s.Tokens.GetRange(1, s.Tokens.Count - 1), "", f)), S.Server.Name, "", 1);
-                    return;
-                case "RAISERROR":
-                case "THROW": RaiseError(s, f); return;
                 case "BEGIN": S.BeginTransaction(); Done(f, 0, -1); return;
                 case "COMMIT": S.CommitTransaction(); Done(f, 0, -1); return;
                 case "ROLLBACK": S.RollbackTransaction(); Done(f, 0, -1); return;
-                case "SAVE":
-                case "GRANT":
-                case "DENY":
-                case "REVOKE":
-                case "REVERT":
-                case "CHECKPOINT":
                 case "DBCC":
-                case "BREAK":
-                case "CONTINUE":
                     Done(f, 0, -1);
                     return;
             }
@@ -188,16 +158,13 @@ namespace SqlServer
         // Runs a statement on SQLite and sends its rows or its count.
         private void Statement(Statement s, Frame f)
         {
-            // SET FMTONLY ON: only the columns of what a SELECT would return; nothing else runs.
-            if (S.FmtOnly && s.First != "SELECT") { Done(f, 0, -1); return; }
             var rw = new Rewriter(S, f.Vars);
             string sql = rw.Rewrite(s.Tokens);
             ResultSet rs = Query(sql, rw, f);
             string first = s.First;
-            bool dml = first == "INSERT" || first == "UPDATE" || first == "DELETE" || first == "MERGE" || (first == "WITH" && rs == null);
+            bool dml = first == "INSERT" || first == "UPDATE" || first == "DELETE" || (first == "WITH" && rs == null);
             if (rs != null)
             {
-                if (S.FmtOnly) rs.Rows.Clear();
                 S.W.ColMetadata(rs);
                 S.W.Rows(rs);
                 S.LastRowCount = rs.Rows.Count;
@@ -359,51 +326,18 @@ namespace SqlServer
             }
             string option = s.Word(1);
             if (option == "NOCOUNT") S.NoCount = s.Word(2) == "ON";
-            else if (option == "FMTONLY") S.FmtOnly = s.Word(2) == "ON";
             else if (option == "LOCK_TIMEOUT")
             {
                 S.LockTimeout = Convert.ToInt32(Scalar("SELECT ", s.Tokens.GetRange(2, s.Tokens.Count - 2), "", f));
             }
         }
 
-        private void RaiseError(Statement s, Frame f)
-        {
-            var args = new List<List<Token>> { new List<Token>() };
-            int depth = 0;
-            foreach (Token t in s.Tokens.Skip(1))
-            {
-                if (t.Is("(")) { if (depth++ == 0 && s.First == "RAISERROR") continue; }
-                else if (t.Is(")")) { if (--depth == 0 && s.First == "RAISERROR") continue; }
-                else if (t.Is(",") && depth == (s.First == "RAISERROR" ? 1 : 0)) { args.Add(new List<Token>()); continue; }
-                args[args.Count - 1].Add(t);
-            }
-            var values = args.Select(a => a.Count == 0 ? null : Scalar("SELECT ", a, "", f)).ToList();
-            if (s.First == "THROW")
-            {
-                if (values.Count < 3) throw new SqlError(102, "Incorrect syntax near 'THROW'.");
-                throw new SqlError(Convert.ToInt32(values[0]), Convert.ToString(values[1]), 16, Convert.ToByte(values[2]));
-            }
-            string msg = Convert.ToString(values[0]);
-            int severity = values.Count > 1 ? Convert.ToInt32(values[1]) : 16;
-            byte state = values.Count > 2 ? Convert.ToByte(values[2]) : (byte)1;
-            if (severity <= 10) { S.W.Message(false, 50000, state, (byte)severity, msg, S.Server.Name, "", 1); return; }
-            throw new SqlError(50000, msg, (byte)severity, state);
-        }
-
-        // EXEC [@status =] procedure [@name =] value [OUTPUT], ...   and EXEC ('batch')
+        // EXEC procedure [@name =] value [OUTPUT], ...
         private void Exec(Statement s, Frame f)
         {
             var t = s.Tokens;
             if (t.Count < 2 || t[1].Is("AS")) return;
-            if (t[1].Is("("))
-            {
-                object text = Scalar("SELECT ", t.GetRange(2, t.Count - 3), "", f);
-                RunBatch(Convert.ToString(text), NewVars(), f.InProc);
-                return;
-            }
             int i = 1;
-            string statusVar = null;
-            if (t[1].Kind == 'v' && t.Count > 2 && t[2].Is("=")) { statusVar = t[1].Text; i = 3; }
             string name = t[i].Name;
             i++;
             while (i + 1 < t.Count && t[i].Is(".")) { name = t[i + 1].Name; i += 2; }
@@ -435,16 +369,15 @@ namespace SqlServer
                 targets.Add(target);
                 if (i < t.Count && t[i].Is(",")) i++;
             }
-            int status = CallProcedure(name, parameters, f.InProc);
+            CallProcedure(name, parameters);
             for (int k = 0; k < parameters.Count; k++)
             {
                 if (targets[k] != null) SetVar(f, targets[k], parameters[k].Value);
             }
-            if (statusVar != null) SetVar(f, statusVar, status);
         }
 
         // Runs sp_executesql or a stored procedure; output parameters get their values back.
-        public int CallProcedure(string name, List<Parameter> parameters, bool nested = false)
+        public int CallProcedure(string name, List<Parameter> parameters)
         {
             if (name.StartsWith("sys.", StringComparison.OrdinalIgnoreCase) || name.StartsWith("dbo.", StringComparison.OrdinalIgnoreCase)) name = name.Substring(4);
             var vars = NewVars();
@@ -464,10 +397,6 @@ namespace SqlServer
                 status = RunBatch(Convert.ToString(parameters[0].Value), vars, true);
                 foreach (Parameter p in parameters.Skip(2)) if (p.Output) p.Value = vars[p.Name];
                 return status;
-            }
-            if (name.StartsWith("sp_prep", StringComparison.OrdinalIgnoreCase) || name.Equals("sp_execute", StringComparison.OrdinalIgnoreCase) || name.Equals("sp_unprepare", StringComparison.OrdinalIgnoreCase))
-            {
-                return Prepared(name.ToLowerInvariant(), parameters);
             }
             Procedure proc = Procedure.Find(S.Db, name);
             if (proc == null) throw new SqlError(2812, "Could not find stored procedure '" + name + "'.");
@@ -494,49 +423,6 @@ namespace SqlServer
                 if (bound[i] != null && bound[i].Output && proc.Parameters[i].Output) bound[i].Value = vars[proc.Parameters[i].Name];
             }
             return status;
-        }
-
-        // sp_prepare (@handle OUTPUT, @params, @stmt), sp_prepexec (the same, then values), sp_execute (@handle,
-        // values), sp_unprepare (@handle): a prepared statement runs as sp_executesql would run it.
-        private int Prepared(string name, List<Parameter> parameters)
-        {
-            if (name == "sp_unprepare")
-            {
-                S.Prepared.Remove(Convert.ToInt32(parameters[0].Value));
-                return 0;
-            }
-            string[] statement;
-            var rest = new List<Parameter>();
-            if (name == "sp_execute")
-            {
-                if (!S.Prepared.TryGetValue(Convert.ToInt32(parameters[0].Value), out statement)) throw new SqlError(8179, "Could not find prepared statement with handle " + parameters[0].Value + ".");
-            }
-            else
-            {
-                statement = new[] { (string)parameters[1].Value, (string)parameters[2].Value };
-                int handle = S.Prepared.Count + 1;
-                S.Prepared[handle] = statement;
-                parameters[0].Value = handle;
-                if (name == "sp_prepare") return 0;
-            }
-            rest.Add(new Parameter { Value = statement[1] });
-            rest.Add(new Parameter { Value = statement[0] });
-            rest.AddRange(parameters.Skip(name == "sp_execute" ? 1 : 3));
-            return CallProcedure("sp_executesql", rest);
-        }
-
-        // ALTER LOGIN name WITH PASSWORD = 'new' [OLD_PASSWORD = 'old']
-        private void AlterLogin(Statement s)
-        {
-            string login = NameAt(s, 2);
-            int pwd = s.Tokens.FindIndex(t => t.Is("PASSWORD"));
-            int old = s.Tokens.FindIndex(t => t.Is("OLD_PASSWORD"));
-            bool oldWrong = old > 0 && s.Tokens[old + 2].StringValue != S.Server.Password;
-            if (!login.Equals(S.Server.User, StringComparison.OrdinalIgnoreCase) || oldWrong)
-            {
-                throw new SqlError(15151, "Cannot alter the login '" + login + "', because it does not exist or you do not have permission.");
-            }
-            if (pwd > 0 && pwd + 2 < s.Tokens.Count && s.Tokens[pwd + 2].Kind == 's') S.Server.Password = s.Tokens[pwd + 2].StringValue;
         }
 
         // Server-level statements on the data folder.
@@ -589,11 +475,10 @@ namespace SqlServer
                 using (var target = new SqliteConnection("Data Source=" + disk + ";Version=3;Pooling=False"))
                 {
                     target.Open();
-                    using (var cmd = new SqliteCommand("PRAGMA journal_mode = DELETE; CREATE TABLE __backup (database_name TEXT, physical_name TEXT, backup_date TEXT); INSERT INTO __backup VALUES (@d, @p, @t)", target))
+                    using (var cmd = new SqliteCommand("PRAGMA journal_mode = DELETE; CREATE TABLE __backup (database_name TEXT, physical_name TEXT); INSERT INTO __backup VALUES (@d, @p)", target))
                     {
                         cmd.Parameters.Add(new SqliteParameter("@d", System.IO.Path.GetFileNameWithoutExtension(file)));
                         cmd.Parameters.Add(new SqliteParameter("@p", file));
-                        cmd.Parameters.Add(new SqliteParameter("@t", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")));
                         cmd.ExecuteNonQuery();
                     }
                 }
@@ -606,7 +491,7 @@ namespace SqlServer
             S.W.Message(false, 3014, 1, 0, "BACKUP DATABASE successfully processed for database '" + database + "'.", S.Server.Name, "", 1);
         }
 
-        // database name, original file, backup date of a backup file; errors 3201/3241 when it is none.
+        // database name and original file of a backup file; errors 3201/3241 when it is none.
         private string[] BackupInfo(string disk, string statement)
         {
             if (!System.IO.File.Exists(disk))
@@ -623,11 +508,11 @@ namespace SqlServer
                     {
                         if (!"ok".Equals(cmd.ExecuteScalar())) throw new SqliteException("integrity");
                     }
-                    using (var cmd = new SqliteCommand("SELECT database_name, physical_name, backup_date FROM __backup", c))
+                    using (var cmd = new SqliteCommand("SELECT database_name, physical_name FROM __backup", c))
                     using (var r = cmd.ExecuteReader())
                     {
                         r.Read();
-                        return new[] { r.GetString(0), r.GetString(1), r.GetString(2) };
+                        return new[] { r.GetString(0), r.GetString(1) };
                     }
                 }
             }
@@ -649,20 +534,12 @@ namespace SqlServer
                 Done(f, 0, -1);
                 return;
             }
-            if (what == "FILELISTONLY" || what == "HEADERONLY")
+            if (what == "FILELISTONLY")
             {
                 string[] info = BackupInfo(disk, "RESTORE " + what);
                 var rs = new ResultSet();
-                if (what == "FILELISTONLY")
-                {
-                    rs.Names.AddRange(new[] { "LogicalName", "PhysicalName", "Type", "FileGroupName", "FileId" });
-                    rs.Rows.Add(new object[] { info[0], info[1], "D", "PRIMARY", 1 });
-                }
-                else
-                {
-                    rs.Names.AddRange(new[] { "DatabaseName", "BackupFinishDate", "Position" });
-                    rs.Rows.Add(new object[] { info[0], DateTime.Parse(info[2]), 1 });
-                }
+                rs.Names.AddRange(new[] { "LogicalName", "PhysicalName", "Type", "FileGroupName", "FileId" });
+                rs.Rows.Add(new object[] { info[0], info[1], "D", "PRIMARY", 1 });
                 foreach (object v in rs.Rows[0]) rs.Types.Add(TdsType.For(v.GetType(), false));
                 S.W.ColMetadata(rs);
                 S.W.Rows(rs);

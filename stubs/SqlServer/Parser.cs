@@ -10,8 +10,7 @@ namespace SqlServer
         private static readonly HashSet<string> s_oStarts = new HashSet<string>(StringComparer.OrdinalIgnoreCase)
         {
             "SELECT", "INSERT", "UPDATE", "DELETE", "CREATE", "DROP", "ALTER", "IF", "ELSE", "BEGIN", "END", "DECLARE",
-            "SET", "EXEC", "EXECUTE", "RETURN", "USE", "BACKUP", "RESTORE", "PRINT", "COMMIT", "ROLLBACK", "WHILE",
-            "TRUNCATE", "GO", "RAISERROR", "SAVE", "GRANT", "DENY", "REVOKE", "BREAK", "CONTINUE", "MERGE", "CHECKPOINT", "DBCC", "REVERT", "WITH"
+            "SET", "EXEC", "EXECUTE", "RETURN", "USE", "BACKUP", "RESTORE", "COMMIT", "ROLLBACK", "GO", "DBCC", "WITH"
         };
 
         private readonly List<Token> m_oTokens;
@@ -57,7 +56,7 @@ namespace SqlServer
                     return block;
                 }
             }
-            if (t.Is("IF") || t.Is("WHILE"))
+            if (t.Is("IF"))
             {
                 var s = new Statement { Kind = t.Upper };
                 m_iPos++;
@@ -67,7 +66,7 @@ namespace SqlServer
                 if (body == null) throw new SqlError(102, "Incorrect syntax near '" + t.Text + "'.");
                 s.Body.Add(body);
                 while (Peek != null && Peek.Is(";")) m_iPos++;
-                if (s.Kind == "IF" && Peek != null && Peek.Is("ELSE"))
+                if (Peek != null && Peek.Is("ELSE"))
                 {
                     m_iPos++;
                     s.Else = Next();
@@ -82,14 +81,11 @@ namespace SqlServer
 
         private static bool IsModule(List<Token> tokens)
         {
-            int i = 0;
-            if (tokens.Count > 2 && tokens[1].Is("OR") && tokens[2].Is("ALTER")) i = 2;
-            if (tokens.Count <= i + 1) return false;
-            Token k = tokens[i + 1];
-            return (tokens[0].Is("CREATE") || tokens[0].Is("ALTER")) && (k.Is("PROC") || k.Is("PROCEDURE") || k.Is("FUNCTION") || k.Is("TRIGGER"));
+            Token k = tokens[1];
+            return tokens[0].Is("CREATE") && (k.Is("PROC") || k.Is("PROCEDURE") || k.Is("FUNCTION") || k.Is("TRIGGER"));
         }
 
-        // Gathers the tokens of one plain statement (or of an IF/WHILE condition when ifWord is set).
+        // Gathers the tokens of one plain statement (or of an IF condition when ifWord is set).
         private Statement Simple(string ifWord)
         {
             var s = new Statement { Kind = "SQL" };
@@ -106,7 +102,7 @@ namespace SqlServer
                 else if (t.Is("END") && caseDepth > 0) caseDepth--;
                 s.Tokens.Add(t);
                 m_iPos++;
-                if (s.Tokens.Count == 3 && IsModule(s.Tokens) || s.Tokens.Count == 4 && IsModule(s.Tokens) && s.Tokens[1].Is("OR"))
+                if (s.Tokens.Count == 2 && IsModule(s.Tokens))
                 {
                     // CREATE PROCEDURE and its kind take the rest of the batch.
                     while (Peek != null && !Peek.Is("GO")) { s.Tokens.Add(Peek); m_iPos++; }
@@ -123,7 +119,7 @@ namespace SqlServer
             Token prev = s.Tokens[s.Tokens.Count - 1];
             string word = t.Upper;
             if (prev.Is("ON") && first != "SET" && (word == "DELETE" || word == "UPDATE")) return false;
-            if (prev.Is("WITH") || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT") || prev.Is("AS") || prev.Is("OR") || prev.Is("GRANT") || prev.Is("DENY") || prev.Is("REVOKE")) return false;
+            if (prev.Is("WITH") || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT") || prev.Is("AS") || prev.Is("OR")) return false;
             if (word == "SET" && (prev.Is("DELETE") || prev.Is("UPDATE"))) return false;
             if (word == "WITH") return false;
             bool values = first == "INSERT" && s.Tokens.Exists(x => x.Is("VALUES"));

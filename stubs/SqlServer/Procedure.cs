@@ -14,13 +14,11 @@ namespace SqlServer
         public string Body;
         public string Definition;
 
-        // Parses "CREATE [OR ALTER] PROC[EDURE] name [(] @p type [= default] [OUTPUT], ... [)] [WITH ...] AS body".
+        // Parses "CREATE PROC[EDURE] name [(] @p type [= default] [OUTPUT], ... [)] [WITH ...] AS body".
         public static Procedure Parse(string definition)
         {
             var t = Tokenizer.Tokenize(definition);
-            int i = 1;
-            if (t[i].Is("OR")) i += 2;
-            i++;
+            int i = 2;
             var p = new Procedure { Definition = definition };
             p.Name = t[i].Name;
             i++;
@@ -95,18 +93,14 @@ namespace SqlServer
             }
         }
 
-        // CREATE (error 2714 when it is there) or ALTER (error 208 when it isn't) a procedure.
-        public static void Save(SqliteConnection db, string definition, bool create, bool alter)
+        // CREATE a procedure (error 2714 when it is there).
+        public static void Save(SqliteConnection db, string definition)
         {
             Procedure p = Parse(definition);
             EnsureTable(db);
-            bool exists = Find(db, p.Name) != null;
-            if (exists && create && !alter) throw new SqlError(2714, "There is already an object named '" + p.Name + "' in the database.");
-            if (!exists && alter && !create) throw new SqlError(208, "Invalid object name '" + p.Name + "'.");
+            if (Find(db, p.Name) != null) throw new SqlError(2714, "There is already an object named '" + p.Name + "' in the database.");
             string now = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff");
-            string sql = exists
-                ? "UPDATE main." + Table + " SET definition = @d, altered = @t WHERE name = @n"
-                : "INSERT INTO main." + Table + " (name, definition, created, altered) VALUES (@n, @d, @t, @t)";
+            string sql = "INSERT INTO main." + Table + " (name, definition, created, altered) VALUES (@n, @d, @t, @t)";
             using (var cmd = new SqliteCommand(sql, db))
             {
                 cmd.Parameters.Add(new SqliteParameter("@n", p.Name));

@@ -10,13 +10,13 @@ using System.Threading;
 
 namespace SqlServer
 {
-    public class Server : IDisposable
+    public class Server
     {
         private TcpListener m_oListener;
         internal readonly List<Session> Sessions = new List<Session>();
         internal readonly LockManager Locks = new LockManager();
         internal readonly string User;
-        internal string Password;
+        internal readonly string Password;
         private int m_iNextSpid = 51;
 
         public string DataDir { get; private set; }
@@ -68,8 +68,6 @@ namespace SqlServer
             lock (Sessions) all = Sessions.ToArray();
             foreach (Session s in all) s.Close();
         }
-
-        public void Dispose() { Stop(); }
 
         internal void Remove(Session s)
         {

@@ -31,9 +31,6 @@ namespace SqlServer
         public bool SqliteTransaction;
         public int LockTimeout = -1;
         public bool NoCount;
-        public bool FmtOnly;
-        // statements prepared by sp_prepare / sp_prepexec: handle -> parameter declarations, text
-        public readonly Dictionary<int, string[]> Prepared = new Dictionary<int, string[]>();
         public long LastRowCount;
 
         public Server Server { get { return m_oServer; } }
@@ -138,9 +135,8 @@ namespace SqlServer
         {
             if (TranCount > 0) RollbackTransaction();
             W.Truncate();
-            NoCount = FmtOnly = false;
+            NoCount = false;
             LockTimeout = -1;
-            Prepared.Clear();
             if (!Database.Equals(m_strLoginDatabase, StringComparison.OrdinalIgnoreCase)) OpenDatabase(m_strLoginDatabase);
         }
 
@@ -204,9 +200,6 @@ namespace SqlServer
                 Send();
                 return false;
             }
-            // a login that asks for a new password (SqlConnection.ChangePassword) sets it
-            string newPassword = LoginString(p, 86, true);
-            if (newPassword.Length > 0) m_oServer.Password = newPassword;
             if (string.IsNullOrEmpty(database)) database = "master";
             string file = m_oServer.DatabaseFile(database);
             if (file == null)
@@ -293,7 +286,7 @@ namespace SqlServer
                 if (nameLen == 0xFFFF)
                 {
                     int id = r.ReadUInt16();
-                    name = id == 10 ? "sp_executesql" : id == 11 ? "sp_prepare" : id == 12 ? "sp_execute" : id == 13 ? "sp_prepexec" : id == 15 ? "sp_unprepare" : "#proc" + id;
+                    name = id == 10 ? "sp_executesql" : "#proc" + id;
                 }
                 else name = Encoding.Unicode.GetString(r.ReadBytes(nameLen * 2));
                 r.ReadUInt16();
@@ -354,7 +347,6 @@ namespace SqlServer
                             if (beginNew) BeginTransaction();
                             break;
                         }
-                    case 9: break;
                     default: throw new SqlError(8016, "Transaction manager request " + request + " is not supported.");
                 }
             }

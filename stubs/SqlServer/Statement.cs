@@ -1,12 +1,12 @@
 // Stands in for the SQL Server database server: one parsed T-SQL statement: a plain statement, a BEGIN...END
-// block, or an IF/WHILE with its condition.
+// block, or an IF with its condition.
 using System.Collections.Generic;
 
 namespace SqlServer
 {
     internal class Statement
     {
-        // "SQL", "BLOCK", "IF", "WHILE"
+        // "SQL", "BLOCK", "IF"
         public string Kind;
         public List<Token> Tokens = new List<Token>();
         public List<Statement> Body = new List<Statement>();
