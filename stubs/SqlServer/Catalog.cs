@@ -17,11 +17,7 @@ namespace SqlServer
             "sys.databases (name TEXT" + Nc + ", database_id INT, create_date DATETIME, state INT, state_desc TEXT, compatibility_level INT, collation_name TEXT, user_access_desc TEXT, recovery_model_desc TEXT)",
             "sys.master_files (database_id INT, file_id INT, type INT, type_desc TEXT, name TEXT" + Nc + ", physical_name TEXT, state_desc TEXT, size INT)",
             "sys.dm_exec_sessions (session_id INT, host_name TEXT, program_name TEXT, login_name TEXT, database_id INT, status TEXT, is_user_process BIT)",
-            "sys.sysprocesses (spid INT, dbid INT, hostname TEXT, program_name TEXT, loginame TEXT, status TEXT)",
-            "sys.schemas (schema_id INT, name TEXT" + Nc + ", principal_id INT)",
             "sys.objects (object_id INT, name TEXT" + Nc + ", principal_id INT, schema_id INT, parent_object_id INT, type TEXT, type_desc TEXT, create_date DATETIME, modify_date DATETIME, is_ms_shipped BIT)",
-            "sys.tables (object_id INT, name TEXT" + Nc + ", schema_id INT, type TEXT, type_desc TEXT, create_date DATETIME)",
-            "sys.procedures (object_id INT, name TEXT" + Nc + ", schema_id INT, type TEXT, type_desc TEXT, create_date DATETIME, modify_date DATETIME)",
             "sys.columns (object_id INT, name TEXT" + Nc + ", column_id INT, max_length INT, is_nullable BIT, is_identity BIT)",
             "sys.indexes (object_id INT, name TEXT" + Nc + ", index_id INT, type INT, type_desc TEXT, is_unique BIT, is_primary_key BIT)",
             "sys.index_columns (object_id INT, index_id INT, index_column_id INT, column_id INT, key_ordinal INT)",
@@ -115,9 +111,7 @@ namespace SqlServer
                 int id = names.FindIndex(n => n.Equals(x.Database, StringComparison.OrdinalIgnoreCase)) + 1;
                 string status = x == s ? "running" : "sleeping";
                 Insert(db, "sys.dm_exec_sessions", x.Spid, x.HostName, x.AppName, x.UserName, id, status, 1);
-                Insert(db, "sys.sysprocesses", x.Spid, id, x.HostName, x.AppName, x.UserName, status);
             }
-            Insert(db, "sys.schemas", 1, "dbo", 1);
 
             string catalog = s.Database;
             DateTime created = new System.IO.FileInfo(server.DatabaseFile(catalog)).CreationTime;
@@ -131,7 +125,6 @@ namespace SqlServer
                 if (type == "table")
                 {
                     Insert(db, "sys.objects", id, name, null, 1, 0, "U", "USER_TABLE", created, created, 0);
-                    Insert(db, "sys.tables", id, name, 1, "U", "USER_TABLE", created);
                     Insert(db, "INFORMATION_SCHEMA.TABLES", catalog, "dbo", name, "BASE TABLE");
                     Table(db, catalog, id, name, tableIds, created);
                 }
@@ -156,7 +149,6 @@ namespace SqlServer
                 long id = 1000000 + (long)p[0];
                 string name = (string)p[1];
                 Insert(db, "sys.objects", id, name, null, 1, 0, "P", "SQL_STORED_PROCEDURE", p[3], p[4], 0);
-                Insert(db, "sys.procedures", id, name, 1, "P", "SQL_STORED_PROCEDURE", p[3], p[4]);
                 Insert(db, "sys.sql_modules", id, p[2]);
                 Insert(db, "INFORMATION_SCHEMA.ROUTINES", catalog, "dbo", name, catalog, "dbo", name, "PROCEDURE", p[2], p[3], p[4]);
                 Procedure proc;
