@@ -225,7 +225,6 @@ namespace SqlServer
             if (v is bool) return (bool)v ? 1L : 0L;
             if (v is decimal) return (double)(decimal)v;
             if (v is DateTime) return ((DateTime)v).ToString("yyyy-MM-dd HH:mm:ss.fff");
-            if (v is DateTimeOffset || v is TimeSpan) return v.ToString();
             return v;
         }
 

@@ -37,8 +37,8 @@ namespace SqlServer
                 case 0x1F: return 0;
                 case 0x30: case 0x32: return 1;
                 case 0x34: return 2;
-                case 0x38: case 0x3A: case 0x3B: case 0x7A: return 4;
-                case 0x3C: case 0x3D: case 0x3E: case 0x7F: return 8;
+                case 0x38: case 0x3A: case 0x3B: return 4;
+                case 0x3D: case 0x3E: case 0x7F: return 8;
             }
             return -1;
         }
@@ -67,10 +67,8 @@ namespace SqlServer
             if (FixedSize(code) >= 0) { t.MaxLen = FixedSize(code); return t; }
             switch (code)
             {
-                case 0x24: case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F:
+                case 0x24: case 0x26: case 0x68: case 0x6D: case 0x6F:
                     t.MaxLen = r.ReadByte(); break;
-                case 0x28: t.MaxLen = 3; break;
-                case 0x29: case 0x2A: case 0x2B: t.Scale = r.ReadByte(); break;
                 case 0x37: case 0x3F: case 0x6A: case 0x6C:
                     t.MaxLen = r.ReadByte(); t.Precision = r.ReadByte(); t.Scale = r.ReadByte(); break;
                 case 0xF1:
@@ -141,9 +139,6 @@ namespace SqlServer
                 case 0x3B: return BitConverter.ToSingle(d, 0);
                 case 0x3E: return BitConverter.ToDouble(d, 0);
                 case 0x6D: return d.Length == 4 ? (object)BitConverter.ToSingle(d, 0) : BitConverter.ToDouble(d, 0);
-                case 0x3C: case 0x7A: case 0x6E:
-                    if (d.Length == 4) return BitConverter.ToInt32(d, 0) / 10000m;
-                    return (((long)BitConverter.ToInt32(d, 0) << 32) | BitConverter.ToUInt32(d, 4)) / 10000m;
                 case 0x3A: case 0x3D: case 0x6F:
                     if (d.Length == 4) return Base1900.AddDays(BitConverter.ToUInt16(d, 0)).AddMinutes(BitConverter.ToUInt16(d, 2));
                     return Base1900.AddDays(BitConverter.ToInt32(d, 0)).AddTicks((long)Math.Round(BitConverter.ToUInt32(d, 4) * (TimeSpan.TicksPerSecond / 300.0)));
@@ -155,15 +150,6 @@ namespace SqlServer
                         return d[0] == 1 ? v : -v;
                     }
                 case 0x24: return new Guid(d);
-                case 0x28: return new DateTime(1, 1, 1).AddDays(d[0] | d[1] << 8 | d[2] << 16);
-                case 0x29: return TimeSpan.FromTicks(TimeTicks(d, 0, d.Length));
-                case 0x2A: case 0x2B:
-                    {
-                        int tl = d.Length - (Code == 0x2A ? 3 : 5);
-                        var dt = new DateTime(1, 1, 1).AddDays(d[tl] | d[tl + 1] << 8 | d[tl + 2] << 16).AddTicks(TimeTicks(d, 0, tl));
-                        if (Code == 0x2B) return new DateTimeOffset(dt, TimeSpan.Zero).ToOffset(TimeSpan.FromMinutes(BitConverter.ToInt16(d, tl + 3)));
-                        return dt;
-                    }
                 case 0xA5: case 0xAD: case 0x22: return d;
                 case 0xE7: case 0xEF: case 0x63: case 0xF1: return Encoding.Unicode.GetString(d);
                 case 0xA7: case 0xAF: case 0x23: return Ansi.GetString(d);
@@ -176,14 +162,6 @@ namespace SqlServer
             var b = new byte[d.Length - from + 1];
             Array.Copy(d, from, b, 0, d.Length - from);
             return b;
-        }
-
-        private long TimeTicks(byte[] d, int off, int len)
-        {
-            long v = 0;
-            for (int i = len - 1; i >= 0; i--) v = (v << 8) | d[off + i];
-            for (int i = Scale; i < 7; i++) v *= 10;
-            return v;
         }
 
         public void WriteInfo(BinaryWriter w)
@@ -206,8 +184,6 @@ namespace SqlServer
                 case 0x3E: code = 0x6D; maxLen = 8; break;
                 case 0x3A: code = 0x6F; maxLen = 4; break;
                 case 0x3D: code = 0x6F; maxLen = 8; break;
-                case 0x3C: code = 0x6E; maxLen = 8; break;
-                case 0x7A: code = 0x6E; maxLen = 4; break;
                 case 0x37: code = 0x6A; break;
                 case 0x3F: code = 0x6C; break;
                 case 0x1F: code = 0xE7; maxLen = 8000; break;
@@ -217,9 +193,7 @@ namespace SqlServer
             w.Write(code);
             switch (code)
             {
-                case 0x24: case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F: w.Write((byte)maxLen); break;
-                case 0x28: break;
-                case 0x29: case 0x2A: case 0x2B: w.Write(Scale); break;
+                case 0x24: case 0x26: case 0x68: case 0x6D: case 0x6F: w.Write((byte)maxLen); break;
                 case 0x6A: case 0x6C: w.Write((byte)17); w.Write(Precision == 0 ? (byte)38 : Precision); w.Write(Scale); MaxLen = 17; break;
                 default: w.Write((ushort)maxLen); break;
             }
@@ -267,13 +241,6 @@ namespace SqlServer
                         w.Write((byte)MaxLen);
                         if (MaxLen == 4) w.Write(Convert.ToSingle(v)); else w.Write(Convert.ToDouble(v));
                         return;
-                    case 0x6E:
-                        {
-                            long m = (long)Math.Round(Convert.ToDecimal(v) * 10000m);
-                            w.Write((byte)MaxLen);
-                            if (MaxLen == 4) w.Write((int)m); else { w.Write((int)(m >> 32)); w.Write((uint)m); }
-                            return;
-                        }
                     case 0x6F:
                         {
                             DateTime d = ToDate(v);
@@ -288,24 +255,6 @@ namespace SqlServer
                                 w.Write((d.Date - Base1900).Days);
                                 w.Write((uint)Math.Round(d.TimeOfDay.Ticks / (TimeSpan.TicksPerSecond / 300.0)));
                             }
-                            return;
-                        }
-                    case 0x28:
-                        {
-                            int days = (ToDate(v).Date - new DateTime(1, 1, 1)).Days;
-                            w.Write((byte)3); w.Write((byte)days); w.Write((byte)(days >> 8)); w.Write((byte)(days >> 16));
-                            return;
-                        }
-                    case 0x2A:
-                        {
-                            DateTime d = ToDate(v);
-                            int tl = Scale <= 2 ? 3 : Scale <= 4 ? 4 : 5;
-                            long t = d.TimeOfDay.Ticks;
-                            for (int i = Scale; i < 7; i++) t /= 10;
-                            int days = (d.Date - new DateTime(1, 1, 1)).Days;
-                            w.Write((byte)(tl + 3));
-                            for (int i = 0; i < tl; i++) w.Write((byte)(t >> (8 * i)));
-                            w.Write((byte)days); w.Write((byte)(days >> 8)); w.Write((byte)(days >> 16));
                             return;
                         }
                     case 0x6A: case 0x6C:
@@ -345,7 +294,6 @@ namespace SqlServer
         private static DateTime ToDate(object v)
         {
             if (v is DateTime) return (DateTime)v;
-            if (v is DateTimeOffset) return ((DateTimeOffset)v).DateTime;
             if (v is string) return DateTime.Parse((string)v, System.Globalization.CultureInfo.InvariantCulture);
             return Base1900.AddDays(Convert.ToDouble(v));
         }
