@@ -109,18 +109,16 @@ namespace SqlServer
                     {
                         string what = s.Word(1);
                         int at = 2;
-                        bool ifExists = s.Word(2) == "IF" && s.Word(3) == "EXISTS";
-                        if (ifExists) at = 4;
                         if (what == "DATABASE")
                         {
-                            for (int i = at; i < s.Tokens.Count; i += 2) DropDatabase(s.Tokens[i].Name, ifExists);
+                            for (int i = at; i < s.Tokens.Count; i += 2) DropDatabase(s.Tokens[i].Name);
                             Done(f, 0, -1);
                             return;
                         }
                         if (what == "PROC" || what == "PROCEDURE")
                         {
                             string name = NameAt(s, at);
-                            if (!Procedure.Drop(S.Db, name) && !ifExists) throw new SqlError(3701, "Cannot drop the procedure '" + name + "', because it does not exist or you do not have permission.");
+                            if (!Procedure.Drop(S.Db, name)) throw new SqlError(3701, "Cannot drop the procedure '" + name + "', because it does not exist or you do not have permission.");
                             Done(f, 0, -1);
                             return;
                         }
@@ -313,13 +311,7 @@ namespace SqlServer
             if (s.Tokens.Count > 2 && s.Tokens[1].Kind == 'v')
             {
                 string name = s.Tokens[1].Text;
-                string op = s.Tokens[2].Text;
                 var expr = s.Tokens.GetRange(3, s.Tokens.Count - 3);
-                if (op == "+=" || op == "-=")
-                {
-                    expr.Insert(0, new Token('p', op.Substring(0, 1), 0, 0));
-                    expr.Insert(0, s.Tokens[1]);
-                }
                 SetVar(f, name, Scalar("SELECT ", expr, "", f));
                 return;
             }
@@ -410,8 +402,8 @@ namespace SqlServer
             for (int i = 0; i < bound.Length; i++)
             {
                 Parameter d = proc.Parameters[i];
-                if (bound[i] == null && !d.HasDefault) throw new SqlError(201, "Procedure or function '" + proc.Name + "' expects parameter '" + d.Name + "', which was not supplied.");
-                vars[d.Name] = bound[i] != null ? bound[i].Value : d.Value;
+                if (bound[i] == null) throw new SqlError(201, "Procedure or function '" + proc.Name + "' expects parameter '" + d.Name + "', which was not supplied.");
+                vars[d.Name] = bound[i].Value;
             }
             // SET options made inside a procedure end with it.
             bool noCount = S.NoCount;
@@ -433,12 +425,11 @@ namespace SqlServer
             SqliteConnection.CreateFile(System.IO.Path.Combine(S.Server.DataDir, name + ".mdf"));
         }
 
-        private void DropDatabase(string name, bool ifExists)
+        private void DropDatabase(string name)
         {
             string file = S.Server.DatabaseFile(name);
             if (file == null)
             {
-                if (ifExists) return;
                 throw new SqlError(3701, "Cannot drop the database '" + name + "', because it does not exist or you do not have permission.");
             }
             if (name.Equals("master", StringComparison.OrdinalIgnoreCase)) throw new SqlError(3708, "Cannot drop the database 'master' because it is a system database.");

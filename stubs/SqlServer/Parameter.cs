@@ -8,6 +8,5 @@ namespace SqlServer
         public TdsType Type;
         public object Value;
         public string TypeName;
-        public bool HasDefault;
     }
 }

@@ -130,7 +130,6 @@ namespace SqlServer
             }
             if (first == "UPDATE" && word == "SET" && !innerDml) { innerDml = true; return false; }
             if (first == "ALTER" && (word == "ADD" || word == "DROP" || word == "ALTER" || word == "SET")) return false;
-            if (first == "DROP" && word == "IF") return false;
             if ((first == "BACKUP" || first == "RESTORE") && word == "DATABASE") return false;
             return true;
         }

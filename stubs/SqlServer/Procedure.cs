@@ -12,18 +12,16 @@ namespace SqlServer
         public string Name;
         public List<Parameter> Parameters = new List<Parameter>();
         public string Body;
-        public string Definition;
 
-        // Parses "CREATE PROC[EDURE] name [(] @p type [= default] [OUTPUT], ... [)] [WITH ...] AS body".
+        // Parses "CREATE PROC[EDURE] name [(] @p type [OUTPUT], ... [)] [WITH ...] AS body".
         public static Procedure Parse(string definition)
         {
             var t = Tokenizer.Tokenize(definition);
             int i = 2;
-            var p = new Procedure { Definition = definition };
+            var p = new Procedure();
             p.Name = t[i].Name;
             i++;
             while (i < t.Count && t[i].Is(".")) { p.Name = t[i + 1].Name; i += 2; }
-            if (i < t.Count && t[i].Is(";")) i += 2;
             bool paren = i < t.Count && t[i].Is("(");
             if (paren) i++;
             while (i < t.Count && t[i].Kind == 'v')
@@ -42,15 +40,7 @@ namespace SqlServer
                 prm.TypeName = definition.Substring(t[typeStart].Start, t[i - 1].End - t[typeStart].Start);
                 while (i < t.Count && !t[i].Is(",") && !t[i].Is(")") && !t[i].Is("AS") && !t[i].Is("WITH"))
                 {
-                    if (t[i].Is("="))
-                    {
-                        prm.HasDefault = true;
-                        i++;
-                        bool negative = t[i].Is("-");
-                        if (negative) i++;
-                        prm.Value = Literal(t[i], negative);
-                    }
-                    else if (t[i].Is("OUT") || t[i].Is("OUTPUT")) prm.Output = true;
+                    if (t[i].Is("OUT") || t[i].Is("OUTPUT")) prm.Output = true;
                     i++;
                 }
                 p.Parameters.Add(prm);
@@ -61,20 +51,6 @@ namespace SqlServer
             if (i >= t.Count) throw new SqlError(156, "Incorrect syntax near the keyword 'PROCEDURE'. AS is missing.");
             p.Body = definition.Substring(t[i].End);
             return p;
-        }
-
-        private static object Literal(Token t, bool negative)
-        {
-            if (t.Kind == 's') return t.StringValue;
-            if (t.Is("NULL")) return null;
-            if (t.Kind == 'n')
-            {
-                long l;
-                if (long.TryParse(t.Text, out l)) return negative ? -l : l;
-                double d = double.Parse(t.Text, System.Globalization.CultureInfo.InvariantCulture);
-                return negative ? -d : d;
-            }
-            return t.Text;
         }
 
         private static void EnsureTable(SqliteConnection db)

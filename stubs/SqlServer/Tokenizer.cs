@@ -80,7 +80,7 @@ namespace SqlServer
                 if (i + 1 < n)
                 {
                     string two = sql.Substring(i, 2);
-                    if (two == "<=" || two == ">=" || two == "<>" || two == "!=" || two == "!<" || two == "!>" || two == "+=" || two == "-=" || two == "||")
+                    if (two == "<=" || two == ">=" || two == "<>" || two == "!=" || two == "!<" || two == "!>" || two == "||")
                     {
                         list.Add(new Token('p', two, i, i + 2));
                         i += 2;
