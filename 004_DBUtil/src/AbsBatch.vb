@@ -7,12 +7,10 @@ Namespace Global.Galtarix.AbsDB
     Public Class AbsBatch
 
         Friend Sub New(ByVal oSession As AbsOpsSession, ByVal oInfo As AbsBatchInfo)
-            Session = oSession
             Info = oInfo
             BatchDef = New AbsBatchDef(oSession, oInfo.BatchClassID)
         End Sub
 
-        Friend ReadOnly Property Session As AbsOpsSession
         Public ReadOnly Property Info As AbsBatchInfo
         Public ReadOnly Property BatchDef As AbsBatchDef
 

@@ -23,7 +23,6 @@ namespace Galtarix.ACSBST
 	{
 		private const string cm_strSubKey = "SecurityBoost";
 		private byte[] m_abyKey;
-		private bool m_bBoosted;
 
 		/// <summary>Takes the caller's key; every other member needs it.</summary>
 		public void Init(ref string strKey)
@@ -35,21 +34,14 @@ namespace Galtarix.ACSBST
 			m_abyKey = Encoding.UTF8.GetBytes(strKey);
 		}
 
-		/// <summary>Marks the process as boosted; no account is taken on here (there is no Windows logon to change to).</summary>
+		/// <summary>No account is taken on here (there is no Windows logon to change to); Init must have run.</summary>
 		public void Boost()
 		{
 			CheckInit();
-			m_bBoosted = true;
-		}
-
-		public bool IsBoosted
-		{
-			get { return m_bBoosted; }
 		}
 
 		public void Cleanup()
 		{
-			m_bBoosted = false;
 			m_abyKey = null;
 		}
 

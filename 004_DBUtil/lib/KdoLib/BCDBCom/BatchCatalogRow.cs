@@ -5,10 +5,8 @@ namespace BCDBCom
 	{
 		public int ExternalBatchID { get; set; }
 		public string BatchName { get; set; }
-		public int BatchClassID { get; set; }
 		public string ClassName { get; set; }
 		public int ProcessID { get; set; }
 		public int State { get; set; }
-		public int RelVersion { get; set; }
 	}
 }

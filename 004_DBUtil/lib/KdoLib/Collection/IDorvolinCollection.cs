@@ -3,11 +3,9 @@ using System.Collections.Generic;
 
 namespace Galtarix.Collection
 {
-	/// <summary>A read-only collection of the product's COM objects (For Each, Count, Item).</summary>
+	/// <summary>A read-only collection of the product's COM objects (For Each).</summary>
 	public interface IDorvolinCollection : IEnumerable
 	{
-		int Count { get; }
-		object Item(int nIndex);
 	}
 
 	/// <summary>The collection that the database classes hand out.</summary>
@@ -18,16 +16,6 @@ namespace Galtarix.Collection
 		internal void Add(object oItem)
 		{
 			m_oItems.Add(oItem);
-		}
-
-		public int Count
-		{
-			get { return m_oItems.Count; }
-		}
-
-		public object Item(int nIndex)
-		{
-			return m_oItems[nIndex];
 		}
 
 		public IEnumerator GetEnumerator()

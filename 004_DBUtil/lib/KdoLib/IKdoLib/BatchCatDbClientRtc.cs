@@ -50,7 +50,7 @@ namespace Galtarix.IKdoLib
 		public IDorvolinCollection GetBatches()
 		{
 			DorvolinCollection oRows = new DorvolinCollection();
-			using (KdoRecordset oRs = m_oDatabase.QueryParameters("SELECT ExternalBatchID, BatchName, BatchDefID, ClassName, ProcessID, State, RelVersion FROM BatchCatalog ORDER BY ExternalBatchID"))
+			using (KdoRecordset oRs = m_oDatabase.QueryParameters("SELECT ExternalBatchID, BatchName, ClassName, ProcessID, State FROM BatchCatalog ORDER BY ExternalBatchID"))
 			{
 				for (; !oRs.EOF; oRs.MoveNext())
 				{
@@ -58,11 +58,9 @@ namespace Galtarix.IKdoLib
 					{
 						ExternalBatchID = oRs.FieldValueLong(0),
 						BatchName = oRs.FieldValueString(1),
-						BatchClassID = oRs.FieldValueLong(2),
-						ClassName = oRs.FieldValueString(3),
-						ProcessID = oRs.FieldValueLong(4),
-						State = oRs.FieldValueLong(5),
-						RelVersion = oRs.FieldValueLong(6)
+						ClassName = oRs.FieldValueString(2),
+						ProcessID = oRs.FieldValueLong(3),
+						State = oRs.FieldValueLong(4)
 					});
 				}
 			}

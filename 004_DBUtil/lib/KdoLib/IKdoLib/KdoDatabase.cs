@@ -206,16 +206,6 @@ namespace Galtarix.IKdoLib
 			return new KdoCommand { Database = this, Command = strCommand, CommandType = eType };
 		}
 
-		public void Compact()
-		{
-			KdoErrors.Wrap(() => Connection.Compact());
-		}
-
-		public void Repair()
-		{
-			KdoErrors.Wrap(() => Connection.Repair());
-		}
-
 		/// <summary>Whether the open database holds the table.</summary>
 		public bool TableExists(string strTable)
 		{

@@ -161,35 +161,10 @@ namespace Galtarix.IKdoLib
 			WithOpen(() => ExecuteParameters("UPDATE KGlobal SET USGCBCompliant = @p0", bUSGCBCompliant ? 1 : 0));
 		}
 
-		/// <summary>
-		/// Compacts a file database (a batch's own, or one that is no batch's when nBatchID is 0)
-		/// at strLocation; a location that is no file is the configured system database.
-		/// </summary>
-		public void CompactDatabase(string strLocation, int nBatchID)
-		{
-			if (!string.IsNullOrEmpty(strLocation) && System.IO.File.Exists(strLocation))
-			{
-				Attach(KdoErrors.Wrap(() => new DorvolinWorkspace().OpenFileDatabase(strLocation, string.Empty)));
-			}
-			else
-			{
-				OpenExclusive();
-			}
-			try
-			{
-				Compact();
-			}
-			finally
-			{
-				Close();
-			}
-		}
-
 		/// <summary>KGlobal.ServicePack: the schema level of the open database.</summary>
 		public DorvolinServicePackNum ServicePack
 		{
 			get { return (DorvolinServicePackNum)QueryParameters("SELECT ServicePack FROM KGlobal").FieldValueLong(0); }
-			set { ExecuteParameters("UPDATE KGlobal SET ServicePack = @p0", (int)value); }
 		}
 
 		private T WithOpen<T>(Func<T> oAction)
