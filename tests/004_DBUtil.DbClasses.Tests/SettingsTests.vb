@@ -53,9 +53,9 @@ Public Class SettingsTests
         Using oDb As New KdoDatabase()
             oDb.Open()
             oDb.ExecuteParameters("UPDATE KGlobal SET EnableUserProfiles = 1")
-            oDb.ExecuteParameters("UPDATE UserProfile SET Pwd = @p0 WHERE ProfilePrimaryKey = 1", ProfileCapture.EncodePassword("admin pw"))
+            oDb.ExecuteParameters("UPDATE UserProfile SET Pwd = @p0 WHERE ProfilePrimaryKey = 1", EncodePassword("admin pw"))
             ' Operator: the utility right and the report viewer module only, through the group Operators.
-            oDb.ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Pwd, IsGroup) VALUES (2, @p0, @p0, @p1, 0)", "operator", ProfileCapture.EncodePassword("op pw"))
+            oDb.ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Pwd, IsGroup) VALUES (2, @p0, @p0, @p1, 0)", "operator", EncodePassword("op pw"))
             oDb.ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Pwd, IsGroup) VALUES (3, @p0, @p0, @p1, 1)", "Operators", "")
             oDb.ExecuteParameters("INSERT INTO ProfileMember (UserProfilePrimaryKey, GroupProfilePrimaryKey) VALUES (2, 3)")
             oDb.ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (3, 3, 2)")
@@ -86,5 +86,12 @@ Public Class SettingsTests
         End Using
         ProfileCapture.Logoff()
     End Sub
+
+    ''' <summary>
+    ''' A password as the profiles keep it: the character codes of its one-way encryption.
+    ''' </summary>
+    Private Shared Function EncodePassword(ByVal strPassword As String) As String
+        Return String.Join(",", New Galtarix.RENLETEC.AscentEncryption().EncryptStringAscii(strPassword).Select(Function(ch) AscW(ch).ToString()))
+    End Function
 
 End Class

@@ -61,11 +61,6 @@ namespace Galtarix.PFCapture
 			}
 		}
 
-		public bool ProfilesEnabled
-		{
-			get { return Users.IsProfilesFeatureEnabled(); }
-		}
-
 		/// <summary>
 		/// Logs the user on. Without user profiles anyone is let in. Without a user name, the user
 		/// who already logged on in this process stays, or (bCanPrompt) the user is asked, three
@@ -182,12 +177,6 @@ namespace Galtarix.PFCapture
 				}
 			}
 			return 0;
-		}
-
-		/// <summary>Stores a user's password as the profiles keep it: the character codes of its one-way encryption.</summary>
-		public static string EncodePassword(string strPassword)
-		{
-			return string.Join(",", new RENLETEC.AscentEncryption().EncryptStringAscii(strPassword).Select(c => ((int)c).ToString()));
 		}
 
 		public void Dispose()
