@@ -26,7 +26,7 @@ Public Class JobTests
     Private Shared Sub AddBatchClass()
         Execute("INSERT INTO BatchDef (BatchDefID, Name) VALUES (1, 'Invoices')")
         Execute("INSERT INTO DocumentDef (DocumentDefID, BatchDefID, Name) VALUES (1, 1, 'Invoice')")
-        Execute("INSERT INTO ReleaseSetup (ReleaseSetupID, DocumentDefID, Name, ConnectString, ReleaseDir, TextFileDir, PDFDir) VALUES (1, 1, 'Text', 'old', '', '', '')")
+        Execute("INSERT INTO ReleaseSetup (ReleaseSetupID, DocumentDefID, ConnectString, ReleaseDir, TextFileDir, PDFDir) VALUES (1, 1, 'old', '', '', '')")
     End Sub
 
     ''' <summary>
