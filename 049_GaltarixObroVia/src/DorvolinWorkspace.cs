@@ -69,7 +69,7 @@ namespace Galtarix.ObroVia
 		}
 
 		/// <summary>Server=db2host:50000;Database=CAPTURE;UID=capture;PWD=secret</summary>
-		private static string Db2ConnectionString(string strServer, string strDatabase, string strUserID, string strPassword)
+		internal static string Db2ConnectionString(string strServer, string strDatabase, string strUserID, string strPassword)
 		{
 			return "Server=" + strServer + ";Database=" + strDatabase + ";UID=" + strUserID + ";PWD=" + strPassword;
 		}

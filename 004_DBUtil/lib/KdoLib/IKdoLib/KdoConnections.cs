@@ -105,7 +105,7 @@ namespace Galtarix.IKdoLib
 
 		internal static IDorvolinConnection IbmDb2(string strServer, string strDatabase, string strUserID, string strPassword)
 		{
-			return new ObroVia.Dbms.IbmDb2.Connection("Server=" + strServer + ";Database=" + strDatabase + ";UID=" + strUserID + ";PWD=" + strPassword, new DorvolinConfig().CommandTimeout);
+			return new ObroVia.Dbms.IbmDb2.Connection(DorvolinWorkspace.Db2ConnectionString(strServer, strDatabase, strUserID, strPassword), new DorvolinConfig().CommandTimeout);
 		}
 
 		/// <summary>The statements of a schema script shipped with this library (Schema/*.sql), one per GO batch.</summary>

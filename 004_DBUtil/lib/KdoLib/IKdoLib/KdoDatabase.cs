@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Globalization;
 using System.Linq;
 using System.Runtime.InteropServices;
 using Galtarix.IObroVia;
@@ -161,28 +160,7 @@ namespace Galtarix.IKdoLib
 		/// <summary>The value as a literal of this database for the field, e.g. N'it''s' or 42 (for SQL that the callers build).</summary>
 		public string FormatValue(string strTable, string strField, object oValue)
 		{
-			IDorvolinSQLFormatterHelper oFormatter = Connection.FormatterHelper;
-			if (oValue == null || oValue is DBNull)
-			{
-				return "NULL";
-			}
-			if (oValue is string)
-			{
-				return oFormatter.StringFormat((string)oValue);
-			}
-			if (oValue is bool)
-			{
-				return oFormatter.BooleanFormat((bool)oValue);
-			}
-			if (oValue is DateTime)
-			{
-				return oFormatter.DateFormat(((DateTime)oValue).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture));
-			}
-			if (oValue is Guid)
-			{
-				return oFormatter.StringFormat(oValue.ToString());
-			}
-			return Convert.ToString(oValue, CultureInfo.InvariantCulture);
+			return new DorvolinSQLFormatter(Connection.FormatterHelper).Format(oValue is Guid ? oValue.ToString() : oValue);
 		}
 
 		public DorvolinSchema Schema
