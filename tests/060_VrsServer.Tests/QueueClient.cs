@@ -41,10 +41,21 @@ namespace VrsServer.Tests
     public sealed class Display : IDisposable
     {
         [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(string name);
+        [DllImport("libX11.so.6")] static extern IntPtr XDefaultRootWindow(IntPtr display);
+        [DllImport("libX11.so.6")] static extern bool XQueryPointer(IntPtr display, IntPtr window, out IntPtr root, out IntPtr child,
+            out int rootX, out int rootY, out int x, out int y, out uint mask);
         [DllImport("libX11.so.6")] static extern int XKeysymToKeycode(IntPtr display, IntPtr keysym);
-        [DllImport("libX11.so.6")] static extern int XFlush(IntPtr display);
+        [DllImport("libX11.so.6")] static extern int XSendEvent(IntPtr display, IntPtr window, bool propagate, IntPtr mask, ref XKeyEvent e);
         [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr display);
-        [DllImport("libXtst.so.6")] static extern int XTestFakeKeyEvent(IntPtr display, int keycode, bool press, IntPtr delay);
+
+        [StructLayout(LayoutKind.Sequential)]
+        struct XKeyEvent
+        {
+            public int type; public IntPtr serial; public bool send_event;
+            public IntPtr display, window, root, subwindow, time;
+            public int x, y, x_root, y_root; public uint state, keycode; public bool same_screen;
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 24)] public IntPtr[] rest;   // the size of an XEvent
+        }
 
         readonly Process xvfb = Process.Start(new ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp")
             { UseShellExecute = false, RedirectStandardOutput = true });
@@ -53,13 +64,16 @@ namespace VrsServer.Tests
 
         public string Name { get; }
 
+        /// <summary>Enter, sent to the window under the pointer (a message box is centred where the pointer starts).</summary>
         public void PressEnter()
         {
             IntPtr display = XOpenDisplay(Name);
-            int keycode = XKeysymToKeycode(display, (IntPtr)0xff0d);
-            XTestFakeKeyEvent(display, keycode, true, IntPtr.Zero);
-            XTestFakeKeyEvent(display, keycode, false, IntPtr.Zero);
-            XFlush(display);
+            XQueryPointer(display, XDefaultRootWindow(display), out _, out IntPtr window, out _, out _, out _, out _, out _);
+            var key = new XKeyEvent { type = 2, display = display, window = window, same_screen = true, rest = new IntPtr[24],
+                keycode = (uint)XKeysymToKeycode(display, (IntPtr)0xff0d) };
+            XSendEvent(display, window, true, (IntPtr)1, ref key);     // KeyPress, KeyPressMask
+            key.type = 3;
+            XSendEvent(display, window, true, (IntPtr)2, ref key);     // KeyRelease, KeyReleaseMask
             XCloseDisplay(display);
         }
 
