@@ -39,10 +39,10 @@ Module NetInstUtil
     ''' </summary>
     <STAThread()>
     Public Function Main() As Integer
-        AppendToLog($"Executing command: [{System.Environment.CommandLine}]")
-
         ' AppendToLog stamps each entry with this file version.
         m_oFileVersionInfo = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location)
+
+        AppendToLog($"Executing command: [{System.Environment.CommandLine}]")
 
         ' The test for "TryExclusive2" must stay ahead of the one for "TryExclusive", because the
         ' shorter pattern also matches "-TryExclusive2". Only the first matching switch runs, and
