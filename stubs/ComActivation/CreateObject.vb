@@ -11,13 +11,14 @@ Friend Module ComActivation
     Friend Function CreateObject(ByVal ProgId As String) As Object
         Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory
         For Each strFile As String In Directory.GetFiles(strFolder, "*.dll").Concat(Directory.GetFiles(strFolder, "*.exe"))
-            Dim oAssembly As Assembly
+            Dim aoTypes As Type()
             Try
-                oAssembly = Assembly.LoadFrom(strFile)
-            Catch ex As BadImageFormatException
+                aoTypes = Assembly.LoadFrom(strFile).GetExportedTypes()
+            Catch ex As Exception
+                ' No .NET assembly, or one whose references are not beside it.
                 Continue For
             End Try
-            For Each oType As Type In oAssembly.GetExportedTypes()
+            For Each oType As Type In aoTypes
                 Dim oProgId As ProgIdAttribute = oType.GetCustomAttribute(Of ProgIdAttribute)()
                 If String.Equals(oType.FullName, ProgId, StringComparison.OrdinalIgnoreCase) OrElse
                     (oProgId IsNot Nothing AndAlso String.Equals(oProgId.Value, ProgId, StringComparison.OrdinalIgnoreCase)) Then
