@@ -199,7 +199,7 @@ namespace Galtarix.Capture.Reporting
         /// </summary>
         public void Logon(String strUserId, String strUserName, bool bSuccessfulLogon)
         {
-            InsertActionAudit((bSuccessfulLogon ? AdminActionType.SuccessfulLogin : AdminActionType.FailedLogin), strUserId, strUserName, "", "");
+            InsertActionAudit((bSuccessfulLogon ? AdminActionType.LogonSuccess : AdminActionType.LogonError), strUserId, strUserName, "", "");
 
             // Both checks are needed. ReportingEnabled could be on while _implementation is null,
             // for example after Close.

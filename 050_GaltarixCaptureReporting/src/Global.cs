@@ -84,7 +84,7 @@ namespace Galtarix.Capture.Reporting
             nLength = sbUserID.Capacity;
             // GetUserNameEx returns nonzero on success; nLength is in/out, so it is reset to the
             // buffer capacity before each call.
-            if (GetUserNameEx((int)NameFormat.NameSamCompatible, sbUserID, ref nLength) != 0)
+            if (GetUserNameEx((int)EXTENDED_NAME_FORMAT.NameSamCompatible, sbUserID, ref nLength) != 0)
             {
                 sUserID = sbUserID.ToString();
 
@@ -98,7 +98,7 @@ namespace Galtarix.Capture.Reporting
 
             // Get Display Name
             nLength = sbUserID.Capacity;
-            if (GetUserNameEx((int)NameFormat.NameDisplay, sbUserID, ref nLength) != 0)
+            if (GetUserNameEx((int)EXTENDED_NAME_FORMAT.NameDisplay, sbUserID, ref nLength) != 0)
             {
                 // The same buffer is reused, so this holds only the display name; a failed call
                 // leaves sDisplayName as the caller passed it.

@@ -40,3 +40,15 @@ BEGIN
   SET @DeletedRows = @@ROWCOUNT
 END
 GO
+-- The reporting engine's records (part 050): each batch that a module creates or opens, its
+-- documents, pages and fields when it closes, and the edits and administration actions.
+CREATE TABLE StatsReportingBatch (BatchSessionID NVARCHAR(38) NOT NULL PRIMARY KEY, BatchID NVARCHAR(38) NULL, ModuleLaunchID NVARCHAR(38) NOT NULL, BatchName NVARCHAR(255) NULL, BatchClassName NVARCHAR(255) NULL, BatchClassDescription NVARCHAR(255) NULL, Description NVARCHAR(255) NULL, Priority INT NOT NULL DEFAULT 0, SessionType NVARCHAR(255) NULL, Created INT NOT NULL DEFAULT 0, StartDateTime DATETIME NOT NULL, EndDateTime DATETIME NULL, State NVARCHAR(32) NULL)
+GO
+CREATE TABLE StatsReportingDocument (BatchSessionID NVARCHAR(38) NOT NULL, DocumentID NVARCHAR(255) NOT NULL, DocumentClassName NVARCHAR(255) NULL, FormTypeName NVARCHAR(255) NULL, Confidence INT NOT NULL DEFAULT 0, IsConfident INT NOT NULL DEFAULT 0, IsCompleted INT NOT NULL DEFAULT 0)
+GO
+CREATE TABLE StatsReportingPage (BatchSessionID NVARCHAR(38) NOT NULL, PageID NVARCHAR(255) NOT NULL, DocumentID NVARCHAR(255) NULL)
+GO
+CREATE TABLE StatsReportingField (BatchSessionID NVARCHAR(38) NOT NULL, DocumentID NVARCHAR(255) NULL, Name NVARCHAR(255) NULL, Value NVARCHAR(1024) NULL, RowID INT NULL, KeyStrokes INT NULL, IsValid INT NULL, Confidence INT NULL, ConfidentChars INT NULL)
+GO
+CREATE TABLE StatsReportingEvent (EventID NVARCHAR(38) NOT NULL PRIMARY KEY, ModuleLaunchID NVARCHAR(38) NOT NULL, BatchSessionID NVARCHAR(38) NULL, EventDateTime DATETIME NOT NULL, EventName NVARCHAR(64) NOT NULL, Param1 NVARCHAR(1024) NULL, Param2 NVARCHAR(1024) NULL, Param3 NVARCHAR(1024) NULL)
+GO

@@ -13,3 +13,13 @@ DROP PROCEDURE procDeleteStatsFormType
 GO
 DROP PROCEDURE procDeleteStatsAdministrative
 GO
+DROP TABLE StatsReportingBatch
+GO
+DROP TABLE StatsReportingDocument
+GO
+DROP TABLE StatsReportingPage
+GO
+DROP TABLE StatsReportingField
+GO
+DROP TABLE StatsReportingEvent
+GO
