@@ -2,6 +2,7 @@ namespace Galtarix.Licensing
 {
     using System;
     using System.Collections.Generic;
+    using System.Linq;
     using System.Threading;
     using Galtarix.Licensing.TotalAgility.ProxyCommon.Logging;
 
@@ -76,6 +77,74 @@ namespace Galtarix.Licensing
                 }
 
                 this.disposed = true;
+            }
+        }
+
+        /// <summary>Keeps the entry under the next id, which it is given and which is returned.</summary>
+        public long Add(ConnectionEntry entry)
+        {
+            this.connectionsLock.EnterWriteLock();
+            try
+            {
+                entry.SetId(++this.lastConnectionId);
+                this.connections.Add(entry.GetId(), entry);
+                Log.LogVerbose("Connection added: {0}", entry);
+                return entry.GetId();
+            }
+            finally
+            {
+                this.connectionsLock.ExitWriteLock();
+            }
+        }
+
+        /// <summary>The entry kept under the id, now active again; null when there is none.</summary>
+        public ConnectionEntry Get(long id)
+        {
+            this.connectionsLock.EnterReadLock();
+            try
+            {
+                ConnectionEntry entry;
+                if (!this.connections.TryGetValue(id, out entry))
+                {
+                    return null;
+                }
+
+                entry.SetLastActivity(DateTime.Now);
+                return entry;
+            }
+            finally
+            {
+                this.connectionsLock.ExitReadLock();
+            }
+        }
+
+        public void Remove(long id)
+        {
+            this.connectionsLock.EnterWriteLock();
+            try
+            {
+                this.connections.Remove(id);
+            }
+            finally
+            {
+                this.connectionsLock.ExitWriteLock();
+            }
+        }
+
+        private void RemoveExpiredConnections(object state)
+        {
+            this.connectionsLock.EnterWriteLock();
+            try
+            {
+                foreach (var pair in this.connections.Where(this.IsExpired).ToList())
+                {
+                    this.connections.Remove(pair.Key);
+                    Log.LogVerbose("Expired connection removed: {0}", pair.Value);
+                }
+            }
+            finally
+            {
+                this.connectionsLock.ExitWriteLock();
             }
         }
 

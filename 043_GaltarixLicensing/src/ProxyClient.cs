@@ -6,7 +6,6 @@ using System.Runtime.Serialization;
 using System.ServiceModel;
 using System.ServiceModel.Configuration;
 using System.Threading;
-using Galtarix.Licensing.Activation;
 using Galtarix.Licensing.TotalAgility.Proxy.TALicenseServerService;
 using Galtarix.Licensing.TotalAgility.ProxyCommon.Logging;
 
@@ -160,6 +159,56 @@ namespace Galtarix.Licensing
                 {
                     Logger.LogWarning("LicenseServerServiceSession.CloseService exception: {0}", ex.ToString());
                 }
+            }
+        }
+
+        /// <summary>
+        /// Makes one call to the licence service with this session's id, after checking that the
+        /// service is alive when it has not been pinged for the maximum alive time.
+        /// </summary>
+        internal T Call<T>(Func<LicenseServerClient, string, T> call)
+        {
+            CheckServiceAlivness();
+            _locker.EnterReadLock();
+            try
+            {
+                return call(_service, _sessionId);
+            }
+            finally
+            {
+                _locker.ExitReadLock();
+            }
+        }
+
+        /// <summary>
+        /// Asks the licence service for its information (checking its availability when forced).
+        /// A client that fails is closed and made anew on the same address, and the request is
+        /// tried once more after the retry span.
+        /// </summary>
+        private void CheckServiceAlivness(bool force)
+        {
+            _locker.EnterWriteLock();
+            try
+            {
+                try
+                {
+                    _service.GetServerInfo(_sessionId, force);
+                }
+                catch (CommunicationException ex)
+                {
+                    Logger.LogWarning("LicenseServerServiceSession.CheckServiceAlivness failed, retry in {0}s: {1}", _retrySpan.TotalSeconds, ex.Message);
+                    var serviceUrl = _service.Endpoint.Address.Uri.ToString();
+                    CloseService();
+                    Thread.Sleep(_retrySpan);
+                    _service = CreateServiceClient(serviceUrl);
+                    _service.GetServerInfo(_sessionId, force);
+                }
+
+                _lastPinged = DateTime.Now;
+            }
+            finally
+            {
+                _locker.ExitWriteLock();
             }
         }
 

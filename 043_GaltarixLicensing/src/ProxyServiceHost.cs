@@ -55,6 +55,45 @@ namespace Galtarix.Licensing
         #endregion
 
         #region Public Methods
+        /// <summary>
+        /// The name of the event that asks the host to stop (set by the program's -stopservice).
+        /// </summary>
+        internal const string StopEventName = "Global\\A08ADBEB-9AB9-4FA2-A8E5-52140F7AB840_Galtarix_StopProxyService_EventHandle";
+
+        /// <summary>Starts the host as the Windows service does.</summary>
+        public void Start()
+        {
+            StartService();
+        }
+
+        /// <summary>
+        /// Creates the stop event, opens the proxy's communications (WCF and Remoting) and starts
+        /// the main thread.
+        /// </summary>
+        public void StartService()
+        {
+            using (var method = Logger.StartNewActivity("StartService"))
+            {
+                if (IsStarted())
+                {
+                    Logger.LogVerbose("Service instance was already started.");
+                    return;
+                }
+
+                shutdownEventWaitHandle = new EventWaitHandle(false, EventResetMode.ManualReset, StopEventName);
+                StartTotalAgilityProxyCommunications();
+                mainThread = new Thread(RunThread) { IsBackground = true };
+                mainThread.Start();
+                Logger.LogVerbose("Service instance started.");
+            }
+        }
+
+        /// <summary>The event that is set when the host is asked to stop.</summary>
+        public EventWaitHandle GetStopHandle()
+        {
+            return ShutdownRequest;
+        }
+
         public void Stop()
         {
             using (var method = Logger.StartNewActivity(LicenseStrings.Unpack("ᒼᓝᓘᓙᒉᓜᓎᓛᓟᓒᓌᓎᒉᓒᓗᓜᓝᓊᓗᓌᓎ")))

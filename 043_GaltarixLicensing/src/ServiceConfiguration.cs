@@ -191,5 +191,23 @@ namespace Galtarix.Licensing
                 }
             }
         }
+
+        /// <summary>
+        /// The element's value, trimmed; isDefault tells whether its default attribute says True.
+        /// </summary>
+        private static string ReadElementValue(XElement element, out bool isDefault)
+        {
+            bool.TryParse((string)element.Attribute("default"), out isDefault);
+            return element.Value.Trim();
+        }
+
+        /// <summary>
+        /// Trims the element's value and drops its attributes that hold no value.
+        /// </summary>
+        private static void UpdateElementValue(XElement element)
+        {
+            element.Value = element.Value.Trim();
+            element.Attributes().Where(a => a.Value.Length == 0).Remove();
+        }
     }
 }

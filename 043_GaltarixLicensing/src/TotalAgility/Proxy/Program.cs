@@ -35,7 +35,7 @@ namespace Galtarix.Licensing.TotalAgility.Proxy
                         // call Set.
                         var stopServiceEvent =
                             EventWaitHandle.OpenExisting(
-                                "Global\\A08ADBEB-9AB9-4FA2-A8E5-52140F7AB840_Galtarix_StopProxyService_EventHandle",
+                                ProxyServiceHost.StopEventName,
                                 EventWaitHandleRights.Modify);
                         stopServiceEvent.Set();
                         Console.WriteLine("TotalAgility Service shut down.");
@@ -60,7 +60,7 @@ namespace Galtarix.Licensing.TotalAgility.Proxy
             } 
             catch (Exception ex)
             {
-                Logger.LogError("Error in Galtarix.Licensing.TotalAgility.Proxy.Main.", ex.ToString());
+                Logger.LogError("Error in Galtarix.Licensing.TotalAgility.Proxy.Main. {0}", ex.ToString());
                 // Any exception reaching here is logged and turns the exit code into -1.
                 exitCode = -1;
             }
