@@ -10,13 +10,15 @@ using System.ServiceModel.Dispatcher;
 using ACLicInf;
 using Galtarix.Licensing.TotalAgility.Proxy.TALicenseServerService;
 using Galtarix.Licensing.TotalAgility.ProxyCommon.Logging;
+using Galtarix.SAL.Common;
 using Galtarix.SAL.Inf;
 using Galtarix.SAL.Server.Constants;
 
 namespace Galtarix.Licensing.TotalAgility.Proxy.WcfServices
 {
     /// <summary>
-    /// The licence proxy: answers the licence server's service for the product's licence clients
+    /// The licence proxy: answers the licence server's service (over WCF, and its legacy form over
+    /// Remoting) for the product's licence clients
     /// and relays their licence requests to the hosting platform's licence service. The settings
     /// come from toaconfig.xml: licServiceURI is the address of the platform's service, hostname
     /// the session id under which this proxy calls it, cacheSync how often the platform is pinged.
@@ -25,7 +27,7 @@ namespace Galtarix.Licensing.TotalAgility.Proxy.WcfServices
     /// Every address of the configured endpoint reaches this service.
     /// </summary>
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
-    public class LicTotalAgilityProxyService : MarshalByRefObject, ISALicInterface
+    public class LicTotalAgilityProxyService : MarshalByRefObject, ISALicInterface, ILicInterface
     {
         private static readonly Logger Logger = Logger.GetAssemblyLogger<LicTotalAgilityProxyService>();
         private static readonly Random Challenges = new Random();
@@ -63,46 +65,85 @@ namespace Galtarix.Licensing.TotalAgility.Proxy.WcfServices
 
         public void GetLicSrvKeyWithException(string strHost, string strName, ref long lLicServerKey, ref Guid oBootGuid, ref SALicSrvExceptionWcf ex)
         {
-            ex = null;
-            long key = -1;
-            try
-            {
-                key = this.connections.Add(new ConnectionEntry(strHost, strName));
-                this.session.Call((client, sessionId) => { client.Ping(sessionId, strHost, strName, key); return key; });
-                lLicServerKey = key;
-                oBootGuid = this.bootGuid;
-            }
-            catch (Exception e)
-            {
-                this.connections.Remove(key);
-                ex = this.Refusal(e, SALicErrorCodes.ServerInvalidConnection);
-            }
+            ex = Wcf(this.Open(strHost, strName, ref lLicServerKey, ref oBootGuid));
         }
 
         public void ExecuteWithException(long lLicServerKey, Guid oBootGuid, int eOperation, object[] oArgArray,
             ref object oReturn, ref object[] oRefArgArray, ref SALicSrvExceptionWcf ex)
         {
-            ex = null;
-            try
-            {
-                oReturn = this.Execute(lLicServerKey, oBootGuid, (LicOperationEnum)eOperation, oArgArray, ref oRefArgArray);
-            }
-            catch (Exception e)
-            {
-                ex = this.Refusal(e, SALicErrorCodes.NoLicense);
-            }
+            ex = Wcf(this.Run(lLicServerKey, oBootGuid, (LicOperationEnum)eOperation, oArgArray, ref oReturn, ref oRefArgArray));
         }
 
         public void GetLicenseInfo(long lLicServerKey, Guid oBootGuid, int eOperation, object[] oArgArray,
             ref object oReturn, ref object[] oRefArgArray, ref SALicenseInfo licInfo, ref SALicSrvExceptionWcf ex)
         {
-            ex = this.Refusal(new SALicSrvException(this, (int)SALicErrorCodes.ClientBadOp, SALicClientErrResponseEnum.Throw), SALicErrorCodes.ClientBadOp);
+            ex = Wcf(this.Unsupported());
         }
 
         public object Execute2(string strHost, string strName, ref long lLicServerKey, ref Guid oBootGuid, DateTime clientDate,
             LicOperationEnum eOperation, bool bDisposeConnection, object[] oArgArray, ref object[] oRefArgArray)
         {
-            throw new FaultException<SALicSrvExceptionWcf>(this.Refusal(new SALicSrvException(this, (int)SALicErrorCodes.ClientBadOp, SALicClientErrResponseEnum.Throw), SALicErrorCodes.ClientBadOp));
+            throw new FaultException<SALicSrvExceptionWcf>(Wcf(this.Unsupported()));
+        }
+
+        /// <summary>The legacy (Remoting) form: the refusal comes back serialized, null on success.</summary>
+        public byte[] GetLicSrvKey(string strHost, string strName, ref long lLicServerKey, ref Guid oBootGuid)
+        {
+            return Serialized(this.Open(strHost, strName, ref lLicServerKey, ref oBootGuid));
+        }
+
+        public byte[] Execute(long lLicServerKey, Guid oBootGuid, LicOperationEnum eOperation, object[] oArgArray, ref object oReturn, ref object[] oRefArgArray)
+        {
+            return Serialized(this.Run(lLicServerKey, oBootGuid, eOperation, oArgArray, ref oReturn, ref oRefArgArray));
+        }
+
+        private static SALicSrvExceptionWcf Wcf(SALicSrvException refusal)
+        {
+            return refusal == null ? null : new SALicSrvExceptionWcf(refusal);
+        }
+
+        private static byte[] Serialized(SALicSrvException refusal)
+        {
+            return refusal == null ? null : SALicObjectSerializer.SerializeObject(refusal);
+        }
+
+        /// <summary>
+        /// Keeps the client under a new licence server key and makes it known to the platform.
+        /// </summary>
+        private SALicSrvException Open(string host, string name, ref long lLicServerKey, ref Guid oBootGuid)
+        {
+            long key = -1;
+            try
+            {
+                key = this.connections.Add(new ConnectionEntry(host, name));
+                this.session.Call((client, sessionId) => { client.Ping(sessionId, host, name, key); return key; });
+                lLicServerKey = key;
+                oBootGuid = this.bootGuid;
+                return null;
+            }
+            catch (Exception e)
+            {
+                this.connections.Remove(key);
+                return this.Refusal(e, SALicErrorCodes.ServerInvalidConnection);
+            }
+        }
+
+        private SALicSrvException Run(long key, Guid boot, LicOperationEnum operation, object[] args, ref object result, ref object[] refArgs)
+        {
+            try
+            {
+                result = this.Execute(key, boot, operation, args, ref refArgs);
+                return null;
+            }
+            catch (Exception e)
+            {
+                return this.Refusal(e, SALicErrorCodes.NoLicense);
+            }
+        }
+
+        private SALicSrvException Unsupported()
+        {
+            return new SALicSrvException(this, (int)SALicErrorCodes.ClientBadOp, SALicClientErrResponseEnum.Throw);
         }
 
         private object Execute(long key, Guid boot, LicOperationEnum operation, object[] args, ref object[] refArgs)
@@ -114,7 +155,12 @@ namespace Galtarix.Licensing.TotalAgility.Proxy.WcfServices
             }
 
             string host = entry.GetHost(), name = entry.GetName();
-            var challenge = Challenges.Next();
+            int challenge;
+            lock (Challenges)
+            {
+                challenge = Challenges.Next();
+            }
+
             Logger.LogVerbose("{0} for {1}", operation, entry);
             switch (operation)
             {
@@ -150,7 +196,7 @@ namespace Galtarix.Licensing.TotalAgility.Proxy.WcfServices
                     return this.session.Call((client, sessionId) => { client.ClientDispose(sessionId, host, name, key); return (object)null; });
 
                 default:
-                    throw new SALicSrvException(this, (int)SALicErrorCodes.ClientBadOp, SALicClientErrResponseEnum.Throw);
+                    throw this.Unsupported();
             }
         }
 
@@ -168,18 +214,18 @@ namespace Galtarix.Licensing.TotalAgility.Proxy.WcfServices
         /// (a fault) or a bad request as the given error; the platform out of reach as a server
         /// communication error that sends the client on to its next server.
         /// </summary>
-        private SALicSrvExceptionWcf Refusal(Exception e, SALicErrorCodes refused)
+        private SALicSrvException Refusal(Exception e, SALicErrorCodes refused)
         {
             Logger.LogWarning("Request refused: {0}", e.Message);
             var licenceError = e as SALicSrvException;
-            if (licenceError == null)
+            if (licenceError != null)
             {
-                licenceError = e is FaultException || e is ArgumentException || e is InvalidCastException || e is IndexOutOfRangeException
-                    ? new SALicSrvException(this, (int)refused, SALicClientErrResponseEnum.Throw, e.Message)
-                    : new SALicSrvException(this, (int)SALicErrorCodes.ServerComErr, SALicClientErrResponseEnum.RetryNextServer, e.Message);
+                return licenceError;
             }
 
-            return new SALicSrvExceptionWcf(licenceError);
+            return e is FaultException || e is ArgumentException || e is InvalidCastException || e is IndexOutOfRangeException
+                ? new SALicSrvException(this, (int)refused, SALicClientErrResponseEnum.Throw, e.Message)
+                : new SALicSrvException(this, (int)SALicErrorCodes.ServerComErr, SALicClientErrResponseEnum.RetryNextServer, e.Message);
         }
 
         private static int Setting(string name, int defaultValue)
