@@ -6,7 +6,6 @@ using System.IO;
 using System.Diagnostics;
 using Microsoft.VisualBasic;
 using Galtarix.RENLETEC.Interop;
-using Galtarix.RENLETEC.Interop.Wrappers;
 using System.Reflection.Emit;
 using Galtarix.RENLETEC.Configuration;
 using System.Collections.Generic;

@@ -706,6 +706,11 @@ namespace Galtarix.AscentCapture.Scripting.NetScript
             return ((Galtarix.AscentCaptureModule._BatchField)m_oBatchField).Value;
         }
 
+        void IFieldWrapper.set_Value(ref string strValue)
+        {
+            ((Galtarix.AscentCaptureModule._BatchField)m_oBatchField).Value = strValue;
+        }
+
         public Type Type
         {
             get
@@ -826,6 +831,11 @@ namespace Galtarix.AscentCapture.Scripting.NetScript
         string IFieldWrapper.get_Value()
         {
             return ((Galtarix.AscentCaptureModule._IndexField)m_oIndexField).Value;
+        }
+
+        void IFieldWrapper.set_Value(ref string strValue)
+        {
+            ((Galtarix.AscentCaptureModule._IndexField)m_oIndexField).Value = strValue;
         }
 
         public Type Type

@@ -1,0 +1,39 @@
+using System.Runtime.InteropServices;
+
+namespace Galtarix.AscentCapture.Scripting.NetScript
+{
+    /// <summary>
+    /// The COM contract of NetScript: the capture modules load a script and fire its events through it.
+    /// </summary>
+    [ComVisible(true)]
+    public interface INetScript
+    {
+        bool SuppressFieldEventsOnDocClose { get; }
+        void LoadDocumentScript(object oDocument, string strAssembly, ApplicationEnum eApplication, string strUserID);
+        void LoadFieldScript(object oIndexField, string strAssembly, ApplicationEnum eApplication, string strUserID);
+        void LoadFolderScript(object oFolder, string strAssembly, ApplicationEnum eApplication, string strUserID);
+        void LoadRecognitionScript(string strAssembly);
+        void AddCustomFieldScript(string strFieldTypeName, string strAssembly);
+        string GetIndexFieldValue(string strIndexFieldName, string strDefaultValue);
+        void SetIndexFieldValue(string strIndexFieldName, string strValue);
+        void TriggerBatchLoad();
+        void TriggerBatchUnload();
+        void TriggerDocumentPreProcessing(bool bAlreadyProcessed, ref bool bSaveAndSkip);
+        void TriggerDocumentPostProcessing(bool bDataAccepted);
+        bool TriggerDocumentPreProcessing2(bool bAlreadyProcessed, ref bool bSaveAndSkip, ref string strValidationErrorMessage, ref string strActiveIndexFieldName);
+        bool TriggerDocumentPostProcessing2(bool bDataAccepted, ref string strValidationErrorMessage, ref string strActiveIndexFieldName);
+        void TriggerFieldFormatting(string strIndexFieldName, ref string strDisplayValue);
+        void TriggerFieldFormatting2(object oIndexField, string strIndexFieldName, ref string strDisplayValue);
+        bool TriggerFieldPreProcessing(string strIndexFieldName, ref bool bSaveAndSkipDocumentOrFolder, ref bool bSaveAndSkipField, ref string strValidationErrorMessage, ref string strActiveIndexFieldName);
+        bool TriggerFieldPostProcessing(string strIndexFieldName, string strEnteredValue, ref string strValidationErrorMessage, ref string strActiveIndexFieldName);
+        void TriggerFolderPreProcessing(bool bAlreadyProcessed, ref bool bSaveAndSkip);
+        void TriggerFolderPostProcessing(bool bDataAccepted);
+        void TriggerRecognitionLoading(ref bool bImageFileRequired);
+        void TriggerRecognitionUnloading();
+        void TriggerRecognitionPreProcessing(ref int nConfidence, string strImageFile, ref int nRegistrationHorizBMU, ref int nRegistrationVertBMU, ref bool bSaveAndSkip, string strSearchText, ref string strValue);
+        void TriggerRecognitionPostProcessing(ref int nConfidence, string strImageFile, ref int nRegistrationHorizBMU, ref int nRegistrationVertBMU, string strSearchText, ref string strValue);
+        bool IsManagedScripting(string Assembly);
+        bool IsNetworkPath(string strPath);
+        void TriggerTableRowCountChange(string TableName);
+    }
+}
