@@ -1965,7 +1965,9 @@ typeof(Galtarix.AscentCapture.NetScripting.FolderValidationScript),
             {
                 oField = GetFieldFromType(oBaseType, typeof(Galtarix.AscentCapture.Scripting.ApplicationEnum));
             }
-            oField.SetValue(oScriptObject, eApplication);
+            // The managed scripts' enum is another type of the same values: converted, as Mono's
+            // reflection does not convert one enum into another.
+            oField.SetValue(oScriptObject, Enum.ToObject(oField.FieldType, eApplication));
         }
 
         private void SetUserIDField(object oScriptObject, Type oBaseType, string strUserID)
