@@ -91,3 +91,50 @@ namespace CaptureModuleExample
         public IIndexFields IndexFields { get; }
     }
 }
+
+namespace CaptureModuleExample.Admin
+{
+    using Galtarix.Capture.AdminModule.InteropServices;
+
+    /// <summary>The administration module's part: its document classes, each with its index fields.</summary>
+    public class AdminApplication : Galtarix.Capture.AdminModule.InteropServices.AdminApplication
+    {
+        public AdminApplication(params DocumentClass[] aClasses)
+        {
+            DocumentClasses = aClasses.ToDictionary(c => c.Name, c => (IDocumentClass)c);
+        }
+
+        public IReadOnlyDictionary<string, IDocumentClass> DocumentClasses { get; }
+        public IReadOnlyDictionary<string, IFolderClass> FolderClasses { get; } = new Dictionary<string, IFolderClass>();
+        public IReadOnlyDictionary<string, IRecognitionProf> RecognitionProfs { get; } = new Dictionary<string, IRecognitionProf>();
+        public IReadOnlyDictionary<string, IFieldType> FieldTypes { get; } = new Dictionary<string, IFieldType>();
+
+        public void Dispose()
+        {
+        }
+    }
+
+    public class DocumentClass : Galtarix.Capture.AdminModule.InteropServices.DocumentClass, IndexFields
+    {
+        private readonly List<ClassField> m_oFields;
+
+        public DocumentClass(string strName, IEnumerable<string> oFieldNames)
+        {
+            Name = strName;
+            m_oFields = oFieldNames.Select(n => new ClassField { Name = n }).ToList();
+        }
+
+        public string Name { get; }
+        public IIndexFields IndexFields => this;
+        public IEnumerator GetEnumerator() => m_oFields.GetEnumerator();
+
+        public void Dispose()
+        {
+        }
+    }
+
+    public class ClassField : IndexField
+    {
+        public string Name { get; set; }
+    }
+}

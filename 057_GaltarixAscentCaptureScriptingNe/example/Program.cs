@@ -2,7 +2,14 @@
 // table field with two rows) and a batch field to the script host, fires the script's events in
 // the module's order and prints what comes back.
 //   CaptureModuleExample.exe <script assembly>
+// With "generate", the administration module's part: a document script project for a document
+// class with the given index fields, from the template under <ServerPath>\AdminDB\Scripts.
+//   CaptureModuleExample.exe generate VB|CSharp <document class> <index field>...
 using System;
+using System.IO;
+using System.Linq;
+using CaptureModuleExample.Admin;
+using Galtarix.RENLETEC.Configuration;
 using Galtarix.AscentCapture.Scripting;
 using Galtarix.AscentCapture.Scripting.NetScript;
 
@@ -12,6 +19,14 @@ namespace CaptureModuleExample
     {
         public static int Main(string[] args)
         {
+            if (args[0] == "generate")
+            {
+                var oGenerator = new NetScriptGenerator { ScriptLanguage = (ScriptLanguageEnum)Enum.Parse(typeof(ScriptLanguageEnum), args[1]) };
+                oGenerator.GenerateDocumentScript(new AdminApplication(new DocumentClass(args[2], args.Skip(3))), args[2], args[2], args[2] + " Script", 255);
+                foreach (string strFile in Directory.GetFiles(Path.Combine(AscentInfo.ServerPath, "AdminDB", "Scripts", "000000ff"), "*", SearchOption.AllDirectories))
+                    Console.WriteLine(strFile);
+                return 0;
+            }
             var oBatch = new Batch();
             var oOperator = new Field("Operator", "Operator Name", " jane doe ");
             oBatch.Fields.Add(oOperator);
