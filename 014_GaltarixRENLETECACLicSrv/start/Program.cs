@@ -38,7 +38,12 @@ namespace Galtarix.ACService
             }
             Console.WriteLine(oService.DisplayName + " started; press Enter to stop.");
             WaitForStop();
-            oService.Stop();
+            // Stop runs on a thread of its own, as a service control manager runs it: Mono's ServiceHost leaves
+            // a completed ambient transaction on the thread that opened it, where the volume report's last
+            // write would fail.
+            Thread oStop = new Thread(oService.Stop);
+            oStop.Start();
+            oStop.Join();
             Console.WriteLine(oService.DisplayName + " stopped.");
             return 0;
         }
