@@ -1,14 +1,34 @@
 using System;
+using System.Diagnostics;
+using System.IO;
 using System.Drawing;
 using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
+using Galtarix.KHelpFinder;
 using Xunit;
 
 namespace Galtarix.AscentCapture.UserInterface.Tests
 {
 	public class DialogTests
 	{
+		[Fact]
+		public void HelpOpensTheProgramsHelpFileAtTheTopicInMonosHelpViewer()
+		{
+			Install.Ensure();
+			string strViewer = Path.Combine(Install.Root, "viewer.sh"), strShown = Path.Combine(Install.Root, "viewer.txt");
+			File.WriteAllText(strViewer, "#!/bin/sh\necho \"$@\" > \"$0.tmp\" && mv \"$0.tmp\" \"" + strShown + "\"\n");
+			Process.Start("chmod", "+x \"" + strViewer + "\"").WaitForExit();
+			File.WriteAllText(Path.Combine(Install.Exe, "Program.chm"), "");
+			File.Delete(strShown);
+			Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", strViewer);
+
+			new KChmHlpClass().ShowHelp(Path.Combine(Install.Exe, "Program.exe"), 135316);
+			for (int i = 0; i < 100 && !File.Exists(strShown); i++)
+				Thread.Sleep(100);
+			Assert.Equal(Path.Combine(Install.Exe, "Program.chm") + "::/135316", File.ReadAllText(strShown).Trim());
+		}
+
 		[Fact]
 		public void WaitDialogRunsTheWorkOnItsThreadShowsProgressAndClosesWhenItEnds()
 		{

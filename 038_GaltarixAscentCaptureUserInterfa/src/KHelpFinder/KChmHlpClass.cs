@@ -6,7 +6,8 @@ namespace Galtarix.KHelpFinder
 	/// <summary>
 	/// The product's help finder (a COM class on Windows, a plain class here): finds the compiled
 	/// help file of an application, named after it beside it (Program.exe gives Program.chm), and
-	/// opens it at a topic. An application without a help file shows nothing.
+	/// opens it at a topic, in the help viewer that MONO_HELP_VIEWER names (file::/topic). An
+	/// application without a help file shows nothing.
 	/// </summary>
 	public class KChmHlpClass
 	{
@@ -16,7 +17,7 @@ namespace Galtarix.KHelpFinder
 				return;
 			string strHelpFile = Path.ChangeExtension(strApplication, ".chm");
 			if (File.Exists(strHelpFile))
-				Help.ShowHelp(null, strHelpFile, HelpNavigator.TopicId, nTopicID.ToString());
+				Help.ShowHelp(null, strHelpFile, nTopicID.ToString());
 		}
 	}
 }
