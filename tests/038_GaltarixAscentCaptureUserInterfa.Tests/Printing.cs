@@ -1,16 +1,17 @@
 using System;
-using System.Collections;
 using System.Drawing;
 using System.Drawing.Printing;
+using System.Linq;
 using System.Reflection;
+using System.Windows.Forms;
 
 namespace Galtarix.AscentCapture.UserInterface.Tests
 {
 	/// <summary>
 	/// Prints a ListViewPrinter's document into bitmaps, page by page, through the document's own
-	/// BeginPrint and PrintPage handlers. Mono answers page settings only for an installed printer
-	/// and this machine has none, so Mono's printing services are first made to see one printer
-	/// (named "Test") that the page settings of the printer's page setup use.
+	/// BeginPrint and PrintPage handlers, or reads the pages of a print preview. Mono answers page
+	/// settings only for an installed printer: the page settings are the default printer's, CUPS's
+	/// PDF printer (see .ci/run).
 	/// </summary>
 	static class Printing
 	{
@@ -19,16 +20,7 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 		public static Bitmap[] Pages(ListViewPrinter oPrinter, Rectangle oPage, Rectangle oMargins)
 		{
 			PrintDocument oDocument = (PrintDocument)Field(oPrinter, "m_oPrintDoc");
-			PageSettings oSettings = ((System.Windows.Forms.PageSetupDialog)Field(oPrinter, "m_oPageSetupDlg")).PageSettings;
-			Type oUnix = typeof(PrinterSettings).Assembly.GetType("System.Drawing.Printing.PrintingServicesUnix");
-			if (oUnix != null)
-			{
-				oUnix.GetField("cups_installed", Any).SetValue(null, true);
-				if (oUnix.GetField("installed_printers", Any).GetValue(null) == null)
-					oUnix.GetField("installed_printers", Any).SetValue(null, new Hashtable());
-				((Hashtable)oUnix.GetField("installed_printers", Any).GetValue(null))["Test"] = "Test";
-				typeof(PrinterSettings).GetField("printer_name", Any).SetValue(oSettings.PrinterSettings, "Test");
-			}
+			PageSettings oSettings = ((PageSetupDialog)Field(oPrinter, "m_oPageSetupDlg")).PageSettings;
 
 			Invoke(oDocument, "OnBeginPrint", new PrintEventArgs());
 			var oPages = new System.Collections.Generic.List<Bitmap>();
@@ -48,6 +40,35 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 			}
 			while (oArgs.HasMorePages && oPages.Count < 50);
 			return oPages.ToArray();
+		}
+
+		/// <summary>
+		/// Runs the action that opens a print preview and returns the pages that the preview drew. The
+		/// preview is closed once it has pages, or after 20 seconds with what stands in front of it.
+		/// </summary>
+		public static Bitmap[] Preview(Action oOpen)
+		{
+			Bitmap[] aoPages = new Bitmap[0];
+			DateTime dtmGiveUp = DateTime.Now.AddSeconds(20);
+			Form[] aoBefore = Application.OpenForms.Cast<Form>().ToArray();
+			Timer oTimer = new Timer { Interval = 100 };
+			oTimer.Tick += (s, e) =>
+			{
+				// Copies of the pages that Mono's preview control has made (it keeps them in a field of its own
+				// and lets them go with the preview).
+				PrintPreviewDialog oPreview = Application.OpenForms.OfType<PrintPreviewDialog>().FirstOrDefault();
+				var aoInfos = oPreview == null ? null : (PreviewPageInfo[])Field(oPreview.PrintPreviewControl, "page_infos");
+				if (aoInfos != null)
+					aoPages = aoInfos.Select(o => new Bitmap(o.Image)).ToArray();
+				if (aoPages.Length == 0 && DateTime.Now < dtmGiveUp)
+					return;
+				oTimer.Stop();
+				foreach (Form oForm in Application.OpenForms.Cast<Form>().Except(aoBefore).Reverse().ToArray())
+					oForm.Close();
+			};
+			oTimer.Start();
+			oOpen();
+			return aoPages;
 		}
 
 		/// <summary>

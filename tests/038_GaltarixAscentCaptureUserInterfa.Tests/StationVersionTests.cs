@@ -52,9 +52,7 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 					Item(oList, "copyToolStripMenuItem").PerformClick();
 					strCopied = Clipboard.GetText();
 
-					ListViewPrinter oPrinter = (ListViewPrinter)typeof(StationVersionDlg)
-						.GetField("m_oListViewPrinter", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(oDialog);
-					aoPages = Printing.Pages(oPrinter, new Rectangle(0, 0, 850, 1100), new Rectangle(100, 100, 650, 900));
+					aoPages = Printing.Preview(() => Item(oList, "printPreviewToolStripMenuItem").PerformClick());
 					// Help asks the help finder, which finds no help file beside the test host.
 					Install.Find<Button>(oDialog, "cmdHelp").PerformClick();
 					Install.Find<Button>(oDialog, "cmdClose").PerformClick();
