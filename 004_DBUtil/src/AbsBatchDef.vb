@@ -1,5 +1,3 @@
-Imports Galtarix.IKdoLib
-
 Namespace Global.Galtarix.AbsDB
 
     ''' <summary>

@@ -1,6 +1,4 @@
-Imports System.Data
 Imports System.IO
-Imports Galtarix.IKdoLib
 
 Namespace Global.Galtarix.DBCopy
 

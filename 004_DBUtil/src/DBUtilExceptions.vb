@@ -39,10 +39,6 @@ End Class
 ''' </summary>
 Friend Class SecurityBoostException
     Inherits Exception
-
-    Public Sub New(ByVal strMessage As String)
-        MyBase.New(strMessage)
-    End Sub
 End Class
 
 ''' <summary>

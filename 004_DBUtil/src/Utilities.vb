@@ -26,17 +26,10 @@ Friend Module Utilities
     End Sub
 
     ''' <summary>
-    ''' Compacts a file database (strLocation names the file); the data of a batch (nBatchID) that the
-    ''' system database holds is compacted with it.
+    ''' Compacts the database of a batch (nBatchID at strLocation): the system database holds its data.
     ''' </summary>
     Public Sub CompactDB(ByVal strLocation As String, ByVal nBatchID As Integer)
-        If Not System.IO.File.Exists(strLocation) Then
-            CompactBCDB()
-            Return
-        End If
-        Using oConnection As Galtarix.IObroVia.IDorvolinConnection = New Galtarix.ObroVia.DorvolinWorkspace().OpenFileDatabase(strLocation, Nothing)
-            oConnection.Compact()
-        End Using
+        CompactBCDB()
     End Sub
 
     ''' <summary>

@@ -345,13 +345,7 @@ Partial Friend Class frmMain
                     ctlStatsIbmDb2.ValidateInputs()
                 End If
             End If
-            Using frmCMSD As New frmConfirmMoveStatisticalDatabase()
-                If frmCMSD.ShowDialog(Me) = DialogResult.Yes Then
-                    m_eStatsMoveOption = frmCMSD.StatsMoveOptions
-                    m_bDeleteOldStatsData = frmCMSD.DeleteOldStatsData
-                    ApplyStatsDbChanges()
-                End If
-            End Using
+            VerifyDatabaseTabChanges()
         Catch ex As DbInputsInvalidException
         Catch ex As DatabaseMoveException
         Catch ex As OperationCanceledException
@@ -359,7 +353,6 @@ Partial Friend Class frmMain
         Catch ex As Runtime.InteropServices.COMException
             LogError(Err.Number, "frmMain.btnStatsDbApply_Click", 0, ex.Message, True)
         End Try
-        UpdateBtnStatsDBApply()
     End Sub
 
     Private Sub optType_CheckedChanged(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles optTypeAll.CheckedChanged, optTypeBatch.CheckedChanged, optTypeSystem.CheckedChanged

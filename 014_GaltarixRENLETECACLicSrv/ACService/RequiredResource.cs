@@ -7,12 +7,6 @@ namespace Galtarix.ACService
     {
         public RequiredResource(string strPath, AccessTypeEnum eAccessType)
         {
-            Path = strPath;
-            AccessType = eAccessType;
         }
-
-        public string Path { get; }
-
-        public AccessTypeEnum AccessType { get; }
     }
 }

@@ -40,19 +40,6 @@ namespace Galtarix.ObroVia
 			return oConnection;
 		}
 
-		/// <summary>
-		/// A file database: an XML DataSet file (.xml), else an Access database opened with
-		/// strPassword.
-		/// </summary>
-		public IDorvolinConnection OpenFileDatabase(string strFile, string strPassword)
-		{
-			if (string.Equals(System.IO.Path.GetExtension(strFile), ".xml", System.StringComparison.OrdinalIgnoreCase))
-			{
-				return new Dbms.Xml.Connection(strFile, null);
-			}
-			return new Dbms.AdoAccess.Connection(strFile, strPassword ?? string.Empty);
-		}
-
 		/// <summary>The system workspace of the configured database system (SQL Server or Oracle).</summary>
 		private static IAcSystemWorkspace CreateSystemWorkspace(IDorvolinConfig oConfig)
 		{

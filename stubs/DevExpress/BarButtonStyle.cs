@@ -4,8 +4,6 @@ namespace DevExpress.XtraBars
     public enum BarButtonStyle
     {
         Default,
-        Check,
-        DropDown,
-        CheckDropDown
+        Check
     }
 }

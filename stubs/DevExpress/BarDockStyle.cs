@@ -3,11 +3,6 @@ namespace DevExpress.XtraBars
 {
     public enum BarDockStyle
     {
-        None,
-        Left,
-        Top,
-        Right,
-        Bottom,
         Standalone
     }
 }

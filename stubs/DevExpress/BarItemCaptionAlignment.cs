@@ -3,9 +3,6 @@ namespace DevExpress.XtraBars
 {
     public enum BarItemCaptionAlignment
     {
-        Bottom,
-        Top,
-        Left,
-        Right
+        Left
     }
 }

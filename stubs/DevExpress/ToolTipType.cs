@@ -3,8 +3,6 @@ namespace DevExpress.Utils
 {
     public enum ToolTipType
     {
-        Default,
-        Standard,
         SuperTip
     }
 }

@@ -3,8 +3,6 @@ namespace DevExpress.Utils
 {
     public enum WordWrap
     {
-        Default,
-        Wrap,
-        NoWrap
+        Wrap
     }
 }

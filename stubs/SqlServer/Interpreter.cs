@@ -147,10 +147,28 @@ namespace SqlServer
                 case "COMMIT": S.CommitTransaction(); Done(f, 0, -1); return;
                 case "ROLLBACK": S.RollbackTransaction(); Done(f, 0, -1); return;
                 case "DBCC":
+                    Dbcc(s.Word(1));
                     Done(f, 0, -1);
                     return;
             }
             Statement(s, f);
+        }
+
+        // DBCC SHRINKDATABASE is SQLite's VACUUM; DBCC CHECKDB its integrity check, whose findings are an error.
+        private void Dbcc(string what)
+        {
+            try
+            {
+                if (what == "SHRINKDATABASE") { S.Exec("VACUUM"); return; }
+                if (what != "CHECKDB") throw new SqlError(2526, "Incorrect DBCC statement. Check the documentation for the correct DBCC syntax and options.");
+                var found = new List<string>();
+                using (var cmd = new SqliteCommand("PRAGMA integrity_check", S.Db))
+                using (var r = cmd.ExecuteReader())
+                    while (r.Read()) found.Add(r.GetString(0));
+                if (found.Count != 1 || found[0] != "ok") throw new SqlError(8928, "CHECKDB found consistency errors in database '" + S.Database + "': " + string.Join("; ", found));
+                S.W.Message(false, 8989, 1, 0, "CHECKDB found 0 allocation errors and 0 consistency errors in database '" + S.Database + "'.", S.Server.Name, "", 1);
+            }
+            catch (SqliteException e) { throw Translate(e); }
         }
 
         // Runs a statement on SQLite and sends its rows or its count.

@@ -1,5 +1,5 @@
 // Stands in for the SQL Server database server: rewrites the T-SQL forms that the callers send into SQLite's
-// (TOP n, GETDATE(), ISNULL, [dbo]., N'...', table hints, the catalog functions, ...).
+// (TOP n, [dbo]., N'...', table hints, the catalog functions, ...).
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -206,8 +206,6 @@ namespace SqlServer
             List<string> a;
             switch (name)
             {
-                case "ISNULL": return "IFNULL(" + string.Join(", ", Args(t, open, close)) + ")";
-                case "GETDATE": return "datetime('now','localtime')";
                 case "DB_NAME": return Quote(m_oSession.Database);
                 case "USER_NAME": return "'dbo'";
                 case "PERMISSIONS": return "1";

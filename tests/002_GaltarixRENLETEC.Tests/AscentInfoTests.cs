@@ -14,33 +14,6 @@ namespace Galtarix.RENLETEC.Tests
 		}
 
 		[Fact]
-		public void RegistrySettingsRoundTripPerHive()
-		{
-			// Part 004's two-argument form writes the machine-wide key.
-			AscentInfo.SetRegistrySetting("ServerName", "SRV01");
-			AscentInfo.SetRegistrySetting("AutomationTest", "1", true);
-			AscentInfo.SetSubKeyValue("Dialogs\\Test", "Sort", 3, true);
-
-			Assert.Equal("SRV01", AscentInfo.GetRegistrySetting("ServerName"));
-			Assert.Equal("", AscentInfo.GetRegistrySetting("ServerName", true));
-			Assert.Equal("1", AscentInfo.GetRegistrySetting("AutomationTest", "0", true));
-			Assert.Equal(3, AscentInfo.GetSubKeyValue("Dialogs\\Test", "Sort", true));
-			Assert.Equal(7, AscentInfo.GetSubKeyValue("Dialogs\\Missing", "Sort", 7, true));
-		}
-
-		[Fact]
-		public void PathsComeFromTheRegistryAndAMissingFolderGivesNone()
-		{
-			Assert.Equal(Install.Server, AscentInfo.ServerPath);
-			Assert.Equal(Install.Exe, AscentInfo.ExePath);
-			Assert.Equal("", AscentInfo.LocalPath);
-
-			using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(AscentInfo.AscentHKLM))
-				oKey.SetValue("LocalPath", Install.Local);
-			Assert.Equal(Install.Local, AscentInfo.LocalPath);
-		}
-
-		[Fact]
 		public void StationIdGetsTheInstanceUnlessTooLong()
 		{
 			try

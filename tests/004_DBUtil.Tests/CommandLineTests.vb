@@ -25,11 +25,9 @@ Public Class CommandLineTests
     ''' Runs the program with the switches and returns its exit code; oLog gets what it wrote to the
     ''' capture log.
     ''' </summary>
-    Private Shared Function Run(ByVal strSwitches As String, Optional ByVal oLog As List(Of String) = Nothing) As Integer
+    Friend Shared Function Run(ByVal strSwitches As String, Optional ByVal oLog As List(Of String) = Nothing) As Integer
         Dim nBefore As Integer = LogLines().Length
-        Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DBUtil.exe") & """ " & strSwitches) With {.UseShellExecute = False}
-        oStart.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using oProcess As Process = Process.Start(oStart)
+        Using oProcess As Process = Start(strSwitches)
             If Not oProcess.WaitForExit(60000) Then
                 oProcess.Kill()
                 Assert.True(False, "DBUtil " & strSwitches & " did not end.")
@@ -39,6 +37,15 @@ Public Class CommandLineTests
             End If
             Return oProcess.ExitCode
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Starts the program with the switches, as the installer or a user does.
+    ''' </summary>
+    Friend Shared Function Start(ByVal strSwitches As String) As Process
+        Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DBUtil.exe") & """ " & strSwitches) With {.UseShellExecute = False}
+        oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(oStart)
     End Function
 
     Private Shared m_strShared As String

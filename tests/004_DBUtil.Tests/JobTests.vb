@@ -1,4 +1,3 @@
-Imports System.Xml.Linq
 Imports Res = DBUtil.My.Resources.Resources
 
 ''' <summary>
@@ -32,7 +31,7 @@ Public Class JobTests
     ''' <summary>
     ''' A batch class with one document class and its release setup, and one batch of it.
     ''' </summary>
-    Private Shared Sub AddBatch(ByVal nBatchID As Integer, ByVal strName As String, ByVal nState As Integer)
+    Friend Shared Sub AddBatch(ByVal nBatchID As Integer, ByVal strName As String, ByVal nState As Integer)
         AddBatchClass()
         Execute("INSERT INTO BatchCatalog (ExternalBatchID, BatchName, BatchDefID, ClassName, ProcessID, State) VALUES (" & nBatchID & ", '" & strName & "', 1, 'Invoices', 3, " & nState & ")")
     End Sub
@@ -131,10 +130,7 @@ Public Class JobTests
     <Fact>
     Public Sub DatabaseTabMovesTheDataToTheProductsOwnInstanceWithItsProgress()
         Dim strDatabase As String = InstallDatabase()
-        Dim oXml As XDocument = XDocument.Load(ConfigFile)
-        oXml.Root.Element("SqlServer").Add(New XElement("StandardInstance", StandardName))
-        oXml.Save(ConfigFile)
-        File.SetLastWriteTime(ConfigFile, DateTime.Now.AddSeconds(1))
+        AddStandardInstance()
         AddBatchClass()
         Using oAnswer As New DialogAnswerer, oMain As frmMain = OpenMain(oAnswer)
             Dim oProgress As New List(Of String)
@@ -165,7 +161,7 @@ Public Class JobTests
             FillSqlServer(oMain.ctlStatsSqlServer, strDatabase & "s", True)
             oMain.btnStatsDbApply.PerformClick()
             Assert.Single(oProgress)
-            Assert.Equal(Galtarix.IKdoLib.KdoLicence.Refusal().Message, oAnswer.Messages.Single())
+            Assert.Equal({Res.SaveChangesPrompt, Galtarix.IKdoLib.KdoLicence.Refusal().Message}, oAnswer.Messages)
             Assert.False(GetIDorvolinConfig().StatsUseSeparateDB)
         End Using
     End Sub
@@ -185,7 +181,7 @@ Public Class JobTests
             Assert.False(oMain.btnStatsDbApply.Enabled)
             oMain.optUseSystemDatabase.Checked = True
             oMain.btnStatsDbApply.PerformClick()
-            Assert.Empty(oAnswer.Messages)
+            Assert.Equal(Res.SaveChangesPrompt, oAnswer.Messages.Single())
             Assert.Single(oProgress)
             Assert.False(GetIDorvolinConfig().StatsUseSeparateDB)
             Assert.Equal(2, CInt(QueryValue("SELECT COUNT(*) FROM StatsBatch")))
@@ -219,6 +215,34 @@ Public Class JobTests
             oMain.chkEnableSecurityBoost.CheckState = CheckState.Unchecked
             oMain.btnSecurityApply.PerformClick()
             Assert.False(g_oACBoost.IsBoostEnabled())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SecurityBoostBrowseTakesTheUserPickedInTheDialog()
+        InstallDatabase()
+        Using oAnswer As New DialogAnswerer, oMain As frmMain = OpenMain(oAnswer)
+            oMain.tabMain.SelectedTab = oMain._tabMain_TabPage1
+            oMain.chkEnableSecurityBoost.CheckState = CheckState.Checked
+            oMain.txtSBUserName.Text = "svc"
+            oMain.txtSBPassword.Text = "secret"
+            Dim oServers As String() = Nothing
+            oAnswer.Handle = Sub(oForm As Form)
+                                 Dim oBrowse As frmAnonUser = TryCast(oForm, frmAnonUser)
+                                 If oBrowse IsNot Nothing AndAlso oServers Is Nothing Then
+                                     oServers = oBrowse.cboServers.Items.Cast(Of String)().ToArray()
+                                     ' Mono reads no users from the directory; the user picks one that the list would hold.
+                                     oBrowse.lstUsers.Items.Add("anna")
+                                     oBrowse.lstUsers.SelectedIndex = 0
+                                     oBrowse.cmdOK.PerformClick()
+                                 End If
+                             End Sub
+            oMain.btnSBBrowse.PerformClick()
+            Assert.Equal(Res.ErrCantGetUsers, oAnswer.Messages.Distinct().Single())
+            Assert.Equal(Environment.MachineName, oServers(0))
+            Assert.Equal("anna", oMain.txtSBUserName.Text)
+            Assert.Equal(Environment.MachineName, oMain.txtSBDomain.Text)
+            Assert.Equal("", oMain.txtSBPassword.Text)
         End Using
     End Sub
 
@@ -348,7 +372,12 @@ Public Class JobTests
                              End Sub
             oMain.mnuAbout.PerformClick()
             Assert.NotNull(strAbout)
+            ' No help file stands beside the program here, so Help opens nothing and reports nothing.
+            Dim nForms As Integer = Application.OpenForms.Count
             oMain.btnHelp.PerformClick()
+            Application.DoEvents()
+            Assert.Equal(nForms, Application.OpenForms.Count)
+            Assert.Empty(oAnswer.Messages)
             oMain.mnuExit.PerformClick()
             Assert.False(oMain.Visible)
         End Using

@@ -1,3 +1,4 @@
+Imports System.Xml.Linq
 Imports Galtarix.RENLETEC.Configuration
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -32,6 +33,16 @@ Friend Module TestEnvironment
         End Using
         Return strName
     End Function
+
+    ''' <summary>
+    ''' Names the product's own instance (the second stand-in server) in the configuration.
+    ''' </summary>
+    Friend Sub AddStandardInstance()
+        Dim oXml As XDocument = XDocument.Load(ConfigFile)
+        oXml.Root.Element("SqlServer").Add(New XElement("StandardInstance", StandardName))
+        oXml.Save(ConfigFile)
+        File.SetLastWriteTime(ConfigFile, DateTime.Now.AddSeconds(1))
+    End Sub
 
     Friend Sub FillSqlServer(ByVal oControl As ctlSqlServer, ByVal strDatabase As String, ByVal bCreate As Boolean)
         oControl.cboDBServerName.Text = ServerName

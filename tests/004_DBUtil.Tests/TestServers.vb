@@ -4,7 +4,7 @@ Imports Galtarix.RENLETEC.Configuration
 ''' <summary>
 ''' The capture directory of the tests (its ServerFiles folder is ServerPath in the registry) and,
 ''' started when first asked for, one stubs/SqlServer on a free port for the customer's databases and
-''' one for the product's own instance. Part 004's two test projects both compile this file.
+''' one for the product's own instance.
 ''' </summary>
 Friend Module TestServers
     Friend Const User As String = "sa"

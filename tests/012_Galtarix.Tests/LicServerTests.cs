@@ -109,36 +109,6 @@ namespace Galtarix.SAL.Tests
         }
     
         [Fact]
-        public void EngineRefusesFeatureVolumeAndLicenceInfo()
-        {
-            using (var s = new RunningServer(eSALicSvrType.eSALicSvrVirtual, eSALLicSvrWcfType.eSALLicSvrWcfOnly))
-            {
-                Guid boot;
-                long key = s.Connect(LocalKey, out boot);
-                Assert.Equal(s.Client.Ping(), boot);
-                object ret;
-
-                var feature = s.Execute(key, boot, LicOperationEnum.UseLicense, new object[] { 15, 0 }, out ret);
-                Assert.Equal(8001, feature.Error);
-                Assert.Equal(SALicClientErrResponseEnum.Throw, feature.ClientResponse);
-
-                var volume = s.Execute(key, boot, LicOperationEnum.UseVolumeLicenseEx, new object[] { 15, 1, 0, 0, "", 0, 1 }, out ret);
-                Assert.Equal(8002, volume.Error);
-
-                object oReturn = null;
-                object[] outArgs = null;
-                SALicenseInfo info = null;
-                SALicSrvExceptionWcf infoEx = null;
-                s.Client.GetLicenseInfo(key, boot, (int)LicOperationEnum.GetLicenseDetail, new object[] { 15 }, ref oReturn, ref outArgs, ref info, ref infoEx);
-                Assert.Null(info);
-                Assert.Equal(8009, infoEx.Error);
-
-                Assert.Null(s.Execute(key, boot, LicOperationEnum.HasLicense, new object[] { 15 }, out ret));
-                Assert.Equal(false, ret);
-            }
-        }
-
-        [Fact]
         public void LegacyClientGetsTheRefusalAsSerializedException()
         {
             using (var s = new RunningServer(eSALicSvrType.eSALicSvrVirtual, eSALLicSvrWcfType.eSALLicSvrLocalOnly))

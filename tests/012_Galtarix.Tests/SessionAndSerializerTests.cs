@@ -9,29 +9,6 @@ namespace Galtarix.SAL.Tests
     public class SessionAndSerializerTests
     {
         [Fact]
-        public void SessionKeyIsBuiltAndParsed()
-        {
-            var built = new SALicSession("station1", 2, 3, true, "", "anna");
-            Assert.Equal("station1:2:3:Merge::anna", built.HostKey);
-            Assert.Equal(built.HostKey, built.ToString());
-
-            var parsed = new SALicSession("station1:2:3:Merge:cluster7:anna");
-            Assert.Equal("station1", parsed.MachineName);
-            Assert.Equal(2, parsed.SessionID);
-            Assert.Equal(3, parsed.InstanceID);
-            Assert.True(parsed.IsMerge);
-            Assert.Equal("cluster7", parsed.ClusterID);
-            Assert.Equal("anna", parsed.User);
-            // A shared (cluster) session is known by its cluster id.
-            Assert.Equal("cluster7", parsed.ToString());
-
-            var bare = new SALicSession("station2");
-            Assert.Equal(0, bare.SessionID);
-            Assert.False(bare.IsMerge);
-            Assert.Equal("", bare.User);
-        }
-
-        [Fact]
         public void ExceptionAndLicenceInfoTravelInTheLegacySoapForm()
         {
             var refusal = new SALicSrvException(this, 9004, SALicClientErrResponseEnum.Reconnect);

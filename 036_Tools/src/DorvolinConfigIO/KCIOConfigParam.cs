@@ -105,7 +105,6 @@ namespace DorvolinConfigIO
         private static XmlDocument LoadFile()
         {
             XmlDocument document = new XmlDocument();
-            document.XmlResolver = null;
             if (File.Exists(ConfigParamFile))
             {
                 document.Load(ConfigParamFile);

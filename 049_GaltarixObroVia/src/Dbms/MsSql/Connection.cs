@@ -15,7 +15,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
 	internal class Connection : DorvolinConnection, IDorvolinConnectionMethods
 	{
 		/// <summary>Passwords the product's own instance had before its current one.</summary>
-		private static readonly string[] sm_astrOldPasswords = { string.Empty };
+		private static readonly string[] sm_astrOldPasswords = { };
 
 		private string m_strUserID;
 		private SecureString m_oPassword;

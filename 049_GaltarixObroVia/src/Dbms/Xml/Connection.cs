@@ -233,8 +233,9 @@ namespace Galtarix.ObroVia.Dbms.Xml
             ThrowNotImplemented();
         }
         /// <summary>
-        /// UPDATE, DELETE and INSERT are carried out here, and all return 0 rather than an
-        /// affected-row count. SELECT must go through GetDataReader.
+        /// Only UPDATE and DELETE are carried out here, and both always return 0 rather than an
+        /// affected-row count. SELECT must go through GetDataReader, and INSERT fails during
+        /// parsing.
         /// </summary>
         public int Execute(string strSQL, bool bWantReturn)
         {
@@ -1438,13 +1439,6 @@ namespace Galtarix.ObroVia.Dbms.Xml
                                 m_oInput.GetChar();
                                 bExitLoop = true;
                             }
-                            else if ('(' == chCurrent || ')' == chCurrent)
-                            {
-                                tokenCurrent.Lexeme = Char.ToString(chCurrent);
-                                tokenCurrent.TokenID = ('(' == chCurrent) ? Token.TokenEnum.TLeftParen : Token.TokenEnum.TRightParen;
-                                m_oInput.GetChar();
-                                bExitLoop = true;
-                            }
                             else if ('*' == chCurrent)
                             {
                                 tokenCurrent.Lexeme = Char.ToString(chCurrent);
@@ -1980,32 +1974,19 @@ namespace Galtarix.ObroVia.Dbms.Xml
                         Match(Token.TokenEnum.TSemicolon);
                     }
                 }
-                /* INSERT INTO TID ( TID [, TID]... ) VALUES ( <ValueLiteral> [, <ValueLiteral>]... ) [;] */
+                /// <summary>
+                /// Insert text is never parsed. Reaching this method always raises the
+                /// unsupported-statement error.
+                /// </summary>
                 void ParseInsertStmt()
                 {
-                    Match(Token.TokenEnum.TInto);
-                    m_oSymbolTable.TableName = Match(Token.TokenEnum.TIdentifier).Lexeme;
-                    Match(Token.TokenEnum.TLeftParen);
-                    m_oSymbolTable.ColumnNames.Add(Match(Token.TokenEnum.TIdentifier).Lexeme);
-                    while (Token.TokenEnum.TComma == m_oScanner.LookAheadOneToken().TokenID)
-                    {
-                        Match(Token.TokenEnum.TComma);
-                        m_oSymbolTable.ColumnNames.Add(Match(Token.TokenEnum.TIdentifier).Lexeme);
-                    }
-                    Match(Token.TokenEnum.TRightParen);
-                    Match(Token.TokenEnum.TValues);
-                    Match(Token.TokenEnum.TLeftParen);
-                    ParseValueLiteral(false);
-                    while (Token.TokenEnum.TComma == m_oScanner.LookAheadOneToken().TokenID)
-                    {
-                        Match(Token.TokenEnum.TComma);
-                        ParseValueLiteral(false);
-                    }
-                    Match(Token.TokenEnum.TRightParen);
-                    if (Token.TokenEnum.TSemicolon == m_oScanner.LookAheadOneToken().TokenID)
-                    {
-                        Match(Token.TokenEnum.TSemicolon);
-                    }
+                    int nResID = 101;
+                    Exception e = new Exception();
+                    throw new ObroViaException(
+                        ObroViaErrorEnum.OBROVIA_E_SQL_MUST_BE_RESULTSET_OR_CHANGE,
+                        new ObroViaRes().GetString(nResID),
+                        e.Source,
+            e.StackTrace);
                 }
                 /// <summary>
                 /// utility used to replace a string case-insensitively.
@@ -2062,12 +2043,16 @@ namespace Galtarix.ObroVia.Dbms.Xml
                             ParseDeleteStmt();
                             Match(Token.TokenEnum.TEOS);
                             break;
+                        // INSERT is rejected at parse time, so the insert path in Execute and
+                        // Executor is reached only if the statement type is set some other way.
                         case Token.TokenEnum.TInsert:
-                            m_oSymbolTable.StatementType = SymbolTable.StmtTypeEnum.StmtInsert;
-                            Match(Token.TokenEnum.TInsert);
-                            ParseInsertStmt();
-                            Match(Token.TokenEnum.TEOS);
-                            break;
+                            int nResID_1 = 101;
+                            Exception e1 = new Exception();
+                            throw new ObroViaException(
+                                ObroViaErrorEnum.OBROVIA_E_UNSUPPORTED_SQL,
+                                new ObroViaRes().GetString(nResID_1),
+                                e1.Source,
+                e1.StackTrace);
                         default:
                             int nResID = 101;
                             Exception e = new Exception();
@@ -2261,14 +2246,14 @@ namespace Galtarix.ObroVia.Dbms.Xml
                     m_oDataSetSelectResults = new DataSet();
                     MemoryStream sSchemaStream = new System.IO.MemoryStream(Encoding.Unicode.GetBytes(m_oDataSet.GetXmlSchema()));
                     m_oDataSetSelectResults.ReadXmlSchema(sSchemaStream);
-                    // Merging rows brings them in with their row state. The copy's rows are taken
-                    // in the ORDER BY order before the unselected columns are pruned.
+                    // Merging rows brings them in with their row state. The final Select returns
+                    // the copy's rows in the copy table's own order.
                     m_oDataSetSelectResults.Merge(oSelectedRows);
-                    DataRow[] oSortedRows = m_oDataSetSelectResults.Tables[m_oSymbolTable.TableName].Select(null, m_oSymbolTable.SelectStmtAttributes.SortExpression);
                     // This must run after m_oDataSetSelectResults is assigned, because the column
                     // pruning works on the copy and throws if the copy is missing.
                     m_oSelectListColumns = GetSelectedDataColumnCollection();
-                    return oSortedRows;
+                    // Select with no arguments returns every current row of the copied table.
+                    return m_oDataSetSelectResults.Tables[m_oSymbolTable.TableName].Select();
                 }
                 public void UpdateDataSet()
                 {

@@ -12,7 +12,6 @@ namespace Galtarix.Eclipse.Toolkit
         public static T ReadFile<T>(string fileName, string keyName) where T : ISerialize, new()
         {
             XmlDocument document = new XmlDocument();
-            document.XmlResolver = null;
             try
             {
                 document.Load(fileName);
