@@ -95,6 +95,7 @@ namespace Galtarix.VRS.Administration.Console
 
             // Check VRS Repository Installation level
             m_InstallType = Utilities.GetInstallationType();
+            Utilities.KCInstalled();
 
             // Initialize the VRS Repository service
             this.TheServiceProxy = VRSRepositoryServiceProxy.CreateInstance();

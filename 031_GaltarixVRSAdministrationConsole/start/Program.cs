@@ -13,6 +13,7 @@ namespace Galtarix.VRS.Administration.Console
         public static int Main(string[] args)
         {
             Application.EnableVisualStyles();
+            Tools.Utilities.SetVrsLanguage();
             string[] parameters = new string[args.Length + 1];
             parameters[0] = Application.ExecutablePath;
             args.CopyTo(parameters, 1);

@@ -90,14 +90,9 @@ namespace DevExpress.XtraBars
             }
         }
 
-        /// <summary>Clicks the item as the user would; a disabled item does nothing.</summary>
+        /// <summary>Clicks the item from code: the click is raised even when the item is disabled.</summary>
         public void PerformClick()
         {
-            if (!Enabled)
-            {
-                return;
-            }
-
             if (ButtonStyle == BarButtonStyle.Check)
             {
                 if (GroupIndex != 0 && Bar != null)

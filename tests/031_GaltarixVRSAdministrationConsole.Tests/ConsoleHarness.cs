@@ -48,7 +48,8 @@ namespace AdministrationConsole.Tests
                     bool played = false;
                     timer.Tick += (s, e) =>
                     {
-                        AdminDialog dialog = Application.OpenForms.OfType<AdminDialog>().FirstOrDefault();
+                        // Mono keeps a window closed while it loads in its open forms: the newest is this run's.
+                        AdminDialog dialog = Application.OpenForms.OfType<AdminDialog>().LastOrDefault();
                         if (played || dialog == null || !dialog.Visible) return;
                         played = true;
                         try { script(dialog); }

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.Drawing;
 using System.IO;
 using System.Linq;
@@ -180,7 +181,7 @@ namespace AdministrationConsole.Tests
             {
                 // Demo mode is a trial gate: the licensing library refuses it, and the setting stays off.
                 Assert.Equal(1, RunProcess("/toggledemomode"));
-                Assert.Contains("Unable to toggle", LogText);
+                Assert.Contains("Unable to toggle demo mode. Status 1.", LogText);
                 Assert.False(Utilities.VRSEliteDemoMode);
 
                 // Switching it off needs no permission.
@@ -222,6 +223,80 @@ namespace AdministrationConsole.Tests
             {
                 restoreSelected();
                 restoreInstall();
+            }
+        }
+
+        [Fact]
+        public void ScannerWhileTheWorkerRunsWarnsAndEnds()
+        {
+            // A process under the worker program's name stands for it.
+            string worker = Path.Combine(AppData, "VrsServer");
+            File.Copy("/bin/sleep", worker, true);
+            using (Process vrs = Process.Start(worker, "60"))
+            {
+                try
+                {
+                    var messages = new List<string>();
+                    // The warning comes while the window loads, from the click on its section; a window left open without it is closed.
+                    int code = Run(() => Program.Main(new[] { "/scanner" }), dialog =>
+                    {
+                        if (!Get<BarLargeButtonItem>(dialog, "barScannerConfiguration").Down) dialog.Close();
+                    }, messages);
+                    Assert.Equal(0, code);
+                    Assert.Equal("Galtarix VRS SceneApp is running. Please close it before continuing.", Assert.Single(messages));
+                }
+                finally
+                {
+                    vrs.Kill();
+                    vrs.WaitForExit();
+                }
+            }
+        }
+
+        [Fact]
+        public void Kc10OpensTheCaptureScannerSettings()
+        {
+            var messages = new List<string>();
+            int code = Run(() => Program.Main(new[] { "/kc10" }), dialog =>
+            {
+                Assert.True(Get<Control>(dialog, "userControlScannerConfiguration").Visible);
+                Assert.Equal("Capture Scanner Settings", dialog.Text);
+                dialog.Close();
+            }, messages);
+            Assert.Equal(0, code);
+            Assert.Empty(messages);
+        }
+
+        [Fact]
+        public void TheLanguageChosenInPreferencesIsTheNextStartsAndCaptureIsSeen()
+        {
+            Action restoreLanguage = SetMachineValue(@"Software\Galtarix\VirtualRescan", Utilities.c_VRSLanguageID, null);
+            Action restoreCapture = SetMachineValue(Utilities.c_regKeySoftware_Galtarix_AscentCapture, Utilities.c_kcCurrentVersion, "10.0");
+            try
+            {
+                var messages = new List<string>();
+                Run(() => Program.Main(new[] { "/admin" }), dialog =>
+                {
+                    Click(dialog, "barPreferences", "userControlVrsPreferences");
+                    Control preferences = Get<Control>(dialog, "userControlVrsPreferences");
+                    Assert.Contains("Capture installed: yes", Controls(preferences));
+                    ((ComboBox)preferences.Controls["comboLanguage"]).SelectedItem = "German";
+                    Get<SimpleButton>(dialog, "buttonClose").PerformClick();
+                }, messages);
+
+                string culture = null;
+                Run(() => Program.Main(new[] { "/admin" }), dialog =>
+                {
+                    culture = Thread.CurrentThread.CurrentUICulture.Name;
+                    dialog.Close();
+                }, messages);
+                Assert.Equal("de-DE", culture);
+                Assert.Empty(messages);
+            }
+            finally
+            {
+                restoreCapture();
+                restoreLanguage();
             }
         }
 

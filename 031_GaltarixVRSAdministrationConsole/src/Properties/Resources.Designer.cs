@@ -202,7 +202,7 @@ namespace Galtarix.VRS.Administration.Console.Properties
         }
 
         /// <summary>
-        ///   Looks up a localized string similar to Capture Settings TITLE.
+        ///   Looks up a localized string similar to Capture Scanner Settings.
         /// </summary>
         public static string CaptureUI_Title {
             get {
@@ -320,7 +320,7 @@ namespace Galtarix.VRS.Administration.Console.Properties
         }
 
         /// <summary>
-        ///   Looks up a localized string similar to Unable to toggle the Administration Console. The {0} is not running.. You can toggle only if the source of the call is from the {0}..
+        ///   Looks up a localized string similar to Unable to toggle demo mode. Status {0}..
         /// </summary>
         public static string Error_StartMenuCallToggle {
             get {
