@@ -1,9 +1,7 @@
 using System.Collections.Concurrent;
-using System.Net.Http.Json;
 using System.Runtime.CompilerServices;
 using System.Text.Json;
 using System.Collections.Concurrent;
-using System.Reflection.PortableExecutable;
 
 namespace DasClientLibrary
 {
