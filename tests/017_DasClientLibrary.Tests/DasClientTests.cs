@@ -48,7 +48,7 @@ namespace DasClientLibrary.Tests
             start.EnvironmentVariables["TMPDIR"] = root;
             start.EnvironmentVariables["DasLoalPreferredPort"] = port.ToString();
             start.EnvironmentVariables["DasLocalIdleTimeout"] = "00:00:02";
-            start.EnvironmentVariables["DasLocalStandInRunTime"] = "00:00:02";
+            start.EnvironmentVariables["DasLocalStandInRunTime"] = "00:00:04";   // c still runs when it is cancelled
             start.EnvironmentVariables["DasLocalLogging"] = "1";
             using (var caller = Process.Start(start))
             {
