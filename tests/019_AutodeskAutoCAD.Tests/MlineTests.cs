@@ -75,6 +75,15 @@ namespace AltaTix.Tests
             Assert.False(enabledAfter);
             Assert.Equal("Current multiline style: PIPE", label);
             Assert.Contains("SYSVAR CMLSTYLE PIPE", drawing);
+
+            // Cancel aborts the dialog's transaction, the current style with it.
+            drawing = MlStyle(f =>
+            {
+                Select(f, "PIPE");
+                Click(f, "setCurrentButton");
+                Click(f, "cancelButton");
+            });
+            Assert.Contains("SYSVAR CMLSTYLE WALL", drawing);
         }
 
         [Fact]

@@ -68,7 +68,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId MLStyleDictionaryId => mlineStyles.ObjectId;
 
-        /// <summary>The current multiline style (CMLSTYLE); one that is gone falls back to the style that CMLSTYLE names, or STANDARD.</summary>
+        /// <summary>The current multiline style (CMLSTYLE), set within the open transaction; one that is gone falls back to the style that CMLSTYLE names, or STANDARD.</summary>
         public ObjectId CmlstyleID
         {
             get
@@ -80,6 +80,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             set
             {
+                ObjectId old = cmlstyle;
+                object oldName = systemVariables["CMLSTYLE"];
+                TransactionManager.TopTransaction?.AddUndo(() => { cmlstyle = old; systemVariables["CMLSTYLE"] = oldName; });
                 systemVariables["CMLSTYLE"] = mlineStyles.NameAt(value);
                 cmlstyle = value;
             }

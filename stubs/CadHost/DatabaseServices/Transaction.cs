@@ -1,6 +1,6 @@
 // Stand-in for the CAD system: a transaction on a drawing. Objects opened for write keep a copy of
 // their state and new objects are noted, so that Abort (or Dispose without Commit) puts the drawing
-// back; Commit keeps the changes (a nested transaction hands its undo to the one around it).
+// back, with the system variables it set; Commit keeps the changes (a nested transaction hands its undo to the one around it).
 using System;
 using System.Collections.Generic;
 
@@ -11,6 +11,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly TransactionManager manager;
         private readonly Dictionary<DBObject, DBObject> snapshots = new Dictionary<DBObject, DBObject>();
         private readonly List<DBObject> created = new List<DBObject>();
+        private readonly List<Action> undo = new List<Action>();
         private bool ended;
 
         internal Transaction(TransactionManager manager)
@@ -26,6 +27,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (mode == OpenMode.ForWrite && !snapshots.ContainsKey(obj) && !created.Contains(obj))
                 snapshots.Add(obj, obj.Snapshot());
             return obj;
+        }
+
+        /// <summary>Notes how to undo a change made outside an object (a system variable) if the transaction is aborted.</summary>
+        internal void AddUndo(Action action)
+        {
+            undo.Add(action);
         }
 
         public void AddNewlyCreatedDBObject(DBObject obj, bool add)
@@ -62,6 +69,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     if (!outer.snapshots.ContainsKey(pair.Key) && !outer.created.Contains(pair.Key))
                         outer.snapshots.Add(pair.Key, pair.Value);
                 outer.created.AddRange(created);
+                outer.undo.AddRange(undo);
             }
             else if (!commit)
             {
@@ -69,6 +77,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     pair.Key.Restore(pair.Value);
                 foreach (DBObject obj in created)
                     manager.Database.RemoveObject(obj);
+                for (int i = undo.Count - 1; i >= 0; i--)
+                    undo[i]();
             }
         }
     }

@@ -35,6 +35,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return open[open.Count - 1].GetObject(id, mode);
         }
 
+        /// <summary>The innermost open transaction, or null.</summary>
+        internal Transaction TopTransaction => open.Count == 0 ? null : open[open.Count - 1];
+
         /// <summary>Ends the innermost transaction, which must be t; returns the one around it.</summary>
         internal Transaction Pop(Transaction t)
         {
