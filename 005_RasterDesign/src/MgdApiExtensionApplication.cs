@@ -11,7 +11,8 @@ using System.Reflection;using System;
 [assembly: AssemblyTrademark("")]
 [assembly: AssemblyCulture("")]
 /// <summary>
-/// The host starts and stops the add-on here; loading and unloading run through MgdApiArx.
+/// Loading and unloading run through MgdApiArx. On the CAD system the add-on's native half calls it
+/// when it loads; that half isn't here, so the host's start reaches MgdApiArx through these members.
 /// </summary>
 public class MgdApiExtensionApplication : Autodesk.AutoCAD.Runtime.IExtensionApplication
 {

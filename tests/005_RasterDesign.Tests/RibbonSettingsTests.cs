@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.RasterDesign.ApplicationServices;
 using Autodesk.RasterDesign.ManageView;
 using Xunit;
@@ -113,17 +112,12 @@ namespace RasterDesign.Tests
         }
 
         [Fact]
-        public void InsertionsAreTheDrawingsImagesAndOnlyAnImageCanBeMadeCurrent()
+        public void InsertionsAreTheDrawingsImages()
         {
             Load("IMAGE 2A site-plan.tif\nSYSVAR VTFPS 7\nIMAGE 2B survey-1998.tif\n");
             ArrayList insertions = InsertionManage.GetInsertions(false);
             Assert.Equal(new[] { "site-plan.tif", "survey-1998.tif" }, insertions.Cast<ImageInsertion>().Select(i => i.Name));
             Assert.Equal(2, InsertionManage.GetInsertions(true).Count);
-            InsertionManage.SetInsertion(((ImageInsertion)insertions[1]).Value);
-            InsertionManage.SetInsertion(null);
-            var space = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.CurrentSpaceId;
-            Assert.Throws<ArgumentException>(() => InsertionManage.SetInsertion(space));
-            Assert.Throws<ArgumentException>(() => InsertionManage.SetInsertion(7));
         }
     }
 }

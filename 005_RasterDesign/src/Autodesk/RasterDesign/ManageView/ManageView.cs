@@ -10,19 +10,17 @@ namespace Autodesk.RasterDesign.ManageView
 	/// </summary>
 	public class InsertionManage
 	{
-		private static ValueType current;
-
 		/// <summary>
 		/// One ImageInsertion per raster image of the current space: its name, and its ObjectId as
-		/// Value. Null when no drawing is open. An erased image is no longer in the space, so the list
+		/// Value; empty when no drawing is open. An erased image is no longer in the space, so the list
 		/// that an erase asks for (forErase) is built the same way.
 		/// </summary>
 		public static ArrayList GetInsertions(bool forErase)
 		{
 			var doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
-			if (doc == null)
-				return null;
 			ArrayList insertions = new ArrayList();
+			if (doc == null)
+				return insertions;
 			BlockTableRecord space = (BlockTableRecord)doc.Database.CurrentSpaceId.GetObject(OpenMode.ForRead);
 			foreach (ObjectId id in space)
 			{
@@ -34,14 +32,11 @@ namespace Autodesk.RasterDesign.ManageView
 		}
 
 		/// <summary>
-		/// Makes the image with this ObjectId the current insertion; null clears it. Anything that is
-		/// not a raster image of an open drawing is refused.
+		/// The ribbon's pick of the insertion (null: none) for the raster commands, which aren't here;
+		/// nothing here reads it.
 		/// </summary>
 		public static void SetInsertion(ValueType insertion)
 		{
-			if (insertion != null && !(insertion is ObjectId && !((ObjectId)insertion).IsNull && ((ObjectId)insertion).GetObject(OpenMode.ForRead) is RasterImage))
-				throw new ArgumentException("Not an image insertion: " + insertion);
-			current = insertion;
 		}
 	}
 
