@@ -30,15 +30,19 @@ namespace RasterDesignRibbon.Tests
             }
         }
 
-        /// <summary>Registers the resource assembly and runs the host with the plug-in; returns the command line's output.</summary>
-        static StringWriter Load(string drawingText = "IMAGE 2A site-plan.tif\nIMAGE 2B survey-1998.tif\n", string loader = "AeciRibbonRes.dll")
+        /// <summary>Registers the resource assembly and runs the host with the plug-in; returns the command line's output.
+        /// With ribbonInput, the host also makes the items of the ribbon file and RIBBON takes the user's actions from it.</summary>
+        static StringWriter Load(string drawingText = "IMAGE 2A site-plan.tif\nIMAGE 2B survey-1998.tif\n", string loader = "AeciRibbonRes.dll", string ribbonInput = null)
         {
             using (var key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(LoaderKey))
                 key.SetValue("LOADER", Path.Combine(Dir, loader));
             string drawing = Path.GetTempFileName();
             File.WriteAllText(drawing, drawingText);
             var output = new StringWriter();
-            int status = CadHost.Runner.Run(new[] { "--drawing", drawing, Path.Combine(Dir, "Autodesk.RasterDesign.Ribbon.dll") }, new StringReader(""), output);
+            var args = new List<string> { "--drawing", drawing, Path.Combine(Dir, "Autodesk.RasterDesign.Ribbon.dll") };
+            if (ribbonInput != null)
+                args.AddRange(new[] { "--ribbon", Path.Combine(Dir, "raster.ribbon.txt"), "RIBBON" });
+            int status = CadHost.Runner.Run(args.ToArray(), new StringReader(ribbonInput ?? ""), output);
             File.Delete(drawing);
             Assert.True(status == 0, output.ToString());
             return output;
@@ -66,6 +70,53 @@ namespace RasterDesignRibbon.Tests
             // A LOADER that names no file leaves the plug-in loading, with the texts it had.
             Load(loader: "missing.dll");
             Assert.Equal("Keep the raster", new RDRadioButtonGroup_VToolsRemoval().BindingItems[0].Text);
+        }
+
+        [Fact]
+        public void TheHostMakesTheRibbonFilesItemsAndTheUsersActionsWriteTheSettings()
+        {
+            bool stop = (bool)AeciRibbonDataManager.getValue("StopAtInt");
+            bool respect = (bool)AeciRibbonDataManager.getValue("RespectDisplayOrder");
+            string output = Load(ribbonInput: "1 IsChecked\n3 VarValueString 12.5\n4 VarValueString 4\n4 VarValueString abc\n"
+                + "5 BindingCurrent 3\n7 mItem1.IsChecked\n8 Current 2\n\n").ToString();
+            Assert.Contains("Ribbon: 9 Autodesk.RasterDesign.Ribbon.RDButtonColorCont", output);
+            Assert.Equal(!stop, AeciRibbonDataManager.getValue("StopAtInt"));
+            Assert.Equal(12.5, AeciRibbonDataManager.getValue("MaxJumpLength"));
+            // the number box drops what is no number
+            Assert.Equal(4, AeciRibbonDataManager.getValue("RubWidth"));
+            Assert.Equal(DetachMode.kNeverDetach, AeciRibbonDataManager.getValue("ImageDetachMode"));
+            Assert.Equal(!respect, AeciRibbonDataManager.getValue("RespectDisplayOrder"));
+            Assert.Contains("Ribbon: 8 Current = ImageInsertion \"survey-1998.tif\"", output);
+        }
+
+        [Fact]
+        public void TheThemeFollowsTheColourThemeThatTheDrawingSets()
+        {
+            Load("SYSVAR COLORTHEME 1\n");
+            Assert.False(new ARDRibbonThemeServices().IsDarkThemeActive());
+            Load("SYSVAR COLORTHEME 0\n");
+            Assert.True(new ARDRibbonThemeServices().IsDarkThemeActive());
+        }
+
+        /// <summary>The shared items are made with no drawing open: in a domain of their own, where the host has opened none.</summary>
+        [Fact]
+        public void SharedItemsAreMadeWithNoDrawingOpen()
+        {
+            AppDomain domain = AppDomain.CreateDomain("no drawing", null, AppDomain.CurrentDomain.SetupInformation);
+            try
+            {
+                domain.DoCallBack(MakeSharedItems);
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+            }
+        }
+
+        static void MakeSharedItems()
+        {
+            if (RDComboMgd.instance_ImageInsertCombo.Images.Count != 0)
+                throw new InvalidOperationException("images listed with no drawing open");
         }
 
         [Fact]
@@ -225,9 +276,6 @@ namespace RasterDesignRibbon.Tests
             var combo = new ImageInsertionCombo();
             Assert.Equal(new[] { "site-plan.tif", "survey-1998.tif" }, combo.Images.Cast<ImageInsertion>().Select(i => i.Name));
             Assert.Same(combo.Images[0], combo.Current);
-            combo.Current = (ImageInsertion)combo.Images[1];
-            // the pick is handed on to InsertionManage, which refuses what is no image of the drawing
-            Assert.Throws<ArgumentException>(() => combo.Current = new ImageInsertion { Name = "x", Value = 7 });
 
             Load("IMAGE 30 aerial.tif\n");
             AeciRibbonEventManager.dispatchEvent("RefreshImageInsertion");

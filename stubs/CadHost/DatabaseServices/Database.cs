@@ -3,7 +3,7 @@
 // block definitions, with their entities), the regapp table, and each object's xdata. Its drawing
 // file is a plain text form that can be written by hand, one record a line (handles in hexadecimal):
 //   ; comment
-//   SYSVAR <name> <value>
+//   SYSVAR <name> <value>                    a system variable (COLORTHEME: the application's)
 //   IMAGE <handle> <name>                    a raster image in model space
 //   REGAPP <name>                            an application registered for xdata
 //   BLOCK <handle> <name> [XREF]             a block definition; XREF marks one from an external reference
@@ -154,8 +154,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return value;
         }
 
+        /// <summary>Sets a variable of the drawing, or one of the application (COLORTHEME) that its user interface binds to.</summary>
         internal void SetSystemVariable(string name, object value)
         {
+            var application = Autodesk.AutoCAD.ApplicationServices.Application.UIBindings.SystemVariables[name];
+            if (application != null)
+            {
+                application.Value = Convert.ChangeType(value, application.Value.GetType(), CultureInfo.InvariantCulture);
+                return;
+            }
             object current = GetSystemVariable(name);
             systemVariables[name] = Convert.ChangeType(value, current.GetType(), CultureInfo.InvariantCulture);
         }

@@ -1,7 +1,8 @@
 // Stand-in for the CAD system: the host's start. It opens one drawing, loads the plug-ins, starts them
 // through IExtensionApplication.Initialize, runs the named commands and LISP calls in turn, stops the
-// plug-ins with Terminate and, with --save, writes the drawing back.
-//   mono CadHost.exe [--drawing FILE] [--save FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
+// plug-ins with Terminate and, with --save, writes the drawing back. With --ribbon it makes the ribbon
+// items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
+//   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -25,14 +26,14 @@ namespace CadHost
         /// <summary>Runs the host as Main does, with the given input (prompt answers) and output (messages).</summary>
         public static int Run(string[] args, TextReader input, TextWriter output)
         {
-            string drawing = null, save = null;
+            string drawing = null, save = null, ribbonFile = null;
             var plugins = new List<string>();
             var calls = new List<string>();
             for (int i = 0; i < args.Length; i++)
             {
-                if ((args[i] == "--drawing" || args[i] == "--save") && i + 1 < args.Length)
+                if ((args[i] == "--drawing" || args[i] == "--save" || args[i] == "--ribbon") && i + 1 < args.Length)
                 {
-                    if (args[i] == "--drawing") drawing = args[++i]; else save = args[++i];
+                    if (args[i] == "--drawing") drawing = args[++i]; else if (args[i] == "--save") save = args[++i]; else ribbonFile = args[++i];
                 }
                 else if (args[i].EndsWith(".dll", StringComparison.OrdinalIgnoreCase))
                     plugins.Add(Path.GetFullPath(args[i]));
@@ -41,7 +42,7 @@ namespace CadHost
             }
             if (plugins.Count == 0)
             {
-                output.WriteLine("usage: CadHost.exe [--drawing FILE] [--save FILE] <plugin.dll>... <COMMAND or (lispfunction args)>...");
+                output.WriteLine("usage: CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or (lispfunction args)>...");
                 return 2;
             }
 
@@ -66,6 +67,7 @@ namespace CadHost
             try
             {
                 var apps = new List<IExtensionApplication>();
+                var assemblies = new List<Assembly>();
                 var commands = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
                 var lisp = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
                 // The host's own LISP functions (those of its services), then the plug-ins' commands and functions.
@@ -77,7 +79,8 @@ namespace CadHost
                     Type[] types;
                     try
                     {
-                        types = Assembly.LoadFrom(path).GetTypes();
+                        assemblies.Add(Assembly.LoadFrom(path));
+                        types = assemblies.Last().GetTypes();
                     }
                     catch (ReflectionTypeLoadException ex)
                     {
@@ -109,6 +112,14 @@ namespace CadHost
                     }
                 }
 
+                Ribbon ribbon = null;
+                if (ribbonFile != null)
+                {
+                    ribbon = Ribbon.Load(ribbonFile, assemblies, output, out bool made);
+                    if (!made)
+                        status = 1;
+                }
+
                 var instances = new Dictionary<Type, object>();
                 foreach (string call in calls)
                 {
@@ -116,6 +127,8 @@ namespace CadHost
                     bool ok;
                     if (call.TrimStart().StartsWith("("))
                         ok = CallLisp(call, lisp, instances, output);
+                    else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
+                        ok = ribbon.Run(input, output);
                     else if (commands.TryGetValue(call, out MethodInfo method))
                         ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
                     else
