@@ -117,6 +117,35 @@ namespace ConnectionPoint.Tests
             Assert.Equal("2", Property(drawing, "50", "Pipe Size"));
         }
 
+        /// <summary>Opens the cell's drop-down as a click does; returns the texts it shows after picking the entry that shows pick.</summary>
+        static string[] Pick(DataGridView grid, string property, string pick)
+        {
+            grid.CurrentCell = grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == property).Cells[1];
+            grid.BeginEdit(true);
+            var combo = (ComboBox)grid.EditingControl;
+            string[] shown = combo.Items.Cast<object>().Select(combo.GetItemText).ToArray();
+            combo.SelectedIndex = Array.IndexOf(shown, pick);
+            grid.EndEdit();
+            return shown;
+        }
+
+        [Fact]
+        public void EditPicksAPipeSizeAndAnEndTypeFromTheirLists()
+        {
+            string[] sizes = null, ends = null;
+            var (_, drawing) = Run(Plant, new[] { Cmd }, "Edit\n50\n", f =>
+            {
+                var grid = Find<DataGridView>(f, "_myDataGridView");
+                sizes = Pick(grid, "Pipe Size", "3 \"");
+                ends = Pick(grid, "End Type", "Butt weld");
+                Find<Button>(f, "buttonOK").PerformClick();
+            });
+            Assert.Equal("0.5 \"|0.75 \"|1 \"|1.5 \"|2 \"|3 \"|4 \"|6 \"|8 \"", string.Join("|", sizes));
+            Assert.Equal("Flanged|Butt weld|Socket weld|Threaded", string.Join("|", ends));
+            Assert.Equal("3", Property(drawing, "50", "Pipe Size"));
+            Assert.Equal("BW", Property(drawing, "50", "End Type"));
+        }
+
         [Fact]
         public void EditOfAConnectionPointFromAnExternalReferenceIsReadOnlyWithMetricSizes()
         {

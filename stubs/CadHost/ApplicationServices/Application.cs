@@ -1,5 +1,8 @@
 // Stand-in for the CAD system: the application object of the user interface side (documents, modal
 // dialogs, help).
+using System.Collections;
+using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Autodesk.AutoCAD.ApplicationServices
@@ -20,7 +23,34 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow)
         {
             DeferButtonResults(formToShow, formToShow);
+            // Made now, as .NET has it: Mono makes it when a drop-down cell first binds its list, and the
+            // grid then ends that first edit.
+            _ = formToShow.BindingContext;
+            KeepPickedValues(formToShow);
             return formToShow.ShowDialog(owner);
+        }
+
+        /// <summary>
+        /// As on .NET, a grid's drop-down cell that lists objects keeps the value (ValueMember) of the entry
+        /// whose text (DisplayMember) was picked; Mono would keep the text.
+        /// </summary>
+        private static void KeepPickedValues(Control parent)
+        {
+            foreach (Control control in parent.Controls)
+            {
+                if (control is DataGridView grid)
+                    grid.CellValueChanged += (s, e) =>
+                    {
+                        if (e.RowIndex >= 0 && grid[e.ColumnIndex, e.RowIndex] is DataGridViewComboBoxCell cell && cell.DataSource is IList list
+                            && cell.Value is string text && cell.DisplayMember != "" && cell.ValueMember != "")
+                        {
+                            object entry = list.Cast<object>().FirstOrDefault(o => Equals(TypeDescriptor.GetProperties(o)[cell.DisplayMember]?.GetValue(o), text));
+                            if (entry != null)
+                                cell.Value = TypeDescriptor.GetProperties(entry)[cell.ValueMember]?.GetValue(entry);
+                        }
+                    };
+                KeepPickedValues(control);
+            }
         }
 
         /// <summary>
