@@ -31,27 +31,44 @@ namespace Autodesk.AutoCAD.ApplicationServices
         }
 
         /// <summary>
-        /// As on .NET, a grid's drop-down cell that lists objects keeps the value (ValueMember) of the entry
-        /// whose text (DisplayMember) was picked; Mono would keep the text.
+        /// As on .NET, a grid's drop-down cell that lists objects shows the text (DisplayMember) of the entry
+        /// whose value (ValueMember) it holds, and keeps the value of the entry whose text was picked; Mono
+        /// would show the value and keep the text.
         /// </summary>
         private static void KeepPickedValues(Control parent)
         {
             foreach (Control control in parent.Controls)
             {
                 if (control is DataGridView grid)
-                    grid.CellValueChanged += (s, e) =>
+                {
+                    grid.CellFormatting += (s, e) =>
                     {
-                        if (e.RowIndex >= 0 && grid[e.ColumnIndex, e.RowIndex] is DataGridViewComboBoxCell cell && cell.DataSource is IList list
-                            && cell.Value is string text && cell.DisplayMember != "" && cell.ValueMember != "")
+                        if (e.RowIndex >= 0 && grid[e.ColumnIndex, e.RowIndex] is DataGridViewComboBoxCell cell && Entry(cell, cell.ValueMember, e.Value) is object entry)
                         {
-                            object entry = list.Cast<object>().FirstOrDefault(o => Equals(TypeDescriptor.GetProperties(o)[cell.DisplayMember]?.GetValue(o), text));
-                            if (entry != null)
-                                cell.Value = TypeDescriptor.GetProperties(entry)[cell.ValueMember]?.GetValue(entry);
+                            e.Value = Member(entry, cell.DisplayMember);
+                            e.FormattingApplied = true;
                         }
                     };
+                    grid.CellValueChanged += (s, e) =>
+                    {
+                        if (e.RowIndex >= 0 && grid[e.ColumnIndex, e.RowIndex] is DataGridViewComboBoxCell cell && Entry(cell, cell.DisplayMember, cell.Value) is object entry
+                            && !Equals(Member(entry, cell.ValueMember), cell.Value))
+                            cell.Value = Member(entry, cell.ValueMember);
+                    };
+                }
                 KeepPickedValues(control);
             }
         }
+
+        /// <summary>The first entry of the cell's list whose member is the text; null when it lists no objects.</summary>
+        private static object Entry(DataGridViewComboBoxCell cell, string member, object text)
+        {
+            if (!(cell.DataSource is IList list && text is string && cell.DisplayMember != "" && cell.ValueMember != ""))
+                return null;
+            return list.Cast<object>().FirstOrDefault(o => Equals(Member(o, member), text));
+        }
+
+        private static object Member(object entry, string name) => TypeDescriptor.GetProperties(entry)[name]?.GetValue(entry);
 
         /// <summary>
         /// As on .NET, a button's DialogResult closes the dialog only after the button's Click handlers
