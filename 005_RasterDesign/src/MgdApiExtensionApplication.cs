@@ -11,8 +11,8 @@ using System.Reflection;using System;
 [assembly: AssemblyTrademark("")]
 [assembly: AssemblyCulture("")]
 /// <summary>
-/// Loading and unloading run through MgdApiArx. On the CAD system the add-on's native half calls it
-/// when it loads; that half isn't here, so the host's start reaches MgdApiArx through these members.
+/// Loading and unloading run through MgdApiArx. Nothing here calls it otherwise (on the CAD system a
+/// native loader would), so the host's start reaches MgdApiArx through these members.
 /// </summary>
 public class MgdApiExtensionApplication : Autodesk.AutoCAD.Runtime.IExtensionApplication
 {

@@ -45,16 +45,11 @@ namespace CadHost
                 if (line.Length == 0 || line.StartsWith(";"))
                     continue;
                 string[] parts = line.Split(new[] { ' ', '\t' }, StringSplitOptions.RemoveEmptyEntries);
-                try
-                {
-                    ribbon.items.Add(Make(parts, assemblies));
+                if (Runner.Guard(output, () => ribbon.items.Add(Make(parts, assemblies))))
                     output.WriteLine("Ribbon: " + ribbon.items.Count + " " + line);
-                }
-                catch (Exception ex)
+                else
                 {
-                    if (ex is TargetInvocationException && ex.InnerException != null)
-                        ex = ex.InnerException;
-                    output.WriteLine("; error: ribbon item \"" + line + "\": " + ex.GetType().Name + ": " + ex.Message);
+                    output.WriteLine("; error: ribbon item not made: " + line);
                     ok = false;
                 }
             }
@@ -101,7 +96,7 @@ namespace CadHost
             while (!string.IsNullOrWhiteSpace(line = input.ReadLine()))
             {
                 string[] parts = line.Trim().Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries);
-                try
+                ok &= Runner.Guard(output, () =>
                 {
                     if (parts.Length < 2 || !int.TryParse(parts[0], out int number) || number < 1 || number > items.Count)
                         throw new FormatException("expected <item number 1-" + items.Count + "> <member> [<value>]");
@@ -117,14 +112,7 @@ namespace CadHost
                     else if (parts.Length > 2)
                         m.SetValue(owner, Choice(items[number - 1], m.Type, parts[2]));
                     output.WriteLine("Ribbon: " + number + " " + parts[1] + " = " + Show(m.GetValue(owner)));
-                }
-                catch (Exception ex)
-                {
-                    if (ex is TargetInvocationException && ex.InnerException != null)
-                        ex = ex.InnerException;
-                    output.WriteLine("; error: " + ex.GetType().Name + ": " + ex.Message);
-                    ok = false;
-                }
+                });
             }
             return ok;
         }

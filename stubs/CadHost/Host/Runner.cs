@@ -216,7 +216,7 @@ namespace CadHost
         }
 
         /// <summary>Runs a plug-in call; an exception is reported on the command line and the host goes on.</summary>
-        private static bool Guard(TextWriter output, Action action)
+        internal static bool Guard(TextWriter output, Action action)
         {
             try
             {
