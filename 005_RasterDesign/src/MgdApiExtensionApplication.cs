@@ -11,7 +11,8 @@ using System.Reflection;using System;
 [assembly: AssemblyTrademark("")]
 [assembly: AssemblyCulture("")]
 /// <summary>
-/// The host starts and stops the add-on here; loading and unloading run through MgdApiArx.
+/// Loading and unloading run through MgdApiArx. Nothing here calls it otherwise (on the CAD system a
+/// native loader would), so the host's start reaches MgdApiArx through these members.
 /// </summary>
 public class MgdApiExtensionApplication : Autodesk.AutoCAD.Runtime.IExtensionApplication
 {

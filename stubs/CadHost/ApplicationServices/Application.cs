@@ -1,5 +1,8 @@
 // Stand-in for the CAD system: the application object of the user interface side (documents, modal
 // dialogs, help).
+using System.Collections;
+using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Autodesk.AutoCAD.ApplicationServices
@@ -20,8 +23,52 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow)
         {
             DeferButtonResults(formToShow, formToShow);
+            // Made now, as .NET has it: Mono makes it when a drop-down cell first binds its list, and the
+            // grid then ends that first edit.
+            _ = formToShow.BindingContext;
+            KeepPickedValues(formToShow);
             return formToShow.ShowDialog(owner);
         }
+
+        /// <summary>
+        /// As on .NET, a grid's drop-down cell that lists objects shows the text (DisplayMember) of the entry
+        /// whose value (ValueMember) it holds, and keeps the value of the entry whose text was picked; Mono
+        /// would show the value and keep the text.
+        /// </summary>
+        private static void KeepPickedValues(Control parent)
+        {
+            foreach (Control control in parent.Controls)
+            {
+                if (control is DataGridView grid)
+                {
+                    grid.CellFormatting += (s, e) =>
+                    {
+                        if (e.RowIndex >= 0 && grid[e.ColumnIndex, e.RowIndex] is DataGridViewComboBoxCell cell && Entry(cell, cell.ValueMember, e.Value) is object entry)
+                        {
+                            e.Value = Member(entry, cell.DisplayMember);
+                            e.FormattingApplied = true;
+                        }
+                    };
+                    grid.CellValueChanged += (s, e) =>
+                    {
+                        if (e.RowIndex >= 0 && grid[e.ColumnIndex, e.RowIndex] is DataGridViewComboBoxCell cell && Entry(cell, cell.DisplayMember, cell.Value) is object entry
+                            && !Equals(Member(entry, cell.ValueMember), cell.Value))
+                            cell.Value = Member(entry, cell.ValueMember);
+                    };
+                }
+                KeepPickedValues(control);
+            }
+        }
+
+        /// <summary>The first entry of the cell's list whose member is the text; null when it lists no objects.</summary>
+        private static object Entry(DataGridViewComboBoxCell cell, string member, object text)
+        {
+            if (!(cell.DataSource is IList list && text is string && cell.DisplayMember != "" && cell.ValueMember != ""))
+                return null;
+            return list.Cast<object>().FirstOrDefault(o => Equals(Member(o, member), text));
+        }
+
+        private static object Member(object entry, string name) => TypeDescriptor.GetProperties(entry)[name]?.GetValue(entry);
 
         /// <summary>
         /// As on .NET, a button's DialogResult closes the dialog only after the button's Click handlers
