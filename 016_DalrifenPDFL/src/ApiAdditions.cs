@@ -78,6 +78,10 @@ namespace Dalrifen.PDFL
         /// wrapper ever deletes the native object. A null rhs yields an empty wrapper that owns
         /// nothing and whose Dispose does nothing.
         /// </summary>
+        internal enum InternalConstruct {
+          Signifier
+        }
+
         internal QRColor(QRColor rhs, QRColor.InternalConstruct signifier) {
           if (rhs == null) {
                   swigCPtr = new HandleRef(null, IntPtr.Zero);
@@ -216,6 +220,10 @@ namespace Dalrifen.PDFL
         /// wrapper ever deletes the native object. A null rhs yields an empty wrapper that owns
         /// nothing and whose Dispose does nothing.
         /// </summary>
+        internal enum InternalConstruct {
+          Signifier
+        }
+
         internal QREncodeParams(QREncodeParams rhs, QREncodeParams.InternalConstruct signifier) {
           if (rhs == null) {
                   swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -48,6 +48,10 @@ public partial class Clip : global::System.IDisposable {
   /// Ownership moves from the source, so only the new wrapper deletes the native object. A null
   /// source gives a zero, unowned handle.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal Clip(Clip rhs, Clip.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

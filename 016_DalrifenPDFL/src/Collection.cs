@@ -44,6 +44,10 @@ public partial class Collection : global::System.IDisposable {
   /// Ownership moves from the source, so the native collection is deleted only once. A null source
   /// gives a zero, unowned handle.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal Collection(Collection rhs, Collection.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

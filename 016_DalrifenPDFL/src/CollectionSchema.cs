@@ -44,6 +44,10 @@ public partial class CollectionSchema : global::System.IDisposable {
   /// Ownership moves from the source, so the native schema is deleted only once. A null source
   /// gives a zero, unowned handle.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal CollectionSchema(CollectionSchema rhs, CollectionSchema.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

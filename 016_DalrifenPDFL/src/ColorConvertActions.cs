@@ -81,6 +81,10 @@ namespace Dalrifen.PDFL {
     /// object. A null rhs yields an empty, non-owning wrapper. InternalConstruct only selects this
     /// overload.
     /// </summary>
+    internal enum InternalConstruct {
+      Signifier
+    }
+
     internal ColorConvertActions(ColorConvertActions rhs, InternalConstruct signifier) {
       if (rhs == null) {
         swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

@@ -47,6 +47,10 @@ public partial class DocTextFinderConfig : IDisposable {
     return (DocTextFinderConfig)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal DocTextFinderConfig(DocTextFinderConfig rhs, InternalConstruct signifier) {
       if (rhs == null) {
         swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -62,6 +62,10 @@ public partial class DocTextFinderMatch : IDisposable {
     return (DocTextFinderMatch)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   // This internal constructor should only be invoked by ConstructorRetrieve.
   internal DocTextFinderMatch(DocTextFinderMatch rhs,
       InternalConstruct signifier) {

@@ -53,6 +53,10 @@ public partial class DocTextFinderQuadInfo : IDisposable {
     return (DocTextFinderQuadInfo)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   // This internal constructor should only be invoked by ConstructorRetrieve.
   internal DocTextFinderQuadInfo(DocTextFinderQuadInfo rhs,
       InternalConstruct signifier) {

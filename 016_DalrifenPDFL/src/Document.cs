@@ -190,6 +190,10 @@ public partial class Document : IDisposable {
   /// only zeroes its handle. A null rhs gives an empty, non-owning wrapper, on which Dispose does
   /// nothing.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal Document(Document rhs, InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -72,6 +72,10 @@ public partial class DrawParams : IDisposable {
   /// wrapper ever deletes the native object. A null rhs yields a wrapper with a zero handle that
   /// owns nothing.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal DrawParams(DrawParams rhs, InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -58,6 +58,10 @@ public partial class Element : IDisposable {
   /// Takes over rhs's handle and ownership and clears rhs's flag. A null rhs gives an empty,
   /// non-owning wrapper.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal Element(Element rhs, InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

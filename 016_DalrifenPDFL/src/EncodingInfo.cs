@@ -61,6 +61,10 @@ public partial class EncodingInfo : IDisposable {
   /// <summary>
   /// Moves ownership from rhs to this object, so only one wrapper ever deletes the native object.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal EncodingInfo(EncodingInfo rhs, InternalConstruct signifier) {
     if (rhs == null)
     { swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero); swigCMemOwn = false; return; }

@@ -54,6 +54,10 @@ public partial class ExtendedGraphicState : IDisposable {
   /// <summary>
   /// Moves ownership from rhs to this object, so the native state is deleted once.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal ExtendedGraphicState(ExtendedGraphicState rhs, InternalConstruct signifier) {
     if (rhs == null)
     { swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero); swigCMemOwn = false; return; }

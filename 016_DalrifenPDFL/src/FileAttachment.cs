@@ -64,6 +64,10 @@ public partial class FileAttachment : IDisposable {
   /// <summary>
   /// Moves ownership from rhs to this object, so the native attachment is deleted once.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal FileAttachment(FileAttachment rhs, InternalConstruct signifier) {
     if (rhs == null)
     { swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero); swigCMemOwn = false; return; }

@@ -51,6 +51,10 @@ public partial class FileSpecification : global::System.IDisposable {
   /// Takes over rhs's handle and ownership, and rhs stops owning, so exactly one wrapper deletes
   /// the native object. A null rhs yields a wrapper with a zero handle.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal FileSpecification(FileSpecification rhs, FileSpecification.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

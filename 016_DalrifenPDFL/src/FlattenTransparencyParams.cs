@@ -56,6 +56,10 @@ public partial class FlattenTransparencyParams : global::System.IDisposable {
   /// Moves ownership from the factory wrapper to this one. The old wrapper stops owning, so its
   /// finalization does not delete the shared native object.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal FlattenTransparencyParams(FlattenTransparencyParams rhs, FlattenTransparencyParams.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

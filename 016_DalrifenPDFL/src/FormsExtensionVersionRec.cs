@@ -59,6 +59,10 @@ public partial class FormsExtensionVersionRec : IDisposable {
   internal static FormsExtensionVersionRec ConstructorRetrieve(nint ignored) {
     return (FormsExtensionVersionRec)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   /// <summary>
   /// Moves ownership from rhs, so exactly one wrapper ends up deleting the native object.
   /// </summary>

@@ -80,6 +80,10 @@ public partial class Function : IDisposable {
   internal static Function ConstructorRetrieve(nint ignored) {
     return (Function)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   /// <summary>
   /// Moves ownership from rhs so only one wrapper frees the native function.
   /// </summary>

@@ -61,6 +61,10 @@ public partial class GraphicState : IDisposable {
     return (GraphicState)(PDFLPINVOKE.SWIGObjectFactory.Retrieve());
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   /// <summary>
   /// Takes over rhs's handle and its ownership, leaving rhs non-owning, so disposing rhs never
   /// deletes the object this instance now holds. A null rhs gives an empty, non-owning wrapper.

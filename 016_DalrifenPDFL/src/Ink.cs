@@ -63,6 +63,10 @@ public partial class Ink : IDisposable {
   /// Takes over both the pointer and the ownership of rhs. rhs keeps the pointer but no longer
   /// deletes it, so only one wrapper frees the native ink.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal Ink(Ink rhs, Ink.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -57,6 +57,10 @@ public partial class LanguageSetting : IDisposable {
   /// Takes over rhs's pointer and ownership and leaves rhs non-owning, so only one wrapper deletes
   /// the native object. A null rhs gives an empty, non-owning wrapper.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal LanguageSetting(LanguageSetting rhs, InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);

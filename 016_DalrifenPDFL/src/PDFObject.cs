@@ -63,6 +63,10 @@ public partial class PDFObject : IDisposable {
   /// Moves ownership: the new wrapper takes the handle and the flag, and rhs keeps the handle but
   /// no longer deletes the object.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal PDFObject(PDFObject rhs, InternalConstruct signifier) {
     if (rhs != null) {
       swigCPtr = rhs.swigCPtr;

@@ -52,6 +52,10 @@ public partial class PDFObjectEnumProc : IDisposable {
     return (PDFObjectEnumProc)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal PDFObjectEnumProc(PDFObjectEnumProc rhs, InternalConstruct signifier) {
     if (rhs != null) {
       swigCPtr = rhs.swigCPtr;

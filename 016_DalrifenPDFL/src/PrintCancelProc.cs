@@ -65,6 +65,10 @@ public partial class PrintCancelProc : global::System.IDisposable {
     return (PrintCancelProc)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal PrintCancelProc(PrintCancelProc rhs, InternalConstruct signifier) {
     if ((object)rhs == null) {
 	  swigCPtr = new HandleRef(null, IntPtr.Zero);

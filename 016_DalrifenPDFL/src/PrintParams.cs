@@ -93,6 +93,10 @@ public partial class PrintParams : IDisposable {
   /// be used after the new instance is disposed, since its handle would then refer to deleted
   /// memory.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal PrintParams(PrintParams rhs, InternalConstruct signifier) {
       if (rhs == null) {
         swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -121,6 +121,10 @@ public partial class PrintProgressProc : global::System.IDisposable {
     SwigDirectorConnect();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal PrintProgressProc(PrintProgressProc rhs, PrintProgressProc.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

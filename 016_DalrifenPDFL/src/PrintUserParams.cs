@@ -135,6 +135,10 @@ public partial class PrintUserParams : global::System.IDisposable {
   /// Used by the public constructor to move the handle and ownership from the factory-built wrapper
   /// into this one.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal PrintUserParams(PrintUserParams rhs, PrintUserParams.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

@@ -74,6 +74,10 @@ public partial class SignDoc : System.IDisposable {
   /// Takes over rhs's handle and ownership and clears rhs's flag, so only this instance deletes the
   /// native object. A null rhs yields an empty, non-owning wrapper.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal SignDoc(SignDoc rhs, InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

@@ -70,6 +70,10 @@ public partial class StructElement : global::System.IDisposable {
   /// Transfers ownership from rhs: after this only the new wrapper deletes the native object, so
   /// the two never both free it.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal StructElement(StructElement rhs, StructElement.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

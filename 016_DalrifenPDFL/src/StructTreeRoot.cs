@@ -64,6 +64,10 @@ public partial class StructTreeRoot : global::System.IDisposable {
   /// <summary>
   /// Moves ownership: rhs stops owning, so exactly one wrapper deletes the native root.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal StructTreeRoot(StructTreeRoot rhs, StructTreeRoot.InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

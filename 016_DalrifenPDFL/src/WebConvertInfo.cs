@@ -56,6 +56,10 @@ public partial class WebConvertInfo : IDisposable {
     return (WebConvertInfo)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
   }
 
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal WebConvertInfo(WebConvertInfo rhs, InternalConstruct signifier) {
     if (rhs == null) {
        swigCPtr = new HandleRef(null, IntPtr.Zero);

@@ -62,6 +62,10 @@ public partial class WebToPDFConvertParams : global::System.IDisposable {
   /// ownership flag, and rhs keeps the handle but stops owning it, so only one wrapper ever deletes
   /// the native object. With a null rhs the result wraps a zero handle and owns nothing.
   /// </summary>
+  internal enum InternalConstruct {
+    Signifier
+  }
+
   internal WebToPDFConvertParams(WebToPDFConvertParams rhs, InternalConstruct signifier) {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);

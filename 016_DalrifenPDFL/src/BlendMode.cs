@@ -1,0 +1,7 @@
+namespace Dalrifen.PDFL {
+
+public enum BlendMode {
+
+}
+
+}

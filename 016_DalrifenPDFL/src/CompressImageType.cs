@@ -1,0 +1,9 @@
+namespace Dalrifen.PDFL {
+
+public enum CompressImageType {
+  LineArt = 0,
+  Color,
+  Mono
+}
+
+}

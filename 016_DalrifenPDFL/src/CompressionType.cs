@@ -1,0 +1,9 @@
+namespace Dalrifen.PDFL {
+
+public enum CompressionType {
+  JBIG2 = 0,
+  JPEG,
+  JPEG2000
+}
+
+}

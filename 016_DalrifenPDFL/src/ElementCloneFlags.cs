@@ -1,0 +1,8 @@
+namespace Dalrifen.PDFL {
+
+[global::System.Flags]
+public enum ElementCloneFlags {
+
+}
+
+}

@@ -1,0 +1,58 @@
+namespace Dalrifen.PDFL {
+
+public class OCRParams : global::System.IDisposable {
+  private global::System.Runtime.InteropServices.HandleRef swigCPtr;
+  protected bool swigCMemOwn;
+
+  internal OCRParams(global::System.IntPtr cPtr, bool cMemoryOwn) {
+    swigCMemOwn = cMemoryOwn;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, cPtr);
+  }
+
+  internal static global::System.Runtime.InteropServices.HandleRef getCPtr(OCRParams obj) {
+    return (obj == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : obj.swigCPtr;
+  }
+
+  ~OCRParams() {
+    Dispose(false);
+  }
+
+  public void Dispose() {
+    Dispose(true);
+    global::System.GC.SuppressFinalize(this);
+  }
+
+  public virtual void Dispose(bool disposing) {
+    lock(this) {
+      if (swigCPtr.Handle != global::System.IntPtr.Zero) {
+        if (swigCMemOwn) {
+          swigCMemOwn = false;
+          PDFLPINVOKE.delete_OCRParams(swigCPtr);
+        }
+        swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
+      }
+    }
+  }
+
+  internal static OCRParams ConstructorRetrieve(global::System.IntPtr ignored) {
+    return (OCRParams)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
+  }
+
+  internal OCRParams(OCRParams rhs, InternalConstruct signifier) {
+    if (rhs == null) {
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
+      swigCMemOwn = false;
+      return;
+    }
+    swigCPtr = rhs.swigCPtr;
+    swigCMemOwn = rhs.swigCMemOwn;
+    rhs.swigCMemOwn = false;
+  }
+
+  internal enum InternalConstruct {
+    Signifier
+  }
+
+}
+
+}

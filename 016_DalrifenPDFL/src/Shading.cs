@@ -1,0 +1,58 @@
+namespace Dalrifen.PDFL {
+
+public class Shading : global::System.IDisposable {
+  private global::System.Runtime.InteropServices.HandleRef swigCPtr;
+  protected bool swigCMemOwn;
+
+  internal Shading(global::System.IntPtr cPtr, bool cMemoryOwn) {
+    swigCMemOwn = cMemoryOwn;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, cPtr);
+  }
+
+  internal static global::System.Runtime.InteropServices.HandleRef getCPtr(Shading obj) {
+    return (obj == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : obj.swigCPtr;
+  }
+
+  ~Shading() {
+    Dispose(false);
+  }
+
+  public void Dispose() {
+    Dispose(true);
+    global::System.GC.SuppressFinalize(this);
+  }
+
+  public virtual void Dispose(bool disposing) {
+    lock(this) {
+      if (swigCPtr.Handle != global::System.IntPtr.Zero) {
+        if (swigCMemOwn) {
+          swigCMemOwn = false;
+          PDFLPINVOKE.delete_Shading(swigCPtr);
+        }
+        swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
+      }
+    }
+  }
+
+  internal static Shading ConstructorRetrieve(global::System.IntPtr ignored) {
+    return (Shading)PDFLPINVOKE.SWIGObjectFactory.Retrieve();
+  }
+
+  internal Shading(Shading rhs, InternalConstruct signifier) {
+    if (rhs == null) {
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
+      swigCMemOwn = false;
+      return;
+    }
+    swigCPtr = rhs.swigCPtr;
+    swigCMemOwn = rhs.swigCMemOwn;
+    rhs.swigCMemOwn = false;
+  }
+
+  internal enum InternalConstruct {
+    Signifier
+  }
+
+}
+
+}
