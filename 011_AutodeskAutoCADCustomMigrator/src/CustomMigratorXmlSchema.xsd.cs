@@ -63,3 +63,62 @@ public enum MigrationAppProfileTransRuleAction {
 	/// <remarks/>
 	ZipMigrate,
 }
+
+
+[GeneratedCodeAttribute("xsd", "2.0.50727.3038")]
+[SerializableAttribute()]
+[XmlTypeAttribute(AnonymousType=true)]
+[XmlRootAttribute(Namespace="", IsNullable=false)]
+public partial class Migration {
+	
+	[XmlElementAttribute("AppProfile")]
+	public MigrationAppProfile[] AppProfile;
+	
+	[XmlAttributeAttribute()]
+	public string FileVersion;
+}
+
+
+[GeneratedCodeAttribute("xsd", "2.0.50727.3038")]
+[SerializableAttribute()]
+[XmlTypeAttribute(AnonymousType=true)]
+public partial class MigrationAppProfile {
+	
+	[XmlElementAttribute("TransRule")]
+	public MigrationAppProfileTransRule[] TransRule;
+	
+	[XmlElementAttribute("EnvVar")]
+	public MigrationAppProfileEnvVar[] EnvVar;
+}
+
+
+[GeneratedCodeAttribute("xsd", "2.0.50727.3038")]
+[SerializableAttribute()]
+[XmlTypeAttribute(AnonymousType=true)]
+public partial class MigrationAppProfileTransRule {
+	
+	[XmlAttributeAttribute()]
+	public string SrcRegKey;
+	
+	[XmlAttributeAttribute()]
+	public string DefaultLocation;
+	
+	[XmlAttributeAttribute()]
+	public MigrationAppProfileTransRuleAction Action;
+	
+	[XmlAttributeAttribute()]
+	public string Extension;
+}
+
+
+[GeneratedCodeAttribute("xsd", "2.0.50727.3038")]
+[SerializableAttribute()]
+[XmlTypeAttribute(AnonymousType=true)]
+public partial class MigrationAppProfileEnvVar {
+	
+	[XmlAttributeAttribute()]
+	public string Name;
+	
+	[XmlAttributeAttribute()]
+	public string Value;
+}

@@ -60,7 +60,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
             if (fileResolver == null)
                 fileResolver = this.DefaultFileResolver;
 
-            string[] refFiles = MatLibUtil.GetDependencyFilesFromMatLib(this.Path);
+            var refFiles = MatLibUtil.GetDependencyFilesFromMatLib(this.Path);
             foreach (string refFile in refFiles)
             {
                 string file = fileResolver(refFile);

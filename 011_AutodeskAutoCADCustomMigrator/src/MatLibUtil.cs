@@ -4,7 +4,7 @@ using System.Security;
 using System.Windows.Forms;
 using System.Collections.Generic;
 using System.Collections.Specialized;
-
+using Autodesk.Autocad.MaterialLibrary.Serialization;
 
 using Microsoft.Win32;
 using Autodesk.AutoCAD.CustomMigrator;

@@ -42,6 +42,13 @@ namespace Autodesk.AutoCAD.CustomMigrator
         void LogXMLElement(LogOperation operation, LogCategory category, string message);
     }
 
+    /// <summary>
+    /// The migration log: plain lines and XML elements.
+    /// </summary>
+    public interface IFileLog : ITxtLog, IXmlLog
+    {
+    }
+
     public enum LogCategory
     {
         Usage,

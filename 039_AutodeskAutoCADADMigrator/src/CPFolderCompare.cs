@@ -213,7 +213,7 @@ namespace Autodesk.AutoCAD.ADMigrator
                             // Not trimmed, so modified entries keep a leading backslash, for
                             // example "\Support\acad.pgp", unlike added and removed names.
                             string refFileName = foundFile.Substring(refRootFolder.Length);
-                            if (CPCompare.GetInputType(file) != InputType.UNKNOW)
+                            if (CPCompare.GetInputType(file) != CPCompare.CompareType.Invalid)
                             {
                                 CPCompare ccp = new CPCompare(file, foundFile);
                                 CPCompareResult ccr = (CPCompareResult)ccp.Compare();

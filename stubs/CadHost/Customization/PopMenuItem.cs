@@ -1,0 +1,9 @@
+// Stand-in for the CAD system: an item of a pull-down menu in a customization file.
+namespace Autodesk.AutoCAD.Customization
+{
+    public class PopMenuItem : CustomizationElement
+    {
+        public string Name { get; set; }
+        public string MacroID { get; set; }
+    }
+}
