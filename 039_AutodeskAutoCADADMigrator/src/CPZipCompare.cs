@@ -30,7 +30,7 @@ namespace Autodesk.AutoCAD.ADMigrator
                 m_result.MD5Same = true;
                 return m_result;
             }
-            string rootfolder = "c:\\temp";
+            string rootfolder = Path.GetTempPath();
             string baseUnZipContentFolder = getANewUnZipTempfolder(rootfolder, true);
             string refUnZipContentFolder = getANewUnZipTempfolder(rootfolder, false);
             FileUtil.UnZipToFolder(m_baseLocation, baseUnZipContentFolder);
