@@ -46,6 +46,7 @@ namespace CustomMigrator.Tests
             Product(SrcKey, "AutoCAD 2024", m_root + "/old");
             Write(m_old + "Plotters/Plot Styles/mono.ctb", "ctb");
             Write(m_old + "Plotters/Plot Styles/named.stb", "stb");
+            Write(m_old + "Plotters/My Plotter.pc3", "pc3");
             Directory.CreateDirectory(m_new + "Plotters");
             Write(m_old + "Support/Profiles/Unnamed Profile/Profile.aws", "<Profile><Name>Unnamed Profile</Name><Description>mine</Description><StorageRoot>"
                 + "<ToolPaletteScheme Name=\"Mine\"/><AcApData><AdUiTools><StartupInfo Start=\"old\"/><ToolsInfo Tools=\"old\"/></AdUiTools></AcApData></StorageRoot></Profile>");
@@ -53,6 +54,7 @@ namespace CustomMigrator.Tests
                 + "<ToolPaletteScheme Name=\"Shipped\"/><AcApData><AdUiTools><StartupInfo Start=\"new\"/></AdUiTools></AcApData></StorageRoot></Profile>");
             General(SrcKey, Unnamed, "PrinterStyleSheetDir", Win(m_old + "Plotters/Plot Styles"));
             General(SrcKey, Unnamed, "ACAD", Win(m_old + "support;" + m_root + "/custom"));
+            General(SrcKey, Unnamed, "PrinterConfigDir", Win(m_old + "Plotters"));
             General(SrcKey, Unnamed, "MyOption", "on");
             General(SrcKey, Unnamed, "Secret", "kept back");
             General(SrcKey, Unnamed, "ProfileStorage", Win(m_old + "Support/Profiles/Unnamed Profile/Profile.aws"));
@@ -63,6 +65,7 @@ namespace CustomMigrator.Tests
             Write(m_root + "/rules.xml", "<Migration FileVersion=\"1.0\"><AppProfile>"
                 + "<TransRule SrcRegKey=\"General\\PrinterStyleSheetDir\" Action=\"Migrate\" />"
                 + "<TransRule SrcRegKey=\"General\\ACAD\" Action=\"Migrate\" />"
+                + "<TransRule SrcRegKey=\"General\\PrinterConfigDir\" Action=\"Migrate\" />"
                 + "<TransRule SrcRegKey=\"General\\ProfileStorage\" Action=\"ForceMigrate\" />"
                 + "<TransRule SrcRegKey=\"General\\Secret\" Action=\"Ignore\" />"
                 + "</AppProfile></Migration>");
@@ -138,6 +141,10 @@ namespace CustomMigrator.Tests
             Assert.Equal(Win(m_new + "Plotters/Plot Styles"), DestGeneral(Unnamed, "PrinterStyleSheetDir"));
             Assert.Equal("ctb", File.ReadAllText(m_new + "Plotters/Plot Styles/mono.ctb"));
             Assert.Equal("stb", File.ReadAllText(m_new + "Plotters/Plot Styles/named.stb"));
+            // Plotter configurations go into a folder of the new product, with a shortcut to its plotter wizard.
+            string plotters = m_new + "plotters/AutoCAD 2026 Plotters/";
+            Assert.Equal("pc3", File.ReadAllText(plotters + "My Plotter.pc3"));
+            Assert.Contains("TargetPath=" + Win(m_root + "/new/install/AddPlWiz.exe"), File.ReadAllLines(plotters + "Add-A-Plotter Wizard.lnk"));
             Assert.Equal("on", DestGeneral(Unnamed, "MyOption"));
             Assert.Null(DestGeneral(Unnamed, "Secret"));
             Assert.Equal(Win(m_new + "Support/Profiles/Unnamed Profile/Profile.aws"), DestGeneral(Unnamed, "ProfileStorage"));
