@@ -14,7 +14,7 @@ namespace CustomMigrator.Tests
     /// </summary>
     public class MigratorTests : IDisposable
     {
-        const string Products = @"SOFTWARE\Autodesk\AutoCAD\";
+        const string Products = @"SOFTWARE\Vendor\Cad\";
         const string DestKey = Products + @"R25.1\ACAD-9001:409";
         const string SrcKey = Products + @"R24.3\ACAD-8001:409";
         const string Unnamed = "<<Unnamed Profile>>";
@@ -40,10 +40,10 @@ namespace CustomMigrator.Tests
         {
             m_old = m_root + "/old/roam/";
             m_new = m_root + "/new/roam/";
-            Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\Autodesk", false);
-            Registry.CurrentUser.DeleteSubKeyTree(@"SOFTWARE\Autodesk", false);
-            Product(DestKey, "AutoCAD 2026", m_root + "/new");
-            Product(SrcKey, "AutoCAD 2024", m_root + "/old");
+            Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\Vendor", false);
+            Registry.CurrentUser.DeleteSubKeyTree(@"SOFTWARE\Vendor", false);
+            Product(DestKey, "CAD 2026", m_root + "/new");
+            Product(SrcKey, "CAD 2024", m_root + "/old");
             Write(m_old + "Plotters/Plot Styles/mono.ctb", "ctb");
             Write(m_old + "Plotters/Plot Styles/named.stb", "stb");
             Write(m_old + "Plotters/My Plotter.pc3", "pc3");
@@ -126,12 +126,12 @@ namespace CustomMigrator.Tests
         [Fact]
         public void OlderInstallsOfTheSameProductAndLanguageAreListed()
         {
-            Product(Products + @"R24.2\ACAD-7001:407", "AutoCAD 2023", m_root + "/de");       // another language
-            Product(Products + @"R26.0\ACAD-A001:409", "AutoCAD 2027", m_root + "/next");     // newer
-            Registry.LocalMachine.CreateSubKey(Products + @"R24.0\ACAD-5001:409").SetValue("ProductName", "AutoCAD 2021");   // not used by this user
-            Product(Products + @"R23.1\ACAD-4001:409", "AutoCAD 2020", m_root + "/older");
+            Product(Products + @"R24.2\ACAD-7001:407", "CAD 2023", m_root + "/de");       // another language
+            Product(Products + @"R26.0\ACAD-A001:409", "CAD 2027", m_root + "/next");     // newer
+            Registry.LocalMachine.CreateSubKey(Products + @"R24.0\ACAD-5001:409").SetValue("ProductName", "CAD 2021");   // not used by this user
+            Product(Products + @"R23.1\ACAD-4001:409", "CAD 2020", m_root + "/older");
             var listed = new Migrator().GetInstalledAppList(DestKey).Cast<ProductInfo>().Select(p => p.ToString()).OrderBy(n => n);
-            Assert.Equal(new[] { "AutoCAD 2020 - English", "AutoCAD 2024 - English" }, listed);
+            Assert.Equal(new[] { "CAD 2020 - English", "CAD 2024 - English" }, listed);
         }
 
         [Fact]
@@ -142,7 +142,7 @@ namespace CustomMigrator.Tests
             Assert.Equal("ctb", File.ReadAllText(m_new + "Plotters/Plot Styles/mono.ctb"));
             Assert.Equal("stb", File.ReadAllText(m_new + "Plotters/Plot Styles/named.stb"));
             // Plotter configurations go into a folder of the new product, with a shortcut to its plotter wizard.
-            string plotters = m_new + "plotters/AutoCAD 2026 Plotters/";
+            string plotters = m_new + "plotters/CAD 2026 Plotters/";
             Assert.Equal("pc3", File.ReadAllText(plotters + "My Plotter.pc3"));
             Assert.Contains("TargetPath=" + Win(m_root + "/new/install/AddPlWiz.exe"), File.ReadAllLines(plotters + "Add-A-Plotter Wizard.lnk"));
             Assert.Equal("on", DestGeneral(Unnamed, "MyOption"));
@@ -154,7 +154,7 @@ namespace CustomMigrator.Tests
             Assert.Contains(Win(m_new + "support"), support);
             Assert.DoesNotContain(Win(m_old + "support"), support);
             // The new install's own default profile is kept as a backup, with its storage file.
-            Assert.Contains("shipped", File.ReadAllText(m_new + "Support/Profiles/AutoCAD 2026 Unnamed Profile/Profile.aws"));
+            Assert.Contains("shipped", File.ReadAllText(m_new + "Support/Profiles/CAD 2026 Unnamed Profile/Profile.aws"));
             Assert.Empty(m_log.Errors);
         }
 
