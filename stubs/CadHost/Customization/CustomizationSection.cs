@@ -7,7 +7,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Xml;
-using System.Xml.Serialization;
 
 namespace Autodesk.AutoCAD.Customization
 {
@@ -24,8 +23,6 @@ namespace Autodesk.AutoCAD.Customization
         public List<RibbonPanelSourceReference> RibbonPanelReferences { get; } = new List<RibbonPanelSourceReference>();
         public List<WSRibbonTabSourceReference> WorkspaceRibbonTabs { get; } = new List<WSRibbonTabSourceReference>();
         public List<string> PartialCuiFiles { get; } = new List<string>();
-        [XmlIgnore]
-        public string CUIFileName { get; private set; }
 
         public CustomizationSection()
         {
@@ -38,7 +35,6 @@ namespace Autodesk.AutoCAD.Customization
         /// <summary>Loads the file; a missing file gives an empty section.</summary>
         public CustomizationSection(string file, bool readOnly, bool loadPartials) : this()
         {
-            CUIFileName = file;
             if (!File.Exists(file))
                 return;
             var doc = new XmlDocument();

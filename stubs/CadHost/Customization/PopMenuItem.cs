@@ -4,6 +4,5 @@ namespace Autodesk.AutoCAD.Customization
     public class PopMenuItem : CustomizationElement
     {
         public string Name { get; set; }
-        public string MacroID { get; set; }
     }
 }
