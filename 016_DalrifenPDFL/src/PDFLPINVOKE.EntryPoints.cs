@@ -6,9 +6,12 @@ namespace Dalrifen.PDFL {
 internal partial class PDFLPINVOKE {
 
   /// <summary>
-  /// Runs the exception helper's registration before the first entry point is called.
+  /// Runs the exception helper's and the object factories' registrations before the first entry
+  /// point is called: a native constructor hands its object to a factory before the wrapper reads
+  /// it back.
   /// </summary>
   static PDFLPINVOKE() {
+    global::System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(SWIGObjectFactory).TypeHandle);
   }
 
   /// <summary>

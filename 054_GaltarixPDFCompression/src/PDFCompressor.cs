@@ -6,6 +6,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
+using Path = System.IO.Path;
 
 namespace Galtarix.PDFCompression
 {

@@ -62,8 +62,8 @@ namespace Galtarix.PDFCompression
         {
             if (!(m_oDLDocument is null) && !string.IsNullOrEmpty(strPDFPath))
             {
-                // Saves without the PDF/A retry setting, and with no exception flagged.
-                m_oDLDocument.Save(strPDFPath, oSaveSettings, bUsePDFASetting: false, bExceptionOccurred: false);
+                // Saves without converting every PDF/A conformance and without the PDF/UA fix.
+                m_oDLDocument.Save(strPDFPath, oSaveSettings, false, false);
             }
         }
 
@@ -184,8 +184,8 @@ namespace Galtarix.PDFCompression
         {
             if (!(m_oDLDocument is null))
             {
-                // Always appends to the target file.
-                m_oDLDocument.CopyTextsToFile(oPageIndices, strPdfFilePath, bAppendMode: true, bTextUnderImage);
+                // Paths are copied along with the texts.
+                m_oDLDocument.CopyTextsToFile(oPageIndices, strPdfFilePath, true, bTextUnderImage);
             }
         }
 

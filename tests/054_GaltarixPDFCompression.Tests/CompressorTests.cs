@@ -1,0 +1,80 @@
+using System.IO;
+using Xunit;
+
+namespace Galtarix.PDFCompression.Tests
+{
+    // The compressor as a PDF module creates and calls it (through its COM interfaces), on PDFs
+    // made for the purpose, over the native PDF library's stand-in and the image engine's.
+    public class CompressorTests
+    {
+        private static IPDFCompressor NewCompressor(string dir)
+        {
+            IPDFCompressor compressor = new PDFCompressor();
+            compressor.Initialize(dir);
+            return compressor;
+        }
+
+        [Fact]
+        public void CompressPdfFileToFileCompressesThePagesWithImagesButTheExcludedOne()
+        {
+            string dir = TestPdfs.Dir();
+            string src = TestPdfs.Make(Path.Combine(dir, "in.pdf"), "itii");
+            string dest = Path.Combine(dir, "out.pdf");
+            IPDFCompressor compressor = NewCompressor(dir);
+            IPDFCompressionSettings settings = compressor.CreatePDFCompressionSettings();
+            settings.ExcludePages = new[] { 3 };
+
+            int pages = compressor.CompressPDF(src, dest, settings);
+
+            Assert.Equal(2, pages);
+            Assert.Equal(4, TestPdfs.PageCount(dest));
+            Assert.True(new FileInfo(dest).Length < new FileInfo(src).Length);
+            Assert.Equal("", compressor.GetLastErrorMessage());
+            Assert.Equal(2, Directory.GetFiles(dir, "*.pdf").Length);
+        }
+
+        [Fact]
+        public void CompressPdfStreamToStreamReturnsZeroWhenTheResultIsNotSmaller()
+        {
+            string dir = TestPdfs.Dir();
+            byte[] bytes = File.ReadAllBytes(TestPdfs.Make(Path.Combine(dir, "in.pdf"), "ii"));
+            var src = new MemoryStream(bytes);
+            var dest = new MemoryStream();
+            dest.Write(bytes, 0, bytes.Length);
+            IPDFCompressor compressor = NewCompressor(dir);
+
+            int pages = compressor.CompressPDF(src, dest, compressor.CreatePDFCompressionSettings());
+
+            Assert.Equal(0, pages);
+            Assert.Equal(2, TestPdfs.PageCount(dest.ToArray()));
+        }
+
+        // A landscape page of a PDF/A-1b document fails in the image engine with PDF/A on; the
+        // compressor tries again without PDF/A and saves the PDF/A conversion.
+        [Fact]
+        public void CompressPdfRetriesWithoutPdfAAfterAFailure()
+        {
+            string dir = TestPdfs.Dir();
+            string src = TestPdfs.Make(Path.Combine(dir, "in.pdf"), "Li", TestPdfs.Xmp("pdfaid:part=\"1\" pdfaid:conformance=\"B\""));
+            string dest = Path.Combine(dir, "out.pdf");
+            IPDFCompressor compressor = NewCompressor(dir);
+
+            int pages = compressor.CompressPDF(src, dest, compressor.CreatePDFCompressionSettings());
+
+            Assert.Equal(2, pages);
+            Assert.Equal(2, TestPdfs.PageCount(dest));
+        }
+
+        [Fact]
+        public void CompressPdfOfAMissingFileFailsAndKeepsTheMessage()
+        {
+            string dir = TestPdfs.Dir();
+            IPDFCompressor compressor = NewCompressor(dir);
+
+            Assert.Throws<FileNotFoundException>(() => compressor.CompressPDF(Path.Combine(dir, "none.pdf"), Path.Combine(dir, "out.pdf"), compressor.CreatePDFCompressionSettings()));
+
+            Assert.Contains("none.pdf", compressor.GetLastErrorMessage());
+            Assert.False(File.Exists(Path.Combine(dir, "out.pdf")));
+        }
+    }
+}
