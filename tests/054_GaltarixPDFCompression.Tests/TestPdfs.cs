@@ -1,4 +1,6 @@
 using System.IO;
+using System.Text;
+using System.Text.RegularExpressions;
 using PdfSharp.Drawing;
 using PdfSharp.Pdf;
 using PdfSharp.Pdf.Security;
@@ -29,8 +31,8 @@ namespace Galtarix.PDFCompression.Tests
             return dir;
         }
 
-        // pages: "i" a page with an image and a text, "t" a page with text only, "L" a landscape
-        // page with an image. xmp: the document's XMP metadata, or null.
+        // pages: "i" a page with an image and a text, "t" a page with text only, "n" a page with an
+        // image only, "L" a landscape page with an image and a text. xmp: the document's XMP metadata, or null.
         public static string Make(string path, string pages, string xmp = null, string userPassword = null)
         {
             using (var document = new PdfDocument())
@@ -46,7 +48,11 @@ namespace Galtarix.PDFCompression.Tests
                     }
                     using (XGraphics g = XGraphics.FromPdfPage(page))
                     {
-                        g.DrawString("Page " + (++n), new XFont("Arial", 20), XBrushes.Black, 72, 72);
+                        n++;
+                        if (kind != 'n')
+                        {
+                            g.DrawString("Page " + n, new XFont("Arial", 20), XBrushes.Black, 72, 72);
+                        }
                         if (kind != 't')
                         {
                             using (XImage image = XImage.FromStream(new MemoryStream(NoiseBmp(400, 300, n))))
@@ -56,22 +62,39 @@ namespace Galtarix.PDFCompression.Tests
                         }
                     }
                 }
-                if (xmp != null)
-                {
-                    var meta = new PdfDictionary(document);
-                    meta.Elements["/Type"] = new PdfName("/Metadata");
-                    meta.Elements["/Subtype"] = new PdfName("/XML");
-                    meta.CreateStream(System.Text.Encoding.UTF8.GetBytes(xmp));
-                    document.Internals.AddObject(meta);
-                    document.Internals.Catalog.Elements["/Metadata"] = meta.Reference;
-                }
                 if (userPassword != null)
                 {
                     document.SecuritySettings.UserPassword = userPassword;
                 }
                 document.Save(path);
             }
+            if (xmp != null)
+            {
+                AddMetadata(path, xmp);
+            }
             return path;
+        }
+
+        // PDFsharp writes XMP of its own when it saves: the document's XMP is added after, as an
+        // update of the file that points the catalog at it.
+        private static void AddMetadata(string path, string xmp)
+        {
+            var latin1 = System.Text.Encoding.GetEncoding(28591);
+            string text = latin1.GetString(File.ReadAllBytes(path));
+            var catalog = Regex.Match(text, @"\n(\d+) 0 obj\s*(<<[^\n]*?/Type\s*/Catalog.*?>>)\s*endobj", RegexOptions.Singleline);
+            int size = int.Parse(Regex.Match(text, @"/Size (\d+)").Groups[1].Value);
+            string startxref = Regex.Match(text, @"startxref\s+(\d+)").Groups[1].Value;
+            string root = Regex.Replace(catalog.Groups[2].Value, @"/Metadata\s*\d+ 0 R", "");
+            root = root.Substring(0, root.Length - 2) + "/Metadata " + size + " 0 R>>";
+            var update = new StringBuilder("\n");
+            int metaOffset = text.Length + update.Length;
+            update.Append(size + " 0 obj\n<</Type/Metadata/Subtype/XML/Length " + xmp.Length + ">>\nstream\n" + xmp + "\nendstream\nendobj\n");
+            int rootOffset = text.Length + update.Length;
+            update.Append(catalog.Groups[1].Value + " 0 obj\n" + root + "\nendobj\n");
+            int xref = text.Length + update.Length;
+            update.Append("xref\n" + catalog.Groups[1].Value + " 1\n" + rootOffset.ToString("D10") + " 00000 n \n" + size + " 1\n" + metaOffset.ToString("D10") + " 00000 n \n");
+            update.Append("trailer\n<</Size " + (size + 1) + "/Root " + catalog.Groups[1].Value + " 0 R/Prev " + startxref + ">>\nstartxref\n" + xref + "\n%%EOF\n");
+            File.AppendAllText(path, update.ToString(), latin1);
         }
 
         public static string Xmp(string properties)
@@ -105,6 +128,14 @@ namespace Galtarix.PDFCompression.Tests
             using (var document = UglyToad.PdfPig.PdfDocument.Open(path))
             {
                 return document.NumberOfPages;
+            }
+        }
+
+        public static string PageText(string path, int page)
+        {
+            using (var document = UglyToad.PdfPig.PdfDocument.Open(path))
+            {
+                return document.GetPage(page + 1).Text;
             }
         }
 
