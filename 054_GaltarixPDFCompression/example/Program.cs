@@ -15,7 +15,16 @@ internal static class Program
 
         IPDFCompressionSettings settings = compressor.CreatePDFCompressionSettings();
         string compressed = Path.Combine(args[3], "compressed.pdf");
-        int pages = compressor.CompressPDF(args[1], compressed, settings);
+        int pages;
+        try
+        {
+            pages = compressor.CompressPDF(args[1], compressed, settings);
+        }
+        catch (Exception)
+        {
+            Console.WriteLine("CompressPDF failed: {0}", compressor.GetLastErrorMessage());
+            return 1;
+        }
         Console.WriteLine("CompressPDF: {0} page(s) compressed, {1} -> {2} bytes", pages, new FileInfo(args[1]).Length, new FileInfo(compressed).Length);
 
         IPDFManipulator manipulator = compressor.CreatePDFManipulator();

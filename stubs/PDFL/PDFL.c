@@ -1030,7 +1030,7 @@ NOFREE(Action)
 #define NOCHILDREN(T) void T##_DisposeChildren(void *p) { (void)p; }
 NOCHILDREN(Document) NOCHILDREN(CDotNetStreamFile) NOCHILDREN(Element) NOCHILDREN(Image) NOCHILDREN(Container)
 NOCHILDREN(Group) NOCHILDREN(ColorSpace) NOCHILDREN(GraphicState) NOCHILDREN(PDFObject) NOCHILDREN(PDFName)
-NOCHILDREN(PDFObjectEnumProc) NOCHILDREN(Page) NOCHILDREN(Content) NOCHILDREN(Library)
+NOCHILDREN(PDFObjectEnumProc)
 #undef NOCHILDREN
 
 /* Library */

@@ -46,7 +46,7 @@ namespace Galtarix.PDFCompression.Tests
         }
 
         // With bitmap pages only off, a page is imaged when it has an image; the cursor passes
-        // the pages without one. The image.s resolution (144 DPI on an A4 page here) sizes the bitmap.
+        // the pages without one. The image's resolution (144 DPI on an A4 page here) sizes the bitmap.
         [Fact]
         public void GetNextCompositeImageWritesThePagesWithImages()
         {
