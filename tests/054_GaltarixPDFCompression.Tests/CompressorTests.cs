@@ -50,7 +50,8 @@ namespace Galtarix.PDFCompression.Tests
         }
 
         // A landscape page of a PDF/A-1b document fails in the image engine with PDF/A on; the
-        // compressor tries again without PDF/A and saves the PDF/A conversion.
+        // compressor tries again without PDF/A and saves the PDF/A conversion, or with the
+        // conversion off the document as it is.
         [Fact]
         public void CompressPdfRetriesWithoutPdfAAfterAFailure()
         {
@@ -62,6 +63,27 @@ namespace Galtarix.PDFCompression.Tests
             int pages = compressor.CompressPDF(src, dest, compressor.CreatePDFCompressionSettings());
 
             Assert.Equal(2, pages);
+            Assert.Equal(2, TestPdfs.PageCount(dest));
+
+            // Without the PDF/A conversion the document is saved as it is.
+            IPDFSaveSettings saveSettings = compressor.CreatePDFSaveSettings();
+            saveSettings.PDFAConversion = false;
+            Assert.Equal(2, compressor.CompressPDF(src, dest, compressor.CreatePDFCompressionSettings(), saveSettings));
+            Assert.Equal(2, TestPdfs.PageCount(dest));
+        }
+
+        // The PDF library's own compression replaces the page pass: no page is counted.
+        [Fact]
+        public void CompressPdfWithTheLibrarysCompressionOptimizesTheWholeFile()
+        {
+            string dir = TestPdfs.Dir();
+            string src = TestPdfs.Make(Path.Combine(dir, "in.pdf"), "it");
+            string dest = Path.Combine(dir, "out.pdf");
+            IPDFCompressor compressor = NewCompressor(dir);
+            IPDFCompressionSettings settings = compressor.CreatePDFCompressionSettings();
+            settings.EnableDLCompression = true;
+
+            Assert.Equal(0, compressor.CompressPDF(src, dest, settings));
             Assert.Equal(2, TestPdfs.PageCount(dest));
         }
 
