@@ -77,14 +77,12 @@ namespace Galtarix.PDFCompression.Tests
         public void CompressPdfWithTheLibrarysCompressionOptimizesTheWholeFile()
         {
             string dir = TestPdfs.Dir();
-            string src = TestPdfs.Make(Path.Combine(dir, "in.pdf"), "it");
-            string dest = Path.Combine(dir, "out.pdf");
             IPDFCompressor compressor = NewCompressor(dir);
             IPDFCompressionSettings settings = compressor.CreatePDFCompressionSettings();
             settings.EnableDLCompression = true;
 
-            Assert.Equal(0, compressor.CompressPDF(src, dest, settings));
-            Assert.Equal(2, TestPdfs.PageCount(dest));
+            Assert.Equal(0, compressor.CompressPDF(TestPdfs.Make(Path.Combine(dir, "in.pdf"), "it"), Path.Combine(dir, "out.pdf"), settings));
+            Assert.Equal(2, TestPdfs.PageCount(Path.Combine(dir, "out.pdf")));
         }
 
         [Fact]
