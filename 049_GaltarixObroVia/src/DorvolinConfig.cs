@@ -126,23 +126,25 @@ namespace Galtarix.ObroVia
 		}
 
 		/// <summary>
-		/// Finds the element strKey under strParent in the XML text; null when either is absent.
+		/// Finds the element strKey of the group strParent (a child of the root) in the XML text; null when either is absent.
 		/// </summary>
 		protected DataElement GetElement(string strConfigXml, string strParent, string strKey)
 		{
 			DataElement oConfig = new DataElement();
 			oConfig.SetXmlString(strConfigXml);
-			DataElement oParent = oConfig.FindChildElementByName(strParent);
-			return (oParent == null) ? null : oParent.FindChildElementByName(strKey);
+			DataElement oParent = oConfig.FindSingleChildElementByName(strParent);
+			return oParent.IsNull() ? null : oParent.FindSingleChildElementByName(strKey);
 		}
 
 		/// <summary>
-		/// Returns the element strKey under strParent, creating both where they are missing.
+		/// Returns the element strKey of the group strParent (a child of the root), creating both where they are missing.
 		/// </summary>
 		protected DataElement CreateChildElement(DataElement oConfig, string strParent, string strKey)
 		{
-			DataElement oParent = oConfig.FindChildElementByName(strParent) ?? oConfig.CreateChildElement(strParent);
-			return oParent.FindChildElementByName(strKey) ?? oParent.CreateChildElement(strKey);
+			DataElement oParent = oConfig.FindSingleChildElementByName(strParent);
+			oParent = oParent.IsNull() ? oConfig.CreateChildElement(strParent) : oParent;
+			DataElement oElement = oParent.FindSingleChildElementByName(strKey);
+			return oElement.IsNull() ? oParent.CreateChildElement(strKey) : oElement;
 		}
 
 		/// <summary>
@@ -154,7 +156,7 @@ namespace Galtarix.ObroVia
 		}
 
 		/// <summary>
-		/// The cipher of the custom key: ACConfig.xml names the algorithm AES and holds the IV
+		/// The cipher of the custom key: ACConfig.xml names the algorithm AES (in any case) and holds the IV
 		/// (PasswordEncryptionAlgorithm, PasswordInitializationVector), and GaltarixCapture.key in
 		/// the server folder holds the Base64 key. Null while no custom key is installed.
 		/// </summary>
@@ -166,7 +168,7 @@ namespace Galtarix.ObroVia
 			oACConfig.SetXmlString(oACConfigFile.Read());
 			DataElement oAlgorithm = oACConfig.FindChildElementByName("PasswordEncryptionAlgorithm");
 			string strKeyFile = Path.Combine(AscentInfo.ServerPath, "GaltarixCapture.key");
-			if (oAlgorithm == null || oAlgorithm.ElementText != "AES" || !File.Exists(strKeyFile))
+			if (oAlgorithm == null || !string.Equals(oAlgorithm.ElementText, "AES", StringComparison.OrdinalIgnoreCase) || !File.Exists(strKeyFile))
 			{
 				return null;
 			}
@@ -233,10 +235,10 @@ namespace Galtarix.ObroVia
 			get { return ReadString(cm_strDatabase, "DBMS"); }
 		}
 
-		/// <summary>A database system is configured and its installation was not marked as undone.</summary>
+		/// <summary>A database system is configured and its install finished (Installed 1).</summary>
 		public bool IsDatabaseInstalled
 		{
-			get { return DataArchitecture.Length > 0 && ReadConfigStringValue(cm_strDatabase, "Installed", "1") != "0"; }
+			get { return DataArchitecture.Length > 0 && ReadConfigStringValue(cm_strDatabase, "Installed", "0") != "0"; }
 			set { UpdateConfigValue(cm_strDatabase, "Installed", value); }
 		}
 

@@ -38,6 +38,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
                     writer.WriteLine("\tRAISERROR ('This script must be run in SQLCMD mode.', 20, 1) WITH LOG");
                     writer.WriteLine("GO");
                     writer.WriteLine("USE " + Name);
+                    writer.WriteLine("GO");
                     writer.Flush();
                 }
             }
@@ -66,6 +67,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
                     writer.WriteLine("\tRAISERROR ('This script must be run in SQLCMD mode.', 20, 1) WITH LOG");
                     writer.WriteLine("GO");
                     writer.WriteLine("USE " + Name);
+                    writer.WriteLine("GO");
                     writer.Flush();
                 }
             }
