@@ -49,9 +49,9 @@ Friend Module CommandLineJobs
 
     ''' <summary>
     ''' An installed database stays as it is. A configuration without a database system gets the
-    ''' product's own instance (Standard); one that names a database creates it, or installs into it
-    ''' where it exists already. The site of the command line (kept in Site.tmp until it is written)
-    ''' becomes the database's site.
+    ''' product's own instance (Standard); one that names a SQL Server database creates it, or installs
+    ''' into it where it exists already; Oracle and DB2 install into the existing database. The site
+    ''' of the command line (kept in Site.tmp until it is written) becomes the database's site.
     ''' </summary>
     Private Sub InstallDatabase()
         Dim oConfig As IDorvolinConfig = GetIDorvolinConfig()
@@ -64,6 +64,10 @@ Friend Module CommandLineJobs
         If oConfig.DataArchitecture.Length = 0 OrElse CType(oConfig, Galtarix.ObroVia.DorvolinConfig).IsStandardArchitecture Then
             Using oStandard As New ctlStandard
                 oStandard.Install(oConfig, False)
+            End Using
+        ElseIf oConfig.IsDBMSOracle OrElse oConfig.IsDBMSIbmDb2 Then
+            Using oInstaller As New clsDatabaseInstaller
+                oInstaller.InstallExistingDatabase(oConfig, False)
             End Using
         Else
             Using oInstaller As New clsDatabaseInstaller

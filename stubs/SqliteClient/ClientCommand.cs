@@ -1,7 +1,10 @@
 // Stands in for the command part that the Oracle (ODP.NET) and DB2 .NET clients share: the statement text
-// and its named parameters are handed on to SQLite; SQLite errors become the client's own errors.
+// and its named parameters are handed on to SQLite, procedures to ClientProcedure; SQLite errors become the
+// client's own errors.
 using System;
 using System.Data;
+using System.Linq;
+using System.Text.RegularExpressions;
 using Mono.Data.Sqlite;
 
 namespace SqliteClient
@@ -59,12 +62,29 @@ namespace SqliteClient
 
         private T Run<T>(Func<SqliteCommand, T> fnExecute)
         {
-            if (CommandType != CommandType.Text)
+            if (CommandType == CommandType.TableDirect)
             {
-                throw new NotSupportedException("Only statement text runs on the stand-in client.");
+                throw new NotSupportedException("Only statement text and procedures run on the stand-in client.");
+            }
+            try
+            {
+                if (CommandType == CommandType.StoredProcedure)
+                {
+                    return ClientProcedure.Call(m_oConnection.Sqlite, (SqliteTransaction)Transaction, CommandText, m_oParameters.Cast<IDataParameter>(), fnExecute);
+                }
+                SqliteCommand oDefinition = ClientProcedure.Definition(m_oConnection.Sqlite, CommandText);
+                if (oDefinition != null)
+                {
+                    return fnExecute(oDefinition);
+                }
+            }
+            catch (SqliteException oException)
+            {
+                throw m_oConnection.Translate(oException);
             }
             SqliteCommand oCommand = m_oConnection.Sqlite.CreateCommand();
-            oCommand.CommandText = CommandText;
+            // N'...' (a national character literal of both systems) is a plain literal in SQLite.
+            oCommand.CommandText = Regex.Replace(CommandText, @"(?<![\w'])N'", "'");
             oCommand.CommandTimeout = CommandTimeout;
             oCommand.Transaction = (SqliteTransaction)Transaction;
             foreach (IDataParameter oParameter in m_oParameters)

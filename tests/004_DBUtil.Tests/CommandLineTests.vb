@@ -25,7 +25,7 @@ Public Class CommandLineTests
     ''' Runs the program with the switches and returns its exit code; oLog gets what it wrote to the
     ''' capture log.
     ''' </summary>
-    Private Shared Function Run(ByVal strSwitches As String, Optional ByVal oLog As List(Of String) = Nothing) As Integer
+    Friend Shared Function Run(ByVal strSwitches As String, Optional ByVal oLog As List(Of String) = Nothing) As Integer
         Dim nBefore As Integer = LogLines().Length
         Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DBUtil.exe") & """ " & strSwitches) With {.UseShellExecute = False}
         oStart.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -202,7 +202,8 @@ Public Class CommandLineTests
         Assert.Equal(0, CInt(QueryValue("SELECT ServicePack FROM KGlobal")))
         Assert.Equal("earlier", File.ReadAllText(strScript & ".bak"))
         Dim strText As String = File.ReadAllText(strScript)
-        Assert.Contains("CREATE PROCEDURE procCountStatsRecords", strText)
+        ' Each procedure begins a batch, the first one too.
+        Assert.Matches("USE \w+\r?\nGO\r?\nCREATE PROCEDURE procCountStatsRecords", strText)
         Assert.Contains("ALTER TABLE KGlobal ADD USGCBCompliant INT NULL", strText)
         Assert.Contains("UPDATE KGlobal SET USGCBCompliant = 0, ServicePack = 1", strText)
     End Sub
@@ -308,10 +309,10 @@ Public Class CommandLineTests
             Dim strNewKey As String = Path.Combine(Path.GetDirectoryName(ServerPath), "new.key")
             File.WriteAllText(strNewKey, Convert.ToBase64String(Enumerable.Range(1, 32).Select(Function(i) CByte(i)).ToArray()) & vbLf)
             oLog.Clear()
-            Assert.Equal(0, Run("/algorithm:AES /privatekey:" & strNewKey, oLog))
+            Assert.Equal(0, Run("/algorithm:aes /privatekey:" & strNewKey, oLog))
             Assert.Contains("Password successfully updated.", oLog.Single())
             Dim oACConfig As XElement = XDocument.Load(strACConfig).Root
-            Assert.Equal("AES", oACConfig.Element("PasswordEncryptionAlgorithm").Value)
+            Assert.Equal("aes", oACConfig.Element("PasswordEncryptionAlgorithm").Value)
             Assert.Equal(16, Convert.FromBase64String(oACConfig.Element("PasswordInitializationVector").Value).Length)
             Assert.Equal(File.ReadAllText(strNewKey), File.ReadAllText(strKeyFile))
             Assert.NotEqual(Password, XDocument.Load(ConfigFile).Root.Element("SqlServer").Element("Password").Value)

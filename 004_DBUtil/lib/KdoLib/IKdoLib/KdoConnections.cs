@@ -108,10 +108,14 @@ namespace Galtarix.IKdoLib
 			return new ObroVia.Dbms.IbmDb2.Connection(DorvolinWorkspace.Db2ConnectionString(strServer, strDatabase, strUserID, strPassword), new DorvolinConfig().CommandTimeout);
 		}
 
-		/// <summary>The statements of a schema script shipped with this library (Schema/*.sql), one per GO batch.</summary>
-		internal static IEnumerable<string> SchemaBatches(string strSchema)
+		/// <summary>
+		/// The statements of a schema script shipped with this library (Schema/*.sql), one per GO
+		/// batch; in the form strForm (Schema/NAME.Oracle.sql) where the library has one.
+		/// </summary>
+		internal static IEnumerable<string> SchemaBatches(string strSchema, string strForm = "")
 		{
-			using (Stream oStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("Galtarix.IKdoLib.Schema." + strSchema + ".sql"))
+			Assembly oAssembly = Assembly.GetExecutingAssembly();
+			using (Stream oStream = oAssembly.GetManifestResourceStream("Galtarix.IKdoLib.Schema." + strSchema + strForm + ".sql") ?? oAssembly.GetManifestResourceStream("Galtarix.IKdoLib.Schema." + strSchema + ".sql"))
 			using (StreamReader oReader = new StreamReader(oStream))
 			{
 				List<string> oLines = new List<string>();

@@ -198,10 +198,15 @@ namespace Galtarix.IKdoLib
 			}
 		}
 
-		/// <summary>Creates the tables and procedures of a schema script shipped with the library.</summary>
+		/// <summary>
+		/// Creates the tables and procedures of a schema script shipped with the library, in the
+		/// form of the open database's system where it has its own (Schema/NAME.Oracle.sql, NAME.Db2.sql).
+		/// </summary>
 		internal void InstallSchema(string strSchema)
 		{
-			foreach (string strBatch in KdoConnections.SchemaBatches(strSchema))
+			DorvolinConnectionTypeEnum eType = Connection.ConnectionType;
+			string strForm = eType == DorvolinConnectionTypeEnum.DorvolinConnOracle ? ".Oracle" : eType == DorvolinConnectionTypeEnum.DorvolinConnIbmDb2 ? ".Db2" : "";
+			foreach (string strBatch in KdoConnections.SchemaBatches(strSchema, strForm))
 			{
 				Execute(strBatch, false);
 			}

@@ -206,7 +206,8 @@ namespace Galtarix.PFCapture
 				oXml.Append("<RightTableTypes><RightTableType Table_Name=\"Process\" RightTableType=\"1\"/><RightTableType Table_Name=\"BatchDefID\" RightTableType=\"2\"/><RightTableType Table_Name=\"Rights\" RightTableType=\"3\"/></RightTableTypes>");
 				Rows(oXml, "Relationships", "Relationship", "SELECT ProfilePrimaryKey, RightTablePrimaryKey, RightTableType FROM ProfileRight");
 				Rows(oXml, "Users", "User", "SELECT ProfilePrimaryKey, UserID, Name, Description, Pwd FROM UserProfile WHERE IsGroup = 0");
-				Rows(oXml, "MemberUsers", "MemberUser", "SELECT UserProfilePrimaryKey, GroupProfilePrimaryKey FROM ProfileMember");
+				// Part 001 needs at least one membership: each user also stands as a member of its own profile.
+				Rows(oXml, "MemberUsers", "MemberUser", "SELECT UserProfilePrimaryKey, GroupProfilePrimaryKey FROM ProfileMember UNION ALL SELECT ProfilePrimaryKey, ProfilePrimaryKey FROM UserProfile WHERE IsGroup = 0");
 				Rows(oXml, "Processes", "Process", "SELECT ProcessID, UniqueID FROM Process");
 				Rows(oXml, "BatchClassIDs", "BatchClassID", "SELECT BatchDefID, Deleted, LastPublished FROM BatchDef");
 				oXml.Append("</UPR>");

@@ -1,0 +1,21 @@
+-- The statistics of Stats.sql in DB2's form (see Stats.sql); batches are separated by GO lines.
+CREATE TABLE StatsModuleLaunch (ModuleLaunchID VARCHAR(38) NOT NULL PRIMARY KEY, ModuleName VARCHAR(255), StationID VARCHAR(255), UserID VARCHAR(255), StartDateTime TIMESTAMP NOT NULL, EndDateTime TIMESTAMP)
+GO
+CREATE TABLE StatsBatch (ExternalBatchID INTEGER NOT NULL PRIMARY KEY, BatchName VARCHAR(255), BatchClassName VARCHAR(255), CreationDateTime TIMESTAMP NOT NULL)
+GO
+CREATE TABLE StatsBatchModule (BatchModuleID VARCHAR(38) NOT NULL PRIMARY KEY, ExternalBatchID INTEGER NOT NULL, ModuleLaunchID VARCHAR(38), StartDateTime TIMESTAMP NOT NULL, EndDateTime TIMESTAMP, PagesScanned INTEGER DEFAULT 0 NOT NULL)
+GO
+CREATE TABLE StatsFormType (FormTypeEntryID VARCHAR(38) NOT NULL PRIMARY KEY, BatchModuleID VARCHAR(38) NOT NULL, FormTypeName VARCHAR(255), Documents INTEGER DEFAULT 0 NOT NULL, Pages INTEGER DEFAULT 0 NOT NULL, EntryDateTime TIMESTAMP NOT NULL)
+GO
+CREATE TABLE StatsAdministrative (AdministrativeID VARCHAR(38) NOT NULL PRIMARY KEY, ActionKey INTEGER NOT NULL, ActionDateTime TIMESTAMP NOT NULL, ModuleName VARCHAR(255), ModuleUniqueID VARCHAR(255), UserID VARCHAR(255), UserName VARCHAR(255), WindowsUserID VARCHAR(255), WindowsUserName VARCHAR(255), StationID VARCHAR(255), MachineName VARCHAR(255), MachineAddress VARCHAR(64), SiteID INTEGER, SiteName VARCHAR(255), Param1 VARCHAR(255), Param2 VARCHAR(255), Param3 VARCHAR(255), Param4 VARCHAR(255))
+GO
+CREATE PROCEDURE procDeleteAllStats ()
+LANGUAGE SQL
+BEGIN
+  DELETE FROM StatsFormType;
+  DELETE FROM StatsBatchModule;
+  DELETE FROM StatsBatch;
+  DELETE FROM StatsModuleLaunch;
+  DELETE FROM StatsAdministrative;
+END
+GO
