@@ -15,6 +15,8 @@ namespace Galtarix.ObroVia.Tests
             Assert.False(oConfig.IsDatabaseInstalled);
 
             oConfig.SetDbmsSqlServer("dbhost", "Capture", true, "capture", "pa'ss");
+            Assert.False(oConfig.IsDatabaseInstalled);
+            oConfig.IsDatabaseInstalled = true;
             oConfig.BatchStorageOption = true;
             Assert.Contains("<Password>pa'ss</Password>", File.ReadAllText(TestEnvironment.ConfigFile));
 
