@@ -28,8 +28,7 @@ Public Class OtherDatabaseSystemsTests
         Assert.False(GetIDorvolinConfig().IsDatabaseInstalled)
 
         File.WriteAllBytes(Path.Combine(strData, strDatabase & ".mdf"), New Byte() {})
-        Dim oDbg As New List(Of String)
-        Assert.True(0 = CommandLineTests.Run("/Install /siteid:3 /sitename:East", oDbg), String.Join("|", oDbg))
+        Assert.Equal(0, CommandLineTests.Run("/Install /siteid:3 /sitename:East"))
         Assert.True(GetIDorvolinConfig().IsDatabaseInstalled)
         Assert.False(GetIDorvolinConfig().IsCreatedDatabase)
         Assert.Equal("East", CStr(QueryValue("SELECT SiteName FROM SiteInfo")))
