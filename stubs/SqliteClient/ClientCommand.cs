@@ -4,7 +4,6 @@
 using System;
 using System.Data;
 using System.Linq;
-using System.Text.RegularExpressions;
 using Mono.Data.Sqlite;
 
 namespace SqliteClient
@@ -83,8 +82,7 @@ namespace SqliteClient
                 throw m_oConnection.Translate(oException);
             }
             SqliteCommand oCommand = m_oConnection.Sqlite.CreateCommand();
-            // N'...' (a national character literal of both systems) is a plain literal in SQLite.
-            oCommand.CommandText = Regex.Replace(CommandText, @"(?<![\w'])N'", "'");
+            oCommand.CommandText = m_oConnection.Rewrite(CommandText);
             oCommand.CommandTimeout = CommandTimeout;
             oCommand.Transaction = (SqliteTransaction)Transaction;
             foreach (IDataParameter oParameter in m_oParameters)

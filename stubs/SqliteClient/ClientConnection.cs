@@ -1,9 +1,11 @@
 // Stands in for the connection part that the Oracle (ODP.NET) and DB2 .NET clients share: a database is
 // the SQLite file <name>.mdf in the stand-in data folder (environment variable STANDIN_DATA_DIR, else the
-// folder Data beside the program), the store that stubs/SqlServer keeps its databases in.
+// folder Data beside the program), the store that stubs/SqlServer keeps its databases in; the client's catalog
+// views are read from SQLite's own when it opens.
 using System;
 using System.Data;
 using System.IO;
+using System.Text.RegularExpressions;
 using Mono.Data.Sqlite;
 
 namespace SqliteClient
@@ -66,6 +68,37 @@ namespace SqliteClient
             }
             m_oSqlite = new SqliteConnection("Data Source=" + strFile);
             m_oSqlite.Open();
+            ClientProcedure.ListParameters(m_oSqlite);
+            foreach (string strView in CatalogViews)
+            {
+                using (SqliteCommand oCommand = m_oSqlite.CreateCommand())
+                {
+                    oCommand.CommandText = "CREATE TEMP TABLE " + strView;
+                    oCommand.ExecuteNonQuery();
+                }
+            }
+        }
+
+        /// <summary>
+        /// The catalog views of the client's system over SQLite's own (pragma_table_info and the
+        /// like), "name AS SELECT ..." each; they are read into TEMP tables when the connection opens
+        /// (SQLite's DISTINCT over views of pragma functions returns no rows).
+        /// </summary>
+        protected virtual string[] CatalogViews
+        {
+            get { return new string[0]; }
+        }
+
+        /// <summary>The statement text as SQLite takes it: N'...' (a national character literal of both systems) is a plain literal.</summary>
+        protected virtual string RewriteStatement(string strSql)
+        {
+            return Regex.Replace(strSql, @"(?<![\w'])N'", "'");
+        }
+
+        /// <summary>The schema of the connection's user, for the catalog views.</summary>
+        protected string SchemaName(string strUserKey)
+        {
+            return "'" + Setting(strUserKey).ToUpperInvariant().Replace("'", "''") + "'";
         }
 
         public void Close()
@@ -111,6 +144,11 @@ namespace SqliteClient
                 }
                 return m_oSqlite;
             }
+        }
+
+        internal string Rewrite(string strSql)
+        {
+            return RewriteStatement(strSql);
         }
 
         internal Exception Translate(SqliteException oException)

@@ -47,17 +47,14 @@ namespace SqliteClient
                 throw new SqliteException(1, "no such procedure: " + strName);
             }
             string strDefinition = (string)oDefinition;
-            Match oHeader = Regex.Match(strDefinition, @"PROCEDURE\s+\w+\s*(\((?<params>[^()]*(\([^()]*\)[^()]*)*)\))?", RegexOptions.IgnoreCase);
             Dictionary<string, object> oValues = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
             HashSet<string> oOutputs = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
-            foreach (string strDeclaration in oHeader.Groups["params"].Value.Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries))
+            foreach (string[] astrParameter in Parameters(strDefinition))
             {
-                string[] astrWords = strDeclaration.Split((char[])null, StringSplitOptions.RemoveEmptyEntries);
-                string strParameter = astrWords.First(s => !Regex.IsMatch(s, "^(IN|OUT|INOUT)$", RegexOptions.IgnoreCase));
-                oValues[strParameter] = DBNull.Value;
-                if (astrWords.Any(s => Regex.IsMatch(s, "^(OUT|INOUT)$", RegexOptions.IgnoreCase)))
+                oValues[astrParameter[0]] = DBNull.Value;
+                if (astrParameter[1] != "IN")
                 {
-                    oOutputs.Add(strParameter);
+                    oOutputs.Add(astrParameter[0]);
                 }
             }
             foreach (IDataParameter oParameter in oParameters)
@@ -94,6 +91,46 @@ namespace SqliteClient
             return fnExecute(Statement(oDb, oTransaction, strResult ?? "SELECT " + nRows + " WHERE 0", oValues));
         }
 
+        /// <summary>The parameters of a definition: name, mode (IN, OUT or INOUT) and type each.</summary>
+        private static IEnumerable<string[]> Parameters(string strDefinition)
+        {
+            Match oHeader = Regex.Match(strDefinition, @"PROCEDURE\s+\w+\s*(\((?<params>[^()]*(\([^()]*\)[^()]*)*)\))?", RegexOptions.IgnoreCase);
+            foreach (string strDeclaration in oHeader.Groups["params"].Value.Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                List<string> oWords = strDeclaration.Split((char[])null, StringSplitOptions.RemoveEmptyEntries).ToList();
+                string[] astrModes = oWords.Where(s => Regex.IsMatch(s, "^(IN|OUT|INOUT)$", RegexOptions.IgnoreCase)).Select(s => s.ToUpperInvariant()).ToArray();
+                oWords.RemoveAll(s => astrModes.Contains(s.ToUpperInvariant()));
+                yield return new[] { oWords[0], astrModes.Length == 2 ? "INOUT" : astrModes.FirstOrDefault() ?? "IN", string.Join(" ", oWords.Skip(1)) };
+            }
+        }
+
+        /// <summary>
+        /// Makes the connection's TEMP table procedure_parameters (routine_name, parm_name, ordinal,
+        /// parm_mode, type_name) of the procedures kept in the database, for the clients' catalog views.
+        /// </summary>
+        internal static void ListParameters(SqliteConnection oDb)
+        {
+            EnsureTable(oDb);
+            Command(oDb, "CREATE TEMP TABLE procedure_parameters (routine_name, parm_name, ordinal, parm_mode, type_name)").ExecuteNonQuery();
+            List<string[]> oDefinitions = new List<string[]>();
+            using (SqliteDataReader oReader = Command(oDb, "SELECT name, definition FROM main." + Table).ExecuteReader())
+            {
+                while (oReader.Read())
+                {
+                    oDefinitions.Add(new[] { oReader.GetString(0), oReader.GetString(1) });
+                }
+            }
+            foreach (string[] astrDefinition in oDefinitions)
+            {
+                int nOrdinal = 0;
+                foreach (string[] astrParameter in Parameters(astrDefinition[1]))
+                {
+                    Command(oDb, "INSERT INTO procedure_parameters VALUES (@r, @n, @o, @m, @t)", "r", astrDefinition[0], "n", astrParameter[0], "o", ++nOrdinal,
+                        "m", astrParameter[1], "t", astrParameter[2]).ExecuteNonQuery();
+                }
+            }
+        }
+
         /// <summary>A body statement on SQLite: the procedure's parameters become SQLite parameters.</summary>
         private static SqliteCommand Statement(SqliteConnection oDb, SqliteTransaction oTransaction, string strStatement, Dictionary<string, object> oValues)
         {
@@ -109,7 +146,7 @@ namespace SqliteClient
             return oCommand;
         }
 
-        private static void EnsureTable(SqliteConnection oDb)
+        internal static void EnsureTable(SqliteConnection oDb)
         {
             Command(oDb, "CREATE TABLE IF NOT EXISTS main." + Table + " (name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT, created TEXT, altered TEXT)").ExecuteNonQuery();
         }

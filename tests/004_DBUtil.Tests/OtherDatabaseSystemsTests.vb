@@ -4,7 +4,7 @@ Imports Galtarix.IObroVia
 ''' The command-line jobs on Oracle and DB2, through their stand-ins (stubs/Oracle.DataAccess and
 ''' stubs/IBM.Data.DB2, whose databases are the files of the tests' data folder): the install into the
 ''' existing database, the statistics cleanup through the procedures, and the way back and forth
-''' between the schema levels, each in the form that the system takes.
+''' between the schema levels with the schema files, each in the form that the system takes.
 ''' </summary>
 Public Class OtherDatabaseSystemsTests
 
@@ -44,8 +44,9 @@ Public Class OtherDatabaseSystemsTests
         Assert.Equal(0, CommandLineTests.Run("/unpatchAll"))
         Assert.Equal(0, CInt(QueryValue("SELECT ServicePack FROM KGlobal")))
         Assert.Equal(1, CommandLineTests.Run("/CleanupStatsData 1 /nologging /y"))
-        CommandLineTests.Run("/patch")
+        Assert.Equal(0, CommandLineTests.Run("/patch"))
         Assert.Equal(1, CInt(QueryValue("SELECT ServicePack FROM KGlobal")))
+        Assert.Contains("specific_name: procCountStatsRecords", File.ReadAllLines(Path.Combine(ServerPath, "Schema", "Statistics.txt")), StringComparer.OrdinalIgnoreCase)
         Assert.Equal(0, CommandLineTests.Run("/CleanupStatsData 1 /nologging /y"))
         Assert.Equal(0, CInt(QueryValue("SELECT COUNT(*) FROM StatsBatch")))
     End Sub
