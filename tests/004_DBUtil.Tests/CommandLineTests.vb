@@ -281,6 +281,8 @@ Public Class CommandLineTests
         Directory.CreateDirectory(Path.Combine(strHome, "odp.net", "bin", "4"))
         File.WriteAllText(Path.Combine(strHome, "odp.net", "bin", "4", "Oracle.DataAccess.dll"), "client 4")
         Dim strTarget As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Oracle.DataAccess.dll")
+        ' The Oracle client stand-in beside the program is put back afterwards.
+        Dim abyClient As Byte() = If(File.Exists(strTarget), File.ReadAllBytes(strTarget), Nothing)
         Try
             Using oKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Oracle\ODP.NET\4.112.3.0")
                 oKey.SetValue("DllPath", Path.Combine(strHome, "bin"))
@@ -289,7 +291,7 @@ Public Class CommandLineTests
             Assert.Equal("client 4", File.ReadAllText(strTarget))
         Finally
             Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Oracle\ODP.NET", False)
-            File.Delete(strTarget)
+            If abyClient Is Nothing Then File.Delete(strTarget) Else File.WriteAllBytes(strTarget, abyClient)
         End Try
     End Sub
 
