@@ -209,7 +209,8 @@ Public Class CommandLineTests
         Assert.Equal(0, CInt(QueryValue("SELECT ServicePack FROM KGlobal")))
         Assert.Equal("earlier", File.ReadAllText(strScript & ".bak"))
         Dim strText As String = File.ReadAllText(strScript)
-        Assert.Contains("CREATE PROCEDURE procCountStatsRecords", strText)
+        ' Each procedure begins a batch, the first one too.
+        Assert.Matches("USE \w+\r?\nGO\r?\nCREATE PROCEDURE procCountStatsRecords", strText)
         Assert.Contains("ALTER TABLE KGlobal ADD USGCBCompliant INT NULL", strText)
         Assert.Contains("UPDATE KGlobal SET USGCBCompliant = 0, ServicePack = 1", strText)
     End Sub
@@ -287,6 +288,8 @@ Public Class CommandLineTests
         Directory.CreateDirectory(Path.Combine(strHome, "odp.net", "bin", "4"))
         File.WriteAllText(Path.Combine(strHome, "odp.net", "bin", "4", "Oracle.DataAccess.dll"), "client 4")
         Dim strTarget As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Oracle.DataAccess.dll")
+        ' The Oracle client stand-in beside the program is put back afterwards.
+        Dim abyClient As Byte() = If(File.Exists(strTarget), File.ReadAllBytes(strTarget), Nothing)
         Try
             Using oKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Oracle\ODP.NET\4.112.3.0")
                 oKey.SetValue("DllPath", Path.Combine(strHome, "bin"))
@@ -295,7 +298,7 @@ Public Class CommandLineTests
             Assert.Equal("client 4", File.ReadAllText(strTarget))
         Finally
             Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Oracle\ODP.NET", False)
-            File.Delete(strTarget)
+            If abyClient Is Nothing Then File.Delete(strTarget) Else File.WriteAllBytes(strTarget, abyClient)
         End Try
     End Sub
 
@@ -315,10 +318,10 @@ Public Class CommandLineTests
             Dim strNewKey As String = Path.Combine(Path.GetDirectoryName(ServerPath), "new.key")
             File.WriteAllText(strNewKey, Convert.ToBase64String(Enumerable.Range(1, 32).Select(Function(i) CByte(i)).ToArray()) & vbLf)
             oLog.Clear()
-            Assert.Equal(0, Run("/algorithm:AES /privatekey:" & strNewKey, oLog))
+            Assert.Equal(0, Run("/algorithm:aes /privatekey:" & strNewKey, oLog))
             Assert.Contains("Password successfully updated.", oLog.Single())
             Dim oACConfig As XElement = XDocument.Load(strACConfig).Root
-            Assert.Equal("AES", oACConfig.Element("PasswordEncryptionAlgorithm").Value)
+            Assert.Equal("aes", oACConfig.Element("PasswordEncryptionAlgorithm").Value)
             Assert.Equal(16, Convert.FromBase64String(oACConfig.Element("PasswordInitializationVector").Value).Length)
             Assert.Equal(File.ReadAllText(strNewKey), File.ReadAllText(strKeyFile))
             Assert.NotEqual(Password, XDocument.Load(ConfigFile).Root.Element("SqlServer").Element("Password").Value)
