@@ -12,6 +12,101 @@ namespace Autodesk.AutoCAD.LayerTools {
 
 		public static Func<string> DialogCallback { get; set; }
 
+		/// <summary>
+		/// The whole command: select objects, choose the layer (on the command line, or through
+		/// DialogCallback), copy the objects onto it in their own space, then optionally move the
+		/// copies by a base point and a second point, or by a displacement.
+		/// </summary>
+		public CopyToLayerCmd(bool bCmdLine) {
+			db = Application.DocumentManager.MdiActiveDocument.Database;
+			tm = db.TransactionManager;
+			ed = Application.DocumentManager.MdiActiveDocument.Editor;
+			PromptSelectionOptions selOptions = new PromptSelectionOptions();
+			selOptions.MessageForAdding = LocalResources.GetString("IDS_COPYTOLAYER_SELECT");
+			selOptions.RejectObjectsFromNonCurrentSpace = true;
+			selOptions.RejectPaperspaceViewport = true;
+			PromptSelectionResult selRes = ed.GetSelection(selOptions);
+			if (selRes.Status != PromptStatus.OK)
+				return;
+			string layerName = bCmdLine ? GetLayerFromCmdLine() : GetLayerFromDialog();
+			if (layerName == null)
+				return;
+			IdMap copies = new IdMap();
+			using (Transaction t = tm.StartTransaction()) {
+				LayerTable lt = t.GetObject(db.LayerTableId, OpenMode.ForRead) as LayerTable;
+				ObjectId layerId = lt[layerName];
+				using (new LayerLockPicker(db, t)) {
+					foreach (ObjectId id in selRes.Value.GetObjectIds()) {
+						Entity ent = t.GetObject(id, OpenMode.ForRead) as Entity;
+						if (ent == null || ent is Viewport)
+							continue;
+						Entity copy = ent.Clone() as Entity;
+						copy.LayerId = layerId;
+						BlockTableRecord owner = t.GetObject(ent.OwnerId, OpenMode.ForWrite) as BlockTableRecord;
+						copies.Add(id, owner.AppendEntity(copy));
+						t.AddNewlyCreatedDBObject(copy, true);
+					}
+				}
+				ed.WriteMessage("\n" + string.Format(LocalResources.GetString("IDS_COPYTOLAYER_RESULT"), copies.Count, layerName) + "\n");
+				PromptPointOptions baseOptions = new PromptPointOptions(LocalResources.GetString("IDS_COPYTOLAYER_BASEPOINT"));
+				baseOptions.Keywords.Add("Displacement");
+				baseOptions.Keywords.Add("eXit");
+				baseOptions.Keywords.Default = "eXit";
+				baseOptions.AllowNone = true;
+				PromptPointResult baseRes = ed.GetPoint(baseOptions);
+				bool bDisplacement = baseRes.Status == PromptStatus.Keyword && baseRes.StringResult == "Displacement";
+				if (baseRes.Status == PromptStatus.OK || bDisplacement) {
+					Point3d startPt = bDisplacement ? Point3d.Origin : baseRes.Value;
+					Vector3d move = DragCopies(t, copies, startPt, bDisplacement);
+					if (move.X != 0 || move.Y != 0 || move.Z != 0) {
+						Matrix3d xform = Matrix3d.Displacement(move);
+						foreach (ObjectId id in selRes.Value.GetObjectIds()) {
+							if (copies.Contains(id))
+								(t.GetObject(copies.Find(id), OpenMode.ForWrite) as Entity).TransformBy(xform);
+						}
+					}
+				}
+				else if (baseRes.Status == PromptStatus.Cancel) {
+					return;
+				}
+				t.Commit();
+			}
+		}
+
+		/// <summary>
+		/// Drags a temporary block of the copies with EntityDragger and returns the move: the
+		/// second point less the base point, or the displacement typed. Enter at the second point
+		/// takes the base point as the displacement.
+		/// </summary>
+		Vector3d DragCopies(Transaction t, IdMap copies, Point3d startPt, bool bDoDisplacement) {
+			BlockTable bt = t.GetObject(db.BlockTableId, OpenMode.ForWrite) as BlockTable;
+			BlockTableRecord preview = new BlockTableRecord();
+			preview.Name = "*U";
+			bt.Add(preview);
+			t.AddNewlyCreatedDBObject(preview, true);
+			foreach (ObjectId copyId in copies.Values) {
+				Entity ghost = (t.GetObject(copyId, OpenMode.ForRead) as Entity).Clone() as Entity;
+				preview.AppendEntity(ghost);
+				t.AddNewlyCreatedDBObject(ghost, true);
+			}
+			BlockReference blkRef = new BlockReference(Point3d.Origin, preview.ObjectId);
+			BlockTableRecord space = t.GetObject(db.CurrentSpaceId, OpenMode.ForWrite) as BlockTableRecord;
+			space.AppendEntity(blkRef);
+			t.AddNewlyCreatedDBObject(blkRef, true);
+			EntityDragger dragger = new EntityDragger(startPt, ref blkRef, bDoDisplacement);
+			PromptResult dragRes = ed.Drag(dragger);
+			Vector3d move = new Vector3d(0, 0, 0);
+			if (dragRes.Status == PromptStatus.OK)
+				move = blkRef.Position - Point3d.Origin;
+			else if (dragRes.Status == PromptStatus.None && !bDoDisplacement)
+				move = startPt - Point3d.Origin;
+			blkRef.Erase();
+			foreach (ObjectId ghostId in preview)
+				t.GetObject(ghostId, OpenMode.ForWrite).Erase();
+			preview.Erase();
+			return move;
+		}
+
 		string GetLayerFromDialog()
 		{
 			if (DialogCallback == null)
@@ -224,6 +319,8 @@ namespace Autodesk.AutoCAD.LayerTools {
 			public ObjectId Find(ObjectId key) {
 				return values[keys.IndexOf(key)];
 			}
+			public int Count { get { return keys.Count; } }
+			public ObjectIdCollection Values { get { return values; } }
 		}
 	}
 }

@@ -23,9 +23,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId BlockTableRecord { get; }
 
         /// <summary>The name of the block inserted.</summary>
+        /// <summary>From the block's coordinates to those of the space that holds the reference (rotation and position).</summary>
+        public Matrix3d BlockTransform => Matrix3d.Displacement(new Vector3d(Position.X, Position.Y, Position.Z)) * Matrix3d.Rotation(Rotation, Normal, Point3d.Origin);
+
+        /// <summary>The attributes of the reference (the stand-in's references carry none).</summary>
+        public AttributeCollection AttributeCollection { get; } = new AttributeCollection();
+
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 
-        public void TransformBy(Matrix3d transform)
+        public override void TransformBy(Matrix3d transform)
         {
             Vector3d x = transform.Transform(Axes(Normal, Rotation));
             Position = transform.Transform(Position);

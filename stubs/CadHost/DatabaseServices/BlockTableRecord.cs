@@ -10,6 +10,29 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public const string ModelSpace = "*Model_Space";
 
+        public const string PaperSpace = "*Paper_Space";
+
+        /// <summary>The file of an external reference.</summary>
+        public string PathName { get; set; }
+
+        public bool IsLayout => Name == ModelSpace || Name == PaperSpace;
+
+        public bool IsDependent => Name.Contains("|");
+
+        public bool IsFromOverlayReference => false;
+
+        /// <summary>Moves the entities into this block from the blocks that hold them.</summary>
+        public void AssumeOwnershipOf(ObjectIdCollection entitiesToMove)
+        {
+            foreach (ObjectId id in entitiesToMove)
+            {
+                var e = (Entity)Database.GetObject(id);
+                ((BlockTableRecord)Database.GetObject(e.OwnerId)).Entities.Remove(id);
+                e.OwnerId = ObjectId;
+                Entities.Add(id);
+            }
+        }
+
         internal List<ObjectId> Entities { get; private set; } = new List<ObjectId>();
 
         public bool IsFromExternalReference { get; internal set; }

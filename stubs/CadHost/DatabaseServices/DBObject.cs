@@ -75,6 +75,36 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public bool IsErased { get; private set; }
 
+        public Handle Handle => ObjectId.Handle;
+
+        public ObjectId Id => ObjectId;
+
+        /// <summary>The object that holds this one (an entity's block).</summary>
+        public ObjectId OwnerId { get; internal set; }
+
+        public void Erase()
+        {
+            Erase(true);
+        }
+
+        /// <summary>Objects are always open for write in the stand-in.</summary>
+        public void UpgradeOpen()
+        {
+        }
+
+        public void DowngradeOpen()
+        {
+        }
+
+        /// <summary>A copy of the object that is in no drawing yet (its xdata goes with it).</summary>
+        public virtual object Clone()
+        {
+            DBObject copy = Snapshot();
+            copy.ObjectId = ObjectId.Null;
+            copy.IsErased = false;
+            return copy;
+        }
+
         /// <summary>Marks the object erased (undone with the transaction that opened it for write).</summary>
         public void Erase(bool erasing)
         {

@@ -16,6 +16,18 @@
 //                                            an application's group, 1000 is a string
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
+//   LAYER <handle> <name> [OFF] [FROZEN] [LOCKED] [HIDDEN]
+//                                            a layer (layer "0" is always there; a record of that name sets it)
+//   LINE <handle> <in block> <start x,y,z> <end x,y,z>
+//                                            a line, in model space (*Model_Space), paper space (*Paper_Space) or a block
+//   PROPS <handle> <layer> [<colour> [<linetype> [<lineweight> [<transparency>]]]]
+//                                            an entity's layer and own properties: colour BYLAYER, BYBLOCK, an index
+//                                            or r,g,b; linetype BYLAYER, BYBLOCK or CONTINUOUS; lineweight -1 (by
+//                                            layer), -2 (by block) or hundredths of a millimetre; transparency
+//                                            BYLAYER, BYBLOCK or an alpha value
+//   VIEWPORT <handle> <number> <centre x,y,z> <view centre x,y> <view target x,y,z> <scale> [<twist degrees>] [OFF] [FROZEN=<layer>,...]
+//                                            a viewport of the paper layout (Layout1); number 1 is the paper space view
+//   XREF <block> <path>                      the file that an external reference block comes from
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -35,6 +47,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTFPS", 7.0 },
             { "INSUNITS", (short)1 },
             { "CMLSTYLE", "STANDARD" },
+            { "CLAYER", "0" },
+            { "CTAB", "Model" },
+            { "TILEMODE", (short)1 },
+            { "CVPORT", (short)2 },
+            { "BLOCKEDITOR", (short)0 },
+            { "FULLOPEN", (short)1 },
+            { "REFEDITNAME", "" },
+            { "LAYLOCKFADECTL", (short)50 },
+            { "LAYOUTREGENCTL", (short)2 },
+            { "SETBYLAYERMODE", (short)255 },
+            { "PSTYLEMODE", (short)1 },
+            { "CMDDIA", (short)1 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -45,6 +69,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
         private readonly DBDictionary mlineStyles = new DBDictionary();
         private ObjectId cmlstyle;
+        private readonly LayerTable layerTable = new LayerTable();
+        private readonly LinetypeTable linetypeTable = new LinetypeTable();
+        private readonly BlockTableRecord paperSpace = new BlockTableRecord { Name = BlockTableRecord.PaperSpace };
+        private readonly Layout[] layouts = { new Layout { LayoutName = "Model" }, new Layout { LayoutName = "Layout1" } };
 
         internal Database()
         {
@@ -55,10 +83,61 @@ namespace Autodesk.AutoCAD.DatabaseServices
             EnterStyle(new MlineStyle { Name = "STANDARD", Elements = { { new MlineStyleElement(0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false },
                 { new MlineStyleElement(-0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false } } }, 0x18);
             TransactionManager = new TransactionManager(this);
+            AddObject(layerTable, 2);
+            layerTable.Enter(new LayerTableRecord { Name = "0" }, 0x10);
+            AddObject(linetypeTable, 5);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByBlock" }, 0x14);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByLayer" }, 0x15);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "Continuous" }, 0x16);
+            blockTable.Enter(paperSpace, 0x1E);
+            layouts[0].BlockTableRecordId = modelSpace.ObjectId;
+            layouts[1].BlockTableRecordId = paperSpace.ObjectId;
+            AddObject(layouts[0], 0x1A);
+            AddObject(layouts[1], 0x1D);
+            AddObject(LayerStatesDictionary, 0x1B);
+            LayerStateManager = new LayerStateManager(this);
         }
 
-        /// <summary>The space that commands work in: model space.</summary>
-        public ObjectId CurrentSpaceId => modelSpace.ObjectId;
+        public ObjectId LayerTableId => layerTable.ObjectId;
+
+        public ObjectId LinetypeTableId => linetypeTable.ObjectId;
+
+        internal ObjectId LayerZero => layerTable["0"];
+
+        internal IEnumerable<LayerTableRecord> Layers => layerTable.Select(id => (LayerTableRecord)GetObject(id)).Where(l => !l.IsErased);
+
+        internal IEnumerable<Layout> Layouts => layouts;
+
+        internal DBDictionary LayerStatesDictionary { get; } = new DBDictionary();
+
+        public LayerStateManager LayerStateManager { get; }
+
+        public ObjectId ByLayerLinetype => linetypeTable["ByLayer"];
+
+        public ObjectId ByBlockLinetype => linetypeTable["ByBlock"];
+
+        /// <summary>The current layer (CLAYER).</summary>
+        public ObjectId Clayer
+        {
+            get { return layerTable[(string)GetSystemVariable("CLAYER")]; }
+            set { SetSystemVariable("CLAYER", ((LayerTableRecord)GetObject(value)).Name); }
+        }
+
+        /// <summary>True while the model tab is current (TILEMODE 1).</summary>
+        public bool TileMode
+        {
+            get { return (short)GetSystemVariable("TILEMODE") == 1; }
+            set { LayoutManager.Current.CurrentLayout = value ? "Model" : "Layout1"; }
+        }
+
+        /// <summary>True for colour-dependent plot styles (PSTYLEMODE 1), false for named ones.</summary>
+        public bool PlotStyleMode => (short)GetSystemVariable("PSTYLEMODE") == 1;
+
+        /// <summary>The viewports of the paper layout (number 1 first).</summary>
+        public ObjectIdCollection GetViewports(bool bGetPaperspaceVports) => layouts[1].GetViewports();
+
+        /// <summary>The space that commands work in: model space, or paper space while the paper layout's own view is current.</summary>
+        public ObjectId CurrentSpaceId => !TileMode && (short)GetSystemVariable("CVPORT") == 1 ? paperSpace.ObjectId : modelSpace.ObjectId;
 
         public ObjectId BlockTableId => blockTable.ObjectId;
 
@@ -208,11 +287,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     else if (kind == "SOLID" && parts.Length >= 7)
                     {
                         var s = new Solid3d { Min = ReadPoint(parts[4]), Max = ReadPoint(parts[5]), Shape = string.Join(" ", parts.Skip(6)) };
-                        if (parts[3] != "-")
-                        {
-                            int[] c = parts[3].Split(',').Select(int.Parse).ToArray();
-                            s.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.FromArgb(c[0], c[1], c[2]));
-                        }
+                        s.Color = Autodesk.AutoCAD.Colors.Color.Parse(parts[3]);
                         db.AddEntity(s, ReadHandle(parts[1]), parts[2]);
                     }
                     else if (kind == "MLSTYLE" && parts.Length >= 6)
@@ -231,6 +306,58 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     }
                     else if (kind == "ATTDEF" && parts.Length == 4)
                         db.AddEntity(new AttributeDefinition { Tag = parts[3].ToUpperInvariant() }, ReadHandle(parts[1]), parts[2]);
+                    else if (kind == "LAYER" && parts.Length >= 3)
+                    {
+                        var l = db.layerTable.Has(parts[2]) ? (LayerTableRecord)db.GetObject(db.layerTable[parts[2]]) : new LayerTableRecord { Name = parts[2] };
+                        var flags = new HashSet<string>(parts.Skip(3), StringComparer.OrdinalIgnoreCase);
+                        l.IsOff = flags.Remove("OFF");
+                        l.IsFrozen = flags.Remove("FROZEN");
+                        l.IsLocked = flags.Remove("LOCKED");
+                        l.IsHidden = flags.Remove("HIDDEN");
+                        if (flags.Count > 0)
+                            throw new FormatException("unknown layer flag " + flags.First());
+                        if (l.ObjectId.IsNull)
+                            db.layerTable.Enter(l, ReadHandle(parts[1]));
+                    }
+                    else if (kind == "LINE" && parts.Length == 5)
+                        db.AddEntity(new Line(ReadPoint(parts[3]), ReadPoint(parts[4])), ReadHandle(parts[1]), parts[2]);
+                    else if (kind == "PROPS" && parts.Length >= 3 && parts.Length <= 7)
+                    {
+                        var e = (Entity)db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        e.LayerId = db.layerTable[parts[2]];
+                        if (parts.Length > 3)
+                            e.Color = Autodesk.AutoCAD.Colors.Color.Parse(parts[3]);
+                        if (parts.Length > 4)
+                            e.LinetypeId = db.linetypeTable[parts[4]];
+                        if (parts.Length > 5)
+                            e.LineWeight = (LineWeight)int.Parse(parts[5], CultureInfo.InvariantCulture);
+                        if (parts.Length > 6)
+                            e.Transparency = parts[6].Equals("BYLAYER", StringComparison.OrdinalIgnoreCase) ? new Autodesk.AutoCAD.Colors.Transparency(Autodesk.AutoCAD.Colors.TransparencyMethod.ByLayer)
+                                : parts[6].Equals("BYBLOCK", StringComparison.OrdinalIgnoreCase) ? new Autodesk.AutoCAD.Colors.Transparency(Autodesk.AutoCAD.Colors.TransparencyMethod.ByBlock)
+                                : new Autodesk.AutoCAD.Colors.Transparency(byte.Parse(parts[6], CultureInfo.InvariantCulture));
+                    }
+                    else if (kind == "VIEWPORT" && parts.Length >= 8)
+                    {
+                        Point3d vc = ReadPoint(parts[4]);
+                        var v = new Viewport
+                        {
+                            Number = int.Parse(parts[2], CultureInfo.InvariantCulture), CenterPoint = ReadPoint(parts[3]), ViewCenter = new Point2d(vc.X, vc.Y),
+                            ViewTarget = ReadPoint(parts[5]), CustomScale = double.Parse(parts[6], CultureInfo.InvariantCulture),
+                            TwistAngle = double.Parse(parts[7], CultureInfo.InvariantCulture) * Math.PI / 180,
+                        };
+                        foreach (string flag in parts.Skip(8))
+                        {
+                            if (flag.Equals("OFF", StringComparison.OrdinalIgnoreCase))
+                                v.On = false;
+                            else if (flag.StartsWith("FROZEN=", StringComparison.OrdinalIgnoreCase))
+                                v.FreezeLayersInViewport(flag.Substring(7).Split(',').Select(n => db.layerTable[n]).ToArray().GetEnumerator());
+                            else
+                                throw new FormatException("unknown viewport flag " + flag);
+                        }
+                        db.AddEntity(v, ReadHandle(parts[1]), BlockTableRecord.PaperSpace);
+                    }
+                    else if (kind == "XREF" && parts.Length >= 3)
+                        ((BlockTableRecord)db.GetObject(db.blockTable[parts[1]])).PathName = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim();
                     else if (kind == "XDATA" && parts.Length >= 4)
                     {
                         DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
@@ -247,7 +374,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
-                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT or MLINE");
+                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
+                        + "LAYER, LINE, PROPS, VIEWPORT or XREF");
                 }
             }
             foreach (var pair in xdata)
@@ -265,13 +393,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
+                foreach (LayerTableRecord l in Layers)
+                    w.WriteLine("LAYER " + l.ObjectId.Handle + " " + l.Name + (l.IsOff ? " OFF" : "") + (l.IsFrozen ? " FROZEN" : "") + (l.IsLocked ? " LOCKED" : "") + (l.IsHidden ? " HIDDEN" : ""));
                 var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();
-                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace))
+                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace && b != paperSpace && !b.IsErased))
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
+                foreach (BlockTableRecord b in blocks.Where(b => b.PathName != null && !b.IsErased))
+                    w.WriteLine("XREF " + b.Name + " " + b.PathName);
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
                 foreach (BlockTableRecord b in blocks)
-                    foreach (Entity e in b.Entities.Select(GetObject))
+                    foreach (Entity e in b.Entities.Select(GetObject).Where(e => !e.IsErased))
                     {
                         string owner = b == modelSpace ? null : b.Name;
                         if (e is RasterImage image)
@@ -282,10 +414,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         else if (e is Mline m)
                             w.WriteLine(m.ToRecord());
                         else if (e is Solid3d s)
-                            w.WriteLine("SOLID " + s.ObjectId.Handle + " " + b.Name + " " + (s.Color?.ToString() ?? "-") + " "
+                            w.WriteLine("SOLID " + s.ObjectId.Handle + " " + b.Name + " " + (s.Color.IsByLayer ? "-" : s.Color.ToString()) + " "
                                 + Pt(s.Min.X, s.Min.Y, s.Min.Z) + " " + Pt(s.Max.X, s.Max.Y, s.Max.Z) + " " + s.Shape);
                         else if (e is AttributeDefinition a)
                             w.WriteLine(a.Write(b.Name));
+                        else if (e is Line line)
+                            w.WriteLine("LINE " + line.ObjectId.Handle + " " + b.Name + " " + Pt(line.StartPoint.X, line.StartPoint.Y, line.StartPoint.Z) + " " + Pt(line.EndPoint.X, line.EndPoint.Y, line.EndPoint.Z));
+                        else if (e is Viewport v)
+                            w.WriteLine("VIEWPORT " + v.ObjectId.Handle + " " + v.Number + " " + Pt(v.CenterPoint.X, v.CenterPoint.Y, v.CenterPoint.Z) + " " + Num(v.ViewCenter.X) + "," + Num(v.ViewCenter.Y)
+                                + " " + Pt(v.ViewTarget.X, v.ViewTarget.Y, v.ViewTarget.Z) + " " + Num(v.CustomScale) + " " + Num(v.TwistAngle * 180 / Math.PI) + (v.On ? "" : " OFF")
+                                + (v.FrozenLayers.Any() ? " FROZEN=" + string.Join(",", v.FrozenLayers.Select(id => ((LayerTableRecord)GetObject(id)).Name)) : ""));
+                        string props = e.Layer + " " + e.Color + " " + e.Linetype.ToUpperInvariant() + " " + (int)e.LineWeight + " "
+                            + (e.Transparency.IsByLayer ? "BYLAYER" : e.Transparency.IsByBlock ? "BYBLOCK" : e.Transparency.Alpha.ToString(CultureInfo.InvariantCulture));
+                        if (!(e is Viewport) && props != "0 BYLAYER BYLAYER -1 BYLAYER")
+                            w.WriteLine("PROPS " + e.ObjectId.Handle + " " + props);
                         foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }

@@ -3,6 +3,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum DxfCode
     {
+        Operator = -4,
+        LayerName = 8,
         ExtendedDataAsciiString = 1000,
         ExtendedDataRegAppName = 1001
     }

@@ -2,15 +2,89 @@
 // definition). There is no screen: highlighting is written to the command line.
 using System.Linq;
 using Autodesk.AutoCAD.Colors;
+using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public abstract class Entity : DBObject
     {
-        /// <summary>The block table record that holds the entity.</summary>
-        internal ObjectId OwnerId { get; set; }
+        private Color color;
+        private ObjectId layerId;
+        private ObjectId linetypeId;
 
-        public Color Color { get; set; }
+        /// <summary>The entity's own colour; ByLayer when it has none.</summary>
+        public Color Color
+        {
+            get { return color ?? Color.FromColorIndex(ColorMethod.ByLayer, 256); }
+            set { color = value; }
+        }
+
+        public int ColorIndex => Color.ColorIndex;
+
+        /// <summary>The layer (layer "0" of the working drawing until one is set).</summary>
+        public ObjectId LayerId
+        {
+            get { return layerId.IsNull ? (Database ?? HostApplicationServices.WorkingDatabase).LayerZero : layerId; }
+            set { layerId = value; }
+        }
+
+        /// <summary>The layer's name; setting names a layer of the working drawing.</summary>
+        public string Layer
+        {
+            get { return ((LayerTableRecord)LayerId.Database.GetObject(LayerId)).Name; }
+            set
+            {
+                Database db = Database ?? HostApplicationServices.WorkingDatabase;
+                LayerId = db.GetObject(db.LayerTableId) is LayerTable t && t.Has(value) ? t[value]
+                    : throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound);
+            }
+        }
+
+        public ObjectId LinetypeId
+        {
+            get { return linetypeId.IsNull ? (Database ?? HostApplicationServices.WorkingDatabase).ByLayerLinetype : linetypeId; }
+            set { linetypeId = value; }
+        }
+
+        public string Linetype => ((LinetypeTableRecord)LinetypeId.Database.GetObject(LinetypeId)).Name;
+
+        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
+
+        public Transparency Transparency { get; set; } = new Transparency(TransparencyMethod.ByLayer);
+
+        public string Material { get; set; } = "ByLayer";
+
+        public string PlotStyleName { get; set; } = "ByLayer";
+
+        public virtual void TransformBy(Matrix3d transform)
+        {
+        }
+
+        /// <summary>There is no screen to redraw.</summary>
+        public void RecordGraphicsModified(bool setModified)
+        {
+        }
+
+        /// <summary>The objects that follow this one (the associative hatches of its boundary).</summary>
+        public ObjectIdCollection GetPersistentReactorIds()
+        {
+            var ids = new ObjectIdCollection();
+            foreach (Hatch h in Database.Objects.OfType<Hatch>())
+                if (h.GetAssociatedObjectIds().Contains(ObjectId))
+                    ids.Add(h.ObjectId);
+            return ids;
+        }
+
+        public void Unhighlight()
+        {
+        }
+
+        public override object Clone()
+        {
+            var copy = (Entity)base.Clone();
+            copy.OwnerId = ObjectId.Null;
+            return copy;
+        }
 
         public void Highlight()
         {

@@ -48,7 +48,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             solid.Min = solid.Max = Point3d.Origin;
         }
 
-        public void TransformBy(Matrix3d transform)
+        public override void TransformBy(Matrix3d transform)
         {
             var corners = new[] { Min.X, Max.X }.SelectMany(x => new[] { Min.Y, Max.Y }.SelectMany(y => new[] { Min.Z, Max.Z }.Select(z => transform.Transform(new Point3d(x, y, z))))).ToList();
             Min = new Point3d(corners.Min(p => p.X), corners.Min(p => p.Y), corners.Min(p => p.Z));

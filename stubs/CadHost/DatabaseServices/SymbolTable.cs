@@ -29,6 +29,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>Adds the record to the drawing under its name; a name that is taken is refused.</summary>
         public ObjectId Add(SymbolTableRecord value)
         {
+            if (value.Name == "*U")
+                value.Name += order.Count;
             if (string.IsNullOrEmpty(value.Name) || Has(value.Name))
                 throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.DuplicateRecordName);
             ObjectId id = Database.AddObject(value, 0);

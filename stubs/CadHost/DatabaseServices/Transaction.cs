@@ -28,6 +28,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return obj;
         }
 
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased)
+        {
+            return GetObject(id, mode);
+        }
+
+        /// <summary>Objects on locked layers open as the others do in the stand-in.</summary>
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer)
+        {
+            return GetObject(id, mode);
+        }
+
         public void AddNewlyCreatedDBObject(DBObject obj, bool add)
         {
             if (add && !created.Contains(obj))

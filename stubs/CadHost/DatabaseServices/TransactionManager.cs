@@ -36,6 +36,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>Ends the innermost transaction, which must be t; returns the one around it.</summary>
+        /// <summary>There is no screen to flush the graphics to.</summary>
+        public void QueueForGraphicsFlush()
+        {
+        }
+
         internal Transaction Pop(Transaction t)
         {
             if (open.Count == 0 || open[open.Count - 1] != t)

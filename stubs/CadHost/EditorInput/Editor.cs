@@ -88,13 +88,37 @@ namespace Autodesk.AutoCAD.EditorInput
                     return new PromptSelectionResult(PromptStatus.Cancel, null);
                 if (answer.Length == 0)
                     return new PromptSelectionResult(PromptStatus.Error, null);
+                string keyword = options.Keywords.Match(answer);
+                if (keyword != null || !answer.Split(new[] { ' ', ',' }, StringSplitOptions.RemoveEmptyEntries).All(h => long.TryParse(h.Split('>')[0], System.Globalization.NumberStyles.HexNumber, null, out _)))
+                {
+                    // A keyword or other text: its handler runs, and the prompt goes on (with what the handler added).
+                    var e = new SelectionTextInputEventArgs(keyword ?? answer);
+                    if (keyword != null)
+                        options.OnKeywordInput(e);
+                    else if (!options.OnUnknownInput(e) || e.ErrorMessage == null)
+                        WriteMessage("*Invalid selection*\n");
+                    if (!string.IsNullOrEmpty(e.ErrorMessage))
+                        WriteMessage(e.ErrorMessage + "\n");
+                    if (e.Added.Count > 0)
+                        return new PromptSelectionResult(PromptStatus.OK, new SelectionSet(e.Added.ToArray()));
+                    continue;
+                }
                 var picks = answer.Split(new[] { ' ', ',' }, StringSplitOptions.RemoveEmptyEntries).Select(h => Pick(h)).ToList();
                 if (options.SingleOnly)
                     picks = picks.Take(1).ToList();
                 if (picks.All(p => p != null))
                 {
-                    WriteMessage(picks.Count + " found\n");
-                    return new PromptSelectionResult(PromptStatus.OK, new SelectionSet(picks.Select(p => p[0]).ToArray()));
+                    var ids = picks.Select(p => p[0]).ToList();
+                    if (options.RejectObjectsOnLockedLayers)
+                    {
+                        int locked = ids.RemoveAll(id => ((LayerTableRecord)id.Database.GetObject(((Entity)id.Database.GetObject(id)).LayerId)).IsLocked);
+                        if (locked > 0)
+                            WriteMessage(locked + " were on a locked layer.\n");
+                    }
+                    WriteMessage(ids.Count + " found\n");
+                    if (ids.Count == 0)
+                        continue;
+                    return new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids.ToArray()));
                 }
                 WriteMessage("*Invalid selection*\n");
             }
@@ -140,6 +164,193 @@ namespace Autodesk.AutoCAD.EditorInput
             if (e2.ToolTipText.Length > 0)
                 WriteMessage("[tooltip: " + e2.ToolTipText + "]\n");
             return path.ToArray();
+        }
+
+        public PromptSelectionResult GetSelection()
+        {
+            return GetSelection(new PromptSelectionOptions());
+        }
+
+        /// <summary>All entities of model space and paper space that pass the filter; Error when there are none.</summary>
+        public PromptSelectionResult SelectAll(SelectionFilter filter)
+        {
+            Database db = HostApplicationServices.WorkingDatabase;
+            var ids = new[] { BlockTableRecord.ModelSpace, BlockTableRecord.PaperSpace }
+                .SelectMany(name => (BlockTableRecord)db.GetObject(((BlockTable)db.GetObject(db.BlockTableId))[name]))
+                .Where(id => db.GetObject(id) is Entity e && !e.IsErased && !(e is Viewport) && (filter == null || filter.Accepts(e))).ToArray();
+            return ids.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids));
+        }
+
+        public PromptEntityResult GetEntity(string message)
+        {
+            return GetEntity(new PromptEntityOptions(message));
+        }
+
+        /// <summary>One entity of the current space by its handle, or a keyword.</summary>
+        public PromptEntityResult GetEntity(PromptEntityOptions options)
+        {
+            while (true)
+            {
+                string answer = Ask(Message(options));
+                if (answer == null)
+                    return new PromptEntityResult(PromptStatus.Cancel, ObjectId.Null, null);
+                if (answer.Length == 0)
+                    return new PromptEntityResult(options.AllowNone ? PromptStatus.None : PromptStatus.Error, ObjectId.Null, "");
+                string keyword = options.Keywords.Match(answer);
+                if (keyword != null)
+                    return new PromptEntityResult(PromptStatus.Keyword, ObjectId.Null, keyword);
+                ObjectId[] path = answer.Contains(">") ? null : Pick(answer);
+                if (path == null)
+                    WriteMessage("*Invalid selection*\n");
+                else if (!options.AllowObjectOnLockedLayer && ((LayerTableRecord)path[0].Database.GetObject(((Entity)path[0].Database.GetObject(path[0])).LayerId)).IsLocked)
+                    WriteMessage("Object is on a locked layer.\n");
+                else
+                    return new PromptEntityResult(PromptStatus.OK, path[0], null);
+            }
+        }
+
+        /// <summary>An entity, also one nested in block references ("50>61"), or a keyword.</summary>
+        public PromptNestedEntityResult GetNestedEntity(PromptNestedEntityOptions options)
+        {
+            while (true)
+            {
+                string answer = Ask(Message(options));
+                if (answer == null)
+                    return new PromptNestedEntityResult(PromptStatus.Cancel, ObjectId.Null, new ObjectId[0]);
+                if (answer.Length == 0)
+                    return new PromptNestedEntityResult(options.AllowNone ? PromptStatus.None : PromptStatus.Error, ObjectId.Null, new ObjectId[0], "");
+                string keyword = options.Keywords.Match(answer);
+                if (keyword != null)
+                    return new PromptNestedEntityResult(PromptStatus.Keyword, ObjectId.Null, new ObjectId[0], keyword);
+                ObjectId[] path = Pick(answer);
+                if (path != null)
+                    return new PromptNestedEntityResult(PromptStatus.OK, path[path.Length - 1], path.Take(path.Length - 1).Reverse().ToArray());
+                WriteMessage("*Invalid selection*\n");
+            }
+        }
+
+        public PromptResult GetKeywords(string message, params string[] globalKeywords)
+        {
+            return GetKeywords(new PromptKeywordOptions(message, string.Join(" ", globalKeywords)));
+        }
+
+        public PromptResult GetString(PromptStringOptions options)
+        {
+            string answer = Ask(Message(options) + (string.IsNullOrEmpty(options.DefaultValue) ? "" : " <" + options.DefaultValue + ">"));
+            if (answer == null)
+                return new PromptResult(PromptStatus.Cancel, null);
+            return new PromptResult(PromptStatus.OK, answer.Length == 0 && options.DefaultValue != null ? options.DefaultValue : answer);
+        }
+
+        public PromptIntegerResult GetInteger(PromptIntegerOptions options)
+        {
+            while (true)
+            {
+                string answer = Ask(Message(options) + (options.UseDefaultValue ? " <" + options.DefaultValue + ">" : ""));
+                if (answer == null)
+                    return new PromptIntegerResult(PromptStatus.Cancel, 0, null);
+                if (answer.Length == 0 && (options.UseDefaultValue || options.AllowNone))
+                    return new PromptIntegerResult(options.UseDefaultValue ? PromptStatus.OK : PromptStatus.None, options.DefaultValue, "");
+                string keyword = options.Keywords.Match(answer);
+                if (keyword != null)
+                    return new PromptIntegerResult(PromptStatus.Keyword, 0, keyword);
+                if (!int.TryParse(answer, out int value))
+                    WriteMessage("\nRequires an integer value or option keyword.");
+                else if (value < 0 && !options.AllowNegative || value < options.LowerLimit || value > options.UpperLimit)
+                    WriteMessage("\nValue out of range.");
+                else
+                    return new PromptIntegerResult(PromptStatus.OK, value, answer);
+            }
+        }
+
+        public PromptPointResult GetPoint(PromptPointOptions options)
+        {
+            while (true)
+            {
+                string answer = Ask(Message(options));
+                if (answer == null)
+                    return new PromptPointResult(PromptStatus.Cancel, Point3d.Origin);
+                if (answer.Length == 0)
+                    return new PromptPointResult(options.AllowNone ? PromptStatus.None : PromptStatus.Error, Point3d.Origin);
+                string keyword = options.Keywords.Match(answer);
+                if (keyword != null)
+                    return new PromptPointResult(PromptStatus.Keyword, Point3d.Origin, keyword);
+                if (Point3d.TryParse(answer, out Point3d point))
+                    return new PromptPointResult(PromptStatus.OK, point);
+                WriteMessage("\nInvalid point.");
+            }
+        }
+
+        /// <summary>A file name typed on the command line (the host's file dialog).</summary>
+        public PromptFileNameResult GetFileNameForOpen(PromptOpenFileOptions options)
+        {
+            string answer = Ask(Message(options));
+            return answer == null || answer.Length == 0 ? new PromptFileNameResult(PromptStatus.Cancel, null) : new PromptFileNameResult(PromptStatus.OK, answer.Trim('"'));
+        }
+
+        /// <summary>A drag: the jig's sampler reads a point, the entity is updated once; the status is that of the point prompt.</summary>
+        public PromptResult Drag(EntityJig jig)
+        {
+            var prompts = new JigPrompts(this);
+            SamplerStatus status;
+            do
+                status = jig.Sampler(prompts);
+            while (status == SamplerStatus.NoChange);
+            if (status == SamplerStatus.Cancel)
+                return new PromptResult(PromptStatus.Cancel, null);
+            jig.Update();
+            return new PromptResult(prompts.LastStatus, null);
+        }
+
+        private static string Message(PromptOptions options)
+        {
+            string message = options.Message ?? "";
+            return message.TrimEnd().EndsWith(":") ? message + " " : message + ": ";
+        }
+
+        public Document Document => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
+
+        /// <summary>The version of the command being run: 1, that of a command typed on the command line.</summary>
+        public int GetCommandVersion()
+        {
+            return 1;
+        }
+
+        /// <summary>True when prompts are to be answered on the command line rather than in dialogs (CMDDIA 0).</summary>
+        public bool UseCommandLineInterface => (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("CMDDIA") == 0;
+
+        /// <summary>The viewport of the paper layout that is current (CVPORT); none on the model tab.</summary>
+        public ObjectId CurrentViewportObjectId
+        {
+            get
+            {
+                Database db = HostApplicationServices.WorkingDatabase;
+                if (db.TileMode)
+                    return ObjectId.Null;
+                short number = (short)db.GetSystemVariable("CVPORT");
+                return db.GetViewports(false).Cast<ObjectId>().FirstOrDefault(id => ((Viewport)db.GetObject(id)).Number == number);
+            }
+        }
+
+        /// <summary>In the paper layout: makes the first viewport that is on current, so that model space is worked in.</summary>
+        public void SwitchToModelSpace()
+        {
+            Database db = HostApplicationServices.WorkingDatabase;
+            if (db.TileMode)
+                return;
+            Viewport v = db.GetViewports(false).Cast<ObjectId>().Select(id => (Viewport)db.GetObject(id)).FirstOrDefault(p => p.Number > 1 && p.On);
+            if (v == null)
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable);
+            db.SetSystemVariable("CVPORT", v.Number);
+        }
+
+        /// <summary>In the paper layout: makes the paper space view current.</summary>
+        public void SwitchToPaperSpace()
+        {
+            Database db = HostApplicationServices.WorkingDatabase;
+            if (db.TileMode)
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable);
+            db.SetSystemVariable("CVPORT", 1);
         }
 
         /// <summary>There is no screen to regenerate.</summary>

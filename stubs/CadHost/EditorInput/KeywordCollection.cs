@@ -1,28 +1,60 @@
 // Stand-in for the CAD system: the keywords of a prompt and the one an empty answer takes.
 using System;
+using System.Collections;
+using System.Collections.Generic;
 using System.Linq;
 
 namespace Autodesk.AutoCAD.EditorInput
 {
-    public sealed class KeywordCollection
+    public sealed class KeywordCollection : IEnumerable
     {
-        private readonly string[] keywords;
+        private readonly List<Keyword> keywords = new List<Keyword>();
 
         internal KeywordCollection(string globalKeywords)
         {
-            keywords = (globalKeywords ?? "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
+            foreach (string k in (globalKeywords ?? "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
+                Add(k);
         }
 
         public string Default { get; set; }
 
-        /// <summary>The keyword typed in full or by a start that fits no other, in any case; null when none fits.</summary>
+        public int Count => keywords.Count;
+
+        public void Add(string globalName)
+        {
+            Add(globalName, globalName, globalName);
+        }
+
+        public void Add(string globalName, string localName)
+        {
+            Add(globalName, localName, localName);
+        }
+
+        public void Add(string globalName, string localName, string displayName)
+        {
+            keywords.Add(new Keyword(globalName, localName, displayName));
+        }
+
+        public void Clear()
+        {
+            keywords.Clear();
+        }
+
+        /// <summary>The global name of the keyword that the answer names (its global or local name, or the start of
+        /// one alone); null for none.</summary>
         internal string Match(string answer)
         {
-            string exact = keywords.FirstOrDefault(k => k.Equals(answer, StringComparison.OrdinalIgnoreCase));
+            var enabled = keywords.Where(k => k.Enabled).ToList();
+            Keyword exact = enabled.FirstOrDefault(k => k.GlobalName.Equals(answer, StringComparison.OrdinalIgnoreCase) || k.LocalName.Equals(answer, StringComparison.OrdinalIgnoreCase));
             if (exact != null)
-                return exact;
-            var starts = keywords.Where(k => k.StartsWith(answer, StringComparison.OrdinalIgnoreCase)).ToList();
-            return starts.Count == 1 ? starts[0] : null;
+                return exact.GlobalName;
+            var starts = enabled.Where(k => k.LocalName.StartsWith(answer, StringComparison.OrdinalIgnoreCase)).ToList();
+            return answer.Length > 0 && starts.Count == 1 ? starts[0].GlobalName : null;
+        }
+
+        public IEnumerator GetEnumerator()
+        {
+            return keywords.GetEnumerator();
         }
     }
 }

@@ -2,16 +2,21 @@
 // keywords, given as one string separated by spaces.
 namespace Autodesk.AutoCAD.EditorInput
 {
-    public sealed class PromptKeywordOptions
+    public sealed class PromptKeywordOptions : PromptOptions
     {
         public PromptKeywordOptions(string messageAndKeywords, string globalKeywords)
+            : base(messageAndKeywords)
         {
-            Message = messageAndKeywords;
-            Keywords = new KeywordCollection(globalKeywords);
+            SetMessageAndKeywords(messageAndKeywords, globalKeywords);
         }
 
-        internal string Message { get; }
+        public PromptKeywordOptions(string message)
+            : base(message)
+        {
+        }
 
-        public KeywordCollection Keywords { get; }
+        public bool AllowNone { get; set; }
+
+        public bool AllowArbitraryInput { get; set; }
     }
 }

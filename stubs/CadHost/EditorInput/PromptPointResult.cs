@@ -5,8 +5,8 @@ namespace Autodesk.AutoCAD.EditorInput
 {
     public sealed class PromptPointResult : PromptResult
     {
-        internal PromptPointResult(PromptStatus status, Point3d value)
-            : base(status, null)
+        internal PromptPointResult(PromptStatus status, Point3d value, string stringResult = null)
+            : base(status, stringResult)
         {
             Value = value;
         }

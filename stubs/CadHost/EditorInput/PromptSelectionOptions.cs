@@ -10,5 +10,34 @@ namespace Autodesk.AutoCAD.EditorInput
 
         /// <summary>The first pick ends the selection.</summary>
         public bool SingleOnly { get; set; }
+
+        /// <summary>Keywords that may be typed at the prompt; each raises KeywordInput and the selection goes on.</summary>
+        public KeywordCollection Keywords { get; } = new KeywordCollection(null);
+
+        public event SelectionTextInputEventHandler KeywordInput;
+
+        /// <summary>Raised for text that is neither a keyword nor a pick.</summary>
+        public event SelectionTextInputEventHandler UnknownInput;
+
+        internal void OnKeywordInput(SelectionTextInputEventArgs e) => KeywordInput?.Invoke(this, e);
+
+        internal bool OnUnknownInput(SelectionTextInputEventArgs e)
+        {
+            UnknownInput?.Invoke(this, e);
+            return UnknownInput != null;
+        }
+
+        public void SetKeywords(string keywordsForDisplay, string globalKeywords)
+        {
+            Keywords.Clear();
+            foreach (string k in (globalKeywords ?? "").Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries))
+                Keywords.Add(k);
+        }
+
+        public bool RejectObjectsFromNonCurrentSpace { get; set; }
+
+        public bool RejectObjectsOnLockedLayers { get; set; }
+
+        public bool RejectPaperspaceViewport { get; set; }
     }
 }

@@ -6,6 +6,7 @@ namespace Autodesk.AutoCAD.EditorInput
         None = 5000,
         OK = 5100,
         Error = -5001,
-        Cancel = -5002
+        Cancel = -5002,
+        Keyword = -5005
     }
 }

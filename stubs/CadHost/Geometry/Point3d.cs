@@ -14,11 +14,25 @@ namespace Autodesk.AutoCAD.Geometry
 
         public static Point3d Origin => new Point3d(0, 0, 0);
 
-        internal double X { get; }
+        public double X { get; }
 
-        internal double Y { get; }
+        public double Y { get; }
 
-        internal double Z { get; }
+        public double Z { get; }
+
+        public static Vector3d operator -(Point3d a, Point3d b) => b.GetVectorTo(a);
+
+        public static Point3d operator +(Point3d p, Vector3d v) => new Point3d(p.X + v.X, p.Y + v.Y, p.Z + v.Z);
+
+        public static bool operator ==(Point3d a, Point3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
+
+        public static bool operator !=(Point3d a, Point3d b) => !(a == b);
+
+        public override bool Equals(object obj) => obj is Point3d p && this == p;
+
+        public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
+
+        public Point3d TransformBy(Matrix3d transform) => transform.Transform(this);
 
         public Vector3d GetVectorTo(Point3d point)
         {

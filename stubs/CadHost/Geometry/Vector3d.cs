@@ -17,11 +17,11 @@ namespace Autodesk.AutoCAD.Geometry
 
         public static Vector3d ZAxis => new Vector3d(0, 0, 1);
 
-        internal double X { get; }
+        public double X { get; }
 
-        internal double Y { get; }
+        public double Y { get; }
 
-        internal double Z { get; }
+        public double Z { get; }
 
         internal double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
 

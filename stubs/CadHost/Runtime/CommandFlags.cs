@@ -5,6 +5,12 @@ namespace Autodesk.AutoCAD.Runtime
     public enum CommandFlags
     {
         Modal = 0,
-        Transparent = 1
+        Transparent = 1,
+        UsePickSet = 2,
+        Session = 4,
+        NoPerspective = 8,
+        NoTileMode = 16,
+        NoPaperSpace = 32,
+        NoInternalLock = 64,
     }
 }

@@ -10,5 +10,11 @@ namespace Autodesk.AutoCAD.Runtime
         DuplicateRecordName = 53,
         UnknownHandle = 64,
         RegisteredApplicationIdNotFound = 95,
+        InvalidInput = 100,
+        NotApplicable = 101,
+        NotImplementedYet = 102,
+        WasErased = 103,
+        UserBreak = 104,
+        DwgNotRecoverable = 105,
     }
 }

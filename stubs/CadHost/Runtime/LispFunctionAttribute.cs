@@ -11,6 +11,12 @@ namespace Autodesk.AutoCAD.Runtime
             GlobalName = globalName;
         }
 
+        /// <summary>The localized name and the help topic are the host's business.</summary>
+        public LispFunctionAttribute(string globalName, string localizedNameId, string helpTopic = null)
+            : this(globalName)
+        {
+        }
+
         public string GlobalName { get; }
     }
 }

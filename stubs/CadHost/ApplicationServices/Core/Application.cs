@@ -4,5 +4,27 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
     public static class Application
     {
         public static DocumentCollection DocumentManager { get; internal set; } = new DocumentCollection();
+
+        public static UserConfigurationManager UserConfigurationManager { get; } = new UserConfigurationManager();
+
+        /// <summary>The host's main window: there is none, so dialogs have no owner.</summary>
+        public static Autodesk.AutoCAD.Windows.Window MainWindow { get; } = new Autodesk.AutoCAD.Windows.Window("CadHost");
+
+        /// <summary>A system variable of the active drawing.</summary>
+        public static object GetSystemVariable(string name)
+        {
+            return DocumentManager.MdiActiveDocument.Database.GetSystemVariable(name);
+        }
+
+        public static void SetSystemVariable(string name, object value)
+        {
+            DocumentManager.MdiActiveDocument.Database.SetSystemVariable(name, value);
+        }
+
+        /// <summary>An alert box: its message goes to the command line.</summary>
+        public static void ShowAlertDialog(string message)
+        {
+            DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[alert] " + message + "\n");
+        }
     }
 }
