@@ -46,7 +46,11 @@ namespace Autodesk.AutoCAD.RecoverAll
 					var buf = new byte[s.Length];
 					// The buffer is sized from Length, so the resource stream must report its
 					// length.
-					s.ReadExactly( buf, 0, buf.Length );
+					for ( int read = 0; read < buf.Length; ) {
+						int n = s.Read( buf, read, buf.Length - read );
+						if ( n <= 0 ) throw new EndOfStreamException();
+						read += n;
+					}
 					base64Images_[index] = "data:image/gif;base64," + Convert.ToBase64String( buf );
 				}
 			}
@@ -249,7 +253,7 @@ namespace Autodesk.AutoCAD.RecoverAll
 					{
 						string expandSectionElement = activeElement.Id;
 						// A toggle's id is its detail section's id plus one trailing character.
-						string detailSectionId = expandSectionElement[..^1];
+						string detailSectionId = expandSectionElement.Substring( 0, expandSectionElement.Length - 1 );
 						if ( detailSectionId != null ) 
 						{
 							this.currentElement_ = htmlDocument.GetElementById(detailSectionId);

@@ -36,5 +36,16 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         /// <summary>True when the drawing was opened from a file that may not be written.</summary>
         public bool IsReadOnly { get; }
+
+        public DocumentLock LockDocument()
+        {
+            return new DocumentLock();
+        }
+
+        /// <summary>Closes the document without saving; the one opened before it is active again.</summary>
+        public void CloseAndDiscard()
+        {
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Close(this);
+        }
     }
 }

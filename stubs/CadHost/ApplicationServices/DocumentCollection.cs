@@ -2,6 +2,8 @@
 // Opening the next closes the one before, with the collection's events.
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
+using Autodesk.AutoCAD.DatabaseServices;
 
 namespace Autodesk.AutoCAD.ApplicationServices
 {
@@ -28,6 +30,45 @@ namespace Autodesk.AutoCAD.ApplicationServices
                 if (active != null)
                     DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(active));
             }
+        }
+
+        private readonly List<Document> behind = new List<Document>();
+
+        /// <summary>Opens the drawing file as the active document (the one before waits behind it). In recover mode
+        /// (Internal.Utils) what can't be read is left out and, with AUDITCTL 1, listed in its audit log beside it
+        /// (<name>.adt); a file with nothing that can be read is not recoverable.</summary>
+        public Document Open(string fileName, bool forReadOnly)
+        {
+            Document current = active;
+            var audit = Autodesk.AutoCAD.Internal.Utils.RecoverRequestedMode ? new List<string>() : null;
+            Database db;
+            try
+            {
+                db = Database.Read(fileName, audit);
+            }
+            catch (System.FormatException)
+            {
+                throw new Autodesk.AutoCAD.Runtime.Exception(audit != null ? Autodesk.AutoCAD.Runtime.ErrorStatus.DwgNotRecoverable : Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput);
+            }
+            if (audit != null && current != null && (short)current.Database.GetSystemVariable("AUDITCTL") == 1)
+                System.IO.File.WriteAllLines(System.IO.Path.ChangeExtension(fileName, ".adt"), new[] { "Recovering " + fileName }
+                    .Concat(audit).Concat(new[] { audit.Count + " errors found, " + audit.Count + " fixed" }));
+            var doc = new Document(System.IO.Path.GetFileName(fileName), db, current?.Editor, forReadOnly || new System.IO.FileInfo(fileName).IsReadOnly);
+            if (current != null)
+                behind.Add(current);
+            active = null;
+            MdiActiveDocument = doc;
+            return doc;
+        }
+
+        internal void Close(Document document)
+        {
+            if (document != active)
+                return;
+            DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(active));
+            active = behind.Count == 0 ? null : behind[behind.Count - 1];
+            if (behind.Count > 0)
+                behind.RemoveAt(behind.Count - 1);
         }
 
         public IEnumerator GetEnumerator()

@@ -15,6 +15,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The file of an external reference.</summary>
         public string PathName { get; set; }
 
+        /// <summary>An external reference's file, found as it is named or beside the drawing that holds it.</summary>
+        private string XrefFile
+        {
+            get
+            {
+                if (string.IsNullOrEmpty(PathName))
+                    return null;
+                string beside = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Database.Filename) ?? "", System.IO.Path.GetFileName(PathName));
+                return System.IO.File.Exists(PathName) ? System.IO.Path.GetFullPath(PathName) : System.IO.File.Exists(beside) ? beside : null;
+            }
+        }
+
+        public XrefStatus XrefStatus => !IsFromExternalReference ? XrefStatus.NotAnXref : XrefFile == null ? XrefStatus.FileNotFound : XrefStatus.Resolved;
+
+        /// <summary>The referenced drawing, read from its file; none for a reference that isn't resolved.</summary>
+        public Database GetXrefDatabase(bool includeUnresolved)
+        {
+            return XrefStatus == XrefStatus.Resolved ? Database.Read(XrefFile, new List<string>()) : null;
+        }
+
         public bool IsLayout => Name == ModelSpace || Name == PaperSpace;
 
         public bool IsDependent => Name.Contains("|");

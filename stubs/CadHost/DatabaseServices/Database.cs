@@ -59,6 +59,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SETBYLAYERMODE", (short)255 },
             { "PSTYLEMODE", (short)1 },
             { "CMDDIA", (short)1 },
+            { "SDI", (short)0 },
+            { "AUDITCTL", (short)0 },
+            { "ISAVEBAK", (short)1 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -84,17 +87,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 { new MlineStyleElement(-0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false } } }, 0x18);
             TransactionManager = new TransactionManager(this);
             AddObject(layerTable, 2);
-            layerTable.Enter(new LayerTableRecord { Name = "0" }, 0x10);
-            AddObject(linetypeTable, 5);
-            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByBlock" }, 0x14);
-            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByLayer" }, 0x15);
-            linetypeTable.Enter(new LinetypeTableRecord { Name = "Continuous" }, 0x16);
-            blockTable.Enter(paperSpace, 0x1E);
+            layerTable.Enter(new LayerTableRecord { Name = "0" }, 3);
+            AddObject(linetypeTable, 4);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByBlock" }, 5);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByLayer" }, 6);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "Continuous" }, 7);
+            blockTable.Enter(paperSpace, 8);
             layouts[0].BlockTableRecordId = modelSpace.ObjectId;
             layouts[1].BlockTableRecordId = paperSpace.ObjectId;
-            AddObject(layouts[0], 0x1A);
-            AddObject(layouts[1], 0x1D);
-            AddObject(LayerStatesDictionary, 0x1B);
+            AddObject(layouts[0], 0xA);
+            AddObject(layouts[1], 0xB);
+            AddObject(LayerStatesDictionary, 0xC);
             LayerStateManager = new LayerStateManager(this);
         }
 
@@ -249,9 +252,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         private static string Pt(double x, double y, double z) => Num(x) + "," + Num(y) + "," + Num(z);
 
-        internal static Database Read(string path)
+        /// <summary>Reads the drawing file; with an audit list (recover), a line that can't be read is left out and
+        /// noted there, and only a file with nothing that can be read fails.</summary>
+        internal static Database Read(string path, List<string> audit = null)
         {
-            var db = new Database();
+            var db = new Database { Filename = Path.GetFullPath(path) };
+            int readLines = 0, allLines = 0;
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -262,10 +268,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     continue;
                 string[] parts = line.Split(new[] { ' ', '\t' }, StringSplitOptions.RemoveEmptyEntries);
                 string kind = parts[0].ToUpperInvariant();
+                allLines++;
                 try
                 {
-                    if (kind == "SYSVAR" && parts.Length >= 3)
-                        db.SetSystemVariable(parts[1], line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
+                    if (kind == "SYSVAR" && parts.Length >= 2)
+                        db.SetSystemVariable(parts[1], parts.Length == 2 ? "" : line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
                     else if (kind == "IMAGE" && parts.Length >= 3)
                         db.AddEntity(new RasterImage { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
                     else if (kind == "REGAPP" && parts.Length == 2)
@@ -372,6 +379,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 }
                 catch (System.Exception ex) when (!(ex is IOException))
                 {
+                    if (audit != null)
+                    {
+                        audit.Add("Line " + lineNo + ": " + line + " - " + ex.Message + ": left out");
+                        continue;
+                    }
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
@@ -380,7 +392,30 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             foreach (var pair in xdata)
                 pair.Key.XData = new ResultBuffer(pair.Value.ToArray());
+            if (audit != null && allLines > 0 && audit.Count == allLines)
+                throw new FormatException(path + ": nothing in it can be read");
             return db;
+        }
+
+        /// <summary>The file the drawing was read from or last saved to.</summary>
+        public string Filename { get; private set; } = "";
+
+        /// <summary>Writes the drawing to the file; with ISAVEBAK 1 a file that is there is kept as .bak first.</summary>
+        public void SaveAs(string fileName, bool bBakAndRename, DwgVersion version, object security)
+        {
+            if ((short)GetSystemVariable("ISAVEBAK") == 1 && File.Exists(fileName))
+                File.Copy(fileName, Path.ChangeExtension(fileName, ".bak"), true);
+            Write(fileName);
+            Filename = Path.GetFullPath(fileName);
+        }
+
+        /// <summary>The drawing (node 0) and its external reference blocks.</summary>
+        public XrefGraph GetHostDwgXrefGraph(bool includeGhosts)
+        {
+            var nodes = new List<XrefGraphNode> { new XrefGraphNode(Path.GetFileNameWithoutExtension(Filename), ObjectId.Null) };
+            foreach (BlockTableRecord b in blockTable.Select(id => (BlockTableRecord)GetObject(id)).Where(b => b.IsFromExternalReference && !b.IsErased))
+                nodes.Add(new XrefGraphNode(b.Name, b.ObjectId));
+            return new XrefGraph(nodes);
         }
 
         internal void Write(string path)
