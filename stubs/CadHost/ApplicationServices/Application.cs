@@ -17,6 +17,12 @@ namespace Autodesk.AutoCAD.ApplicationServices
             return ShowModalDialog(null, formToShow);
         }
 
+        /// <summary>With the owner's window handle (none here) and whether the dialog keeps its last place.</summary>
+        public static DialogResult ShowModalDialog(System.IntPtr owner, Form formToShow, bool persistSizeAndPosition)
+        {
+            return ShowModalDialog(null, formToShow);
+        }
+
         public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow)
         {
             DeferButtonResults(formToShow, formToShow);

@@ -29,6 +29,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The attributes of the reference (the stand-in's references carry none).</summary>
         public AttributeCollection AttributeCollection { get; } = new AttributeCollection();
 
+        /// <summary>Copies of the block's entities, placed as the reference shows them; they are in no drawing.</summary>
+        public void Explode(DBObjectCollection entitySet)
+        {
+            foreach (ObjectId id in (BlockTableRecord)Database.GetObject(BlockTableRecord))
+            {
+                var copy = (Entity)((Entity)Database.GetObject(id)).Clone();
+                copy.LayerId = ((Entity)Database.GetObject(id)).LayerId;
+                copy.TransformBy(BlockTransform);
+                entitySet.Add(copy);
+            }
+        }
+
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 
         public override void TransformBy(Matrix3d transform)

@@ -79,6 +79,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId Id => ObjectId;
 
+        public Autodesk.AutoCAD.Runtime.RXClass GetRXClass()
+        {
+            return Autodesk.AutoCAD.Runtime.RXObject.GetClass(GetType());
+        }
+
+        /// <summary>The protocol extension of the class that the object answers to (3D solids: the interference check); zero for none.</summary>
+        public IntPtr QueryX(Autodesk.AutoCAD.Runtime.RXClass protocolClass)
+        {
+            return this is Solid3d && protocolClass.Type.IsAssignableFrom(typeof(InterferenceProtocolExtension)) ? InterferenceProtocolExtension.Solids.Pointer : IntPtr.Zero;
+        }
+
         /// <summary>The object that holds this one (an entity's block).</summary>
         public ObjectId OwnerId { get; internal set; }
 

@@ -62,6 +62,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SDI", (short)0 },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
+            { "CECOLOR", "BYLAYER" },
+            { "INTERFERECOLOR", "1" },
+            { "INTERFEREOBJVS", "Realistic" },
+            { "INTERFEREVPVS", "3D Wireframe" },
+            { "VSCURRENT", "2D Wireframe" },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -99,6 +104,71 @@ namespace Autodesk.AutoCAD.DatabaseServices
             AddObject(layouts[1], 0xB);
             AddObject(LayerStatesDictionary, 0xC);
             LayerStateManager = new LayerStateManager(this);
+            AddObject(new DBVisualStyle { Name = "2D Wireframe" }, 0xD);
+            AddObject(new DBVisualStyle { Name = "3D Wireframe", Is3d = true }, 0xE);
+            AddObject(new DBVisualStyle { Name = "Realistic", Is3d = true }, 0xF);
+        }
+
+        internal IEnumerable<DBVisualStyle> VisualStyles => objects.Values.OfType<DBVisualStyle>();
+
+        public System.Collections.Generic.List<string> GetVisualStyleList() => VisualStyles.Select(v => v.Name).ToList();
+
+        private ObjectId VisualStyle(string name) => VisualStyles.First(v => v.Name.Equals(name, StringComparison.OrdinalIgnoreCase)).ObjectId;
+
+        /// <summary>The visual style of interference objects (INTERFEREOBJVS).</summary>
+        public ObjectId Interfereobjvs
+        {
+            get { return VisualStyle((string)GetSystemVariable("INTERFEREOBJVS")); }
+            set { SetSystemVariable("INTERFEREOBJVS", ((DBVisualStyle)GetObject(value)).Name); }
+        }
+
+        /// <summary>The viewport's visual style during an interference check (INTERFEREVPVS).</summary>
+        public ObjectId Interferevpvs
+        {
+            get { return VisualStyle((string)GetSystemVariable("INTERFEREVPVS")); }
+            set { SetSystemVariable("INTERFEREVPVS", ((DBVisualStyle)GetObject(value)).Name); }
+        }
+
+        /// <summary>The colour of interference objects (INTERFERECOLOR).</summary>
+        public Autodesk.AutoCAD.Colors.Color Interferecolor
+        {
+            get { return Autodesk.AutoCAD.Colors.Color.Parse((string)GetSystemVariable("INTERFERECOLOR")); }
+            set { SetSystemVariable("INTERFERECOLOR", value.ToString()); }
+        }
+
+        /// <summary>The colour of new objects (CECOLOR).</summary>
+        public Autodesk.AutoCAD.Colors.Color Cecolor
+        {
+            get { return Autodesk.AutoCAD.Colors.Color.Parse((string)GetSystemVariable("CECOLOR")); }
+            set { SetSystemVariable("CECOLOR", value.ToString()); }
+        }
+
+        /// <summary>Copies the entities into the owner block (of this drawing); the mapping gets each copy.</summary>
+        public void DeepCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, bool deferTranslation)
+        {
+            var owner = (BlockTableRecord)GetObject(id);
+            foreach (ObjectId source in identifiers)
+            {
+                var copy = (Entity)((Entity)source.Database.GetObject(source)).Clone();
+                if (copy.LayerId.Database != this)
+                    copy.LayerId = LayerZero;
+                mapping.Add(new IdPair(source, owner.AppendEntity(copy), true));
+            }
+        }
+
+        /// <summary>Copies entities of another drawing (an external reference's) into the owner block.</summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            DeepCloneObjects(identifiers, id, mapping, deferTranslation);
+        }
+
+        /// <summary>External references' symbols keep their own names here: nothing to restore.</summary>
+        public void RestoreOriginalXrefSymbols()
+        {
+        }
+
+        public void RestoreForwardingXrefSymbols()
+        {
         }
 
         public ObjectId LayerTableId => layerTable.ObjectId;

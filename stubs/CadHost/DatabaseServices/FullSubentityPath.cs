@@ -9,7 +9,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public FullSubentityPath(ObjectId[] objectIds, SubentityId subentId)
         {
             ids = (ObjectId[])objectIds.Clone();
+            SubentId = subentId;
         }
+
+        public SubentityId SubentId { get; }
 
         public ObjectId[] GetObjectIds()
         {

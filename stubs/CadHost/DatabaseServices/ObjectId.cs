@@ -25,6 +25,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
         }
 
+        public bool IsEffectivelyErased => IsErased;
+
         public bool IsErased => !IsNull && Database.GetObject(this).IsErased;
 
         public Database Database { get; }

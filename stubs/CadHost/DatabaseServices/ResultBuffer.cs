@@ -24,9 +24,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return values.ToArray();
         }
 
-        public IEnumerator<TypedValue> GetEnumerator()
+        public ResultBufferEnumerator GetEnumerator()
         {
-            return values.GetEnumerator();
+            return new ResultBufferEnumerator(values.GetEnumerator());
+        }
+
+        IEnumerator<TypedValue> IEnumerable<TypedValue>.GetEnumerator()
+        {
+            return GetEnumerator();
         }
 
         IEnumerator IEnumerable.GetEnumerator()

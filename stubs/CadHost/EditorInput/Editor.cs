@@ -109,6 +109,12 @@ namespace Autodesk.AutoCAD.EditorInput
                 if (picks.All(p => p != null))
                 {
                     var ids = picks.Select(p => p[0]).ToList();
+                    if (SelectionAdded != null)
+                    {
+                        var added = new SelectionAddedEventArgs(ids.ToArray());
+                        SelectionAdded(this, added);
+                        ids = ids.Where((id, i) => !added.Removed.Contains(i)).ToList();
+                    }
                     if (options.RejectObjectsOnLockedLayers)
                     {
                         int locked = ids.RemoveAll(id => ((LayerTableRecord)id.Database.GetObject(((Entity)id.Database.GetObject(id)).LayerId)).IsLocked);
@@ -158,6 +164,12 @@ namespace Autodesk.AutoCAD.EditorInput
                 space = db.GetObject(id) is BlockReference r ? r.BlockTableRecord : ObjectId.Null;
                 if (space.IsNull && path.Count < handles.Split('>').Length)
                     return null;
+            }
+            if (Rollover != null)
+            {
+                var over = new RolloverEventArgs(new FullSubentityPath(path.ToArray(), new SubentityId()));
+                Rollover(this, over);
+                WriteMessage("[rollover: " + string.Join(">", over.Highlighted.GetObjectIds().Select(id => id.Handle.ToString())) + "]\n");
             }
             var e2 = new PointMonitorEventArgs(new InputPointContext(new[] { new FullSubentityPath(path.ToArray(), new SubentityId()) }));
             PointMonitor?.Invoke(this, e2);
@@ -306,6 +318,21 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             string message = options.Message ?? "";
             return message.TrimEnd().EndsWith(":") ? message + " " : message + ": ";
+        }
+
+        public event RolloverEventHandler Rollover;
+
+        /// <summary>Raised with the picks of a selection before they are added; a handler may take some out.</summary>
+        public event SelectionAddedEventHandler SelectionAdded;
+
+        /// <summary>The objects selected before a command: there is no pick-first selection here.</summary>
+        public void SetImpliedSelection(ObjectId[] selectedObjects)
+        {
+        }
+
+        public ViewTableRecord GetCurrentView()
+        {
+            return new ViewTableRecord();
         }
 
         public Document Document => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;

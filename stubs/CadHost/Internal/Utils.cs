@@ -2,6 +2,9 @@
 // opening a drawing, the status bar's progress meter (written to the command line), viewport visual
 // styles and views (there is no screen: zoom, pan and orbit are told on the command line).
 using System;
+using System.Linq;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
 
 namespace Autodesk.AutoCAD.Internal
 {
@@ -21,6 +24,89 @@ namespace Autodesk.AutoCAD.Internal
         public static void SetRecoverRequestedMode(bool mode)
         {
             RecoverRequestedMode = mode;
+        }
+
+        private static void Tell(string message)
+        {
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[" + message + "]");
+        }
+
+        private static Database Db => HostApplicationServices.WorkingDatabase;
+
+        public static bool SetApplicationStatusBarProgressMeter(string label, int minPos, int maxPos)
+        {
+            Tell(label + " (0 of " + maxPos + ")");
+            return true;
+        }
+
+        public static void SetApplicationStatusBarProgressMeter(int pos)
+        {
+        }
+
+        public static void RestoreApplicationStatusBar()
+        {
+        }
+
+        /// <summary>The visual style of the current viewport (VSCURRENT).</summary>
+        public static ObjectId GetCurrentViewportVisualStyleId()
+        {
+            return visualStyleId((string)Db.GetSystemVariable("VSCURRENT"));
+        }
+
+        public static void SetCurrentViewportVisualStyle(ObjectId visualStyleId)
+        {
+            Db.SetSystemVariable("VSCURRENT", visualStyleName(visualStyleId));
+        }
+
+        public static ObjectId visualStyleId(string name)
+        {
+            return Db.VisualStyles.First(v => v.Name.Equals(name, StringComparison.OrdinalIgnoreCase)).ObjectId;
+        }
+
+        public static string visualStyleName(ObjectId id)
+        {
+            return ((DBVisualStyle)id.Database.GetObject(id)).Name;
+        }
+
+        public static bool Is3dVisualStyle(string name)
+        {
+            return Db.VisualStyles.Any(v => v.Is3d && v.Name.Equals(name, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public static void Zoom()
+        {
+            Tell("zoom");
+        }
+
+        public static void ZoomObjects(bool perspective)
+        {
+            Tell("zoom to the selected objects");
+        }
+
+        public static void Pan()
+        {
+            Tell("pan");
+        }
+
+        public static void Orbit()
+        {
+            Tell("orbit");
+        }
+
+        public static void VpMaxCommand()
+        {
+        }
+
+        public static void VpMinCommand()
+        {
+        }
+
+        /// <summary>The question whether meshes are turned into solids: answered on the command line.</summary>
+        public static MeshConversionType ShowMeshConversionTaskDialog()
+        {
+            PromptResult r = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+                .GetKeywords("\nConvert the meshes to solids [Convert/Cancel]", "Convert", "Cancel");
+            return r.Status == PromptStatus.OK && r.StringResult == "Convert" ? MeshConversionType.EnclosedSolid : MeshConversionType.Cancel;
         }
     }
 }

@@ -22,5 +22,20 @@ namespace Autodesk.AutoCAD.Internal.Forms
         {
             Autodesk.AutoCAD.ApplicationServices.Application.InvokeHelp(null, HelpTopic);
         }
+
+        /// <summary>The prefix of the topics of the dialog's controls.</summary>
+        public string HelpPrefix { get; set; }
+
+        public void InvokeHelp(string helpTopic)
+        {
+            Autodesk.AutoCAD.ApplicationServices.Application.InvokeHelp(null, helpTopic);
+        }
+
+        private readonly ToolTip toolTip = new ToolTip();
+
+        public void SetToolTip(Control control, string caption)
+        {
+            toolTip.SetToolTip(control, caption);
+        }
     }
 }

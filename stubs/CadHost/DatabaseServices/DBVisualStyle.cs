@@ -1,0 +1,10 @@
+// Stand-in for the CAD system: a visual style of the drawing (its name; whether it shows 3D shading).
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public sealed class DBVisualStyle : DBObject
+    {
+        public string Name { get; internal set; }
+
+        internal bool Is3d { get; set; }
+    }
+}
