@@ -22,7 +22,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             get { return xdata.Length == 0 ? null : new ResultBuffer(xdata); }
             set
             {
-                var groups = Groups(value?.AsArray() ?? new TypedValue[0]);
+                // A string value (code 1000) is kept as the text of what it was given (a handle, say).
+                var groups = Groups((value?.AsArray() ?? new TypedValue[0]).Select(v => v.TypeCode == (short)DxfCode.ExtendedDataAsciiString && !(v.Value is string)
+                    ? new TypedValue(v.TypeCode, Convert.ToString(v.Value, System.Globalization.CultureInfo.InvariantCulture)) : v).ToArray());
                 foreach (string app in groups.Select(g => (string)g[0].Value))
                     if (Database != null && !Database.HasRegApp(app))
                         throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.RegisteredApplicationIdNotFound);
