@@ -67,6 +67,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "INTERFEREOBJVS", "Realistic" },
             { "INTERFEREVPVS", "3D Wireframe" },
             { "VSCURRENT", "2D Wireframe" },
+            { "GRIPS", (short)2 },
+            { "GTAUTO", (short)1 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);

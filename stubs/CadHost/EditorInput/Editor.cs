@@ -169,7 +169,6 @@ namespace Autodesk.AutoCAD.EditorInput
             {
                 var over = new RolloverEventArgs(new FullSubentityPath(path.ToArray(), new SubentityId()));
                 Rollover(this, over);
-                WriteMessage("[rollover: " + string.Join(">", over.Highlighted.GetObjectIds().Select(id => id.Handle.ToString())) + "]\n");
             }
             var e2 = new PointMonitorEventArgs(new InputPointContext(new[] { new FullSubentityPath(path.ToArray(), new SubentityId()) }));
             PointMonitor?.Invoke(this, e2);
@@ -248,7 +247,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public PromptResult GetString(PromptStringOptions options)
         {
-            string answer = Ask(Message(options) + (string.IsNullOrEmpty(options.DefaultValue) ? "" : " <" + options.DefaultValue + ">"));
+            string answer = Ask(Message(options, options.DefaultValue));
             if (answer == null)
                 return new PromptResult(PromptStatus.Cancel, null);
             return new PromptResult(PromptStatus.OK, answer.Length == 0 && options.DefaultValue != null ? options.DefaultValue : answer);
@@ -258,7 +257,7 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             while (true)
             {
-                string answer = Ask(Message(options) + (options.UseDefaultValue ? " <" + options.DefaultValue + ">" : ""));
+                string answer = Ask(Message(options, options.UseDefaultValue ? options.DefaultValue.ToString() : null));
                 if (answer == null)
                     return new PromptIntegerResult(PromptStatus.Cancel, 0, null);
                 if (answer.Length == 0 && (options.UseDefaultValue || options.AllowNone))
@@ -314,10 +313,13 @@ namespace Autodesk.AutoCAD.EditorInput
             return new PromptResult(prompts.LastStatus, null);
         }
 
-        private static string Message(PromptOptions options)
+        /// <summary>The prompt's message, with the default that an empty answer takes, ending in ": ".</summary>
+        private static string Message(PromptOptions options, string defaultValue = null)
         {
-            string message = options.Message ?? "";
-            return message.TrimEnd().EndsWith(":") ? message + " " : message + ": ";
+            string message = (options.Message ?? "").TrimEnd();
+            if (message.EndsWith(":"))
+                message = message.Substring(0, message.Length - 1);
+            return message + (string.IsNullOrEmpty(defaultValue) ? "" : " <" + defaultValue + ">") + ": ";
         }
 
         public event RolloverEventHandler Rollover;

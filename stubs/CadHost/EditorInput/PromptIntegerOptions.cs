@@ -12,7 +12,14 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public bool AllowNone { get; set; }
 
-        public int DefaultValue { get; set; }
+        private int defaultValue;
+
+        /// <summary>The value that an empty answer takes (setting it makes it used).</summary>
+        public int DefaultValue
+        {
+            get { return defaultValue; }
+            set { defaultValue = value; UseDefaultValue = true; }
+        }
 
         public bool UseDefaultValue { get; set; }
 
