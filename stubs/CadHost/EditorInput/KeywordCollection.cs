@@ -40,12 +40,14 @@ namespace Autodesk.AutoCAD.EditorInput
             keywords.Clear();
         }
 
-        /// <summary>The global name of the keyword that the answer names (its global or local name, or the start of
-        /// one alone); null for none.</summary>
+        /// <summary>The global name of the keyword that the answer names (its global or local name, its capitals, or
+        /// the start of one alone); null for none.</summary>
         internal string Match(string answer)
         {
             var enabled = keywords.Where(k => k.Enabled).ToList();
-            Keyword exact = enabled.FirstOrDefault(k => k.GlobalName.Equals(answer, StringComparison.OrdinalIgnoreCase) || k.LocalName.Equals(answer, StringComparison.OrdinalIgnoreCase));
+            // A keyword is named in full or by its capital letters ("X" for eXit).
+            Keyword exact = enabled.FirstOrDefault(k => k.GlobalName.Equals(answer, StringComparison.OrdinalIgnoreCase) || k.LocalName.Equals(answer, StringComparison.OrdinalIgnoreCase)
+                || new string(k.LocalName.Where(char.IsUpper).ToArray()).Equals(answer, StringComparison.OrdinalIgnoreCase));
             if (exact != null)
                 return exact.GlobalName;
             var starts = enabled.Where(k => k.LocalName.StartsWith(answer, StringComparison.OrdinalIgnoreCase)).ToList();
