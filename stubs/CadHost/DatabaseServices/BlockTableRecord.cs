@@ -15,15 +15,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The file of an external reference.</summary>
         public string PathName { get; set; }
 
-        /// <summary>An external reference's file, found as it is named or beside the drawing that holds it.</summary>
+        /// <summary>An external reference's file: its path (a relative one from the folder of the drawing that holds it),
+        /// else a file of its name beside that drawing.</summary>
         private string XrefFile
         {
             get
             {
                 if (string.IsNullOrEmpty(PathName))
                     return null;
-                string beside = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Database.Filename) ?? "", System.IO.Path.GetFileName(PathName));
-                return System.IO.File.Exists(PathName) ? System.IO.Path.GetFullPath(PathName) : System.IO.File.Exists(beside) ? beside : null;
+                string folder = System.IO.Path.GetDirectoryName(Database.Filename) ?? "";
+                string named = System.IO.Path.Combine(folder, PathName), beside = System.IO.Path.Combine(folder, System.IO.Path.GetFileName(PathName));
+                return System.IO.File.Exists(named) ? System.IO.Path.GetFullPath(named) : System.IO.File.Exists(beside) ? beside : null;
             }
         }
 

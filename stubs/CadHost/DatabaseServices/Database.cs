@@ -59,9 +59,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SETBYLAYERMODE", (short)255 },
             { "PSTYLEMODE", (short)1 },
             { "CMDDIA", (short)1 },
-            { "SDI", (short)0 },
-            { "AUDITCTL", (short)0 },
-            { "ISAVEBAK", (short)1 },
             { "CECOLOR", "BYLAYER" },
             { "INTERFERECOLOR", "1" },
             { "INTERFEREOBJVS", "Realistic" },
@@ -72,6 +69,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
+
+        /// <summary>The host's own variables, the same for every drawing (kept in its settings, not in the drawing file).</summary>
+        private static readonly Dictionary<string, object> HostVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
+        {
+            { "SDI", (short)0 },
+            { "AUDITCTL", (short)0 },
+            { "ISAVEBAK", (short)1 },
+        };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
         private readonly BlockTable blockTable = new BlockTable();
@@ -300,7 +305,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal object GetSystemVariable(string name)
         {
             object value;
-            if (!systemVariables.TryGetValue(name, out value))
+            if (!systemVariables.TryGetValue(name, out value) && !HostVariables.TryGetValue(name, out value))
                 throw new ArgumentException("Unknown system variable: " + name);
             return value;
         }
@@ -308,7 +313,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal void SetSystemVariable(string name, object value)
         {
             object current = GetSystemVariable(name);
-            systemVariables[name] = Convert.ChangeType(value, current.GetType(), CultureInfo.InvariantCulture);
+            (HostVariables.ContainsKey(name) ? HostVariables : systemVariables)[name] = Convert.ChangeType(value, current.GetType(), CultureInfo.InvariantCulture);
         }
 
         private static Point3d ReadPoint(string text)
