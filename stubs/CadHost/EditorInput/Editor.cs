@@ -66,17 +66,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public PromptPointResult GetPoint(string message)
         {
-            while (true)
-            {
-                string answer = Ask(message + ": ");
-                if (answer == null)
-                    return new PromptPointResult(PromptStatus.Cancel, Point3d.Origin);
-                if (answer.Length == 0)
-                    return new PromptPointResult(PromptStatus.None, Point3d.Origin);
-                if (Point3d.TryParse(answer, out Point3d point))
-                    return new PromptPointResult(PromptStatus.OK, point);
-                WriteMessage("\nInvalid point.");
-            }
+            return GetPoint(new PromptPointOptions(message) { AllowNone = true });
         }
 
         public PromptSelectionResult GetSelection(PromptSelectionOptions options)
@@ -132,18 +122,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public PromptNestedEntityResult GetNestedEntity(string message)
         {
-            while (true)
-            {
-                string answer = Ask(message + ": ");
-                if (answer == null)
-                    return new PromptNestedEntityResult(PromptStatus.Cancel, ObjectId.Null, new ObjectId[0]);
-                if (answer.Length == 0)
-                    return new PromptNestedEntityResult(PromptStatus.None, ObjectId.Null, new ObjectId[0]);
-                ObjectId[] path = Pick(answer);
-                if (path != null)
-                    return new PromptNestedEntityResult(PromptStatus.OK, path[path.Length - 1], path.Take(path.Length - 1).Reverse().ToArray());
-                WriteMessage("*Invalid selection*\n");
-            }
+            return GetNestedEntity(new PromptNestedEntityOptions(message) { AllowNone = true });
         }
 
         /// <summary>The path (outermost first) that "h1>h2>..." names: an entity of model space, then each an entity
