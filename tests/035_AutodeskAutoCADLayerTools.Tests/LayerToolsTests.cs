@@ -92,6 +92,14 @@ namespace LayerTools.Tests
         }
 
         [Fact]
+        public void LayfrzInAViewportOfTheLayoutFreezesTheLayerThereOnly()
+        {
+            var run = RunWith("SYSVAR TILEMODE 0\nSYSVAR CTAB Layout1\nSYSVAR CVPORT 2\n", "23\n\n", "LAYFRZ");
+            Assert.Contains("VIEWPORT 31 2 100,100,0 5,5 0,0,0 2 0 FROZEN=Notes", run.drawing);
+            Assert.Equal("", Layer(run.drawing, "Notes"));
+        }
+
+        [Fact]
         public void LayfrzRefusesTheCurrentLayer()
         {
             var run = RunWith("SYSVAR CLAYER Notes\n", "23\n\n", "LAYFRZ");
