@@ -10,6 +10,51 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public const string ModelSpace = "*Model_Space";
 
+        public const string PaperSpace = "*Paper_Space";
+
+        /// <summary>The file of an external reference.</summary>
+        public string PathName { get; set; }
+
+        /// <summary>An external reference's file: its path (a relative one from the folder of the drawing that holds it),
+        /// else a file of its name beside that drawing.</summary>
+        private string XrefFile
+        {
+            get
+            {
+                if (string.IsNullOrEmpty(PathName))
+                    return null;
+                string folder = System.IO.Path.GetDirectoryName(Database.Filename) ?? "";
+                string named = System.IO.Path.Combine(folder, PathName), beside = System.IO.Path.Combine(folder, System.IO.Path.GetFileName(PathName));
+                return System.IO.File.Exists(named) ? System.IO.Path.GetFullPath(named) : System.IO.File.Exists(beside) ? beside : null;
+            }
+        }
+
+        public XrefStatus XrefStatus => !IsFromExternalReference ? XrefStatus.NotAnXref : XrefFile == null ? XrefStatus.FileNotFound : XrefStatus.Resolved;
+
+        /// <summary>The referenced drawing, read from its file; none for a reference that isn't resolved.</summary>
+        public Database GetXrefDatabase(bool includeUnresolved)
+        {
+            return XrefStatus == XrefStatus.Resolved ? Database.Read(XrefFile, new List<string>()) : null;
+        }
+
+        public bool IsLayout => Name == ModelSpace || Name == PaperSpace;
+
+        public bool IsDependent => Name.Contains("|");
+
+        public bool IsFromOverlayReference => false;
+
+        /// <summary>Moves the entities into this block from the blocks that hold them.</summary>
+        public void AssumeOwnershipOf(ObjectIdCollection entitiesToMove)
+        {
+            foreach (ObjectId id in entitiesToMove)
+            {
+                var e = (Entity)Database.GetObject(id);
+                ((BlockTableRecord)Database.GetObject(e.OwnerId)).Entities.Remove(id);
+                e.OwnerId = ObjectId;
+                Entities.Add(id);
+            }
+        }
+
         internal List<ObjectId> Entities { get; private set; } = new List<ObjectId>();
 
         public bool IsFromExternalReference { get; internal set; }

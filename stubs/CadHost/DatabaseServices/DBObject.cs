@@ -22,7 +22,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             get { return xdata.Length == 0 ? null : new ResultBuffer(xdata); }
             set
             {
-                var groups = Groups(value?.AsArray() ?? new TypedValue[0]);
+                // A string value (code 1000) is kept as the text of what it was given (a handle, say).
+                var groups = Groups((value?.AsArray() ?? new TypedValue[0]).Select(v => v.TypeCode == (short)DxfCode.ExtendedDataAsciiString && !(v.Value is string)
+                    ? new TypedValue(v.TypeCode, Convert.ToString(v.Value, System.Globalization.CultureInfo.InvariantCulture)) : v).ToArray());
                 foreach (string app in groups.Select(g => (string)g[0].Value))
                     if (Database != null && !Database.HasRegApp(app))
                         throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.RegisteredApplicationIdNotFound);
@@ -74,6 +76,47 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public bool IsErased { get; private set; }
+
+        public Handle Handle => ObjectId.Handle;
+
+        public ObjectId Id => ObjectId;
+
+        public Autodesk.AutoCAD.Runtime.RXClass GetRXClass()
+        {
+            return Autodesk.AutoCAD.Runtime.RXObject.GetClass(GetType());
+        }
+
+        /// <summary>The protocol extension of the class that the object answers to (3D solids: the interference check); zero for none.</summary>
+        public IntPtr QueryX(Autodesk.AutoCAD.Runtime.RXClass protocolClass)
+        {
+            return this is Solid3d && protocolClass.Type.IsAssignableFrom(typeof(InterferenceProtocolExtension)) ? InterferenceProtocolExtension.Solids.Pointer : IntPtr.Zero;
+        }
+
+        /// <summary>The object that holds this one (an entity's block).</summary>
+        public ObjectId OwnerId { get; internal set; }
+
+        public void Erase()
+        {
+            Erase(true);
+        }
+
+        /// <summary>Objects are always open for write in the stand-in.</summary>
+        public void UpgradeOpen()
+        {
+        }
+
+        public void DowngradeOpen()
+        {
+        }
+
+        /// <summary>A copy of the object that is in no drawing yet (its xdata goes with it).</summary>
+        public virtual object Clone()
+        {
+            DBObject copy = Snapshot();
+            copy.ObjectId = ObjectId.Null;
+            copy.IsErased = false;
+            return copy;
+        }
 
         /// <summary>Marks the object erased (undone with the transaction that opened it for write).</summary>
         public void Erase(bool erasing)
