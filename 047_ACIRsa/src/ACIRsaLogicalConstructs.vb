@@ -38,6 +38,9 @@ Module Globals_Renamed
                                                 ByVal uTimeout As System.UInt32,
                                                 ByRef lpMsgResult As System.UIntPtr) As System.IntPtr
     End Function
+    Public Enum SendMessageTimeoutFlags As UInteger
+        SMTO_NORMAL = 0
+    End Enum
     ''' <summary>
     ''' Windows returns the same id for the same string in every process, so both sides can agree on
     ''' a message without sharing a constant.
@@ -152,9 +155,8 @@ Module Globals_Renamed
             Dim mainHandle As String = ret.Substring(1, ret.IndexOf("_") - 1)
             Dim mainProcessId As String = ret.Substring(mainHandle.Length + 2)
             m_bIsChildProcess = True
-            ' Only a leading "d" selects LearningInstanceSupervisor; any other first character
-            ' means Verification.
-            m_nTaskType = If(ret(0) = "d", ACITaskType.LearningInstanceSupervisor, ACITaskType.Verification)
+            ' Only a leading "d" selects the download task; any other first character means upload.
+            m_nTaskType = If(ret(0) = "d", ACITaskType.DownloadingProcess, ACITaskType.UploadingProcess)
             m_hMainProcessHandle = CType(Int32.Parse(mainHandle), System.IntPtr)
             m_sMainProcessId = mainProcessId
         Else
@@ -215,14 +217,14 @@ Module Help
         CType(helpFinder, IKChmHlp).ShowHelp(System.Reflection.Assembly.GetExecutingAssembly().Location, contextId)
         ' A new COM object is created and released on every call, so nothing stays held between
         ' calls.
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(helpFinder)
+        If System.Runtime.InteropServices.Marshal.IsComObject(helpFinder) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(helpFinder)
     End Sub
 
     Public ReadOnly Property ServicePack() As String
         Get
             Dim helpFinder As KChmHlp = New KChmHlpClass()
             Dim v As String = CType(helpFinder, IKChmHlp).ServicePack
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(helpFinder)
+            If System.Runtime.InteropServices.Marshal.IsComObject(helpFinder) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(helpFinder)
             Return v
         End Get
     End Property

@@ -110,6 +110,16 @@ Partial Public Class ACITaskMgr
     End If
   End Sub
 
+  ''' <summary>
+  ''' A worker ends itself once its main process (the holder of the main run id's mutex) is gone.
+  ''' </summary>
+  Private Sub OnACIStatusTimerEvent(sender As Object, e As System.Timers.ElapsedEventArgs)
+    If Not IsProcessAlive(GetMutexName(MainProcessId)) Then
+      StopACIStatusCheckingTimer()
+      RaiseEvent UpdateUIEvent(New UpdateUIEventArgs(EventTypeEnum.ACIRsaExit, String.Empty))
+    End If
+  End Sub
+
   Public Sub StopACIStatusCheckingTimer()
     If m_oACICheckingTimer IsNot Nothing Then
       m_oACICheckingTimer.Stop()

@@ -23,9 +23,11 @@ Public Class ProjectInstaller
     ''' Returns the installer built in InitializeComponent, which is also the one added to
     ''' Installers.
     ''' </summary>
-    Public Function get_ServiceInstaller() As ServiceInstaller Implements Galtarix.UnattendedModules.IProjectInstaller.get_ServiceInstaller
-        Return Me._serviceInstaller
-    End Function
+    Public ReadOnly Property ServiceInstaller() As ServiceInstaller Implements Galtarix.UnattendedModules.IProjectInstaller.ServiceInstaller
+        Get
+            Return Me._serviceInstaller
+        End Get
+    End Property
 
     ''' <summary>
     ''' Performs the installation defined by the WindowsPIService component.
@@ -37,7 +39,7 @@ Public Class ProjectInstaller
 
         Dim serviceKey As Microsoft.Win32.RegistryKey
         ' Opened writable, because ImagePath is changed in place.
-        serviceKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\" & get_ServiceInstaller().ServiceName, True)
+        serviceKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\" & ServiceInstaller.ServiceName, True)
 
         Try
             Dim value As String

@@ -838,6 +838,88 @@ Friend Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Applies an update on the UI thread. A worker (child process) has no window of its own to
+    ''' show: it hands the updates on to the main process, its transfers as its busy state and its
+    ''' last attempt. The workers' transfers start here, on the main process's request.
+    ''' </summary>
+    Private Sub UpdateUIEventHandling(args As UpdateUIEventArgs)
+        Dim strValue As String = If(args.EventValue Is Nothing, String.Empty, args.EventValue.ToString())
+        Select Case args.EventType
+            Case EventTypeEnum.ACIRsaExit
+                m_bACIRsaExit = True
+                System.Windows.Forms.Application.Exit()
+            Case EventTypeEnum.ACIRsaStartDownload
+                m_serverConnect.DownloadBatch()
+            Case EventTypeEnum.ACIRsaStartUpload
+                m_serverConnect.UploadBatch()
+            Case EventTypeEnum.ACIRsaTransfered
+                If IsChildProcess Then
+                    Dim dtLast As Date, nStatus As dorvolinLastConnectStatus
+                    m_serverConnect.GetLastAttemptStatus(dtLast, nStatus)
+                    m_oACITaskMgr.SendToServer(Me.Handle, TaskType, EventTypeEnum.ACIRsaTransferedExt, If(m_serverConnect.IsTranferring, "1", "0"))
+                    m_oACITaskMgr.SendToServer(Me.Handle, TaskType, EventTypeEnum.ACIRsaLastAttemptExt, String.Format("{0}_{1}", dtLast.ToBinary(), CInt(nStatus)))
+                Else
+                    lblLastSend.Text = m_serverConnect.GetLastAttempt()
+                End If
+            Case Else
+                If IsChildProcess Then
+                    m_oACITaskMgr.SendToServer(Me.Handle, TaskType, args.EventType, strValue)
+                    Return
+                End If
+                Select Case args.EventType
+                    Case EventTypeEnum.ShowControl
+                        GetControlByID(args.Control).Visible = CBool(args.EventValue)
+                    Case EventTypeEnum.EnableControl
+                        GetControlByID(args.Control).Enabled = CBool(args.EventValue)
+                    Case EventTypeEnum.ControlText
+                        GetControlByID(args.Control).Text = strValue
+                    Case EventTypeEnum.ACIRsaSetTip
+                        SetTip(strValue)
+                    Case EventTypeEnum.ACIRsaSetStatus
+                        SetStatus(strValue)
+                    Case EventTypeEnum.ACIRsaLastStatus
+                        lblLastStatus.Text = strValue
+                    Case EventTypeEnum.ACIRsaLastSend
+                        lblLastSend.Text = strValue
+                    Case EventTypeEnum.ACIRsaLastAttempt
+                        lblLastSend.Text = m_serverConnect.GetLastAttempt()
+                    Case EventTypeEnum.ACIRsaUpdateCredential
+                        UpdateCredential()
+                    Case EventTypeEnum.ACIRsaLogMessage
+                        m_serverConnect.LogErrorMessage(0, strValue)
+                End Select
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Handles a report that came by WM_COPYDATA ("task,event,value"). A worker's ready report
+    ''' ("handle_id") records its window and run id, its transfer report marks it busy or ready,
+    ''' and its last attempt becomes the main window's. Other reports update the window.
+    ''' </summary>
+    Public Sub ProcessMessage(strData As String)
+        Dim nTask As ACITaskType, nEvent As EventTypeEnum, strValue As String = Nothing
+        If Not ACITaskMgr.ParseMessage(strData, nTask, nEvent, strValue) Then Return
+        Select Case nEvent
+            Case EventTypeEnum.ACIRsaReady
+                Dim astrParts = strValue.Split("_"c)
+                m_oACITaskMgr.Handle(nTask) = New IntPtr(Long.Parse(astrParts(0)))
+                m_oACITaskMgr.Id(nTask) = astrParts(1)
+                m_oACITaskMgr(nTask) = True
+                UpdateControls()
+                StartSyncTimer()
+            Case EventTypeEnum.ACIRsaTransferedExt
+                m_oACITaskMgr(nTask) = strValue <> "1"
+                UpdateControls()
+            Case EventTypeEnum.ACIRsaLastAttemptExt
+                Dim astrParts = strValue.Split("_"c)
+                m_serverConnect.SetLastAttemptStatus(Date.FromBinary(Long.Parse(astrParts(0))), CType(CInt(astrParts(1)), dorvolinLastConnectStatus))
+                lblLastSend.Text = m_serverConnect.GetLastAttempt()
+            Case Else
+                UpdateUIEventHandling(New UpdateUIEventArgs(nEvent, strValue))
+        End Select
+    End Sub
+
     Private Sub closeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles closeToolStripMenuItem.Click
         Dim msgResult As MsgBoxResult = MsgBox(My.Resources.CheckOnClose, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, My.Resources.Rsa)
         If msgResult = vbYes Then

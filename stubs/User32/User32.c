@@ -3,6 +3,7 @@
    list view that messages could reach, so a message sent to one is answered 0 (no header, no item)
    and a posted one is not delivered (FALSE). Window message names are registered for real: each
    name gets its own id from 0xC000 up, the same id each time it is asked for. */
+#include <errno.h>
 #include <stdint.h>
 #include <stdlib.h>
 #include <string.h>
@@ -33,6 +34,19 @@ intptr_t SendMessage(void *hwnd, int msg, intptr_t wParam, intptr_t lParam)
 }
 
 int PostMessage(void *hwnd, int msg, intptr_t wParam, intptr_t lParam)
+{
+    return 0;
+}
+
+/* Part 047: a message sent to another process's window can't be delivered (no native windows):
+   0 with ERROR_INVALID_WINDOW_HANDLE (1400) as the last error. */
+intptr_t SendMessageTimeout(void *hwnd, int msg, intptr_t wParam, intptr_t lParam, unsigned flags, unsigned timeout, uintptr_t *result)
+{
+    errno = 1400;
+    return 0;
+}
+
+int SetForegroundWindow(void *hwnd)
 {
     return 0;
 }

@@ -9,8 +9,25 @@ namespace Galtarix.KHelpFinder
 	/// opens it at a topic, in the help viewer that MONO_HELP_VIEWER names (file::/topic). An
 	/// application without a help file shows nothing.
 	/// </summary>
-	public class KChmHlpClass
+	public interface IKChmHlp
 	{
+		void ShowHelp(string strApplication, int nTopicID);
+		string ServicePack { get; }
+	}
+
+	/// <summary>The help finder's COM class interface.</summary>
+	public interface KChmHlp : IKChmHlp
+	{
+	}
+
+	public class KChmHlpClass : KChmHlp
+	{
+		/// <summary>The product's service pack level.</summary>
+		public string ServicePack
+		{
+			get { return Galtarix.RENLETEC.Configuration.AscentInfo.ServicePack.ToString(); }
+		}
+
 		public void ShowHelp(string strApplication, int nTopicID)
 		{
 			if (string.IsNullOrEmpty(strApplication))

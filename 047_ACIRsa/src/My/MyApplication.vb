@@ -68,7 +68,7 @@ Namespace My
                 Dim configurationArg = Regex.IsMatch(Command(), "[-/](install|uninstall|stop)\b", RegexOptions.IgnoreCase)
                 ' Service runs, batch runs, /install, /uninstall, /stop and child processes may
                 ' run beside another copy. Only a plain desktop launch is single-instance.
-                MyBase.IsSingleInstance = Not (ApplicationState.Instance.Service Or batchArg Or configurationArg Or Globals.IsChildProcess)
+                MyBase.IsSingleInstance = Not (ApplicationState.Instance.Service Or batchArg Or configurationArg Or Globals_Renamed.IsChildProcess)
             End Set
         End Property
 
@@ -168,7 +168,7 @@ Namespace My
                         m_oService.Stop()
                         Return False
                     End If
-                ElseIf Not Globals.IsChildProcess Then
+                ElseIf Not Globals_Renamed.IsChildProcess Then
                     m_oProfile = New ProfileCapture
                     m_oProfile.InitProfileCapture()
                     m_oProfile.ProcessID = 15000
@@ -315,7 +315,7 @@ Namespace My
             m_shutdownTriggerWatcher.EnableRaisingEvents = False
             If ApplicationState.Instance.Service Then
                 m_oService.Stop()
-            ElseIf Not Globals.IsChildProcess Then
+            ElseIf Not Globals_Renamed.IsChildProcess Then
                 ' If the form was never shown, there is no window to ask, so the message loop is
                 ' ended directly.
                 If MainForm.IsHandleCreated Then

@@ -14,7 +14,8 @@ namespace Galtarix.PFCapture
 	/// <summary>The tables whose rights a profile grants.</summary>
 	public enum TableType
 	{
-		ttBatchClass = 1
+		ttBatchClass = 1,
+		App = 3
 	}
 
 	/// <summary>The rights on a table: opening (using) it and adding to it (administering).</summary>
@@ -39,6 +40,49 @@ namespace Galtarix.PFCapture
 
 		/// <summary>The module (Process.UniqueID) whose use the logon checks; that of the program by default.</summary>
 		public string ModuleUniqueID { get; set; } = Path.GetFileName((Assembly.GetEntryAssembly() ?? Assembly.GetExecutingAssembly()).Location).ToLowerInvariant();
+
+		/// <summary>The module (Process.ProcessID) whose use the logon checks: sets ModuleUniqueID from the Process table.</summary>
+		public int ProcessID
+		{
+			set
+			{
+				using (KdoRecordset oRs = m_oDatabase.QueryParameters("SELECT UniqueID FROM Process WHERE ProcessID = @p0", value))
+				{
+					if (!oRs.EOF)
+					{
+						ModuleUniqueID = oRs.FieldValueString(0);
+					}
+				}
+			}
+		}
+
+		/// <summary>
+		/// Records a logon (action 2; Param1 "1" when it was let in, "0" when refused) in the
+		/// statistics' administration audit, where the database tracks users (KGlobal.UserTracking).
+		/// </summary>
+		public void AuditLogon(string strUserID, string strPassword, bool bSuccess)
+		{
+			using (BCDBCom.BatchCatDBClient oCatalog = new BCDBCom.BatchCatDBClient())
+			{
+				oCatalog.OpenDatabase();
+				if (!oCatalog.IsUserTrackingEnabled())
+				{
+					return;
+				}
+				oCatalog.InsertActionAudit(new BCDBCom.ActionAuditRecord
+				{
+					ActionKey = 2, ActionDateTime = DateTime.Now, ModuleName = Path.GetFileNameWithoutExtension(ModuleUniqueID), ModuleUniqueID = ModuleUniqueID,
+					UserID = string.IsNullOrEmpty(strUserID) ? sm_strLoggedOnUser : strUserID, WindowsUserID = Environment.UserName,
+					MachineName = Environment.MachineName, StationID = Environment.MachineName, Param1 = bSuccess ? "1" : "0"
+				});
+			}
+		}
+
+		/// <summary>Logs the user of this process off.</summary>
+		public void Logout()
+		{
+			Logoff();
+		}
 
 		/// <summary>Opens the configured database's user profiles.</summary>
 		public void InitProfileCapture()
