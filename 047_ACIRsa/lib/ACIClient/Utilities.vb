@@ -39,24 +39,22 @@ Namespace Galtarix.UnattendedModules
             Return If(AscentInfo.InstanceID > 1, String.Format("{0} {1}", BaseServiceName, AscentInfo.InstanceID), BaseServiceName)
         End Function
 
-        Private Shared Function Transacted() As TransactedInstaller
+        ''' <summary>The module's installer, set up for the service of this name and for this program.</summary>
+        Private Shared Function Prepared(strName As String) As Installer
             Dim oInstaller = CType(Installer, Installer)
-            Installer.ServiceInstaller.ServiceName = InstanceServiceName()
-            Installer.ServiceInstaller.DisplayName = InstanceServiceName()
-            Dim oTransacted As New TransactedInstaller()
-            oTransacted.Installers.Add(oInstaller)
-            oTransacted.Context = New InstallContext(Nothing, {"/assemblypath=" & Reflection.Assembly.GetEntryAssembly().Location})
-            oInstaller.Context = oTransacted.Context
-            Return oTransacted
+            Installer.ServiceInstaller.ServiceName = strName
+            Installer.ServiceInstaller.DisplayName = strName
+            oInstaller.Context = New InstallContext()
+            oInstaller.Context.Parameters("assemblypath") = Reflection.Assembly.GetEntryAssembly().Location
+            Return oInstaller
         End Function
 
         Public Shared Sub InstallService()
-            Using oTransacted = Transacted()
-                Using oKey = Registry.LocalMachine.CreateSubKey(cm_strServicesKey & InstanceServiceName())
-                    oKey.SetValue("DisplayName", InstanceServiceName())
-                End Using
-                oTransacted.Install(New Hashtable())
+            Dim oInstaller = Prepared(InstanceServiceName())
+            Using oKey = Registry.LocalMachine.CreateSubKey(cm_strServicesKey & InstanceServiceName())
+                oKey.SetValue("DisplayName", InstanceServiceName())
             End Using
+            oInstaller.Install(New Hashtable())
             DisplayMessage.Invoke(String.Format("The service {0} is installed.", InstanceServiceName()), MessageBoxIcon.Information)
         End Sub
 
@@ -71,14 +69,11 @@ Namespace Galtarix.UnattendedModules
         End Sub
 
         Private Shared Sub Uninstall(strName As String)
-            If Not InstalledServices().Contains(strName) Then
+            If Not InstalledServices().Contains(strName, StringComparer.OrdinalIgnoreCase) Then
                 DisplayMessage.Invoke(String.Format("The service {0} is not installed.", strName), MessageBoxIcon.Exclamation)
                 Return
             End If
-            Using oTransacted = Transacted()
-                Installer.ServiceInstaller.ServiceName = strName
-                oTransacted.Uninstall(Nothing)
-            End Using
+            Prepared(strName).Uninstall(Nothing)
             Registry.LocalMachine.DeleteSubKeyTree(cm_strServicesKey & strName, False)
             DisplayMessage.Invoke(String.Format("The service {0} is uninstalled.", strName), MessageBoxIcon.Information)
         End Sub
@@ -102,11 +97,11 @@ Namespace Galtarix.UnattendedModules
             End Using
         End Sub
 
-        ''' <summary>The module's service and its instances, as the service manager lists them.</summary>
+        ''' <summary>The module's service and its instances, as the service manager lists them (names in any case).</summary>
         Private Shared Function InstalledServices() As List(Of String)
             Using oKey = Registry.LocalMachine.OpenSubKey(cm_strServicesKey.TrimEnd("\"c))
                 If oKey Is Nothing Then Return New List(Of String)
-                Return oKey.GetSubKeyNames().Where(Function(s) s = BaseServiceName OrElse s.StartsWith(BaseServiceName & " ")).ToList()
+                Return oKey.GetSubKeyNames().Where(Function(s) String.Equals(s, BaseServiceName, StringComparison.OrdinalIgnoreCase) OrElse s.StartsWith(BaseServiceName & " ", StringComparison.OrdinalIgnoreCase)).ToList()
             End Using
         End Function
 

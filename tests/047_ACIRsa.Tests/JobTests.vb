@@ -1,0 +1,102 @@
+Imports Galtarix.ACIClient
+
+''' <summary>The agent's jobs, each from the program's start.</summary>
+Public Class JobTests
+    Public Sub New()
+        Prepare()
+    End Sub
+
+    <Fact>
+    Public Sub SendsOneBatchFromTheCommandLine()
+        File.WriteAllText(Path.Combine(Outbox, "7.xml"), "<Batch Id=""7"" />")
+        File.WriteAllText(Path.Combine(Outbox, "8.xml"), "<Batch Id=""8"" />")
+
+        Assert.Equal(0, RunAgent("/b:7 /w:0 /m:0"))
+
+        Assert.Equal("<Batch Id=""7"" />", File.ReadAllText(Path.Combine(CentralData, "Batches", "7.xml")))
+        Assert.False(File.Exists(Path.Combine(Outbox, "7.xml")))
+        Assert.True(File.Exists(Path.Combine(Outbox, "8.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub RefusesToRunAtTheCentralSite()
+        WriteACConfig("<Cache />")
+        Try
+            Assert.Equal(0, RunAgent("/s"))
+        Finally
+            WriteACConfig("")
+        End Try
+        Assert.Contains(vbTab & "20003" & vbTab, File.ReadAllText(Path.Combine(ServerPath, "Logs", "err.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub InstallsAndUninstallsAnInstanceService()
+        Const strKey As String = "SYSTEM\CurrentControlSet\Services\ACIS Remote Synchronization Agent 2"
+        Assert.Equal(0, RunAgent("/install -instance:2"))
+        Using oKey = Registry.LocalMachine.OpenSubKey(strKey)
+            Assert.Equal(String.Format("""{0}"" /SERVICE -instance:2", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ACIRsa.exe")), oKey.GetValue("ImagePath"))
+        End Using
+
+        Assert.Equal(0, RunAgent("/uninstall -instance:2"))
+        Assert.Null(Registry.LocalMachine.OpenSubKey(strKey))
+    End Sub
+
+    <Fact>
+    Public Sub WorkerEndsWhenItsMainProcessIsGone()
+        Dim strToken = ConvertString2HexString(EncryptDecrypt("u1234_" & Guid.NewGuid().ToString(), True))
+        Dim oWatch = Stopwatch.StartNew()
+        Assert.Equal(0, RunAgent("-task:" & strToken, 30))
+        Assert.True(oWatch.Elapsed.TotalSeconds >= 4)
+    End Sub
+End Class
+
+''' <summary>The client's rules that the synchronization rests on, against the capture server's stand-in.</summary>
+Public Class ClientTests
+    Public Sub New()
+        Prepare()
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsRefusedAsUnauthorized()
+        SetCredentials("admin", "wrong")
+        Try
+            Using oClient As New Client()
+                Assert.Throws(Of InvalidOperationException)(Sub() oClient.GetClasses())
+                Assert.True(oClient.IsLastHTTPErrorUnauthorized)
+            End Using
+        Finally
+            SetCredentials("admin", Password)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DownloadsBatchesAndClassesOneAtATime()
+        Directory.CreateDirectory(Path.Combine(CentralData, "ToRemote"))
+        Directory.CreateDirectory(Path.Combine(CentralData, "BatchClasses"))
+        File.WriteAllText(Path.Combine(CentralData, "ToRemote", "31.xml"), "<Batch Id=""31"" />")
+        File.WriteAllText(Path.Combine(CentralData, "ToRemote", "32.xml"), "<Batch Id=""32"" />")
+        File.WriteAllText(Path.Combine(CentralData, "BatchClasses", "Invoices.xml"), "<BatchClass />")
+        Using oClient As New Client()
+            Assert.False(oClient.GetBatches())
+            Assert.True(oClient.GetBatches())
+            Assert.True(oClient.GetBatches())
+            Assert.Equal(1, oClient.GetClasses())
+        End Using
+        Assert.True(File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "32.xml")))
+        Assert.Empty(Directory.GetFiles(Path.Combine(CentralData, "ToRemote")))
+    End Sub
+
+    <Fact>
+    Public Sub PollsOnTheServersScheduleAndRetriesAfterAFailure()
+        File.WriteAllText(Path.Combine(CentralData, "PollingSettings.xml"), "<PollingSettings RSAPollingStart=""2026-01-01T09:00:00"" RSAPollingInterval=""3600"" RSARetryInterval=""600"" RSARetryMax=""1900"" />")
+        Try
+            Dim oConnect As New ServerConnect()
+            Assert.Equal(#1/2/2026 11:00:00 AM#, oConnect.GetNextConnectTime(#1/2/2026 10:20:00 AM#))
+            oConnect.SetLastAttemptStatus(#1/2/2026 10:05:00 AM#, dorvolinLastConnectStatus.dorvolinLastConnectFail)
+            ' The first retry falls in the current minute, before the next poll.
+            Assert.Equal(oConnect.GetTimeMinute(Date.Now), oConnect.GetNextConnectTime(Date.Now))
+        Finally
+            File.Delete(Path.Combine(CentralData, "PollingSettings.xml"))
+        End Try
+    End Sub
+End Class
