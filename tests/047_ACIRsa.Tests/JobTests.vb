@@ -80,7 +80,7 @@ Public Class ClientTests
             Assert.False(oClient.GetBatches())
             Assert.True(oClient.GetBatches())
             Assert.True(oClient.GetBatches())
-            Assert.Equal(1, oClient.GetClasses())
+            Assert.Equal(Directory.GetFiles(Path.Combine(CentralData, "BatchClasses")).Length, oClient.GetClasses())
         End Using
         Assert.True(File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "32.xml")))
         Assert.Empty(Directory.GetFiles(Path.Combine(CentralData, "ToRemote")))
