@@ -42,6 +42,21 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub ServiceStopsWhenTheEnterpriseLicenceIsRefused()
+        Assert.Equal(0, RunAgent("/SERVICE"))
+        Dim strLog = Directory.GetFiles(Path.Combine(Root, "EventLog"), "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText)
+        Assert.Contains(strLog, Function(s) s.Contains("Source: ACIS Remote Synchronization Agent") AndAlso s.Contains("InstanceID: 7004"))
+    End Sub
+
+    <Fact>
+    Public Sub ShutdownFileClosesTheTrayProgram()
+        Assert.Equal(0, RunAgent("", 60, Sub()
+                                             Threading.Thread.Sleep(8000)
+                                             File.WriteAllText(Path.Combine(LocalPath, "RSAShutD.txt"), "")
+                                         End Sub))
+    End Sub
+
+    <Fact>
     Public Sub WorkerEndsWhenItsMainProcessIsGone()
         Dim strToken = ConvertString2HexString(EncryptDecrypt("u1234_" & Guid.NewGuid().ToString(), True))
         Dim oWatch = Stopwatch.StartNew()

@@ -79,10 +79,12 @@ Friend Module TestSite
     End Sub
 
     ''' <summary>Runs the agent as a user would (mono ACIRsa.exe ...) and returns its exit code.</summary>
-    Friend Function RunAgent(strArgs As String, Optional nTimeoutSeconds As Integer = 60) As Integer
+    Friend Function RunAgent(strArgs As String, Optional nTimeoutSeconds As Integer = 60, Optional oWhileRunning As Action = Nothing) As Integer
         Dim oStart As New ProcessStartInfo("mono", String.Format("""{0}"" {1}", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ACIRsa.exe"), strArgs)) With {.UseShellExecute = False, .WorkingDirectory = Root}
         oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+        oStart.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & Path.Combine(Root, "EventLog")
         Using oProcess = Process.Start(oStart)
+            If oWhileRunning IsNot Nothing Then oWhileRunning()
             If Not oProcess.WaitForExit(nTimeoutSeconds * 1000) Then
                 oProcess.Kill()
                 Throw New TimeoutException("ACIRsa.exe " & strArgs & " did not end.")
