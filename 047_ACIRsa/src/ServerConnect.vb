@@ -53,11 +53,12 @@ Friend Class ServerConnect
     With frmMain.g_oMainForm
       m_bShowAuthDialogOnAuthError = True
       oClientPolling = ACIClientGetPollingSettings()
-      lInteractiveInterval = oClientPolling.InteractivePollingInterval
 
       Try
         bSentCompletely = ACIClientSendBatch(lBatchID, bDialogsVisible)
         While Not bSentCompletely
+          ' Each status check waits a full interval.
+          lInteractiveInterval = oClientPolling.InteractivePollingInterval
           .Invoke(.m_oUpdateDelegate, New Object() {1, 0})
           ' WaitOne with a zero timeout tests the signal without blocking, so a set
           ' m_oSendSingleBatchThread stops the countdown at once.
