@@ -307,9 +307,9 @@ Friend Class ServerConnect
     Try
       m_bIsTransferring = True
       RaiseEvent UpdateUIEvent(New UpdateUIEventArgs(EventTypeEnum.ACIRsaTransfered, Nothing))
-    Catch ex As Exception
       m_bShowAuthDialogOnAuthError = True
       ACIClientSynchronizeAdminIfNeeded()
+    Catch ex As Exception
       Throw
     Finally
       m_bIsTransferring = False

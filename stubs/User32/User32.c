@@ -1,5 +1,5 @@
 /* Stand-in for the Windows user interface library user32.dll: the calls that part 006's list view
-   makes. Mono's WinForms controls are no native Windows controls: they have no native header or
+   and part 047 make. Mono's WinForms controls are no native Windows controls: they have no native header or
    list view that messages could reach, so a message sent to one is answered 0 (no header, no item)
    and a posted one is not delivered (FALSE). Window message names are registered for real: each
    name gets its own id from 0xC000 up, the same id each time it is asked for. */

@@ -30,6 +30,7 @@ Public Class WindowTests
                 oForm.ProcessMessage("3,13,1002_" & Guid.NewGuid().ToString())
                 Assert.True(oForm.tmrStatusCheck.Enabled)
                 Assert.True(File.Exists(Path.Combine(strClient, "BatchClasses", "Orders.xml")))
+                Assert.True(File.Exists(Path.Combine(strClient, "Admin.xml")))
 
                 oForm.ProcessMessage("1,16,")
                 Assert.Empty(Directory.GetFiles(Outbox))
