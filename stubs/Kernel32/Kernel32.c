@@ -1,11 +1,22 @@
-/* Stand-in for Windows' kernel32.dll: GetPrivateProfileString, which reads a value of an INI file
-   ("[section]" lines, then "key=value" lines; names compared without case, blanks around them
-   dropped). The value, or the default when the file, section or key is missing, is copied into the
-   buffer (cut to size - 1 characters); the result is the number of characters copied. */
+/* Stand-in for Windows' kernel32.dll: the calls that parts 011 and 047 make.
+   GetPrivateProfileString reads a value of an INI file ("[section]" lines, then "key=value" lines;
+   names compared without case, blanks around them dropped). The value, or the default when the file,
+   section or key is missing, is copied into the buffer (cut to size - 1 characters); the result is
+   the number of characters copied. LocalAlloc and LocalFree allocate fixed memory (zero-filled with
+   LMEM_ZEROINIT) below 2 GB, as in the 32-bit process that part 047 is built for, whose code keeps
+   such addresses in an Int32. SetLastError sets the error that Marshal.GetLastWin32Error reads
+   (errno under Mono). LoadLibraryEx loads a shared library by name and answers 0 when it can't. */
+#define _GNU_SOURCE
 #include <stdio.h>
 #include <string.h>
 #include <strings.h>
 #include <ctype.h>
+#include <dlfcn.h>
+#include <errno.h>
+#include <stdint.h>
+#include <sys/mman.h>
+
+#define LMEM_ZEROINIT 0x40
 
 static char *trim(char *s)
 {
@@ -61,4 +72,37 @@ long GetPrivateProfileString(const char *section, const char *key, const char *d
     strncpy(value, found, size - 1);
     value[size - 1] = '\0';
     return (long)strlen(value);
+}
+
+void *LocalAlloc(int flags, int bytes)
+{
+    size_t *block = mmap(NULL, bytes + sizeof(size_t), PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
+    if (block == MAP_FAILED)
+        return NULL;
+    *block = bytes + sizeof(size_t);
+    return block + 1;
+}
+
+void *LocalFree(void *mem)
+{
+    if (mem != NULL) {
+        size_t *block = (size_t *)mem - 1;
+        munmap(block, *block);
+    }
+    return NULL;
+}
+
+void SetLastError(int code)
+{
+    errno = code;
+}
+
+int LoadLibraryEx(const uint16_t *name, int file, int flags)
+{
+    char path[1024];
+    int i;
+    for (i = 0; name[i] != 0 && i < (int)sizeof(path) - 1; i++)
+        path[i] = (char)name[i];
+    path[i] = '\0';
+    return dlopen(path, RTLD_NOW) != NULL;
 }
