@@ -15,6 +15,9 @@ namespace PerfMonAgent
         /// <summary>
         /// Used when the server answers HTTP 407.
         /// </summary>
-        kProxyAuthenticationRequired = 6 //407
+        kProxyAuthenticationRequired = 6, //407
+        kNoRegisteration = 7,
+        kSaveConfig = 8,
+        kNoMonitor = 9
     }
 }

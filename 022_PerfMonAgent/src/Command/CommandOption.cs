@@ -3,19 +3,27 @@ namespace PerfMonAgent.Command
     /// <summary>
     /// Cast to int as keys of the argument dictionary, so the order here sets each key.
     /// </summary>
-    enum CommandOption
+    enum CommandOptions
     {
-        kUserId = 0,
-        kProcessId,
+        kUserID = 0,
+        kPid,
         kConfig,
         kTrace,
-        kVernum,
-        kMergedLogFileName,
-        kDoNotSend,
+        kVerNum,
+        kFileName,
+        kDoNotSendReport,
         kAuthen,
         kAnalyzeOnly,
-        kResultFile,
+        kResult,
         kCancel,
-        kUPIInfo
+        kUpi
+    }
+
+    /// <summary>
+    /// The argument dictionary's keys as ints, for lookups in it.
+    /// </summary>
+    static class CommandParameter
+    {
+        public const int kTrace = (int)CommandOptions.kTrace;
     }
 }
