@@ -65,6 +65,7 @@ namespace PerfMonIntake
             Console.WriteLine("{0} {1} -> {2}", request.HttpMethod, request.Url.PathAndQuery, status);
             var bytes = Encoding.UTF8.GetBytes(answer);
             context.Response.StatusCode = status;
+            context.Response.KeepAlive = false;
             context.Response.ContentLength64 = bytes.Length;
             context.Response.OutputStream.Write(bytes, 0, bytes.Length);
             context.Response.Close();
@@ -98,8 +99,10 @@ namespace PerfMonIntake
                     response.ContentType = "text/html";
                     answer = string.Format(Page, "Performance feedback", ReportForm);
                     return 200;
-                case "PUT upload":
-                    return UploadPart(path, request.QueryString["token"], content, response, out answer);
+            }
+            if (request.HttpMethod == "PUT" && path.Length > 0 && path[0] == "upload")
+            {
+                return UploadPart(path, request.QueryString["token"], content, response, out answer);
             }
             if (path.Length < 3 || path[0] != "api" || path[1] != "v1" || path[2] != "cpr")
             {
