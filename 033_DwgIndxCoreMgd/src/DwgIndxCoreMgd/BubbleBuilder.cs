@@ -50,9 +50,9 @@ namespace DwgIndxCoreMgd {
             }
             TranslatedFiles = lstTranslatedFiles;
             string bubbleJson = System.IO.File.ReadAllText(bubblePath);
-            // Values are deserialized as object, so how ProcessDictionary reaches nested content
-            // depends on the runtime types the deserializer produces.
-            Manifast = System.Text.Json.JsonSerializer.Deserialize<Dictionary<string, object>>(bubbleJson);
+            // Values are read as the types that ProcessDictionary walks (see ManifestValueConverter).
+            Manifast = System.Text.Json.JsonSerializer.Deserialize<Dictionary<string, object>>(bubbleJson,
+                new System.Text.Json.JsonSerializerOptions { Converters = { new ManifestValueConverter() } });
             ProcessBubleDescribedFiles();
             ProcessCustomFiles();
             // Add additional files if part of declared folder(s)
@@ -170,6 +170,35 @@ namespace DwgIndxCoreMgd {
             // Returns true for every "urn" key, even when the referenced file was missing and
             // nothing was copied.
             return true;
+        }
+        /// <summary>
+        /// Reads a JSON value as Dictionary (object), ArrayList (array), string, long or double, bool or null.
+        /// </summary>
+        private class ManifestValueConverter : System.Text.Json.Serialization.JsonConverter<object> {
+            public override object Read(ref System.Text.Json.Utf8JsonReader reader, Type typeToConvert, System.Text.Json.JsonSerializerOptions options) {
+                switch (reader.TokenType) {
+                    case System.Text.Json.JsonTokenType.StartObject:
+                        return System.Text.Json.JsonSerializer.Deserialize<Dictionary<string, object>>(ref reader, options);
+                    case System.Text.Json.JsonTokenType.StartArray:
+                        var list = new System.Collections.ArrayList();
+                        while (reader.Read() && reader.TokenType != System.Text.Json.JsonTokenType.EndArray) {
+                            list.Add(Read(ref reader, typeof(object), options));
+                        }
+                        return list;
+                    case System.Text.Json.JsonTokenType.String:
+                        return reader.GetString();
+                    case System.Text.Json.JsonTokenType.Number:
+                        return reader.TryGetInt64(out long l) ? (object)l : reader.GetDouble();
+                    case System.Text.Json.JsonTokenType.True:
+                    case System.Text.Json.JsonTokenType.False:
+                        return reader.GetBoolean();
+                    default:
+                        return null;
+                }
+            }
+            public override void Write(System.Text.Json.Utf8JsonWriter writer, object value, System.Text.Json.JsonSerializerOptions options) {
+                System.Text.Json.JsonSerializer.Serialize(writer, value, value.GetType());
+            }
         }
         /// <summary>
         /// Add additional files, not declared in "bubble.json" if any.

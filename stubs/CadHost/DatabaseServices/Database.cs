@@ -28,6 +28,7 @@
 //   VIEWPORT <handle> <number> <centre x,y,z> <view centre x,y> <view target x,y,z> <scale> [<twist degrees>] [OFF] [FROZEN=<layer>,...]
 //                                            a viewport of the paper layout (Layout1); number 1 is the paper space view
 //   XREF <block> <path>                      the file that an external reference block comes from
+//   DWGVAR <dictionary> <key> <value>        a drawing variable that a plug-in keeps in a named dictionary
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -341,9 +342,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>Reads the drawing file; with an audit list (recover), a line that can't be read is left out and
         /// noted there, and only a file with nothing that can be read fails.</summary>
-        internal static Database Read(string path, List<string> audit = null)
+        internal static Database Read(string path, List<string> audit = null, Database into = null)
         {
-            var db = new Database { Filename = Path.GetFullPath(path) };
+            var db = into ?? new Database();
+            db.Filename = Path.GetFullPath(path);
             int readLines = 0, allLines = 0;
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
@@ -452,6 +454,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     }
                     else if (kind == "XREF" && parts.Length >= 3)
                         ((BlockTableRecord)db.GetObject(db.blockTable[parts[1]])).PathName = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim();
+                    else if (kind == "DWGVAR" && parts.Length == 4)
+                        db.DwgVars[parts[1] + "/" + parts[2]] = parts[3];
                     else if (kind == "XDATA" && parts.Length >= 4)
                     {
                         DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
@@ -474,7 +478,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
-                        + "LAYER, LINE, PROPS, VIEWPORT or XREF");
+                        + "LAYER, LINE, PROPS, VIEWPORT, XREF or DWGVAR <dictionary> <key> <value>");
                 }
             }
             foreach (var pair in xdata)
@@ -482,6 +486,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (audit != null && allLines > 0 && audit.Count == allLines)
                 throw new FormatException(path + ": nothing in it can be read");
             return db;
+        }
+
+        /// <summary>The drawing variables that plug-ins keep in named dictionaries, as "dictionary/key".</summary>
+        internal Dictionary<string, string> DwgVars { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+
+        /// <summary>A database without a document, to read a drawing file into (ReadDwgFile).</summary>
+        public Database(bool buildDefaultDrawing, bool noDocument)
+            : this()
+        {
+        }
+
+        public void ReadDwgFile(string fileName, FileShare shareOption, bool allowCPConversion, string password)
+        {
+            Read(fileName, null, this);
         }
 
         /// <summary>The file the drawing was read from or last saved to.</summary>
@@ -513,6 +531,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 _ = CmlstyleID; // brings CMLSTYLE up to date with a renamed or removed style
                 foreach (var pair in systemVariables)
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
+                foreach (var pair in DwgVars)
+                    w.WriteLine("DWGVAR " + pair.Key.Replace("/", " ") + " " + pair.Value);
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
                 foreach (LayerTableRecord l in Layers)

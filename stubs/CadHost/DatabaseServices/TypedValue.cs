@@ -3,6 +3,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public struct TypedValue
     {
+        public TypedValue(int typeCode)
+            : this(typeCode, null)
+        {
+        }
+
         public TypedValue(int typeCode, object value)
         {
             TypeCode = (short)typeCode;

@@ -200,9 +200,14 @@ namespace CadHost
             return new TypedValue((int)LispDataType.Text, token);
         }
 
-        /// <summary>The host's own function returns a file name or nothing.</summary>
+        /// <summary>The host's own function returns a file name or nothing; a plug-in's, a list (nil when empty).</summary>
         private static string ToLisp(object value)
         {
+            if (value is ResultBuffer list)
+            {
+                var items = list.AsArray().Where(v => v.TypeCode != (short)LispDataType.ListBegin && v.TypeCode != (short)LispDataType.ListEnd).ToList();
+                return items.Count == 0 ? "nil" : "(" + string.Join(" ", items.Select(v => ToLisp(v.Value))) + ")";
+            }
             return value == null ? "nil" : "\"" + value + "\"";
         }
 

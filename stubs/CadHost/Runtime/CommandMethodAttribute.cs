@@ -12,6 +12,12 @@ namespace Autodesk.AutoCAD.Runtime
             GlobalName = globalName;
         }
 
+        /// <summary>Without a localized name.</summary>
+        public CommandMethodAttribute(string groupName, string globalName, CommandFlags flags)
+            : this(groupName, globalName, null, flags)
+        {
+        }
+
         /// <summary>With a help topic, which the stand-in has no use for.</summary>
         public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags, string helpTopic)
             : this(groupName, globalName, localizedNameId, flags)

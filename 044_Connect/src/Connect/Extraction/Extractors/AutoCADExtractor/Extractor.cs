@@ -103,7 +103,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
 
       // Both enum values are compared as ints. Only the FAIL state throws, and a null status
       // counts as success.
-      if (status != null && (int)status.Status == (int)IndexStatus.IndexerState.INDEXERSTATE_FAIL)
+      if (status != null && (int)status.Status == (int)IndexStatus.IndexStatusCode.Failed)
       {
         // The indexer's first exception, when present, becomes the inner exception. Without one a
         // plain Exception carrying the path is thrown.
@@ -114,7 +114,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
         }
         else
         {
-          throw new Exception(String.Format("File Data extraction failed for '{0}'", filePath));
+          throw new System.Exception(String.Format("File Data extraction failed for '{0}'", filePath));
         }
       }
 
@@ -262,7 +262,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       IndexStatus status = null;
       List<IndexObjectProperty> indexProps = m_Indexer.IndexFile(filePath, ACADIndexer.ACADIndexerOptions.DeepIndex, out status);
 
-      if (status != null && (int)status.Status == (int)IndexStatus.IndexerState.INDEXERSTATE_FAIL)
+      if (status != null && (int)status.Status == (int)IndexStatus.IndexStatusCode.Failed)
       {
         if (status.Exceptions.Count > 0 && status.Exceptions[0] != null)
         {
@@ -270,7 +270,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
         }
         else
         {
-          throw new Exception(String.Format("Deep Index Object extraction failed for '{0}'", filePath));
+          throw new System.Exception(String.Format("Deep Index Object extraction failed for '{0}'", filePath));
         }
       }
 
@@ -439,7 +439,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       IndexStatus status = null;
       List<IndexObjectProperty> indexProps = m_Indexer.IndexFile(filePath, ACADIndexer.ACADIndexerOptions.FullContents, out status);
 
-      if (status != null && (int)status.Status == (int)IndexStatus.IndexerState.INDEXERSTATE_FAIL)
+      if (status != null && (int)status.Status == (int)IndexStatus.IndexStatusCode.Failed)
       {
         if (status.Exceptions.Count > 0 && status.Exceptions[0] != null)
         {
@@ -447,7 +447,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
         }
         else
         {
-          throw new Exception(String.Format("Full Contents extraction failed for '{0}'", filePath));
+          throw new System.Exception(String.Format("Full Contents extraction failed for '{0}'", filePath));
         }
       }
 

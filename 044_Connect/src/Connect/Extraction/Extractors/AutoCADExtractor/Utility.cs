@@ -2,6 +2,9 @@ using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.DwgIndx;
 using AcadIndexDataExtractor;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
 
 namespace Connect.Extraction.Extractors.AutoCADExtractor
 {
@@ -33,6 +36,39 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
 
         public List<Exception> Exceptions { get; set; }
         public IndexStatusCode Status { get; set; }
+    }
+
+    // Utility class with statics
+    public static class Utility
+    {
+        /// <summary>
+        /// Always encodes as BMP whatever the source format was, so the returned bytes are an
+        /// uncompressed bitmap file.
+        /// </summary>
+        public static byte[] ExtractBitmap(Bitmap bitmap)
+        {
+            using (var stream = new MemoryStream())
+            {
+                bitmap.Save(stream, ImageFormat.Bmp);
+                return stream.ToArray();
+            }
+        }
+
+        /// <summary>
+        /// True only for two specific AutoCAD error statuses; any other exception type or status
+        /// returns false so the caller can rethrow or handle it.
+        /// </summary>
+        public static bool IgnoreException(System.Exception ex)
+        {
+            if (ex is Autodesk.AutoCAD.Runtime.Exception)
+            {
+                Autodesk.AutoCAD.Runtime.Exception ArxEx = ex as Autodesk.AutoCAD.Runtime.Exception;
+                if (ArxEx.ErrorStatus == (Autodesk.AutoCAD.Runtime.ErrorStatus)159
+                || ArxEx.ErrorStatus == (Autodesk.AutoCAD.Runtime.ErrorStatus)80)
+                    return true;
+            }
+            return false;
+        }
     }
 
     public class PropertyComparer : IComparer<IndexObjectProperty>
