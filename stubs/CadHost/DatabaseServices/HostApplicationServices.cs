@@ -8,11 +8,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         private static Database workingDatabase;
 
-        /// <summary>The database of the active document, or the one that a plug-in made the working one.</summary>
+        /// <summary>The database of the active document, or the one that a plug-in made the working one (until it sets the document's again).</summary>
         public static Database WorkingDatabase
         {
             get => workingDatabase ?? Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
-            set => workingDatabase = value;
+            set => workingDatabase = value == Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database ? null : value;
         }
 
         public string Product => "CadHost";

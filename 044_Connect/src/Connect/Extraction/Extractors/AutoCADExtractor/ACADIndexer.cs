@@ -112,7 +112,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
             foreach (ObjectId id in (SymbolTable)tr.GetObject(m_db.LayerTableId, OpenMode.ForRead))
             {
                 var layer = (LayerTableRecord)tr.GetObject(id, OpenMode.ForRead);
-                if (!AddObject(props, textsOnly, layer, layer.Name, "", "Layer"))
+                if (!AddObject(props, textsOnly, layer, layer.Name, "", "LayerTableRecord"))
                     continue;
                 string handle = layer.Handle.ToString();
                 props.Add(Prop(handle, "General", "On", PropertyDefConstants.PROPERTYDATATYPE_INT, "General", !layer.IsOff, 1));
