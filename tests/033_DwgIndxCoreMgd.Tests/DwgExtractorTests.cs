@@ -75,6 +75,19 @@ namespace DwgIndxCoreMgd.Tests
             Assert.Contains("{\"id\":\"100\",\"name\":\"Line\",\"parent\":\"1F\",\"type\":\"acdbline\",\"properties\":{\"General/Layer\":\"Walls\"", db);
             Assert.Contains("\"type\":\"acdbblocktablerecord_xref\",\"properties\":{\"Xref/Path\":\"survey.dwg.txt\",\"Xref/Found At\":\"" + Path.Combine(work, "survey.dwg.txt") + "\"", db);
             Assert.False(File.Exists(Output("elements.json")));
+
+            // In a build environment (ACPLATFORM set) the item and element properties also go to item.json and elements.json.
+            Environment.SetEnvironmentVariable("ACPLATFORM", "1");
+            try
+            {
+                Run("site.dwg.txt", Index + "\n", "INDEXEXTRACTOR");
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("ACPLATFORM", null);
+            }
+            Assert.Contains("\"name\":\"site.dwg.txt\"", File.ReadAllText(Output("item.json")));
+            Assert.Contains("\"elementId\":\"100\"", File.ReadAllText(Output("elements.json")));
         }
 
         [Fact]
