@@ -257,8 +257,8 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 // Not all entities are annotative, will hit this in several
                 // cases
-                if ((e.ErrorStatus != ErrorStatus.NotApplicable) &&
-                    (e.ErrorStatus != ErrorStatus.NotThatKindOfClass))
+                if ((e.ErrorStatus != Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable) &&
+                    (e.ErrorStatus != Autodesk.AutoCAD.Runtime.ErrorStatus.NotThatKindOfClass))
                 {
                     throw e;
                 }

@@ -13,6 +13,16 @@ namespace Autodesk.AutoCAD.ExportLayout
         Succeeded,
         FailedCantBindXrefs,
         FailedXrefBindVetoed,
+        // The names that part 040 reads: binding is not allowed while an xref holds proxy objects.
+        ProxiesInXrefPresent = FailedCantBindXrefs,
+        XrefBindVetoed = FailedXrefBindVetoed,
+    }
+    /// <summary>
+    /// Statuses of the host's space switch that its managed ErrorStatus does not name.
+    /// </summary>
+    internal enum eErrorStatus
+    {
+        WrongDocumentToSwitchSpace = 412,
     }
     internal enum BindXrefStatus
     {

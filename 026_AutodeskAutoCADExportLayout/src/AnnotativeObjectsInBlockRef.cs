@@ -93,7 +93,7 @@ namespace Autodesk.AutoCAD.ExportLayout
                         ObjectId newBtrId = bt.Add(newBtr);
                         if (!newBtrId.IsValid)
                         {
-                            throw new Exception(ErrorStatus.TransactionError);
+                            throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.TransactionError);
                         }
                         dstTrans.AddNewlyCreatedDBObject(newBtr, true);
 

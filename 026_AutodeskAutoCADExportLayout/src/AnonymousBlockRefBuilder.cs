@@ -90,7 +90,7 @@ namespace Autodesk.AutoCAD.ExportLayout
                     // Only error status 312 from the extents calculation is swallowed; such an
                     // entity adds nothing to the extents but is still blocked. Other errors
                     // propagate.
-                    if (e.ErrorStatus != (ErrorStatus)312)
+                    if (e.ErrorStatus != (Autodesk.AutoCAD.Runtime.ErrorStatus)312)
                     {
                         throw e;
                     }

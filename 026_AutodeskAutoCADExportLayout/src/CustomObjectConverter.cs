@@ -4,6 +4,7 @@ using System.Collections.ObjectModel;
 
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.GraphicsInterface;
+using Viewport = Autodesk.AutoCAD.DatabaseServices.Viewport;
 using Autodesk.AutoCAD.DatabaseServices.Filters;
 using Autodesk.AutoCAD.Internal;
 using Autodesk.AutoCAD.ExportLayout.Wrappers;

@@ -62,9 +62,9 @@ namespace Autodesk.AutoCAD.ExportLayout
                 {
                     // Only these two error codes are mapped to status values; any other failure is
                     // rethrown to the caller.
-                    if (ex.ErrorStatus == ErrorStatus.XRefId)
+                    if (ex.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.XRefId)
                         return BindXrefStatus.BindNotAllowed;
-                    else if (ex.ErrorStatus == ErrorStatus.XRefNotAllowed)
+                    else if (ex.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.XRefNotAllowed)
                         return BindXrefStatus.BindVetoed;
                     else
                         throw ex;
@@ -187,7 +187,7 @@ namespace Autodesk.AutoCAD.ExportLayout
                     {
                         // for an SHX font, we need to ignore this Exception type
                         // Otherwise, we need to propogate this Exception farther
-                        if (exc.ErrorStatus != ErrorStatus.FontExpected)
+                        if (exc.ErrorStatus != Autodesk.AutoCAD.Runtime.ErrorStatus.FontExpected)
                         {
                             throw exc;
                         }

@@ -48,5 +48,58 @@ namespace Autodesk.AutoCAD.ExportLayout
             _assignedOwner = null;
             _entIdToLinetypeIdMap = new Dictionary<ObjectId, ObjectId>();
         }
-    }
+    
+        /// <summary>
+        /// Draws the source entity through the viewport into the graphics capture and appends what
+        /// it drew, as native entities, to the owner (the assigned one, else the entity's own
+        /// block). The properties that the drawing set on the way (layer, linetype, colour, ...)
+        /// are made current in turn, so each new entity takes those in force when it was drawn;
+        /// the database's current properties are put back afterwards.
+        /// </summary>
+        internal void GenerateAndAppend()
+        {
+            GiWorldDraw worldDraw = new GiWorldDraw(_sourceEntity.Database, _sourceVpCache);
+            worldDraw.GiWorldGeometry.Draw(_sourceEntity);
+
+            ObjectId clayer = _targetDb.Clayer, celtype = _targetDb.Celtype, textstyle = _targetDb.Textstyle;
+            Color cecolor = _targetDb.Cecolor;
+            LineWeight celweight = _targetDb.Celweight;
+            double celtscale = _targetDb.Celtscale;
+            using (Transaction trans = _targetDb.TransactionManager.StartTransaction())
+            {
+                try
+                {
+                    BlockTableRecord owner = _assignedOwner ?? (BlockTableRecord)trans.GetObject(_sourceEntity.OwnerId, OpenMode.ForWrite);
+                    foreach (ObjectIngredient ingredient in worldDraw.Ingredients)
+                    {
+                        if (!ingredient.IsGeometry)
+                        {
+                            ingredient.SetPropertyAsCurrent(_targetDb, trans);
+                            continue;
+                        }
+                        Entity entity = ingredient.Geometry as Entity;
+                        if (entity == null)
+                        {
+                            continue;
+                        }
+                        entity.SetDatabaseDefaults(_targetDb);
+                        ObjectId id = owner.AppendEntity(entity);
+                        trans.AddNewlyCreatedDBObject(entity, true);
+                        _newObjCollection.Add(id);
+                        _entIdToLinetypeIdMap[id] = entity.LinetypeId;
+                    }
+                }
+                finally
+                {
+                    _targetDb.Clayer = clayer;
+                    _targetDb.Celtype = celtype;
+                    _targetDb.Textstyle = textstyle;
+                    _targetDb.Cecolor = cecolor;
+                    _targetDb.Celweight = celweight;
+                    _targetDb.Celtscale = celtscale;
+                }
+                trans.Commit();
+            }
+        }
+}
 }

@@ -3,6 +3,7 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.GraphicsInterface;
+using Polyline = Autodesk.AutoCAD.DatabaseServices.Polyline;
 using Autodesk.AutoCAD.Internal;
 using Autodesk.AutoCAD.Runtime;
 using System.Collections.Generic;
@@ -496,7 +497,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             // Only whole polylines are handled. Any sub-range throws NotImplemented.
             if (fromIndex != 0 || segments != 0)
             {
-                throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.NotImplemented);
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotImplemented);
             }
 
             int nVertCount = srcpl.NumberOfVertices;

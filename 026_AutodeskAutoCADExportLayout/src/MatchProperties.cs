@@ -41,7 +41,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             // Null arguments raise InvalidInput instead of being ignored.
             if ((dest == null) || (source == null))
                 throw new Autodesk.AutoCAD.Runtime.Exception(
-                    ErrorStatus.InvalidInput);
+                    Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput);
 
             // Ids can only be shared within one database; across databases, properties are copied
             // by name so that they resolve in the target.
@@ -92,7 +92,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (source == null)
                 throw new Autodesk.AutoCAD.Runtime.Exception(
-                    ErrorStatus.InvalidInput);
+                    Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput);
 
             _layerName = source.Layer;
             _layerId = source.LayerId;
@@ -127,7 +127,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (dest == null)
                 throw new Autodesk.AutoCAD.Runtime.Exception(
-                    ErrorStatus.InvalidInput);
+                    Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput);
 
             // The source database is taken from the stored layer id, because the source entity
             // itself is not kept.

@@ -41,7 +41,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (typ != IngType.Layer && typ != IngType.Linetype && typ != IngType.TextStyle)
             {
-                throw new Exception(ErrorStatus.WrongObjectType, "Incorrect ingredient type");
+                throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType, "Incorrect ingredient type");
             }
 
             _ing = nam;
@@ -61,7 +61,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (typ != IngType.LinetypeScale)
             {
-                throw new Exception(ErrorStatus.WrongObjectType, "Incorrect ingredient type");
+                throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType, "Incorrect ingredient type");
             }
             _ing = value;
             _dataType = typ;
@@ -131,14 +131,14 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 if (_dataType != IngType.Geometry)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 // The tag alone is not trusted: a null object stored as Geometry still throws
                 // here.
                 DBObject ret = _ing as DBObject;
                 if (ret == null)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 return ret;
             }
@@ -150,7 +150,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 if (_dataType != IngType.Color)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 // Unboxing cast; the tag check above guarantees the boxed value is an EntityColor.
                 return (EntityColor)_ing;
@@ -165,12 +165,12 @@ namespace Autodesk.AutoCAD.ExportLayout
 
                 if (_dataType != IngType.Layer)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 ret = _ing as String;
                 if (ret == null)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 return ret;
             }
@@ -183,12 +183,12 @@ namespace Autodesk.AutoCAD.ExportLayout
 
                 if (_dataType != IngType.Linetype)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 ret = _ing as String;
                 if (ret == null)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 return ret;
             }
@@ -199,7 +199,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 if (_dataType != IngType.LineWeight)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 return (LineWeight)_ing;
             }
@@ -210,14 +210,14 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 if (_dataType != IngType.PlotStyle)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 // A descriptor built from a type alone has a null name, so asking for the name of
                 // a non-named plot style throws NilPlotStyleTypeError.
                 PlotStyleIndependentDescriptor plotStyleDescription = (PlotStyleIndependentDescriptor)_ing;
                 if (plotStyleDescription.Name == null)
                 {
-                    throw new Exception(ErrorStatus.NilPlotStyleTypeError);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NilPlotStyleTypeError);
                 }
                 return plotStyleDescription.Name;
             }
@@ -229,7 +229,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 if (_dataType != IngType.PlotStyle)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
 
                 PlotStyleIndependentDescriptor plotStyleDescription = (PlotStyleIndependentDescriptor)_ing;
@@ -244,12 +244,12 @@ namespace Autodesk.AutoCAD.ExportLayout
                 string ret;
                 if (_dataType != IngType.TextStyle)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 ret = _ing as String;
                 if (ret == null)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 return ret;
             }
@@ -261,7 +261,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 if (_dataType != IngType.LinetypeScale)
                 {
-                    throw new Exception(ErrorStatus.WrongObjectType);
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType);
                 }
                 return ((double)_ing);
             }
@@ -276,7 +276,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (IsGeometry == true)
             {
-                throw new Exception(ErrorStatus.WrongObjectType, "Current ingredient is not a property");
+                throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WrongObjectType, "Current ingredient is not a property");
             }
             if (IsLayer == true)
             {

@@ -101,7 +101,7 @@ namespace Autodesk.AutoCAD.ExportLayout
           // An invalid id after Add means the record was not registered; throwing skips the commit
           // so the transaction is discarded.
           if (!newBtrId.IsValid)
-            throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.DuplicateKey);
+            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.DuplicateKey);
 
           _dstTrans.AddNewlyCreatedDBObject(newBtr, true);
           newBtr.Annotative = origBtr.Annotative;

@@ -35,7 +35,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 		{
 			if (origEnt == null)
 			{
-				throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.NullEntityPointer);
+				throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullEntityPointer);
 			}
 
 			// True block references are handled by the overload that takes a BlockReference. For
@@ -66,15 +66,15 @@ namespace Autodesk.AutoCAD.ExportLayout
 					}
 					catch (Autodesk.AutoCAD.Runtime.Exception e)
 					{
-						if (e.ErrorStatus == ErrorStatus.InvalidBlockName)//block reference obj in Xref, #511
+						if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidBlockName)//block reference obj in Xref, #511
 						{
 							continueExplode = false;
 						}
-						else if (e.ErrorStatus == ErrorStatus.NotApplicable)
+						else if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable)
 						{
 							continueExplode = false;
 						}
-						else if (e.ErrorStatus == ErrorStatus.InvalidInput)
+						else if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput)
 						{
 							continueExplode = false;
 						}
@@ -106,7 +106,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 						{
 							// An invalid id means the part was not added to the space. Throwing
 							// aborts the transaction, so no partial set of parts is committed.
-							throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.OpenFile);
+							throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.OpenFile);
 						}
 
 						trans.AddNewlyCreatedDBObject(ent, true);
@@ -124,14 +124,14 @@ namespace Autodesk.AutoCAD.ExportLayout
 		{
 			if (origBlockRef == null)
 			{
-				throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.NullEntityPointer);
+				throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullEntityPointer);
 			}
 
 			Database origDb = origBlockRef.Database;
 
 			if (origDb == null)
 			{
-				throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.FilerError);
+				throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.FilerError);
 			}
 
 			if (_explodeResultIds.Count > 0)
@@ -163,7 +163,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 					catch (Autodesk.AutoCAD.Runtime.Exception e)
 					{
 						//Bug: When Leader is the only object in block, the AutoCAD explode will return error info.
-						if (e.ErrorStatus == ErrorStatus.InvalidBlockName || e.ErrorStatus == ErrorStatus.NotApplicable)//block reference obj in Xref, #511
+						if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidBlockName || e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable)//block reference obj in Xref, #511
 						{
 							continueExplode = false;
 						}
@@ -242,7 +242,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 
 						if (!returnedId.IsValid)
 						{
-							throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.OpenFile);
+							throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.OpenFile);
 						}
 
 						trans.AddNewlyCreatedDBObject(ent, true);

@@ -3,6 +3,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.GraphicsInterface;
+using Viewport = Autodesk.AutoCAD.DatabaseServices.Viewport;
 using Autodesk.AutoCAD.Runtime;
 using Exception = Autodesk.AutoCAD.Runtime.Exception;
 
@@ -18,7 +19,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (viewportId.IsNull)
             {
-                throw new Exception(ErrorStatus.NullObjectId, "Null viewport object id");
+                throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectId, "Null viewport object id");
             }
 
             // Opens erased objects too (last argument true), so an erased viewport can still be
@@ -28,7 +29,7 @@ namespace Autodesk.AutoCAD.ExportLayout
                 DBObject dbobj = tr.GetObject(viewportId, OpenMode.ForRead, false, true);
                 if (dbobj == null)
                 {
-                    throw new Exception(ErrorStatus.NullObjectPointer, "Unable to open viewport object");
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectPointer, "Unable to open viewport object");
                 }
 
                 // Both casts are tried because the id may refer to either kind of viewport.
@@ -44,7 +45,7 @@ namespace Autodesk.AutoCAD.ExportLayout
                 }
                 else
                 {
-                    throw new Exception(ErrorStatus.NotThatKindOfClass, "ObjectId not a viewport");
+                    throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotThatKindOfClass, "ObjectId not a viewport");
                 }
 
                 // Committed only after a successful Initialize; a thrown exception leaves the
@@ -57,7 +58,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (dbvp == null)
             {
-                throw new Exception(ErrorStatus.NotThatKindOfClass, "Viewport object is null");
+                throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotThatKindOfClass, "Viewport object is null");
             }
             Initialize(dbvp);
         }
@@ -66,7 +67,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         {
             if (dbvp == null)
             {
-                throw new Exception(ErrorStatus.NotThatKindOfClass, "ViewportTableRecord object is null");
+                throw new Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotThatKindOfClass, "ViewportTableRecord object is null");
             }
             Initialize(dbvp);
         }

@@ -1,4 +1,6 @@
 // Stand-in for the CAD system: an entity's colour (as its RGB value).
+using System;
+
 namespace Autodesk.AutoCAD.Colors
 {
     public sealed class Color
@@ -16,6 +18,28 @@ namespace Autodesk.AutoCAD.Colors
 
         public System.Drawing.Color ColorValue { get; internal set; }
 
+        private ColorMethod method = ColorMethod.ByColor;
+
+        /// <summary>The palette index (256 by layer, 0 by block) of a colour given by index.</summary>
+        public short ColorIndex { get; private set; } = -1;
+
+        public bool IsByLayer => method == ColorMethod.ByLayer;
+
+        public bool IsByBlock => method == ColorMethod.ByBlock;
+
+        public EntityColor EntityColor => method == ColorMethod.ByColor
+            ? new EntityColor(unchecked((int)0xC2000000) | (ColorValue.ToArgb() & 0xFFFFFF))
+            : new EntityColor(unchecked((int)0xC3000000) | (ushort)ColorIndex);
+
+        /// <summary>A colour by palette index (256 by layer, 0 by block).</summary>
+        public static Color FromColorIndex(ColorMethod colorMethod, short colorIndex)
+        {
+            var c = new Color(System.Drawing.Color.FromArgb(EntityColor.LookUpRgb((byte)Math.Min(255, Math.Max(0, (int)colorIndex)))));
+            c.ColorIndex = colorIndex;
+            c.method = colorIndex == 256 ? ColorMethod.ByLayer : colorIndex == 0 ? ColorMethod.ByBlock : ColorMethod.ByAci;
+            return c;
+        }
+
         public static Color FromColor(System.Drawing.Color value)
         {
             return new Color(value);
@@ -23,8 +47,9 @@ namespace Autodesk.AutoCAD.Colors
 
         public static Color FromEntityColor(EntityColor color)
         {
-            int rgb = color.IsByAci ? EntityColor.LookUpRgb((byte)color.Value) : color.Value;
-            return new Color(System.Drawing.Color.FromArgb(255, System.Drawing.Color.FromArgb(rgb)));
+            if (color.IsByAci)
+                return FromColorIndex(ColorMethod.ByAci, (short)(color.Value & 0xFFFF));
+            return new Color(System.Drawing.Color.FromArgb(255, System.Drawing.Color.FromArgb(color.Value)));
         }
 
         public override string ToString()

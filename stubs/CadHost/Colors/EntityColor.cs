@@ -19,6 +19,12 @@ namespace Autodesk.AutoCAD.Colors
 
         internal bool IsByAci => (byte)(Value >> 24) == 0xC3;
 
+        public short ColorIndex => IsByAci ? (short)(Value & 0xFFFF) : (short)-1;
+
+        public bool IsByLayer => IsByAci && ColorIndex == 256;
+
+        public bool IsByBlock => IsByAci && ColorIndex == 0;
+
         /// <summary>
         /// The RGB value (0xRRGGBB) of a palette index: 1-9 the basic colours, 10-249 24 hues in 15 degree
         /// steps at five levels of brightness (odd indexes paler), 250-255 greys.

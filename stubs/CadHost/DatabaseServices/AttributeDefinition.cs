@@ -10,5 +10,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             return "ATTDEF " + ObjectId.Handle + " " + owner + " " + Tag;
         }
-    }
+    
+        public bool Constant { get; set; }
+}
 }

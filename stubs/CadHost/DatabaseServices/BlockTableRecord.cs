@@ -10,6 +10,67 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public const string ModelSpace = "*Model_Space";
 
+        public const string PaperSpace = "*Paper_Space";
+
+        /// <summary>The layout of a space's block, else the null id.</summary>
+        public ObjectId LayoutId { get; internal set; }
+
+        public bool IsLayout => !LayoutId.IsNull;
+
+        public bool IsAnonymous => Name != null && Name.StartsWith("*") && !IsLayout;
+
+        public bool IsDependent => Name != null && Name.Contains("|");
+
+        public Geometry.Point3d Origin { get; set; }
+
+        private ObjectId drawOrderTable;
+
+        /// <summary>The block's draw order (made when first asked for).</summary>
+        public ObjectId DrawOrderTableId
+        {
+            get
+            {
+                if (drawOrderTable.IsNull)
+                    drawOrderTable = Database.AddObject(new DrawOrderTable { Block = ObjectId, OwnerId = ObjectId }, 0);
+                return drawOrderTable;
+            }
+        }
+
+        public XrefStatus XrefStatus => IsFromExternalReference ? XrefStatus.Resolved : XrefStatus.NotAnXref;
+
+        public bool HasAttributeDefinitions => Entities.Any(id => Database.GetObject(id) is AttributeDefinition);
+
+        public BlockTableRecord()
+        {
+        }
+
+        /// <summary>Takes the entity into this block (from the block that held it).</summary>
+        public void AssumeOwnershipOf(ObjectIdCollection entitiesToMove)
+        {
+            foreach (ObjectId id in entitiesToMove)
+            {
+                var e = (Entity)Database.GetObject(id);
+                if (!e.OwnerId.IsNull)
+                    ((BlockTableRecord)Database.GetObject(e.OwnerId)).Entities.Remove(id);
+                e.OwnerId = ObjectId;
+                Entities.Add(id);
+            }
+        }
+
+        /// <summary>Puts the listed entities in the list's order, in the places that they take among the block's entities.</summary>
+        internal void SortRelative(ObjectIdCollection ids)
+        {
+            var places = new List<int>();
+            foreach (ObjectId id in ids)
+                if (Entities.Contains(id))
+                    places.Add(Entities.IndexOf(id));
+            places.Sort();
+            int i = 0;
+            foreach (ObjectId id in ids)
+                if (i < places.Count && Entities.Contains(id))
+                    Entities[places[i++]] = id;
+        }
+
         internal List<ObjectId> Entities { get; private set; } = new List<ObjectId>();
 
         public bool IsFromExternalReference { get; internal set; }

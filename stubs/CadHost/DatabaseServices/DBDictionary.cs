@@ -7,7 +7,7 @@ using System.Linq;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
+    public class DBDictionary : DBObject, IEnumerable<DBDictionaryEntry>
     {
         private List<DBDictionaryEntry> entries = new List<DBDictionaryEntry>();
 

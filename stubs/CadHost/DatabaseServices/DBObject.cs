@@ -4,16 +4,72 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
+using Autodesk.AutoCAD.GraphicsInterface;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public abstract class DBObject : IDisposable
+    public abstract class DBObject : Drawable
     {
+        protected DBObject()
+        {
+        }
+
+        protected internal DBObject(IntPtr unmanagedObjPtr, bool autoDelete)
+            : base(unmanagedObjPtr, autoDelete)
+        {
+        }
+
+        public ObjectId Id => ObjectId;
+
+        /// <summary>The object that owns this one (a block, a table, a dictionary).</summary>
+        public ObjectId OwnerId { get; internal set; }
+
+        public ObjectId ExtensionDictionary { get; internal set; }
+
+        public void CreateExtensionDictionary()
+        {
+            if (ExtensionDictionary.IsNull)
+            {
+                var dictionary = new DBDictionary { OwnerId = ObjectId };
+                ExtensionDictionary = Database.AddObject(dictionary, 0);
+            }
+        }
+
+        public AnnotativeStates Annotative { get; set; } = AnnotativeStates.NotApplicable;
+
+        /// <summary>The annotation scales of an annotative object, by name.</summary>
+        internal List<string> Contexts { get; private set; } = new List<string>();
+
+        public bool HasContext(ObjectContext context) => Contexts.Contains(context.Name);
+
+        public void AddContext(ObjectContext context)
+        {
+            if (!HasContext(context))
+                Contexts.Add(context.Name);
+        }
+
+        public void RemoveContext(ObjectContext context) => Contexts.Remove(context.Name);
+
+        public bool HasFields => false;
+
+        public bool IsWriteEnabled { get; internal set; } = true;
+
+        public bool IsAProxy => this is ProxyEntity;
+
+        public void UpgradeOpen() => IsWriteEnabled = true;
+
+        public void DowngradeOpen() => IsWriteEnabled = false;
+
+        public void Erase() => Erase(true);
+
+        /// <summary>True for an object of a class that a plug-in defines (here: a proxy of one).</summary>
+        public static bool IsCustomObject(ObjectId id) => !id.IsNull && id.Database.GetObject(id) is ProxyEntity;
+
         private TypedValue[] xdata = new TypedValue[0];
 
         public ObjectId ObjectId { get; internal set; }
 
-        public Database Database => ObjectId.Database;
+        public Database Database => ObjectId.Database ?? ObjectOwner;
 
         /// <summary>All xdata. Setting it replaces the groups of the applications that it names and keeps the others;
         /// a group with the name alone removes that application's xdata. Each application must be in the regapp table.</summary>
@@ -56,6 +112,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal DBObject Snapshot()
         {
             var copy = (DBObject)MemberwiseClone();
+            copy.Contexts = new List<string>(Contexts);
             copy.CopyCollections();
             return copy;
         }
@@ -73,16 +130,38 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
         }
 
-        public bool IsErased { get; private set; }
+        public bool IsErased { get; internal set; }
 
         /// <summary>Marks the object erased (undone with the transaction that opened it for write).</summary>
         public void Erase(bool erasing)
         {
+            foreach (ObjectOverrule overrule in Overrule.For<ObjectOverrule>(this))
+            {
+                overrule.Erase(this, erasing);
+                return;
+            }
+            EraseCore(erasing);
+        }
+
+        internal void EraseCore(bool erasing)
+        {
             IsErased = erasing;
         }
 
-        public void Dispose()
+    
+        /// <summary>A copy of the object outside any drawing (no id, no owner).</summary>
+        public virtual object Clone()
         {
+            DBObject copy = Snapshot();
+            copy.ObjectId = ObjectId.Null;
+            copy.OwnerId = ObjectId.Null;
+            copy.ExtensionDictionary = ObjectId.Null;
+            copy.IsErased = false;
+            copy.ObjectOwner = Database;
+            return copy;
         }
-    }
+
+        /// <summary>The drawing whose records (layers, styles, blocks) a copy outside any drawing still names.</summary>
+        internal Database ObjectOwner { get; set; }
+}
 }

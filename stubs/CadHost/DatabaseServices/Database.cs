@@ -21,11 +21,12 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using Autodesk.AutoCAD.Colors;
 using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class Database
+    public sealed class Database : Autodesk.AutoCAD.Runtime.DisposableWrapper
     {
         /// <summary>The usual defaults; a variable's type is the type of its default.</summary>
         private static readonly Dictionary<string, object> Defaults = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
@@ -35,6 +36,187 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTFPS", 7.0 },
             { "INSUNITS", (short)1 },
             { "CMLSTYLE", "STANDARD" },
+            { "TILEMODE", (short)1 },
+            { "CVPORT", (short)2 },
+            { "CTAB", "Model" },
+            { "CLAYER", "0" },
+            { "CELTYPE", "ByLayer" },
+            { "TEXTSTYLE", "Standard" },
+            { "PSTYLEMODE", (short)1 },
+            { "CDYNDISPLAYMODE", (short)0 },
+            { "GEOMARKERVISIBILITY", (short)1 },
+            { "MLEADERSCALE", 1.0 },
+            { "PREVIEWTYPE", (short)0 },
+            { "BLOCKEDITOR", (short)0 },
+            { "REFEDITNAME", "" },
+            { "VPMAXIMIZEDSTATE", (short)0 },
+            { "SDI", (short)0 },
+            { "FILEDIA", (short)1 },
+            { "ALLOWEXTENDEDNAMES", (short)1 },
+            { "ANGBASE", 0.0 },
+            { "ANGDIR", (short)0 },
+            { "ANNOALLVISIBLE", (short)1 },
+            { "ANNOTATIVEDWG", (short)0 },
+            { "ATTMODE", (short)1 },
+            { "AUNITS", (short)0 },
+            { "AUPREC", (short)0 },
+            { "CAMERADISPLAY", (short)0 },
+            { "CAMERAHEIGHT", 0.0 },
+            { "CELTSCALE", 1.0 },
+            { "CHAMFERA", 0.5 },
+            { "CHAMFERB", 0.5 },
+            { "CHAMFERC", 1.0 },
+            { "CHAMFERD", 0.0 },
+            { "CMLJUST", (short)0 },
+            { "CMLSCALE", 1.0 },
+            { "CSHADOW", (short)0 },
+            { "DGNFRAME", (short)0 },
+            { "DIMADEC", (short)2 },
+            { "DIMALT", (short)0 },
+            { "DIMALTD", (short)2 },
+            { "DIMALTF", 25.4 },
+            { "DIMALTRND", 0.0 },
+            { "DIMALTTD", (short)2 },
+            { "DIMALTTZ", (short)0 },
+            { "DIMALTU", (short)2 },
+            { "DIMALTZ", (short)0 },
+            { "DIMAPOST", "" },
+            { "DIMARCSYM", (short)0 },
+            { "DIMASO", (short)1 },
+            { "DIMASSOC", (short)2 },
+            { "DIMASZ", 2.5 },
+            { "DIMATFIT", (short)3 },
+            { "DIMAUNIT", (short)0 },
+            { "DIMAZIN", (short)0 },
+            { "DIMCEN", 2.5 },
+            { "DIMDEC", (short)2 },
+            { "DIMDLE", 0.0 },
+            { "DIMDLI", 3.75 },
+            { "DIMEXE", 1.25 },
+            { "DIMEXO", 0.625 },
+            { "DIMFRAC", (short)0 },
+            { "DIMFXLEN", 1.0 },
+            { "DIMFXLENON", (short)0 },
+            { "DIMGAP", 0.625 },
+            { "DIMJOGANG", 0.7853981633974483 },
+            { "DIMJUST", (short)0 },
+            { "DIMLFAC", 1.0 },
+            { "DIMLIM", (short)0 },
+            { "DIMLUNIT", (short)2 },
+            { "DIMPOST", "" },
+            { "DIMRND", 0.0 },
+            { "DIMSAH", (short)0 },
+            { "DIMSCALE", 1.0 },
+            { "DIMSD1", (short)0 },
+            { "DIMSD2", (short)0 },
+            { "DIMSE1", (short)0 },
+            { "DIMSE2", (short)0 },
+            { "DIMSHO", (short)1 },
+            { "DIMSOXD", (short)0 },
+            { "DIMTAD", (short)0 },
+            { "DIMTDEC", (short)2 },
+            { "DIMTFAC", 1.0 },
+            { "DIMTFILL", (short)0 },
+            { "DIMTIH", (short)1 },
+            { "DIMTIX", (short)0 },
+            { "DIMTM", 0.0 },
+            { "DIMTMOVE", (short)0 },
+            { "DIMTOFL", (short)0 },
+            { "DIMTOH", (short)1 },
+            { "DIMTOL", (short)0 },
+            { "DIMTOLJ", (short)0 },
+            { "DIMTP", 0.0 },
+            { "DIMTSZ", 0.0 },
+            { "DIMTVP", 0.0 },
+            { "DIMTXT", 2.5 },
+            { "DIMTZIN", (short)0 },
+            { "DIMUPT", (short)0 },
+            { "DIMZIN", (short)0 },
+            { "DISPSILH", (short)0 },
+            { "DRAWORDERCTL", (short)3 },
+            { "DWFFRAME", (short)0 },
+            { "DXEVAL", (short)0 },
+            { "ELEVATION", 0.0 },
+            { "FACETRES", 0.5 },
+            { "FILLETRAD", 0.0 },
+            { "FILLMODE", (short)1 },
+            { "HALOGAP", (short)0 },
+            { "HIDETEXT", (short)0 },
+            { "HPINHERIT", (short)0 },
+            { "HYPERLINKBASE", "" },
+            { "INDEXCTL", (short)0 },
+            { "INTERSECTCOLOR", (short)0 },
+            { "INTERSECTDISPLAY", (short)0 },
+            { "ISOLINES", (short)4 },
+            { "LATITUDE", 37.795 },
+            { "LAYEREVAL", (short)0 },
+            { "LAYERNOTIFY", (short)0 },
+            { "LIGHTGLYPHDISPLAY", (short)0 },
+            { "LIGHTINGUNITS", (short)0 },
+            { "LIGHTSINBLOCKS", (short)1 },
+            { "LIMCHECK", (short)0 },
+            { "LINEWEIGHTDISPLAY", (short)0 },
+            { "LOFTANG1", 1.5707963267948966 },
+            { "LOFTANG2", 1.5707963267948966 },
+            { "LOFTMAG1", 0.0 },
+            { "LOFTMAG2", 0.0 },
+            { "LOFTNORMALS", (short)1 },
+            { "LOFTPARAM", (short)7 },
+            { "LONGITUDE", -122.394 },
+            { "LTSCALE", 1.0 },
+            { "LUNITS", (short)2 },
+            { "LUPREC", (short)4 },
+            { "MAXACTVP", (short)64 },
+            { "MEASUREMENT", (short)0 },
+            { "MIRRTEXT", (short)1 },
+            { "MSLTSCALE", (short)1 },
+            { "MSOLESCALE", 1.0 },
+            { "NORTHDIRECTION", 0.0 },
+            { "OBSCUREDCOLOR", (short)0 },
+            { "OBSCUREDLINETYPE", (short)0 },
+            { "OLESTARTUP", (short)0 },
+            { "ORTHOMODE", (short)0 },
+            { "PDFFRAME", (short)0 },
+            { "PDMODE", (short)0 },
+            { "PLINEELLIPSE", (short)0 },
+            { "PLINEGEN", (short)0 },
+            { "PLINEWID", 0.0 },
+            { "PSLTSCALE", (short)1 },
+            { "PSOLHEIGHT", 80.0 },
+            { "PSOLWIDTH", 5.0 },
+            { "QTEXTMODE", (short)0 },
+            { "REGENMODE", (short)1 },
+            { "SAVEPROXYGRAPHICS", (short)0 },
+            { "SHADEDGE", (short)0 },
+            { "SHADEDIF", (short)0 },
+            { "SHADOWPLANELOCATION", 0.0 },
+            { "SHOWHIST", (short)0 },
+            { "SKETCHINC", 1.0 },
+            { "SKPOLY", (short)0 },
+            { "SOLIDHIST", (short)0 },
+            { "SORTENTS", (short)127 },
+            { "SPLFRAME", (short)0 },
+            { "SPLINESEGS", (short)8 },
+            { "SPLINETYPE", (short)6 },
+            { "STEPSIZE", 6.0 },
+            { "STEPSPERSEC", 2.0 },
+            { "SURFTAB1", (short)6 },
+            { "SURFTAB2", (short)6 },
+            { "SURFTYPE", (short)6 },
+            { "SURFU", (short)6 },
+            { "SURFV", (short)6 },
+            { "THICKNESS", 0.0 },
+            { "TIMEZONE", (short)0 },
+            { "TRACEWID", 0.5 },
+            { "TREEDEPTH", (short)3020 },
+            { "TSTACKALIGN", (short)0 },
+            { "TSTACKSIZE", (short)70 },
+            { "UNITMODE", (short)0 },
+            { "UPDATETHUMBNAIL", (short)0 },
+            { "VISRETAIN", (short)1 },
+            { "WORLDVIEW", (short)1 },
+            { "XCLIPFRAME", (short)0 },
+            { "XREFEDITENABLED", (short)1 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -55,6 +237,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             EnterStyle(new MlineStyle { Name = "STANDARD", Elements = { { new MlineStyleElement(0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false },
                 { new MlineStyleElement(-0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false } } }, 0x18);
             TransactionManager = new TransactionManager(this);
+            AddDefaults();
         }
 
         /// <summary>The space that commands work in: model space.</summary>
@@ -97,7 +280,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             mlineStyles.SetAt(style.Name, style);
         }
 
-        public UnitsValue Insunits => (UnitsValue)(short)GetSystemVariable("INSUNITS");
+        public UnitsValue Insunits { get => (UnitsValue)(short)GetSystemVariable("INSUNITS"); set => SetSystemVariable("INSUNITS", (short)value); }
 
         internal IEnumerable<DBObject> Objects => objects.Values;
 
@@ -179,6 +362,782 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static string Num(double d) => d.ToString("R", CultureInfo.InvariantCulture);
 
         private static string Pt(double x, double y, double z) => Num(x) + "," + Num(y) + "," + Num(z);
+
+        // The drawing's other tables, dictionaries and layouts (part 026's export), at handles of their own.
+        private readonly Dictionary<string, object> header = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+        private readonly LayerTable layerTable = new LayerTable();
+        private readonly LinetypeTable linetypeTable = new LinetypeTable();
+        private readonly TextStyleTable textStyleTable = new TextStyleTable();
+        private readonly DimStyleTable dimStyleTable = new DimStyleTable();
+        private readonly UcsTable ucsTable = new UcsTable();
+        private readonly ViewportTable viewportTable = new ViewportTable();
+        private readonly DBDictionary layouts = new DBDictionary();
+        private readonly DictionaryWithDefaultDictionary plotStyleNames = new DictionaryWithDefaultDictionary();
+        private readonly DBDictionary materials = new DBDictionary(), visualStyles = new DBDictionary(), mleaderStyles = new DBDictionary(), tableStyles = new DBDictionary();
+        private readonly BlockTableRecord paperSpace = new BlockTableRecord { Name = BlockTableRecord.PaperSpace };
+        private readonly Viewport paperSpaceViewport = new Viewport { Number = 1 };
+
+        /// <summary>A new drawing with the usual tables and records, a Model and a Layout1 layout.</summary>
+        public Database(bool buildDefaultDrawing, bool noDocument)
+            : this()
+        {
+            DatabaseConstructed?.Invoke(this, EventArgs.Empty);
+        }
+
+        public static event EventHandler DatabaseConstructed;
+
+        public event IdMappingEventHandler BeginDeepCloneTranslation;
+
+        private void AddDefaults()
+        {
+            AddObject(layerTable, 2);
+            AddObject(textStyleTable, 3);
+            AddObject(linetypeTable, 5);
+            AddObject(ucsTable, 7);
+            AddObject(viewportTable, 8);
+            AddObject(dimStyleTable, 0xA);
+            AddObject(visualStyles, 0xB);
+            AddObject(mleaderStyles, 0xC);
+            AddObject(tableStyles, 0xD);
+            AddObject(plotStyleNames, 0xE);
+            AddObject(materials, 0xF);
+            layerTable.Enter(new LayerTableRecord { Name = "0" }, 0x10);
+            textStyleTable.Enter(new TextStyleTableRecord { Name = "Standard" }, 0x11);
+            viewportTable.Enter(new ViewportTableRecord { Name = "*Active" }, 0x12);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByBlock" }, 0x14);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "ByLayer" }, 0x15);
+            linetypeTable.Enter(new LinetypeTableRecord { Name = "Continuous", AsciiDescription = "Solid line" }, 0x16);
+            AddObject(layouts, 0x1A);
+            blockTable.Enter(paperSpace, 0x1B);
+            dimStyleTable.Enter(new DimStyleTableRecord { Name = "Standard" }, 0x1D);
+            EnterLayout(new Layout { LayoutName = "Model", ModelType = true, BlockTableRecordId = modelSpace.ObjectId }, 0x1E);
+            EnterLayout(new Layout { LayoutName = "Layout1", BlockTableRecordId = paperSpace.ObjectId, TabOrder = 1 }, 0x1C);
+            paperSpaceViewport.OwnerId = paperSpace.ObjectId;
+            paperSpace.Entities.Add(AddObject(paperSpaceViewport, 0x19));
+            ObjectContextManager = new ObjectContextManager();
+        }
+
+        private void EnterLayout(Layout layout, long handle)
+        {
+            AddObject(layout, handle);
+            layout.OwnerId = layouts.ObjectId;
+            layouts.SetAt(layout.LayoutName, layout);
+            ((BlockTableRecord)GetObject(layout.BlockTableRecordId)).LayoutId = layout.ObjectId;
+        }
+
+        private T Header<T>(string name, T defaultValue) => header.TryGetValue(name, out object v) ? (T)v : defaultValue;
+
+        /// <summary>The record of that name in the table, or the null id.</summary>
+        internal ObjectId Record(ObjectId tableId, string name)
+        {
+            var table = (SymbolTable)GetObject(tableId);
+            return name != null && table.Has(name) ? table[name] : ObjectId.Null;
+        }
+
+        public ObjectId LayerTableId => layerTable.ObjectId;
+
+        public ObjectId LinetypeTableId => linetypeTable.ObjectId;
+
+        public ObjectId TextStyleTableId => textStyleTable.ObjectId;
+
+        public ObjectId DimStyleTableId => dimStyleTable.ObjectId;
+
+        public ObjectId UcsTableId => ucsTable.ObjectId;
+
+        public ObjectId ViewportTableId => viewportTable.ObjectId;
+
+        public ObjectId LayoutDictionaryId => layouts.ObjectId;
+
+        public ObjectId PlotStyleNameDictionaryId => plotStyleNames.ObjectId;
+
+        public ObjectId MaterialDictionaryId => materials.ObjectId;
+
+        public ObjectId VisualStyleDictionaryId => visualStyles.ObjectId;
+
+        public ObjectId MLeaderStyleDictionaryId => mleaderStyles.ObjectId;
+
+        public ObjectId TableStyleDictionaryId => tableStyles.ObjectId;
+
+        public ObjectId LayerZero => layerTable["0"];
+
+        public ObjectId ByBlockLinetype => linetypeTable["ByBlock"];
+
+        public ObjectId ByLayerLinetype => linetypeTable["ByLayer"];
+
+        public ObjectId ContinuousLinetype => linetypeTable["Continuous"];
+
+        /// <summary>The paper space viewport of the current layout (number 1).</summary>
+        public ObjectId PaperSpaceVportId => paperSpaceViewport.ObjectId;
+
+        public ObjectId CurrentViewportTableRecordId => viewportTable["*Active"];
+
+        public ObjectContextManager ObjectContextManager { get; private set; }
+
+        public object SummaryInfo { get => Header<object>("SUMMARYINFO", null); set => header["SUMMARYINFO"] = value; }
+
+        /// <summary>Model space (TILEMODE 1) or the layouts (0).</summary>
+        public bool TileMode
+        {
+            get => (short)GetSystemVariable("TILEMODE") != 0;
+            set => SetSystemVariable("TILEMODE", (short)(value ? 1 : 0));
+        }
+
+        public ObjectId Clayer
+        {
+            get => Record(LayerTableId, (string)GetSystemVariable("CLAYER"));
+            set => SetSystemVariable("CLAYER", ((SymbolTableRecord)GetObject(value)).Name);
+        }
+
+        public ObjectId Celtype
+        {
+            get => Record(LinetypeTableId, (string)GetSystemVariable("CELTYPE"));
+            set => SetSystemVariable("CELTYPE", ((SymbolTableRecord)GetObject(value)).Name);
+        }
+
+        public ObjectId Textstyle
+        {
+            get => Record(TextStyleTableId, (string)GetSystemVariable("TEXTSTYLE"));
+            set => SetSystemVariable("TEXTSTYLE", ((SymbolTableRecord)GetObject(value)).Name);
+        }
+
+        public AnnotationScale Cannoscale
+        {
+            get => (AnnotationScale)ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES").CurrentContext;
+            set => ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES").CurrentContext = value;
+        }
+
+        public Point3d Extmin { get => Header("EXTMIN", new Point3d(1e20, 1e20, 1e20)); set => header["EXTMIN"] = value; }
+
+        public Point3d Extmax { get => Header("EXTMAX", new Point3d(-1e20, -1e20, -1e20)); set => header["EXTMAX"] = value; }
+
+        /// <summary>Writes the drawing (its plain text form); a file in use or a folder that can't be written is refused.</summary>
+        public void SaveAs(string fileName, DwgVersion version)
+        {
+            try
+            {
+                Write(fileName);
+            }
+            catch (IOException)
+            {
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.FileSharingViolation);
+            }
+            catch (UnauthorizedAccessException)
+            {
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.FileSharingViolation);
+            }
+        }
+
+        /// <summary>In model space the *Active view; on a layout its viewport numbered CVPORT (the paper space viewport for 1).</summary>
+        internal ObjectId ActiveViewportId
+        {
+            get
+            {
+                if (TileMode)
+                    return CurrentViewportTableRecordId;
+                short number = (short)GetSystemVariable("CVPORT");
+                var layout = (Layout)GetObject(layouts.GetAt((string)GetSystemVariable("CTAB")));
+                foreach (ObjectId id in (BlockTableRecord)GetObject(layout.BlockTableRecordId))
+                    if (GetObject(id) is Viewport v && v.Number == number)
+                        return id;
+                return PaperSpaceVportId;
+            }
+        }
+
+        public PlotStyleDescriptor PlotStyleNameId { get => Header("PLOTSTYLENAMEID", new PlotStyleDescriptor(ObjectId.Null, PlotStyleNameType.PlotStyleNameByLayer)); set => header["PLOTSTYLENAMEID"] = value; }
+
+        public bool AllowExtendedNames { get => (short)GetSystemVariable("ALLOWEXTENDEDNAMES") != 0; set => SetSystemVariable("ALLOWEXTENDEDNAMES", (short)(value ? 1 : 0)); }
+
+        public double Angbase { get => (double)GetSystemVariable("ANGBASE"); set => SetSystemVariable("ANGBASE", value); }
+
+        public int Angdir { get => (short)GetSystemVariable("ANGDIR"); set => SetSystemVariable("ANGDIR", (short)value); }
+
+        public bool AnnoAllVisible { get => (short)GetSystemVariable("ANNOALLVISIBLE") != 0; set => SetSystemVariable("ANNOALLVISIBLE", (short)(value ? 1 : 0)); }
+
+        public bool AnnotativeDwg { get => (short)GetSystemVariable("ANNOTATIVEDWG") != 0; set => SetSystemVariable("ANNOTATIVEDWG", (short)(value ? 1 : 0)); }
+
+        public int Attmode { get => (short)GetSystemVariable("ATTMODE"); set => SetSystemVariable("ATTMODE", (short)value); }
+
+        public int Aunits { get => (short)GetSystemVariable("AUNITS"); set => SetSystemVariable("AUNITS", (short)value); }
+
+        public int Auprec { get => (short)GetSystemVariable("AUPREC"); set => SetSystemVariable("AUPREC", (short)value); }
+
+        public bool CameraDisplay { get => (short)GetSystemVariable("CAMERADISPLAY") != 0; set => SetSystemVariable("CAMERADISPLAY", (short)(value ? 1 : 0)); }
+
+        public double CameraHeight { get => (double)GetSystemVariable("CAMERAHEIGHT"); set => SetSystemVariable("CAMERAHEIGHT", value); }
+
+        public Color Cecolor { get => Header("CECOLOR", Color.FromColorIndex(ColorMethod.ByLayer, 256)); set => header["CECOLOR"] = value; }
+
+        public double Celtscale { get => (double)GetSystemVariable("CELTSCALE"); set => SetSystemVariable("CELTSCALE", value); }
+
+        public LineWeight Celweight { get => Header("CELWEIGHT", LineWeight.ByLayer); set => header["CELWEIGHT"] = value; }
+
+        public double Chamfera { get => (double)GetSystemVariable("CHAMFERA"); set => SetSystemVariable("CHAMFERA", value); }
+
+        public double Chamferb { get => (double)GetSystemVariable("CHAMFERB"); set => SetSystemVariable("CHAMFERB", value); }
+
+        public double Chamferc { get => (double)GetSystemVariable("CHAMFERC"); set => SetSystemVariable("CHAMFERC", value); }
+
+        public double Chamferd { get => (double)GetSystemVariable("CHAMFERD"); set => SetSystemVariable("CHAMFERD", value); }
+
+        public ObjectId Cmaterial { get => Header("CMATERIAL", ObjectId.Null); set => header["CMATERIAL"] = value; }
+
+        public int Cmljust { get => (short)GetSystemVariable("CMLJUST"); set => SetSystemVariable("CMLJUST", (short)value); }
+
+        public double Cmlscale { get => (double)GetSystemVariable("CMLSCALE"); set => SetSystemVariable("CMLSCALE", value); }
+
+        public int Cshadow { get => (short)GetSystemVariable("CSHADOW"); set => SetSystemVariable("CSHADOW", (short)value); }
+
+        public int DgnFrame { get => (short)GetSystemVariable("DGNFRAME"); set => SetSystemVariable("DGNFRAME", (short)value); }
+
+        public int Dimadec { get => (short)GetSystemVariable("DIMADEC"); set => SetSystemVariable("DIMADEC", (short)value); }
+
+        public bool Dimalt { get => (short)GetSystemVariable("DIMALT") != 0; set => SetSystemVariable("DIMALT", (short)(value ? 1 : 0)); }
+
+        public int Dimaltd { get => (short)GetSystemVariable("DIMALTD"); set => SetSystemVariable("DIMALTD", (short)value); }
+
+        public double Dimaltf { get => (double)GetSystemVariable("DIMALTF"); set => SetSystemVariable("DIMALTF", value); }
+
+        public double Dimaltrnd { get => (double)GetSystemVariable("DIMALTRND"); set => SetSystemVariable("DIMALTRND", value); }
+
+        public int Dimalttd { get => (short)GetSystemVariable("DIMALTTD"); set => SetSystemVariable("DIMALTTD", (short)value); }
+
+        public int Dimalttz { get => (short)GetSystemVariable("DIMALTTZ"); set => SetSystemVariable("DIMALTTZ", (short)value); }
+
+        public int Dimaltu { get => (short)GetSystemVariable("DIMALTU"); set => SetSystemVariable("DIMALTU", (short)value); }
+
+        public int Dimaltz { get => (short)GetSystemVariable("DIMALTZ"); set => SetSystemVariable("DIMALTZ", (short)value); }
+
+        public string Dimapost { get => (string)GetSystemVariable("DIMAPOST"); set => SetSystemVariable("DIMAPOST", value); }
+
+        public int Dimarcsym { get => (short)GetSystemVariable("DIMARCSYM"); set => SetSystemVariable("DIMARCSYM", (short)value); }
+
+        public bool Dimaso { get => (short)GetSystemVariable("DIMASO") != 0; set => SetSystemVariable("DIMASO", (short)(value ? 1 : 0)); }
+
+        public int DimAssoc { get => (short)GetSystemVariable("DIMASSOC"); set => SetSystemVariable("DIMASSOC", (short)value); }
+
+        public double Dimasz { get => (double)GetSystemVariable("DIMASZ"); set => SetSystemVariable("DIMASZ", value); }
+
+        public int Dimatfit { get => (short)GetSystemVariable("DIMATFIT"); set => SetSystemVariable("DIMATFIT", (short)value); }
+
+        public int Dimaunit { get => (short)GetSystemVariable("DIMAUNIT"); set => SetSystemVariable("DIMAUNIT", (short)value); }
+
+        public int Dimazin { get => (short)GetSystemVariable("DIMAZIN"); set => SetSystemVariable("DIMAZIN", (short)value); }
+
+        public ObjectId Dimblk { get => Header("DIMBLK", ObjectId.Null); set => header["DIMBLK"] = value; }
+
+        public ObjectId Dimblk1 { get => Header("DIMBLK1", ObjectId.Null); set => header["DIMBLK1"] = value; }
+
+        public ObjectId Dimblk2 { get => Header("DIMBLK2", ObjectId.Null); set => header["DIMBLK2"] = value; }
+
+        public double Dimcen { get => (double)GetSystemVariable("DIMCEN"); set => SetSystemVariable("DIMCEN", value); }
+
+        public Color Dimclrd { get => Header("DIMCLRD", Color.FromColorIndex(ColorMethod.ByBlock, 0)); set => header["DIMCLRD"] = value; }
+
+        public Color Dimclre { get => Header("DIMCLRE", Color.FromColorIndex(ColorMethod.ByBlock, 0)); set => header["DIMCLRE"] = value; }
+
+        public Color Dimclrt { get => Header("DIMCLRT", Color.FromColorIndex(ColorMethod.ByBlock, 0)); set => header["DIMCLRT"] = value; }
+
+        public int Dimdec { get => (short)GetSystemVariable("DIMDEC"); set => SetSystemVariable("DIMDEC", (short)value); }
+
+        public double Dimdle { get => (double)GetSystemVariable("DIMDLE"); set => SetSystemVariable("DIMDLE", value); }
+
+        public double Dimdli { get => (double)GetSystemVariable("DIMDLI"); set => SetSystemVariable("DIMDLI", value); }
+
+        public char Dimdsep { get => Header("DIMDSEP", '.'); set => header["DIMDSEP"] = value; }
+
+        public double Dimexe { get => (double)GetSystemVariable("DIMEXE"); set => SetSystemVariable("DIMEXE", value); }
+
+        public double Dimexo { get => (double)GetSystemVariable("DIMEXO"); set => SetSystemVariable("DIMEXO", value); }
+
+        public int Dimfrac { get => (short)GetSystemVariable("DIMFRAC"); set => SetSystemVariable("DIMFRAC", (short)value); }
+
+        public double Dimfxlen { get => (double)GetSystemVariable("DIMFXLEN"); set => SetSystemVariable("DIMFXLEN", value); }
+
+        public bool DimfxlenOn { get => (short)GetSystemVariable("DIMFXLENON") != 0; set => SetSystemVariable("DIMFXLENON", (short)(value ? 1 : 0)); }
+
+        public double Dimgap { get => (double)GetSystemVariable("DIMGAP"); set => SetSystemVariable("DIMGAP", value); }
+
+        public double Dimjogang { get => (double)GetSystemVariable("DIMJOGANG"); set => SetSystemVariable("DIMJOGANG", value); }
+
+        public int Dimjust { get => (short)GetSystemVariable("DIMJUST"); set => SetSystemVariable("DIMJUST", (short)value); }
+
+        public ObjectId Dimldrblk { get => Header("DIMLDRBLK", ObjectId.Null); set => header["DIMLDRBLK"] = value; }
+
+        public double Dimlfac { get => (double)GetSystemVariable("DIMLFAC"); set => SetSystemVariable("DIMLFAC", value); }
+
+        public bool Dimlim { get => (short)GetSystemVariable("DIMLIM") != 0; set => SetSystemVariable("DIMLIM", (short)(value ? 1 : 0)); }
+
+        public ObjectId Dimltex1 { get => Header("DIMLTEX1", ObjectId.Null); set => header["DIMLTEX1"] = value; }
+
+        public ObjectId Dimltex2 { get => Header("DIMLTEX2", ObjectId.Null); set => header["DIMLTEX2"] = value; }
+
+        public ObjectId Dimltype { get => Header("DIMLTYPE", ObjectId.Null); set => header["DIMLTYPE"] = value; }
+
+        public int Dimlunit { get => (short)GetSystemVariable("DIMLUNIT"); set => SetSystemVariable("DIMLUNIT", (short)value); }
+
+        public LineWeight Dimlwd { get => Header("DIMLWD", LineWeight.ByBlock); set => header["DIMLWD"] = value; }
+
+        public LineWeight Dimlwe { get => Header("DIMLWE", LineWeight.ByBlock); set => header["DIMLWE"] = value; }
+
+        public string Dimpost { get => (string)GetSystemVariable("DIMPOST"); set => SetSystemVariable("DIMPOST", value); }
+
+        public double Dimrnd { get => (double)GetSystemVariable("DIMRND"); set => SetSystemVariable("DIMRND", value); }
+
+        public bool Dimsah { get => (short)GetSystemVariable("DIMSAH") != 0; set => SetSystemVariable("DIMSAH", (short)(value ? 1 : 0)); }
+
+        public double Dimscale { get => (double)GetSystemVariable("DIMSCALE"); set => SetSystemVariable("DIMSCALE", value); }
+
+        public bool Dimsd1 { get => (short)GetSystemVariable("DIMSD1") != 0; set => SetSystemVariable("DIMSD1", (short)(value ? 1 : 0)); }
+
+        public bool Dimsd2 { get => (short)GetSystemVariable("DIMSD2") != 0; set => SetSystemVariable("DIMSD2", (short)(value ? 1 : 0)); }
+
+        public bool Dimse1 { get => (short)GetSystemVariable("DIMSE1") != 0; set => SetSystemVariable("DIMSE1", (short)(value ? 1 : 0)); }
+
+        public bool Dimse2 { get => (short)GetSystemVariable("DIMSE2") != 0; set => SetSystemVariable("DIMSE2", (short)(value ? 1 : 0)); }
+
+        public bool Dimsho { get => (short)GetSystemVariable("DIMSHO") != 0; set => SetSystemVariable("DIMSHO", (short)(value ? 1 : 0)); }
+
+        public bool Dimsoxd { get => (short)GetSystemVariable("DIMSOXD") != 0; set => SetSystemVariable("DIMSOXD", (short)(value ? 1 : 0)); }
+
+        public ObjectId Dimstyle { get => Header("DIMSTYLE", ObjectId.Null); set => header["DIMSTYLE"] = value; }
+
+        public int Dimtad { get => (short)GetSystemVariable("DIMTAD"); set => SetSystemVariable("DIMTAD", (short)value); }
+
+        public int Dimtdec { get => (short)GetSystemVariable("DIMTDEC"); set => SetSystemVariable("DIMTDEC", (short)value); }
+
+        public double Dimtfac { get => (double)GetSystemVariable("DIMTFAC"); set => SetSystemVariable("DIMTFAC", value); }
+
+        public int Dimtfill { get => (short)GetSystemVariable("DIMTFILL"); set => SetSystemVariable("DIMTFILL", (short)value); }
+
+        public Color Dimtfillclr { get => Header("DIMTFILLCLR", Color.FromColorIndex(ColorMethod.ByBlock, 0)); set => header["DIMTFILLCLR"] = value; }
+
+        public bool Dimtih { get => (short)GetSystemVariable("DIMTIH") != 0; set => SetSystemVariable("DIMTIH", (short)(value ? 1 : 0)); }
+
+        public bool Dimtix { get => (short)GetSystemVariable("DIMTIX") != 0; set => SetSystemVariable("DIMTIX", (short)(value ? 1 : 0)); }
+
+        public double Dimtm { get => (double)GetSystemVariable("DIMTM"); set => SetSystemVariable("DIMTM", value); }
+
+        public int Dimtmove { get => (short)GetSystemVariable("DIMTMOVE"); set => SetSystemVariable("DIMTMOVE", (short)value); }
+
+        public bool Dimtofl { get => (short)GetSystemVariable("DIMTOFL") != 0; set => SetSystemVariable("DIMTOFL", (short)(value ? 1 : 0)); }
+
+        public bool Dimtoh { get => (short)GetSystemVariable("DIMTOH") != 0; set => SetSystemVariable("DIMTOH", (short)(value ? 1 : 0)); }
+
+        public bool Dimtol { get => (short)GetSystemVariable("DIMTOL") != 0; set => SetSystemVariable("DIMTOL", (short)(value ? 1 : 0)); }
+
+        public int Dimtolj { get => (short)GetSystemVariable("DIMTOLJ"); set => SetSystemVariable("DIMTOLJ", (short)value); }
+
+        public double Dimtp { get => (double)GetSystemVariable("DIMTP"); set => SetSystemVariable("DIMTP", value); }
+
+        public double Dimtsz { get => (double)GetSystemVariable("DIMTSZ"); set => SetSystemVariable("DIMTSZ", value); }
+
+        public double Dimtvp { get => (double)GetSystemVariable("DIMTVP"); set => SetSystemVariable("DIMTVP", value); }
+
+        public ObjectId Dimtxsty { get => Header("DIMTXSTY", ObjectId.Null); set => header["DIMTXSTY"] = value; }
+
+        public double Dimtxt { get => (double)GetSystemVariable("DIMTXT"); set => SetSystemVariable("DIMTXT", value); }
+
+        public int Dimtzin { get => (short)GetSystemVariable("DIMTZIN"); set => SetSystemVariable("DIMTZIN", (short)value); }
+
+        public bool Dimupt { get => (short)GetSystemVariable("DIMUPT") != 0; set => SetSystemVariable("DIMUPT", (short)(value ? 1 : 0)); }
+
+        public int Dimzin { get => (short)GetSystemVariable("DIMZIN"); set => SetSystemVariable("DIMZIN", (short)value); }
+
+        public bool DispSilh { get => (short)GetSystemVariable("DISPSILH") != 0; set => SetSystemVariable("DISPSILH", (short)(value ? 1 : 0)); }
+
+        public ObjectId dragvs { get => Header("DRAGVS", ObjectId.Null); set => header["DRAGVS"] = value; }
+
+        public int DrawOrderCtl { get => (short)GetSystemVariable("DRAWORDERCTL"); set => SetSystemVariable("DRAWORDERCTL", (short)value); }
+
+        public int DwfFrame { get => (short)GetSystemVariable("DWFFRAME"); set => SetSystemVariable("DWFFRAME", (short)value); }
+
+        public int DxEval { get => (short)GetSystemVariable("DXEVAL"); set => SetSystemVariable("DXEVAL", (short)value); }
+
+        public double Elevation { get => (double)GetSystemVariable("ELEVATION"); set => SetSystemVariable("ELEVATION", value); }
+
+        public double Facetres { get => (double)GetSystemVariable("FACETRES"); set => SetSystemVariable("FACETRES", value); }
+
+        public double Filletrad { get => (double)GetSystemVariable("FILLETRAD"); set => SetSystemVariable("FILLETRAD", value); }
+
+        public bool Fillmode { get => (short)GetSystemVariable("FILLMODE") != 0; set => SetSystemVariable("FILLMODE", (short)(value ? 1 : 0)); }
+
+        public int HaloGap { get => (short)GetSystemVariable("HALOGAP"); set => SetSystemVariable("HALOGAP", (short)value); }
+
+        public bool HideText { get => (short)GetSystemVariable("HIDETEXT") != 0; set => SetSystemVariable("HIDETEXT", (short)(value ? 1 : 0)); }
+
+        public bool HpInherit { get => (short)GetSystemVariable("HPINHERIT") != 0; set => SetSystemVariable("HPINHERIT", (short)(value ? 1 : 0)); }
+
+        public Point2d HpOrigin { get => Header("HPORIGIN", new Point2d(0, 0)); set => header["HPORIGIN"] = value; }
+
+        public string HyperlinkBase { get => (string)GetSystemVariable("HYPERLINKBASE"); set => SetSystemVariable("HYPERLINKBASE", value); }
+
+        public int Indexctl { get => (short)GetSystemVariable("INDEXCTL"); set => SetSystemVariable("INDEXCTL", (short)value); }
+
+        public Point3d Insbase { get => Header("INSBASE", Point3d.Origin); set => header["INSBASE"] = value; }
+
+        public Color Interferecolor { get => Header("INTERFERECOLOR", Color.FromColorIndex(ColorMethod.ByAci, 1)); set => header["INTERFERECOLOR"] = value; }
+
+        public ObjectId Interfereobjvs { get => Header("INTERFEREOBJVS", ObjectId.Null); set => header["INTERFEREOBJVS"] = value; }
+
+        public ObjectId Interferevpvs { get => Header("INTERFEREVPVS", ObjectId.Null); set => header["INTERFEREVPVS"] = value; }
+
+        public int IntersectColor { get => (short)GetSystemVariable("INTERSECTCOLOR"); set => SetSystemVariable("INTERSECTCOLOR", (short)value); }
+
+        public bool IntersectDisplay { get => (short)GetSystemVariable("INTERSECTDISPLAY") != 0; set => SetSystemVariable("INTERSECTDISPLAY", (short)(value ? 1 : 0)); }
+
+        public int Isolines { get => (short)GetSystemVariable("ISOLINES"); set => SetSystemVariable("ISOLINES", (short)value); }
+
+        public double Latitude { get => (double)GetSystemVariable("LATITUDE"); set => SetSystemVariable("LATITUDE", value); }
+
+        public int LayerEval { get => (short)GetSystemVariable("LAYEREVAL"); set => SetSystemVariable("LAYEREVAL", (short)value); }
+
+        public int LayerNotify { get => (short)GetSystemVariable("LAYERNOTIFY"); set => SetSystemVariable("LAYERNOTIFY", (short)value); }
+
+        public int LightGlyphDisplay { get => (short)GetSystemVariable("LIGHTGLYPHDISPLAY"); set => SetSystemVariable("LIGHTGLYPHDISPLAY", (short)value); }
+
+        public int LightingUnits { get => (short)GetSystemVariable("LIGHTINGUNITS"); set => SetSystemVariable("LIGHTINGUNITS", (short)value); }
+
+        public bool LightsInBlocks { get => (short)GetSystemVariable("LIGHTSINBLOCKS") != 0; set => SetSystemVariable("LIGHTSINBLOCKS", (short)(value ? 1 : 0)); }
+
+        public bool Limcheck { get => (short)GetSystemVariable("LIMCHECK") != 0; set => SetSystemVariable("LIMCHECK", (short)(value ? 1 : 0)); }
+
+        public Point2d Limmax { get => Header("LIMMAX", new Point2d(12, 9)); set => header["LIMMAX"] = value; }
+
+        public Point2d Limmin { get => Header("LIMMIN", new Point2d(0, 0)); set => header["LIMMIN"] = value; }
+
+        public bool LineWeightDisplay { get => (short)GetSystemVariable("LINEWEIGHTDISPLAY") != 0; set => SetSystemVariable("LINEWEIGHTDISPLAY", (short)(value ? 1 : 0)); }
+
+        public double LoftAng1 { get => (double)GetSystemVariable("LOFTANG1"); set => SetSystemVariable("LOFTANG1", value); }
+
+        public double LoftAng2 { get => (double)GetSystemVariable("LOFTANG2"); set => SetSystemVariable("LOFTANG2", value); }
+
+        public double LoftMag1 { get => (double)GetSystemVariable("LOFTMAG1"); set => SetSystemVariable("LOFTMAG1", value); }
+
+        public double LoftMag2 { get => (double)GetSystemVariable("LOFTMAG2"); set => SetSystemVariable("LOFTMAG2", value); }
+
+        public int LoftNormals { get => (short)GetSystemVariable("LOFTNORMALS"); set => SetSystemVariable("LOFTNORMALS", (short)value); }
+
+        public int LoftParam { get => (short)GetSystemVariable("LOFTPARAM"); set => SetSystemVariable("LOFTPARAM", (short)value); }
+
+        public double Longitude { get => (double)GetSystemVariable("LONGITUDE"); set => SetSystemVariable("LONGITUDE", value); }
+
+        public double Ltscale { get => (double)GetSystemVariable("LTSCALE"); set => SetSystemVariable("LTSCALE", value); }
+
+        public int Lunits { get => (short)GetSystemVariable("LUNITS"); set => SetSystemVariable("LUNITS", (short)value); }
+
+        public int Luprec { get => (short)GetSystemVariable("LUPREC"); set => SetSystemVariable("LUPREC", (short)value); }
+
+        public int Maxactvp { get => (short)GetSystemVariable("MAXACTVP"); set => SetSystemVariable("MAXACTVP", (short)value); }
+
+        public int Measurement { get => (short)GetSystemVariable("MEASUREMENT"); set => SetSystemVariable("MEASUREMENT", (short)value); }
+
+        public bool Mirrtext { get => (short)GetSystemVariable("MIRRTEXT") != 0; set => SetSystemVariable("MIRRTEXT", (short)(value ? 1 : 0)); }
+
+        public ObjectId MLeaderstyle { get => Header("MLEADERSTYLE", ObjectId.Null); set => header["MLEADERSTYLE"] = value; }
+
+        public bool MsLtScale { get => (short)GetSystemVariable("MSLTSCALE") != 0; set => SetSystemVariable("MSLTSCALE", (short)(value ? 1 : 0)); }
+
+        public double MsOleScale { get => (double)GetSystemVariable("MSOLESCALE"); set => SetSystemVariable("MSOLESCALE", value); }
+
+        public double NorthDirection { get => (double)GetSystemVariable("NORTHDIRECTION"); set => SetSystemVariable("NORTHDIRECTION", value); }
+
+        public int ObscuredColor { get => (short)GetSystemVariable("OBSCUREDCOLOR"); set => SetSystemVariable("OBSCUREDCOLOR", (short)value); }
+
+        public int ObscuredLineType { get => (short)GetSystemVariable("OBSCUREDLINETYPE"); set => SetSystemVariable("OBSCUREDLINETYPE", (short)value); }
+
+        public bool OleStartUp { get => (short)GetSystemVariable("OLESTARTUP") != 0; set => SetSystemVariable("OLESTARTUP", (short)(value ? 1 : 0)); }
+
+        public bool Orthomode { get => (short)GetSystemVariable("ORTHOMODE") != 0; set => SetSystemVariable("ORTHOMODE", (short)(value ? 1 : 0)); }
+
+        public int PdfFrame { get => (short)GetSystemVariable("PDFFRAME"); set => SetSystemVariable("PDFFRAME", (short)value); }
+
+        public int Pdmode { get => (short)GetSystemVariable("PDMODE"); set => SetSystemVariable("PDMODE", (short)value); }
+
+        public bool PlineEllipse { get => (short)GetSystemVariable("PLINEELLIPSE") != 0; set => SetSystemVariable("PLINEELLIPSE", (short)(value ? 1 : 0)); }
+
+        public bool Plinegen { get => (short)GetSystemVariable("PLINEGEN") != 0; set => SetSystemVariable("PLINEGEN", (short)(value ? 1 : 0)); }
+
+        public double Plinewid { get => (double)GetSystemVariable("PLINEWID"); set => SetSystemVariable("PLINEWID", value); }
+
+        public bool PlotStyleMode => (short)GetSystemVariable("PSTYLEMODE") != 0;
+
+        public bool Psltscale { get => (short)GetSystemVariable("PSLTSCALE") != 0; set => SetSystemVariable("PSLTSCALE", (short)(value ? 1 : 0)); }
+
+        public double PsolHeight { get => (double)GetSystemVariable("PSOLHEIGHT"); set => SetSystemVariable("PSOLHEIGHT", value); }
+
+        public double PsolWidth { get => (double)GetSystemVariable("PSOLWIDTH"); set => SetSystemVariable("PSOLWIDTH", value); }
+
+        public ObjectId PucsBase { get => Header("PUCSBASE", ObjectId.Null); set => header["PUCSBASE"] = value; }
+
+        public bool Qtextmode { get => (short)GetSystemVariable("QTEXTMODE") != 0; set => SetSystemVariable("QTEXTMODE", (short)(value ? 1 : 0)); }
+
+        public bool Regenmode { get => (short)GetSystemVariable("REGENMODE") != 0; set => SetSystemVariable("REGENMODE", (short)(value ? 1 : 0)); }
+
+        public int Saveproxygraphics { get => (short)GetSystemVariable("SAVEPROXYGRAPHICS"); set => SetSystemVariable("SAVEPROXYGRAPHICS", (short)value); }
+
+        public int Shadedge { get => (short)GetSystemVariable("SHADEDGE"); set => SetSystemVariable("SHADEDGE", (short)value); }
+
+        public int Shadedif { get => (short)GetSystemVariable("SHADEDIF"); set => SetSystemVariable("SHADEDIF", (short)value); }
+
+        public double ShadowPlaneLocation { get => (double)GetSystemVariable("SHADOWPLANELOCATION"); set => SetSystemVariable("SHADOWPLANELOCATION", value); }
+
+        public int ShowHist { get => (short)GetSystemVariable("SHOWHIST"); set => SetSystemVariable("SHOWHIST", (short)value); }
+
+        public double Sketchinc { get => (double)GetSystemVariable("SKETCHINC"); set => SetSystemVariable("SKETCHINC", value); }
+
+        public bool Skpoly { get => (short)GetSystemVariable("SKPOLY") != 0; set => SetSystemVariable("SKPOLY", (short)(value ? 1 : 0)); }
+
+        public int SolidHist { get => (short)GetSystemVariable("SOLIDHIST"); set => SetSystemVariable("SOLIDHIST", (short)value); }
+
+        public int SortEnts { get => (short)GetSystemVariable("SORTENTS"); set => SetSystemVariable("SORTENTS", (short)value); }
+
+        public bool Splframe { get => (short)GetSystemVariable("SPLFRAME") != 0; set => SetSystemVariable("SPLFRAME", (short)(value ? 1 : 0)); }
+
+        public int Splinesegs { get => (short)GetSystemVariable("SPLINESEGS"); set => SetSystemVariable("SPLINESEGS", (short)value); }
+
+        public int Splinetype { get => (short)GetSystemVariable("SPLINETYPE"); set => SetSystemVariable("SPLINETYPE", (short)value); }
+
+        public double StepSize { get => (double)GetSystemVariable("STEPSIZE"); set => SetSystemVariable("STEPSIZE", value); }
+
+        public double StepsPerSec { get => (double)GetSystemVariable("STEPSPERSEC"); set => SetSystemVariable("STEPSPERSEC", value); }
+
+        public int Surftab1 { get => (short)GetSystemVariable("SURFTAB1"); set => SetSystemVariable("SURFTAB1", (short)value); }
+
+        public int Surftab2 { get => (short)GetSystemVariable("SURFTAB2"); set => SetSystemVariable("SURFTAB2", (short)value); }
+
+        public int Surftype { get => (short)GetSystemVariable("SURFTYPE"); set => SetSystemVariable("SURFTYPE", (short)value); }
+
+        public int Surfu { get => (short)GetSystemVariable("SURFU"); set => SetSystemVariable("SURFU", (short)value); }
+
+        public int Surfv { get => (short)GetSystemVariable("SURFV"); set => SetSystemVariable("SURFV", (short)value); }
+
+        public ObjectId Tablestyle { get => Header("TABLESTYLE", ObjectId.Null); set => header["TABLESTYLE"] = value; }
+
+        public double Thickness { get => (double)GetSystemVariable("THICKNESS"); set => SetSystemVariable("THICKNESS", value); }
+
+        public int TimeZone { get => (short)GetSystemVariable("TIMEZONE"); set => SetSystemVariable("TIMEZONE", (short)value); }
+
+        public double Tracewid { get => (double)GetSystemVariable("TRACEWID"); set => SetSystemVariable("TRACEWID", value); }
+
+        public int Treedepth { get => (short)GetSystemVariable("TREEDEPTH"); set => SetSystemVariable("TREEDEPTH", (short)value); }
+
+        public int TStackAlign { get => (short)GetSystemVariable("TSTACKALIGN"); set => SetSystemVariable("TSTACKALIGN", (short)value); }
+
+        public int TstackSize { get => (short)GetSystemVariable("TSTACKSIZE"); set => SetSystemVariable("TSTACKSIZE", (short)value); }
+
+        public ObjectId UcsBase { get => Header("UCSBASE", ObjectId.Null); set => header["UCSBASE"] = value; }
+
+        public int Unitmode { get => (short)GetSystemVariable("UNITMODE"); set => SetSystemVariable("UNITMODE", (short)value); }
+
+        public int UpdateThumbnail { get => (short)GetSystemVariable("UPDATETHUMBNAIL"); set => SetSystemVariable("UPDATETHUMBNAIL", (short)value); }
+
+        public bool Visretain { get => (short)GetSystemVariable("VISRETAIN") != 0; set => SetSystemVariable("VISRETAIN", (short)(value ? 1 : 0)); }
+
+        public bool Worldview { get => (short)GetSystemVariable("WORLDVIEW") != 0; set => SetSystemVariable("WORLDVIEW", (short)(value ? 1 : 0)); }
+
+        public int XclipFrame { get => (short)GetSystemVariable("XCLIPFRAME"); set => SetSystemVariable("XCLIPFRAME", (short)value); }
+
+        public bool XrefEditEnabled { get => (short)GetSystemVariable("XREFEDITENABLED") != 0; set => SetSystemVariable("XREFEDITENABLED", (short)(value ? 1 : 0)); }
+
+        /// <summary>Clones the objects (with what they own) into the owner of the other drawing; the records they name
+        /// (layers, linetypes, styles, blocks) come along by name, a record of a name the target has is kept (Ignore) or replaced.</summary>
+        public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
+        {
+            new Cloner(this, id.Database, mapping, cloning).Clone(identifiers, id);
+            BeginDeepCloneTranslation?.Invoke(this, new IdMappingEventArgs(mapping));
+        }
+
+        /// <summary>Clones the objects into the owner in this drawing.</summary>
+        public void DeepCloneObjects(ObjectIdCollection objectIds, ObjectId owner, IdMapping idMap, bool deferXlation)
+        {
+            new Cloner(this, this, idMap, DuplicateRecordCloning.Ignore).Clone(objectIds, owner);
+            BeginDeepCloneTranslation?.Invoke(this, new IdMappingEventArgs(idMap));
+        }
+
+        /// <summary>A new drawing with this one's variables, records, blocks, model space and layouts (with their paper space entities).</summary>
+        public Database Wblock()
+        {
+            var db = new Database(true, true);
+            foreach (var pair in systemVariables)
+                db.systemVariables[pair.Key] = pair.Value;
+            foreach (var pair in header)
+                db.header[pair.Key] = pair.Value;
+            var map = new IdMapping();
+            var cloner = new Cloner(this, db, map, DuplicateRecordCloning.Replace);
+            foreach (SymbolTable table in new SymbolTable[] { layerTable, linetypeTable, textStyleTable, dimStyleTable, ucsTable })
+                cloner.Clone(new ObjectIdCollection(table.ToArray()), cloner.Translate(table.ObjectId));
+            cloner.Clone(new ObjectIdCollection(blockTable.Where(b => b != modelSpace.ObjectId && b != paperSpace.ObjectId).ToArray()), db.BlockTableId);
+            cloner.Clone(new ObjectIdCollection(modelSpace.Entities.ToArray()), db.modelSpace.ObjectId);
+            foreach (DBDictionaryEntry entry in layouts)
+            {
+                var layout = (Layout)GetObject(entry.Value);
+                if (layout.ModelType)
+                    continue;
+                ObjectId target = layout.BlockTableRecordId == paperSpace.ObjectId ? db.paperSpace.ObjectId : cloner.Clone(layout.BlockTableRecordId, db.BlockTableId);
+                if (layout.BlockTableRecordId == paperSpace.ObjectId)
+                {
+                    map.Add(new IdPair(paperSpace.ObjectId, target, true));
+                    map.Add(new IdPair(paperSpaceViewport.ObjectId, db.paperSpaceViewport.ObjectId, true));
+                    cloner.Clone(new ObjectIdCollection(paperSpace.Entities.Where(e => e != paperSpaceViewport.ObjectId).ToArray()), target);
+                    db.paperSpaceViewport.CopyViewFrom(paperSpaceViewport);
+                }
+                Layout copy = db.layouts.Contains(layout.LayoutName) ? (Layout)db.GetObject(db.layouts.GetAt(layout.LayoutName)) : null;
+                if (copy == null)
+                {
+                    copy = new Layout { LayoutName = layout.LayoutName, BlockTableRecordId = target };
+                    db.EnterLayout(copy, 0);
+                }
+                copy.Limits = layout.Limits;
+                copy.TabOrder = layout.TabOrder;
+                map.Add(new IdPair(layout.ObjectId, copy.ObjectId, true));
+            }
+            BeginDeepCloneTranslation?.Invoke(this, new IdMappingEventArgs(map));
+            return db;
+        }
+
+        /// <summary>Binds the external references (blocks marked XREF hold their drawing's entities already): they become plain blocks.</summary>
+        public void BindXrefs(ObjectIdCollection xrefIds, bool insertBind)
+        {
+            foreach (ObjectId id in xrefIds)
+                ((BlockTableRecord)GetObject(id)).IsFromExternalReference = false;
+        }
+
+        /// <summary>This drawing (node 0), then its external reference blocks.</summary>
+        public XrefGraph GetHostDwgXrefGraph(bool includeGhosts)
+        {
+            var graph = new XrefGraph();
+            graph.Nodes.Add(new XrefGraphNode { Name = "*", BlockTableRecordId = ObjectId.Null, XrefStatus = XrefStatus.NotAnXref });
+            foreach (BlockTableRecord b in blockTable.Select(GetObject).OfType<BlockTableRecord>().Where(b => b.IsFromExternalReference))
+                graph.Nodes.Add(new XrefGraphNode { Name = b.Name, BlockTableRecordId = b.ObjectId, XrefStatus = XrefStatus.Resolved });
+            return graph;
+        }
+
+        /// <summary>Copies objects from one drawing into another (or the same) and points what they name at the copies.</summary>
+        private sealed class Cloner
+        {
+            private readonly Database source, target;
+            private readonly IdMapping map;
+            private readonly DuplicateRecordCloning cloning;
+
+            internal Cloner(Database source, Database target, IdMapping map, DuplicateRecordCloning cloning)
+            {
+                this.source = source;
+                this.target = target;
+                this.map = map;
+                this.cloning = cloning;
+                map.OriginalDatabase = source;
+                map.DestinationDatabase = target;
+                if (source != target)
+                    foreach (var pair in new[] { (source.BlockTableId, target.BlockTableId), (source.LayerTableId, target.LayerTableId), (source.LinetypeTableId, target.LinetypeTableId),
+                        (source.TextStyleTableId, target.TextStyleTableId), (source.DimStyleTableId, target.DimStyleTableId), (source.UcsTableId, target.UcsTableId),
+                        (source.ViewportTableId, target.ViewportTableId), (source.RegAppTableId, target.RegAppTableId), (source.modelSpace.ObjectId, target.modelSpace.ObjectId),
+                        (source.LayoutDictionaryId, target.LayoutDictionaryId), (source.MLStyleDictionaryId, target.MLStyleDictionaryId) })
+                        if (!map.Contains(pair.Item1))
+                            map.Add(new IdPair(pair.Item1, pair.Item2, false));
+            }
+
+            internal void Clone(ObjectIdCollection ids, ObjectId owner)
+            {
+                foreach (ObjectId id in ids)
+                    Clone(id, owner);
+            }
+
+            /// <summary>The id of the object's copy in the target; a record of a taken name maps to the target's record.</summary>
+            internal ObjectId Clone(ObjectId id, ObjectId ownerId)
+            {
+                if (map.Contains(id) && !map[id].Value.IsNull)
+                    return map[id].Value;
+                DBObject src = source.GetObject(id), owner = target.GetObject(ownerId);
+                if (src is SymbolTableRecord record && owner is SymbolTable table && table.Has(record.Name) && source != target)
+                {
+                    ObjectId existing = table[record.Name];
+                    map.Add(new IdPair(id, existing, false));
+                    if (cloning == DuplicateRecordCloning.Replace && !(src is BlockTableRecord))
+                    {
+                        DBObject old = target.GetObject(existing);
+                        old.Restore(Translated(src.Snapshot()));
+                        old.ObjectId = existing;
+                        old.OwnerId = ownerId;
+                    }
+                    return existing;
+                }
+                DBObject copy = src.Snapshot();
+                copy.IsErased = false;
+                copy.ExtensionDictionary = ObjectId.Null;
+                var block = copy as BlockTableRecord;
+                if (block != null)
+                    block.Entities.Clear();
+                ObjectId newId = target.AddObject(copy, 0);
+                copy.OwnerId = ownerId;
+                map.Add(new IdPair(id, newId, true));
+                if (owner is BlockTableRecord space && copy is Entity)
+                    space.Entities.Add(newId);
+                else if (owner is SymbolTable symbols && copy is SymbolTableRecord named)
+                {
+                    if (symbols.Has(named.Name))
+                        named.Name = named.Name + "$" + newId.Handle;
+                    symbols.Adopt(named);
+                }
+                else if (owner is DBDictionary dictionary && source.GetObject(src.OwnerId) is DBDictionary from)
+                    dictionary.SetAt(from.NameAt(id), copy);
+                Translated(copy);
+                if (copy is Entity entity)
+                    BringRecords(entity);
+                if (block != null)
+                    foreach (ObjectId e in ((BlockTableRecord)src).Entities)
+                        Clone(e, newId);
+                return newId;
+            }
+
+            /// <summary>Points the ids that the copy holds at their copies (cloning the records and blocks they name).</summary>
+            private DBObject Translated(DBObject copy)
+            {
+                for (Type t = copy.GetType(); t != typeof(DBObject); t = t.BaseType)
+                    foreach (var f in t.GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.DeclaredOnly))
+                        if (f.FieldType == typeof(ObjectId))
+                            f.SetValue(copy, Translate((ObjectId)f.GetValue(copy)));
+                return copy;
+            }
+
+            internal ObjectId Translate(ObjectId id)
+            {
+                if (id.IsNull || id.Database != source)
+                    return id;
+                if (map.Contains(id) && !map[id].Value.IsNull)
+                    return map[id].Value;
+                if (source == target)
+                    return id;
+                DBObject obj = source.GetObject(id);
+                if (obj is SymbolTableRecord || obj is BlockTableRecord)
+                    return Clone(id, Translate(obj.OwnerId));
+                return ObjectId.Null;
+            }
+
+            /// <summary>The layer, linetype and text or dimension style that an entity names by name come along.</summary>
+            private void BringRecords(Entity entity)
+            {
+                if (source == target)
+                    return;
+                Bring(source.LayerTableId, entity.Layer);
+                Bring(source.LinetypeTableId, entity.Linetype);
+                if (entity is DBText text)
+                    Bring(source.TextStyleTableId, text.TextStyleName);
+                if (entity is MText mtext)
+                    Bring(source.TextStyleTableId, mtext.TextStyleName);
+                if (entity is Dimension dimension)
+                {
+                    Bring(source.TextStyleTableId, dimension.TextStyleName);
+                    Bring(source.DimStyleTableId, dimension.DimensionStyleName);
+                }
+            }
+
+            private void Bring(ObjectId tableId, string name)
+            {
+                ObjectId id = source.Record(tableId, name);
+                if (!id.IsNull)
+                    Translate(id);
+            }
+        }
 
         internal static Database Read(string path)
         {
@@ -276,7 +1235,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
                 var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();
-                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace))
+                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace && b != paperSpace))
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());

@@ -2,15 +2,93 @@
 // definition). There is no screen: highlighting is written to the command line.
 using System.Linq;
 using Autodesk.AutoCAD.Colors;
+using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public abstract class Entity : DBObject
     {
-        /// <summary>The block table record that holds the entity.</summary>
-        internal ObjectId OwnerId { get; set; }
-
         public Color Color { get; set; }
+
+        public int ColorIndex
+        {
+            get => Color == null ? 256 : Color.ColorIndex;
+            set => Color = Color.FromColorIndex(ColorMethod.ByAci, (short)value);
+        }
+
+        public EntityColor EntityColor => (Color ?? Color.FromColorIndex(ColorMethod.ByLayer, 256)).EntityColor;
+
+        public Transparency Transparency { get; set; }
+
+        /// <summary>The layer by name; its id is looked up in the drawing's layer table.</summary>
+        public string Layer { get; set; } = "0";
+
+        public ObjectId LayerId
+        {
+            get => Database.Record(Database.LayerTableId, Layer);
+            set => Layer = ((SymbolTableRecord)value.Database.GetObject(value)).Name;
+        }
+
+        public string Linetype { get; set; } = "ByLayer";
+
+        public ObjectId LinetypeId
+        {
+            get => Database.Record(Database.LinetypeTableId, Linetype);
+            set => Linetype = ((SymbolTableRecord)value.Database.GetObject(value)).Name;
+        }
+
+        public double LinetypeScale { get; set; } = 1;
+
+        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
+
+        public string PlotStyleName { get; set; } = "ByLayer";
+
+        public PlotStyleDescriptor PlotStyleNameId { get; set; } = new PlotStyleDescriptor(ObjectId.Null, PlotStyleNameType.PlotStyleNameByLayer);
+
+        public ObjectId MaterialId { get; set; }
+
+        public GraphicsInterface.Mapper MaterialMapper { get; set; }
+
+        public bool CastShadows { get; set; } = true;
+
+        public bool ReceiveShadows { get; set; } = true;
+
+        public bool Visible { get; set; } = true;
+
+        public virtual bool IsPlanar => true;
+
+        /// <summary>Takes the general properties (colour, layer, linetype, weight, ...) of another entity.</summary>
+        public void SetPropertiesFrom(Entity other)
+        {
+            Color = other.Color;
+            Layer = other.Layer;
+            Linetype = other.Linetype;
+            LinetypeScale = other.LinetypeScale;
+            LineWeight = other.LineWeight;
+            PlotStyleName = other.PlotStyleName;
+            Transparency = other.Transparency;
+            Visible = other.Visible;
+        }
+
+        /// <summary>Moves, turns or scales the entity's geometry.</summary>
+        public virtual void TransformBy(Matrix3d transform)
+        {
+            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable);
+        }
+
+        /// <summary>Breaks the entity into simpler entities (not in a drawing).</summary>
+        public virtual void Explode(DBObjectCollection entitySet)
+        {
+            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable);
+        }
+
+        /// <summary>The box around the entity's geometry.</summary>
+        public virtual Extents3d GeometricExtents => throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidExtents);
+
+        /// <summary>The size that depends on the annotation scale (text height of annotative objects) goes back to the stored one.</summary>
+        public virtual void ResetScaleDependentProperties()
+        {
+        }
 
         public void Highlight()
         {
@@ -27,5 +105,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[highlighted " + what + "]");
         }
-    }
+    
+        /// <summary>Takes the drawing's current layer, linetype, colour, weight and linetype scale.</summary>
+        public void SetDatabaseDefaults(Database database)
+        {
+            Layer = ((SymbolTableRecord)database.GetObject(database.Clayer)).Name;
+            Linetype = ((SymbolTableRecord)database.GetObject(database.Celtype)).Name;
+            Color = database.Cecolor;
+            LineWeight = database.Celweight;
+            LinetypeScale = database.Celtscale;
+            ObjectOwner = database;
+        }
+}
 }

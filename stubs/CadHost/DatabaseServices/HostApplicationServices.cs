@@ -7,7 +7,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public static HostApplicationServices Current { get; } = new HostApplicationServices();
 
         /// <summary>The database of the active document.</summary>
-        public static Database WorkingDatabase => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
+        private static Database working;
+
+        /// <summary>The drawing that the API works on: the active document's, unless one is set.</summary>
+        public static Database WorkingDatabase
+        {
+            get => working ?? Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
+            set => working = value;
+        }
 
         public string Product => "CadHost";
 

@@ -105,5 +105,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             Elements = Elements.Copy();
         }
-    }
+    
+        public bool Filled { get; set; }
+
+        public Colors.Color FillColor { get; set; } = Colors.Color.FromColorIndex(Colors.ColorMethod.ByLayer, 256);
+
+        /// <summary>Back to a style without elements, caps or fill.</summary>
+        public void Reset()
+        {
+            Elements = new MlineStyleElementCollection();
+            StartAngle = EndAngle = System.Math.PI / 2;
+            StartSquareCap = EndSquareCap = StartRoundCap = EndRoundCap = StartInnerArcs = EndInnerArcs = ShowMiters = Filled = false;
+        }
+}
 }

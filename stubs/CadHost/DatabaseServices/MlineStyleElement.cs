@@ -11,6 +11,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Color = color;
         }
 
+        public MlineStyleElement(double offset, Color color, ObjectId linetypeId)
+            : this(offset, color)
+        {
+            LinetypeId = linetypeId;
+        }
+
+        public ObjectId LinetypeId { get; set; }
+
         public double Offset { get; set; }
 
         public Color Color { get; set; }

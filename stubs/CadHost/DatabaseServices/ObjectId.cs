@@ -58,5 +58,19 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             return "(" + Handle + ")";
         }
-    }
+    
+        public DBObject GetObject(OpenMode mode, bool openErased) => GetObject(mode);
+
+        public bool IsErased => !IsNull && Database.GetObject(this).IsErased;
+
+        /// <summary>Erased, or owned by an erased object.</summary>
+        public bool IsEffectivelyErased => IsErased || (!IsNull && !Database.GetObject(this).OwnerId.IsNull && Database.GetObject(this).OwnerId.IsEffectivelyErased);
+
+        public bool IsResident => !IsNull;
+
+        public Autodesk.AutoCAD.Runtime.RXClass ObjectClass => Database.GetObject(this).GetRXClass();
+
+        /// <summary>The id itself: there are no redirected (xref edit) ids here.</summary>
+        public ObjectId ConvertToRedirectedId() => this;
+}
 }

@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class ObjectIdCollection : IEnumerable<ObjectId>
+    public sealed class ObjectIdCollection : Autodesk.AutoCAD.Runtime.DisposableWrapper, IEnumerable<ObjectId>
     {
         private readonly List<ObjectId> ids = new List<ObjectId>();
 
@@ -13,6 +13,29 @@ namespace Autodesk.AutoCAD.DatabaseServices
             ids.Add(value);
             return ids.Count - 1;
         }
+
+        public ObjectIdCollection()
+        {
+        }
+
+        public ObjectIdCollection(ObjectId[] values)
+        {
+            ids.AddRange(values);
+        }
+
+        public int Count => ids.Count;
+
+        public ObjectId this[int index]
+        {
+            get => ids[index];
+            set => ids[index] = value;
+        }
+
+        public bool Contains(ObjectId value) => ids.Contains(value);
+
+        public void Remove(ObjectId value) => ids.Remove(value);
+
+        public void Clear() => ids.Clear();
 
         public IEnumerator<ObjectId> GetEnumerator()
         {

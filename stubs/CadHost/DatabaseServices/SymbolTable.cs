@@ -45,6 +45,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             order.Add(id);
         }
 
+        /// <summary>Enters a record that is in the drawing already (a clone).</summary>
+        internal void Adopt(SymbolTableRecord value)
+        {
+            records.Add(value.Name, value.ObjectId);
+            order.Add(value.ObjectId);
+        }
+
         internal override void CopyCollections()
         {
             records = new Dictionary<string, ObjectId>(records, StringComparer.OrdinalIgnoreCase);

@@ -29,6 +29,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return obj;
         }
 
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => GetObject(id, mode);
+
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => GetObject(id, mode);
+
         /// <summary>Notes how to undo a change made outside an object (a system variable) if the transaction is aborted.</summary>
         internal void AddUndo(Action action)
         {

@@ -46,5 +46,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             open.RemoveAt(open.Count - 1);
             return open.Count == 0 ? null : open[open.Count - 1];
         }
-    }
+    
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => GetObject(id, mode, openErased);
+}
 }

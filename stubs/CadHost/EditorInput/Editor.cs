@@ -151,5 +151,11 @@ namespace Autodesk.AutoCAD.EditorInput
         public void UpdateScreen()
         {
         }
-    }
+    
+        /// <summary>The current user coordinate system (world, unless a command sets one).</summary>
+        public Autodesk.AutoCAD.Geometry.Matrix3d CurrentUserCoordinateSystem { get; set; } = Autodesk.AutoCAD.Geometry.Matrix3d.Identity;
+
+        /// <summary>The viewport that is current in the active document: in model space the *Active view, on a layout the viewport numbered CVPORT.</summary>
+        public Autodesk.AutoCAD.DatabaseServices.ObjectId ActiveViewportId => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.ActiveViewportId;
+}
 }

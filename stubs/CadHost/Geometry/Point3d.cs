@@ -14,11 +14,11 @@ namespace Autodesk.AutoCAD.Geometry
 
         public static Point3d Origin => new Point3d(0, 0, 0);
 
-        internal double X { get; }
+        public double X { get; }
 
-        internal double Y { get; }
+        public double Y { get; }
 
-        internal double Z { get; }
+        public double Z { get; }
 
         public Vector3d GetVectorTo(Point3d point)
         {
@@ -44,5 +44,46 @@ namespace Autodesk.AutoCAD.Geometry
         {
             return string.Format(CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z);
         }
-    }
+    
+        /// <summary>The point of the plane at those coordinates of the plane's own system.</summary>
+        public Point3d(Plane plane, Point2d point)
+            : this(0, 0, 0)
+        {
+            this = Matrix3d.PlaneToWorld(plane).Transform(new Point3d(point.X, point.Y, 0));
+        }
+
+        public Point3d(double[] xyz)
+            : this(xyz[0], xyz[1], xyz.Length > 2 ? xyz[2] : 0)
+        {
+        }
+
+        public static Point3d operator +(Point3d p, Vector3d v) => new Point3d(p.X + v.X, p.Y + v.Y, p.Z + v.Z);
+
+        public static Point3d operator -(Point3d p, Vector3d v) => new Point3d(p.X - v.X, p.Y - v.Y, p.Z - v.Z);
+
+        public static Vector3d operator -(Point3d a, Point3d b) => new Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
+
+        public static bool operator ==(Point3d a, Point3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
+
+        public static bool operator !=(Point3d a, Point3d b) => !(a == b);
+
+        public override bool Equals(object obj) => obj is Point3d p && p == this;
+
+        public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
+
+        public bool IsEqualTo(Point3d point) => DistanceTo(point) <= 1e-10;
+
+        public double DistanceTo(Point3d point) => GetVectorTo(point).Length;
+
+        public Point3d TransformBy(Matrix3d transform) => transform.Transform(this);
+
+        public Point3d RotateBy(double angle, Vector3d vector, Point3d centerPoint) => Matrix3d.Rotation(angle, vector, centerPoint).Transform(this);
+
+        /// <summary>The point in the plane's own coordinates (see Matrix3d.WorldToPlane).</summary>
+        public Point2d Convert2d(Plane plane)
+        {
+            Point3d p = Matrix3d.WorldToPlane(plane).Transform(this);
+            return new Point2d(p.X, p.Y);
+        }
+}
 }

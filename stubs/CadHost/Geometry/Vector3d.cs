@@ -13,30 +13,30 @@ namespace Autodesk.AutoCAD.Geometry
             Z = z;
         }
 
-        internal static Vector3d YAxis => new Vector3d(0, 1, 0);
+        public static Vector3d YAxis => new Vector3d(0, 1, 0);
 
         public static Vector3d ZAxis => new Vector3d(0, 0, 1);
 
-        internal double X { get; }
+        public double X { get; }
 
-        internal double Y { get; }
+        public double Y { get; }
 
-        internal double Z { get; }
+        public double Z { get; }
 
-        internal double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
+        public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
 
-        internal Vector3d GetNormal()
+        public Vector3d GetNormal()
         {
             double l = Length;
             return l == 0 ? this : new Vector3d(X / l, Y / l, Z / l);
         }
 
-        internal double DotProduct(Vector3d v)
+        public double DotProduct(Vector3d v)
         {
             return X * v.X + Y * v.Y + Z * v.Z;
         }
 
-        internal Vector3d CrossProduct(Vector3d v)
+        public Vector3d CrossProduct(Vector3d v)
         {
             return new Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X);
         }
@@ -59,5 +59,23 @@ namespace Autodesk.AutoCAD.Geometry
         {
             return string.Format(CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z);
         }
-    }
+    
+        public static Vector3d XAxis => new Vector3d(1, 0, 0);
+
+        public static Vector3d operator *(Vector3d v, double s) => new Vector3d(v.X * s, v.Y * s, v.Z * s);
+
+        public static Vector3d operator +(Vector3d a, Vector3d b) => new Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
+
+        public static Vector3d operator -(Vector3d v) => new Vector3d(-v.X, -v.Y, -v.Z);
+
+        public Vector3d TransformBy(Matrix3d transform) => transform.Transform(this);
+
+        /// <summary>The angle of the vector's projection in the plane, from the plane's X axis, 0 to 2 pi.</summary>
+        public double AngleOnPlane(Plane plane)
+        {
+            Vector3d x = plane.Normal.GetPerpendicularVector(), y = plane.Normal.CrossProduct(x);
+            double a = Math.Atan2(DotProduct(y), DotProduct(x));
+            return a < 0 ? a + 2 * Math.PI : a;
+        }
+}
 }

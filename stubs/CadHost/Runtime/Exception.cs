@@ -6,6 +6,15 @@ namespace Autodesk.AutoCAD.Runtime
         public Exception(ErrorStatus errorStatus)
             : base("e" + errorStatus)
         {
+            ErrorStatus = errorStatus;
         }
+
+        public Exception(ErrorStatus errorStatus, string message)
+            : base(message)
+        {
+            ErrorStatus = errorStatus;
+        }
+
+        public ErrorStatus ErrorStatus { get; }
     }
 }

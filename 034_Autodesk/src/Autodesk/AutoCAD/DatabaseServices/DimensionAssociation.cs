@@ -211,5 +211,25 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             Interop.Check((int)Module1.acdbUpdateAllDimensions((AcDbDatabase*)(void*)db.UnmanagedObject));
         }
-    }
+    
+        /// <summary>
+        /// The association of the dimension: the ACAD_DIMASSOC entry of its extension
+        /// dictionary, or the null id when the dimension is not associative.
+        /// </summary>
+        public static ObjectId GetDimensionAssociationId(ObjectId dimId)
+        {
+            DBObject dim = dimId.GetObject(OpenMode.ForRead);
+            if (dim.ExtensionDictionary.IsNull)
+            {
+                return ObjectId.Null;
+            }
+            var dictionary = (DBDictionary)dim.ExtensionDictionary.GetObject(OpenMode.ForRead);
+            return dictionary.Contains("ACAD_DIMASSOC") ? dictionary.GetAt("ACAD_DIMASSOC") : ObjectId.Null;
+        }
+
+        /// <summary>
+        /// The objects whose geometry the dimension's points are associated with.
+        /// </summary>
+        public ObjectIdCollection DimAssocGeomIds { get; } = new ObjectIdCollection();
+}
 }

@@ -53,5 +53,17 @@ namespace Autodesk.AutoCAD.ExportLayout
             }
             return val;
         }
-    }
+    
+        /// <summary>
+        /// The extents of the entity; multiline text gets the box of its actual width and height.
+        /// </summary>
+        public static Extents3d GetGeometricExtents(Entity? entity)
+        {
+            if (entity is MText mtext)
+            {
+                return AccurateMTextExtents(mtext);
+            }
+            return entity.GeometricExtents;
+        }
+}
 }

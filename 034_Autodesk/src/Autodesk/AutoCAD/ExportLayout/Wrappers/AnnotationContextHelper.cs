@@ -1,9 +1,22 @@
+using Autodesk.AutoCAD.DatabaseServices;
+
 namespace Autodesk.AutoCAD.ExportLayout.Wrappers
 {
-    /// <summary>
-    /// Has no members yet and exposes nothing.
-    /// </summary>
     public sealed class AnnotationContextHelper
     {
+        /// <summary>
+        /// Takes every annotation scale off the object, which then shows at its stored size.
+        /// </summary>
+        public static void RemoveAllContexts(DBObject obj)
+        {
+            ObjectContextCollection scales = obj.Database.ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES");
+            foreach (ObjectContext context in scales)
+            {
+                if (obj.HasContext(context))
+                {
+                    obj.RemoveContext(context);
+                }
+            }
+        }
     }
 }

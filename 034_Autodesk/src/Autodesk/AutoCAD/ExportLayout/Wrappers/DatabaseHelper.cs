@@ -137,5 +137,18 @@ namespace Autodesk.AutoCAD.ExportLayout.Wrappers
             GC.KeepAlive(this);
             return result;
         }
-    }
+    
+        /// <summary>
+        /// Forgets the custom objects counted for the database, after they were erased from it.
+        /// The host counts none here: a custom object is a proxy, counted by what the drawing
+        /// holds.
+        /// </summary>
+        public static void ClearCustomObjectsDbInstanceCount(Database? db)
+        {
+            if (ReferenceEquals(db, null))
+            {
+                throw new ArgumentNullException();
+            }
+        }
+}
 }

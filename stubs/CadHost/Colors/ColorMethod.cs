@@ -1,0 +1,12 @@
+// Stand-in for the CAD system: how a colour is given.
+namespace Autodesk.AutoCAD.Colors
+{
+    public enum ColorMethod
+    {
+        ByLayer = 0xC0,
+        ByBlock = 0xC1,
+        ByColor = 0xC2,
+        ByAci = 0xC3,
+        None = 0xC8,
+    }
+}

@@ -1,0 +1,9 @@
+// Stand-in for the CAD system: the attributes of a block reference.
+using System.Collections.Generic;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class AttributeCollection : List<ObjectId>
+    {
+    }
+}

@@ -1,0 +1,7 @@
+// Stand-in for the CAD system: an attached PDF underlay.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class PdfReference : Entity
+    {
+    }
+}

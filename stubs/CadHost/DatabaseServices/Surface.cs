@@ -1,0 +1,7 @@
+// Stand-in for the CAD system: a surface.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class Surface : Entity
+    {
+    }
+}
