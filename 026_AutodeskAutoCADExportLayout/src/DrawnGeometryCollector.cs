@@ -86,7 +86,12 @@ namespace Autodesk.AutoCAD.ExportLayout
                         ObjectId id = owner.AppendEntity(entity);
                         trans.AddNewlyCreatedDBObject(entity, true);
                         _newObjCollection.Add(id);
-                        _entIdToLinetypeIdMap[id] = entity.LinetypeId;
+                        // The linetype of geometry drawn into an external reference's block is
+                        // that drawing's, and is mapped to the host's once the reference is bound.
+                        if (owner.IsFromExternalReference)
+                        {
+                            _entIdToLinetypeIdMap[id] = entity.LinetypeId;
+                        }
                     }
                 }
                 finally

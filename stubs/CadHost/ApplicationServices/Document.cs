@@ -36,5 +36,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         /// <summary>True when the drawing was opened from a file that may not be written.</summary>
         public bool IsReadOnly { get; }
-    }
+    
+        /// <summary>Locks the drawing for a command that runs in the session's context (nothing else runs here).</summary>
+        public DocumentLock LockDocument() => new DocumentLock(this);
+}
 }

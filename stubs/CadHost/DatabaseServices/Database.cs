@@ -7,8 +7,8 @@
 //   IMAGE <handle> <name>                    a raster image in model space
 //   REGAPP <name>                            an application registered for xdata
 //   BLOCK <handle> <name> [XREF]             a block definition; XREF marks one from an external reference
-//   INSERT <handle> <block> <x,y,z> [<rotation degrees> [<normal x,y,z> [<in block>]]]
-//                                            a block reference, in model space or in the named block
+//   INSERT <handle> <block> <x,y,z> [<rotation degrees> [<normal x,y,z> [<in block> [<scale>]]]]
+//                                            a block reference, in model space or in the named block (or layout)
 //   SOLID <handle> <in block> <colour r,g,b or -> <min x,y,z> <max x,y,z> <shape>
 //                                            a 3D solid (its extents and the shapes it was made from)
 //   ATTDEF <handle> <in block> <tag>         an attribute definition in a block definition
@@ -357,11 +357,46 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return p;
         }
 
+        private static double ReadNumber(string text) => double.Parse(text, NumberStyles.Float, CultureInfo.InvariantCulture);
+
+        /// <summary>The block that a record names as its owner: *Model_Space, a layout (its paper space) or a block.</summary>
+        private string Owner(string name) => layouts.Contains(name) ? ((BlockTableRecord)GetObject(((Layout)GetObject(layouts.GetAt(name))).BlockTableRecordId)).Name : name;
+
+        /// <summary>A layout of the paper size: the first one read takes the place of Layout1 (with its paper space and paper viewport), the others get blocks of their own.</summary>
+        private void ReadLayout(long handle, string name, Point3d paper)
+        {
+            Layout layout;
+            if (!readLayout)
+            {
+                readLayout = true;
+                layout = (Layout)GetObject(layouts.GetAt("Layout1"));
+                layouts.SetName("Layout1", name);
+                layout.LayoutName = name;
+                paperSpaceViewport.CenterPoint = new Point3d(paper.X / 2, paper.Y / 2, 0);
+                paperSpaceViewport.Width = paper.X;
+                paperSpaceViewport.Height = paper.Y;
+                paperSpaceViewport.ViewCenter = new Point2d(paper.X / 2, paper.Y / 2);
+                paperSpaceViewport.ViewHeight = paper.Y;
+            }
+            else
+            {
+                var block = new BlockTableRecord { Name = BlockTableRecord.PaperSpace + (layouts.Count - 2) };
+                blockTable.Enter(block, 0);
+                layout = new Layout { LayoutName = name, BlockTableRecordId = block.ObjectId, TabOrder = layouts.Count - 1 };
+                EnterLayout(layout, handle);
+            }
+            layout.Limits = new Extents2d(0, 0, paper.X, paper.Y);
+        }
+
+        private bool readLayout;
+
         private static long ReadHandle(string text) => long.Parse(text, NumberStyles.HexNumber);
 
         private static string Num(double d) => d.ToString("R", CultureInfo.InvariantCulture);
 
         private static string Pt(double x, double y, double z) => Num(x) + "," + Num(y) + "," + Num(z);
+
+        private static string P(Point3d p) => Pt(p.X, p.Y, p.Z);
 
         // The drawing's other tables, dictionaries and layouts (part 026's export), at handles of their own.
         private readonly Dictionary<string, object> header = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
@@ -401,6 +436,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             AddObject(tableStyles, 0xD);
             AddObject(plotStyleNames, 0xE);
             AddObject(materials, 0xF);
+            var wireframe = new DBVisualStyle { Type = VisualStyleType.Wireframe2D };
+            AddObject(wireframe, 0x13);
+            visualStyles.SetAt("2dWireframe", wireframe);
             layerTable.Enter(new LayerTableRecord { Name = "0" }, 0x10);
             textStyleTable.Enter(new TextStyleTableRecord { Name = "Standard" }, 0x11);
             viewportTable.Enter(new ViewportTableRecord { Name = "*Active" }, 0x12);
@@ -415,6 +453,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             paperSpaceViewport.OwnerId = paperSpace.ObjectId;
             paperSpace.Entities.Add(AddObject(paperSpaceViewport, 0x19));
             ObjectContextManager = new ObjectContextManager();
+            foreach (MlineStyleElement element in ((MlineStyle)GetObject(mlineStyles.GetAt("STANDARD"))).Elements)
+                element.LinetypeId = ByLayerLinetype;
         }
 
         private void EnterLayout(Layout layout, long handle)
@@ -459,6 +499,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId TableStyleDictionaryId => tableStyles.ObjectId;
 
         public ObjectId LayerZero => layerTable["0"];
+
+        /// <summary>The visual style of views that name none.</summary>
+        internal ObjectId DefaultVisualStyle => visualStyles.GetAt("2dWireframe");
 
         public ObjectId ByBlockLinetype => linetypeTable["ByBlock"];
 
@@ -943,8 +986,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// (layers, linetypes, styles, blocks) come along by name, a record of a name the target has is kept (Ignore) or replaced.</summary>
         public void WblockCloneObjects(ObjectIdCollection identifiers, ObjectId id, IdMapping mapping, DuplicateRecordCloning cloning, bool deferTranslation)
         {
-            new Cloner(this, id.Database, mapping, cloning).Clone(identifiers, id);
-            BeginDeepCloneTranslation?.Invoke(this, new IdMappingEventArgs(mapping));
+            // The objects come from their own drawing, whichever drawing is asked.
+            Database source = identifiers.Count > 0 ? identifiers[0].Database : this;
+            new Cloner(source, id.Database, mapping, cloning).Clone(identifiers, id);
+            source.BeginDeepCloneTranslation?.Invoke(source, new IdMappingEventArgs(mapping));
         }
 
         /// <summary>Clones the objects into the owner in this drawing.</summary>
@@ -982,7 +1027,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     db.paperSpaceViewport.CopyViewFrom(paperSpaceViewport);
                 }
                 Layout copy = db.layouts.Contains(layout.LayoutName) ? (Layout)db.GetObject(db.layouts.GetAt(layout.LayoutName)) : null;
-                if (copy == null)
+                if (copy == null && target == db.paperSpace.ObjectId)
+                {
+                    // The layout of paper space keeps its record, under the source's name.
+                    copy = (Layout)db.GetObject(db.paperSpace.LayoutId);
+                    db.layouts.SetName(copy.LayoutName, layout.LayoutName);
+                    copy.LayoutName = layout.LayoutName;
+                }
+                else if (copy == null)
                 {
                     copy = new Layout { LayoutName = layout.LayoutName, BlockTableRecordId = target };
                     db.EnterLayout(copy, 0);
@@ -998,8 +1050,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>Binds the external references (blocks marked XREF hold their drawing's entities already): they become plain blocks.</summary>
         public void BindXrefs(ObjectIdCollection xrefIds, bool insertBind)
         {
+            // The referenced drawing's objects are in this drawing already: binding maps each to itself.
+            var map = new IdMapping { OriginalDatabase = this, DestinationDatabase = this };
             foreach (ObjectId id in xrefIds)
-                ((BlockTableRecord)GetObject(id)).IsFromExternalReference = false;
+            {
+                var block = (BlockTableRecord)GetObject(id);
+                block.IsFromExternalReference = false;
+                foreach (ObjectId e in block.Entities)
+                    map.Add(new IdPair(e, e, false));
+            }
+            foreach (ObjectId id in linetypeTable.Concat(layerTable))
+                map.Add(new IdPair(id, id, false));
+            BeginDeepCloneTranslation?.Invoke(this, new IdMappingEventArgs(map));
         }
 
         /// <summary>This drawing (node 0), then its external reference blocks.</summary>
@@ -1096,6 +1158,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     foreach (var f in t.GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.DeclaredOnly))
                         if (f.FieldType == typeof(ObjectId))
                             f.SetValue(copy, Translate((ObjectId)f.GetValue(copy)));
+                        else if (f.FieldType == typeof(List<ObjectId>) && f.GetValue(copy) is List<ObjectId> ids && !(copy is BlockTableRecord))
+                            f.SetValue(copy, ids.Select(Translate).Where(id => !id.IsNull).ToList());
                 return copy;
             }
 
@@ -1162,7 +1226,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         db.regAppTable.Enter(new RegAppTableRecord { Name = parts[1] }, 0);
                     else if (kind == "BLOCK" && (parts.Length == 3 || parts.Length == 4 && parts[3].Equals("XREF", StringComparison.OrdinalIgnoreCase)))
                         db.blockTable.Enter(new BlockTableRecord { Name = parts[2], IsFromExternalReference = parts.Length == 4 }, ReadHandle(parts[1]));
-                    else if (kind == "INSERT" && parts.Length >= 4 && parts.Length <= 7)
+                    else if (kind == "INSERT" && parts.Length >= 4 && parts.Length <= 8)
                     {
                         var r = new BlockReference(ReadPoint(parts[3]), db.blockTable[parts[2]]);
                         if (parts.Length > 4)
@@ -1172,7 +1236,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
                             Point3d n = ReadPoint(parts[5]);
                             r.Normal = new Vector3d(n.X, n.Y, n.Z).GetNormal();
                         }
-                        db.AddEntity(r, ReadHandle(parts[1]), parts.Length > 6 ? parts[6] : null);
+                        if (parts.Length > 7)
+                            r.ScaleFactors = new Scale3d(ReadNumber(parts[7]));
+                        db.AddEntity(r, ReadHandle(parts[1]), parts.Length > 6 ? db.Owner(parts[6]) : null);
                     }
                     else if (kind == "SOLID" && parts.Length >= 7)
                     {
@@ -1190,7 +1256,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     {
                         int[] c = parts[3].Split(',').Select(int.Parse).ToArray();
                         ((MlineStyle)db.GetObject(new ObjectId(db, ReadHandle(parts[1])))).Elements.Add(new MlineStyleElement(double.Parse(parts[2], CultureInfo.InvariantCulture),
-                            Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.FromArgb(c[0], c[1], c[2]))), false);
+                            Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.FromArgb(c[0], c[1], c[2])), db.ByLayerLinetype), false);
                     }
                     else if (kind == "MLINE" && parts.Length >= 5)
                     {
@@ -1200,6 +1266,53 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     }
                     else if (kind == "ATTDEF" && parts.Length == 4)
                         db.AddEntity(new AttributeDefinition { Tag = parts[3].ToUpperInvariant() }, ReadHandle(parts[1]), parts[2]);
+                    else if (kind == "LAYER" && (parts.Length == 3 || parts.Length == 4))
+                    {
+                        var layer = new LayerTableRecord { Name = parts[2] };
+                        if (parts.Length == 4)
+                            layer.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, short.Parse(parts[3], CultureInfo.InvariantCulture));
+                        db.layerTable.Enter(layer, ReadHandle(parts[1]));
+                    }
+                    else if (kind == "LAYOUT" && parts.Length == 4)
+                        db.ReadLayout(ReadHandle(parts[1]), parts[2], ReadPoint(parts[3]));
+                    else if (kind == "LINE" && parts.Length == 6)
+                        db.AddEntity(new Line(ReadPoint(parts[4]), ReadPoint(parts[5])) { Layer = parts[3] }, ReadHandle(parts[1]), db.Owner(parts[2]));
+                    else if (kind == "CIRCLE" && parts.Length == 6)
+                        db.AddEntity(new Circle(ReadPoint(parts[4]), Vector3d.ZAxis, ReadNumber(parts[5])) { Layer = parts[3] }, ReadHandle(parts[1]), db.Owner(parts[2]));
+                    else if (kind == "ARC" && parts.Length == 8)
+                        db.AddEntity(new Arc(ReadPoint(parts[4]), ReadNumber(parts[5]), ReadNumber(parts[6]) * Math.PI / 180, ReadNumber(parts[7]) * Math.PI / 180) { Layer = parts[3] },
+                            ReadHandle(parts[1]), db.Owner(parts[2]));
+                    else if (kind == "PLINE" && parts.Length >= 7)
+                    {
+                        var pline = new Polyline { Layer = parts[3], Closed = parts[4] == "1" };
+                        foreach (string vertex in parts.Skip(5))
+                        {
+                            double[] v = vertex.Split(',').Select(ReadNumber).ToArray();
+                            pline.AddVertexAt(pline.NumberOfVertices, new Point2d(v[0], v[1]), v.Length > 2 ? v[2] : 0, 0, 0);
+                        }
+                        db.AddEntity(pline, ReadHandle(parts[1]), db.Owner(parts[2]));
+                    }
+                    else if (kind == "TEXT" && parts.Length >= 8)
+                        db.AddEntity(new DBText { Layer = parts[3], Position = ReadPoint(parts[4]), Height = ReadNumber(parts[5]), Rotation = ReadNumber(parts[6]) * Math.PI / 180,
+                            TextString = line.Split(new[] { ' ', '\t' }, 8, StringSplitOptions.RemoveEmptyEntries)[7] }, ReadHandle(parts[1]), db.Owner(parts[2]));
+                    else if (kind == "DIMENSION" && (parts.Length == 7 || parts.Length == 8))
+                        db.AddEntity(new RotatedDimension(parts.Length == 8 ? ReadNumber(parts[7]) * Math.PI / 180 : 0, ReadPoint(parts[4]), ReadPoint(parts[5]), ReadPoint(parts[6]), "", ObjectId.Null) { Layer = parts[3] },
+                            ReadHandle(parts[1]), db.Owner(parts[2]));
+                    else if (kind == "VIEWPORT" && parts.Length == 9)
+                    {
+                        Point3d center = ReadPoint(parts[4]), view = ReadPoint(parts[7]);
+                        var vp = new Viewport { Layer = parts[3], CenterPoint = center, Width = ReadNumber(parts[5]), Height = ReadNumber(parts[6]), ViewCenter = new Point2d(view.X, view.Y), ViewHeight = ReadNumber(parts[8]) };
+                        string owner = db.Owner(parts[2]);
+                        vp.Number = 2 + ((BlockTableRecord)db.GetObject(db.blockTable[owner])).Entities.Count(id => db.GetObject(id) is Viewport v && v.Number != 1);
+                        db.AddEntity(vp, ReadHandle(parts[1]), owner);
+                    }
+                    else if (kind == "PROXY" && parts.Length >= 7)
+                    {
+                        var proxy = new ProxyEntity { Layer = parts[3], OriginalClassName = parts[4] };
+                        foreach (string p in parts.Skip(5))
+                            proxy.Graphics.Add(ReadPoint(p));
+                        db.AddEntity(proxy, ReadHandle(parts[1]), db.Owner(parts[2]));
+                    }
                     else if (kind == "XDATA" && parts.Length >= 4)
                     {
                         DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
@@ -1216,6 +1329,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
+                        + "LAYER <handle> <name> [<colour>], LAYOUT <handle> <name> <paper w,h>, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, VIEWPORT, PROXY, "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT or MLINE");
                 }
             }
@@ -1234,20 +1348,26 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
+                foreach (LayerTableRecord layer in layerTable.Select(GetObject).Cast<LayerTableRecord>().Where(l => l.Name != "0"))
+                    w.WriteLine("LAYER " + layer.ObjectId.Handle + " " + layer.Name + (layer.Color.ColorIndex >= 0 ? " " + layer.Color.ColorIndex : ""));
+                foreach (Layout layout in layouts.Select(entry => GetObject(entry.Value)).Cast<Layout>().Where(l => !l.ModelType).OrderBy(l => l.TabOrder))
+                    w.WriteLine("LAYOUT " + layout.ObjectId.Handle + " " + layout.LayoutName + " " + Num(layout.Limits.MaxPoint.X) + "," + Num(layout.Limits.MaxPoint.Y));
                 var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();
-                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace && b != paperSpace))
+                foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace && !b.IsLayout))
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
                 foreach (BlockTableRecord b in blocks)
-                    foreach (Entity e in b.Entities.Select(GetObject))
+                    foreach (Entity e in b.Entities.Select(GetObject).Where(o => !o.IsErased))
                     {
                         string owner = b == modelSpace ? null : b.Name;
+                        string space = b.IsLayout ? ((Layout)GetObject(b.LayoutId)).LayoutName : b.Name;
                         if (e is RasterImage image)
                             w.WriteLine("IMAGE " + image.ObjectId.Handle + " " + image.Name);
                         else if (e is BlockReference r)
                             w.WriteLine("INSERT " + r.ObjectId.Handle + " " + r.Name + " " + Pt(r.Position.X, r.Position.Y, r.Position.Z) + " "
-                                + Num(r.Rotation * 180 / Math.PI) + " " + Pt(r.Normal.X, r.Normal.Y, r.Normal.Z) + (owner == null ? "" : " " + owner));
+                                + Num(r.Rotation * 180 / Math.PI) + " " + Pt(r.Normal.X, r.Normal.Y, r.Normal.Z) + (owner == null && r.ScaleFactors.X == 1 ? "" : " " + (owner ?? b.Name))
+                                + (r.ScaleFactors.X == 1 ? "" : " " + Num(r.ScaleFactors.X)));
                         else if (e is Mline m)
                             w.WriteLine(m.ToRecord());
                         else if (e is Solid3d s)
@@ -1255,6 +1375,25 @@ namespace Autodesk.AutoCAD.DatabaseServices
                                 + Pt(s.Min.X, s.Min.Y, s.Min.Z) + " " + Pt(s.Max.X, s.Max.Y, s.Max.Z) + " " + s.Shape);
                         else if (e is AttributeDefinition a)
                             w.WriteLine(a.Write(b.Name));
+                        else if (e is Line l)
+                            w.WriteLine("LINE " + l.ObjectId.Handle + " " + space + " " + l.Layer + " " + P(l.StartPoint) + " " + P(l.EndPoint));
+                        else if (e is Circle c)
+                            w.WriteLine("CIRCLE " + c.ObjectId.Handle + " " + space + " " + c.Layer + " " + P(c.Center) + " " + Num(c.Radius));
+                        else if (e is Arc arc)
+                            w.WriteLine("ARC " + arc.ObjectId.Handle + " " + space + " " + arc.Layer + " " + P(arc.Center) + " " + Num(arc.Radius) + " "
+                                + Num(arc.StartAngle * 180 / Math.PI) + " " + Num(arc.EndAngle * 180 / Math.PI));
+                        else if (e is Polyline pl)
+                            w.WriteLine("PLINE " + pl.ObjectId.Handle + " " + space + " " + pl.Layer + " " + (pl.Closed ? "1" : "0") + string.Concat(Enumerable.Range(0, pl.NumberOfVertices)
+                                .Select(i => " " + Num(pl.GetPoint3dAt(i).X) + "," + Num(pl.GetPoint3dAt(i).Y) + (pl.GetBulgeAt(i) == 0 ? "" : "," + Num(pl.GetBulgeAt(i))))));
+                        else if (e is DBText t)
+                            w.WriteLine("TEXT " + t.ObjectId.Handle + " " + space + " " + t.Layer + " " + P(t.Position) + " " + Num(t.Height) + " " + Num(t.Rotation * 180 / Math.PI) + " " + t.TextString);
+                        else if (e is RotatedDimension d)
+                            w.WriteLine("DIMENSION " + d.ObjectId.Handle + " " + space + " " + d.Layer + " " + P(d.XLine1Point) + " " + P(d.XLine2Point) + " " + P(d.DimLinePoint) + " " + Num(d.Rotation * 180 / Math.PI));
+                        else if (e is Viewport vp && vp.Number != 1)
+                            w.WriteLine("VIEWPORT " + vp.ObjectId.Handle + " " + space + " " + vp.Layer + " " + P(vp.CenterPoint) + " " + Num(vp.Width) + " " + Num(vp.Height) + " "
+                                + Num(vp.ViewCenter.X) + "," + Num(vp.ViewCenter.Y) + " " + Num(vp.ViewHeight));
+                        else if (e is ProxyEntity proxy)
+                            w.WriteLine("PROXY " + proxy.ObjectId.Handle + " " + space + " " + proxy.Layer + " " + proxy.OriginalClassName + string.Concat(proxy.Graphics.Select(p => " " + P(p))));
                         foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }

@@ -1,5 +1,4 @@
 // Stand-in for the CAD system: the layouts of the working drawing; the current one is CTAB.
-using Autodesk.AutoCAD.ApplicationServices.Core;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
@@ -7,7 +6,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public static LayoutManager Current { get; } = new LayoutManager();
 
-        private static Database Db => Application.DocumentManager.MdiActiveDocument.Database;
+        /// <summary>The layouts are those of the working drawing.</summary>
+    private static Database Db => HostApplicationServices.WorkingDatabase;
 
         public string CurrentLayout
         {

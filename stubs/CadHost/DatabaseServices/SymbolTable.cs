@@ -32,6 +32,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (string.IsNullOrEmpty(value.Name) || Has(value.Name))
                 throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.DuplicateRecordName);
             ObjectId id = Database.AddObject(value, 0);
+            value.OwnerId = ObjectId;
             records.Add(value.Name, id);
             order.Add(id);
             return id;
@@ -41,6 +42,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal void Enter(SymbolTableRecord value, long handle)
         {
             ObjectId id = Database.AddObject(value, handle);
+            value.OwnerId = ObjectId;
             records.Add(value.Name, id);
             order.Add(id);
         }

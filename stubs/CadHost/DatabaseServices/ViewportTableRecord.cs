@@ -33,7 +33,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public double Elevation { get; set; }
 
-        public ObjectId VisualStyleId { get; set; }
+        private ObjectId visualStyleId;
+
+        public ObjectId VisualStyleId
+        {
+            get => visualStyleId.IsNull && Database != null ? Database.DefaultVisualStyle : visualStyleId;
+            set => visualStyleId = value;
+        }
 
         public bool DefaultLightingOn { get; set; } = true;
 

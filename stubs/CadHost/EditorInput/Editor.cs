@@ -157,5 +157,21 @@ namespace Autodesk.AutoCAD.EditorInput
 
         /// <summary>The viewport that is current in the active document: in model space the *Active view, on a layout the viewport numbered CVPORT.</summary>
         public Autodesk.AutoCAD.DatabaseServices.ObjectId ActiveViewportId => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.ActiveViewportId;
+
+        /// <summary>True when prompts for files are answered on the command line (FILEDIA 0): then no dialogs are shown.</summary>
+        public bool UseCommandLineInterface => System.Convert.ToInt32(Autodesk.AutoCAD.ApplicationServices.Core.Application.GetSystemVariable("FILEDIA")) == 0;
+
+        /// <summary>Asks for the name of a file to write, on the command line; an empty answer keeps the suggested name
+        /// (in the initial folder) unless the options' own name is empty; end of input cancels.</summary>
+        public PromptFileNameResult GetFileNameForSave(PromptSaveFileOptions options)
+        {
+            string suggested = string.IsNullOrEmpty(options.InitialFileName) ? "" : System.IO.Path.Combine(options.InitialDirectory ?? "", options.InitialFileName + ".dwg");
+            string answer = Ask(options.Message + (suggested.Length == 0 ? "" : " <" + suggested + ">") + ": ");
+            if (answer == null)
+                return new PromptFileNameResult(PromptStatus.Cancel, null);
+            if (answer.Length == 0)
+                return new PromptFileNameResult(PromptStatus.OK, suggested);
+            return new PromptFileNameResult(PromptStatus.OK, answer.Trim('"'));
+        }
 }
 }

@@ -12,5 +12,13 @@ namespace Autodesk.AutoCAD.Runtime
         }
 
         public string GlobalName { get; }
-    }
+    
+        public LispFunctionAttribute(string globalName, string localizedNameId)
+            : this(globalName)
+        {
+            LocalizedNameId = localizedNameId;
+        }
+
+        public string LocalizedNameId { get; }
+}
 }

@@ -9,5 +9,8 @@ namespace Autodesk.AutoCAD.Windows
         }
 
         public string Text { get; }
-    }
+    
+        /// <summary>No native window: dialogs shown over it have no owner.</summary>
+        public System.IntPtr Handle => System.IntPtr.Zero;
+}
 }

@@ -4,5 +4,31 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
     public static class Application
     {
         public static DocumentCollection DocumentManager { get; internal set; } = new DocumentCollection();
-    }
+    
+        /// <summary>A system variable of the active drawing.</summary>
+        public static object GetSystemVariable(string name) => DocumentManager.MdiActiveDocument.Database.GetSystemVariable(name);
+
+        /// <summary>True when another program holds the file open (it can't be opened for writing alone).</summary>
+        public static bool IsFileLocked(string fileName)
+        {
+            if (!System.IO.File.Exists(fileName))
+                return false;
+            try
+            {
+                using (new System.IO.FileStream(fileName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None))
+                    return false;
+            }
+            catch (System.IO.IOException)
+            {
+                return true;
+            }
+            catch (System.UnauthorizedAccessException)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>The host's main window (there is none on screen: dialogs have no owner).</summary>
+        public static Autodesk.AutoCAD.Windows.Window MainWindow { get; } = new Autodesk.AutoCAD.Windows.Window("CadHost");
+}
 }
