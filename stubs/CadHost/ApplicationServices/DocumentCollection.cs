@@ -27,6 +27,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
                 if (active != null)
                     DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(active));
                 active = value;
+                // The working drawing follows the document that becomes active.
+                Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.WorkingDatabase = active?.Database;
                 if (active != null)
                     DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(active));
             }

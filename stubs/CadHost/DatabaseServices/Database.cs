@@ -1012,7 +1012,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             foreach (SymbolTable table in new SymbolTable[] { layerTable, linetypeTable, textStyleTable, dimStyleTable, ucsTable })
                 cloner.Clone(new ObjectIdCollection(table.ToArray()), cloner.Translate(table.ObjectId));
             cloner.Clone(new ObjectIdCollection(blockTable.Where(b => b != modelSpace.ObjectId && b != paperSpace.ObjectId).ToArray()), db.BlockTableId);
-            cloner.Clone(new ObjectIdCollection(modelSpace.Entities.ToArray()), db.modelSpace.ObjectId);
+            cloner.Clone(new ObjectIdCollection(modelSpace.Entities.Where(e => !GetObject(e).IsErased).ToArray()), db.modelSpace.ObjectId);
             foreach (DBDictionaryEntry entry in layouts)
             {
                 var layout = (Layout)GetObject(entry.Value);
@@ -1023,7 +1023,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     map.Add(new IdPair(paperSpace.ObjectId, target, true));
                     map.Add(new IdPair(paperSpaceViewport.ObjectId, db.paperSpaceViewport.ObjectId, true));
-                    cloner.Clone(new ObjectIdCollection(paperSpace.Entities.Where(e => e != paperSpaceViewport.ObjectId).ToArray()), target);
+                    cloner.Clone(new ObjectIdCollection(paperSpace.Entities.Where(e => e != paperSpaceViewport.ObjectId && !GetObject(e).IsErased).ToArray()), target);
                     db.paperSpaceViewport.CopyViewFrom(paperSpaceViewport);
                 }
                 Layout copy = db.layouts.Contains(layout.LayoutName) ? (Layout)db.GetObject(db.layouts.GetAt(layout.LayoutName)) : null;
@@ -1146,7 +1146,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 if (copy is Entity entity)
                     BringRecords(entity);
                 if (block != null)
-                    foreach (ObjectId e in ((BlockTableRecord)src).Entities)
+                    foreach (ObjectId e in ((BlockTableRecord)src).Entities.Where(e => !source.GetObject(e).IsErased))
                         Clone(e, newId);
                 return newId;
             }
@@ -1220,6 +1220,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     if (kind == "SYSVAR" && parts.Length >= 3)
                         db.SetSystemVariable(parts[1], line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
+                    else if (kind == "SYSVAR" && parts.Length == 2)
+                        db.SetSystemVariable(parts[1], "");
                     else if (kind == "IMAGE" && parts.Length >= 3)
                         db.AddEntity(new RasterImage { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
                     else if (kind == "REGAPP" && parts.Length == 2)
