@@ -16,6 +16,18 @@
 //                                            an application's group, 1000 is a string
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
+//   LAYER <handle> <name> [<colour index>]   a layer
+//   LAYOUT <handle> <name> <width,height>    a layout and its paper size: the first takes the place of Layout1 (with the
+//                                            paper space viewport, number 1), others get a paper space block of their own
+//   LINE <handle> <in> <layer> <x,y,z> <x,y,z>, CIRCLE <handle> <in> <layer> <centre> <radius>,
+//   ARC <handle> <in> <layer> <centre> <radius> <start degrees> <end degrees>,
+//   PLINE <handle> <in> <layer> <closed 0|1> <x,y[,bulge]>..., TEXT <handle> <in> <layer> <position> <height> <rotation degrees> <text>,
+//   DIMENSION <handle> <in> <layer> <point> <point> <dimension line point> [<rotation degrees>]   (a rotated dimension),
+//   PROXY <handle> <in> <layer> <class> <x,y,z>...   an object of a class no application defines, drawn as a polyline through its points
+//                                            entities in model space (<in> *Model_Space), on a layout (its name) or in a block
+//   VIEWPORT <handle> <layout> <layer> <centre> <width> <height> <view centre x,y> <view height>
+//                                            a viewport of a layout: the window on the paper and the part of model space it shows
+//                                            (scale: height over view height); numbered from 2 in their order
 using System;
 using System.Collections.Generic;
 using System.Globalization;

@@ -1,8 +1,7 @@
-// Stand-in for the CAD system: its layer manager's namespace, which part 026 imports; nothing in it is called.
+// Stand-in for the CAD system: its layer manager's namespace, which part 026 imports (nothing in it is called).
 namespace Autodesk.AutoCAD.LayerManager
 {
     public class LayerFilter
     {
-        public string Name { get; set; }
     }
 }

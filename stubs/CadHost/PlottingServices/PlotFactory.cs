@@ -3,6 +3,5 @@ namespace Autodesk.AutoCAD.PlottingServices
 {
     public static class PlotFactory
     {
-        public static bool ProcessPlotState => false;
     }
 }
