@@ -49,7 +49,7 @@ namespace Autodesk.AutoCAD.DataExtraction
         public void DiscoverTypesAndProperties(Database database)
         {
             var blocks = ((BlockTable)database.GetObject(database.BlockTableId)).Select(id => (BlockTableRecord)database.GetObject(id)).ToList();
-            foreach (BlockTableRecord block in blocks.Where(b => b.ObjectId != database.CurrentSpaceId && !b.IsFromExternalReference))
+            foreach (BlockTableRecord block in blocks.Where(b => b.ObjectId != database.CurrentSpaceId && !b.IsLayout && !b.IsFromExternalReference))
             {
                 DxTypeDescriptor type = TypeFor(typeof(BlockReference), block.Name, BlockProperties);
                 foreach (AttributeDefinition a in block.Select(database.GetObject).OfType<AttributeDefinition>())
