@@ -15,7 +15,7 @@ namespace Autodesk.AutoCAD.Runtime
         public void Start(string displayString)
         {
             done = shown = 0;
-            Console.Out.Write(displayString + " ");
+            Show(displayString + " ");
         }
 
         /// <summary>One step; a dot for each tenth of the limit.</summary>
@@ -23,13 +23,15 @@ namespace Autodesk.AutoCAD.Runtime
         {
             done++;
             for (; shown < Math.Min(10, done * 10 / limit); shown++)
-                Console.Out.Write(".");
+                Show(".");
         }
 
         public void Stop()
         {
-            Console.Out.WriteLine();
+            Show("\n");
         }
+
+        private static void Show(string text) => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage(text);
 
         public void Dispose()
         {
