@@ -12,6 +12,7 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Internal;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.AutoCAD.Windows;
+using Viewport = Autodesk.AutoCAD.DatabaseServices.Viewport;
 
 namespace Autodesk.AutoCAD.Interfere
 {

@@ -27,6 +27,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
                 if (active != null)
                     DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(active));
                 active = value;
+                // The working drawing follows the document that becomes active.
+                Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.WorkingDatabase = active?.Database;
                 if (active != null)
                     DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(active));
             }
@@ -58,6 +60,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
                 behind.Add(current);
             active = null;
             MdiActiveDocument = doc;
+            doc.Editor?.WriteMessage("\nOpened " + fileName + ".");
             return doc;
         }
 
@@ -69,6 +72,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
             active = behind.Count == 0 ? null : behind[behind.Count - 1];
             if (behind.Count > 0)
                 behind.RemoveAt(behind.Count - 1);
+            Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.WorkingDatabase = active?.Database;
         }
 
         public IEnumerator GetEnumerator()

@@ -1,4 +1,4 @@
-// Stand-in for the CAD system: a visual style of the drawing (its name; whether it shows 3D shading).
+// Stand-in for the CAD system: a visual style of the drawing (its name and type; whether it shows 3D shading).
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class DBVisualStyle : DBObject
@@ -6,5 +6,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Name { get; internal set; }
 
         internal bool Is3d { get; set; }
+
+        public VisualStyleType Type { get; set; } = VisualStyleType.Wireframe2D;
     }
 }

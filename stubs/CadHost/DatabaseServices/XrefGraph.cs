@@ -6,15 +6,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class XrefGraph
     {
-        private readonly List<XrefGraphNode> nodes;
+        internal List<XrefGraphNode> Nodes { get; } = new List<XrefGraphNode>();
 
-        internal XrefGraph(List<XrefGraphNode> nodes)
-        {
-            this.nodes = nodes;
-        }
+        public int NumNodes => Nodes.Count;
 
-        public int NumNodes => nodes.Count;
-
-        public XrefGraphNode GetXrefNode(int index) => nodes[index];
+        public XrefGraphNode GetXrefNode(int index) => Nodes[index];
     }
 }

@@ -324,8 +324,9 @@ namespace Autodesk.AutoCAD.EditorInput
             return 1;
         }
 
-        /// <summary>True when prompts are to be answered on the command line rather than in dialogs (CMDDIA 0).</summary>
-        public bool UseCommandLineInterface => (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("CMDDIA") == 0;
+        /// <summary>True when prompts are to be answered on the command line rather than in dialogs (CMDDIA 0, or FILEDIA 0 for files).</summary>
+        public bool UseCommandLineInterface => (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("CMDDIA") == 0
+            || (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("FILEDIA") == 0;
 
         /// <summary>The viewport of the paper layout that is current (CVPORT); none on the model tab.</summary>
         public ObjectId CurrentViewportObjectId
@@ -369,6 +370,25 @@ namespace Autodesk.AutoCAD.EditorInput
         /// <summary>There is no screen to update.</summary>
         public void UpdateScreen()
         {
+        }
+    
+        /// <summary>The current user coordinate system (world, unless a command sets one).</summary>
+        public Autodesk.AutoCAD.Geometry.Matrix3d CurrentUserCoordinateSystem { get; set; } = Autodesk.AutoCAD.Geometry.Matrix3d.Identity;
+
+        /// <summary>The viewport that is current in the active document: in model space the *Active view, on a layout the viewport numbered CVPORT.</summary>
+        public Autodesk.AutoCAD.DatabaseServices.ObjectId ActiveViewportId => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.ActiveViewportId;
+
+        /// <summary>Asks for the name of a file to write, on the command line; an empty answer keeps the suggested name
+        /// (in the initial folder) unless the options' own name is empty; end of input cancels.</summary>
+        public PromptFileNameResult GetFileNameForSave(PromptSaveFileOptions options)
+        {
+            string suggested = string.IsNullOrEmpty(options.InitialFileName) ? "" : System.IO.Path.Combine(options.InitialDirectory ?? "", options.InitialFileName + ".dwg");
+            string answer = Ask(options.Message + (suggested.Length == 0 ? "" : " <" + suggested + ">") + ": ");
+            if (answer == null)
+                return new PromptFileNameResult(PromptStatus.Cancel, null);
+            if (answer.Length == 0)
+                return new PromptFileNameResult(PromptStatus.OK, suggested);
+            return new PromptFileNameResult(PromptStatus.OK, answer.Trim('"'));
         }
     }
 }

@@ -26,5 +26,25 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[alert] " + message + "\n");
         }
+
+        /// <summary>True when another program holds the file open (it can't be opened for writing alone).</summary>
+        public static bool IsFileLocked(string fileName)
+        {
+            if (!System.IO.File.Exists(fileName))
+                return false;
+            try
+            {
+                using (new System.IO.FileStream(fileName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None))
+                    return false;
+            }
+            catch (System.IO.IOException)
+            {
+                return true;
+            }
+            catch (System.UnauthorizedAccessException)
+            {
+                return false;
+            }
+        }
     }
 }
