@@ -66,7 +66,7 @@ namespace RecoverAll.Tests
             // The host stand-in recovered both drawings (audit logs beside them) and saved them (the old ones kept as .bak).
             Assert.Contains("0 errors found", File.ReadAllText(Path.Combine(dir, "host.adt")));
             string siteLog = File.ReadAllText(Path.Combine(dir, "site.adt"));
-            Assert.Contains("Line 5: LINE 61 *Model_Space 0,0,0 #bad# 0,20,0 - unknown record: left out", siteLog);
+            Assert.Contains("Line 4: LINE 61 *Model_Space Walls 0,0,0 #bad# 0,20,0 - unknown record: left out", siteLog);
             Assert.Contains("1 errors found, 1 fixed", siteLog);
             Assert.True(File.Exists(Path.Combine(dir, "site.bak")));
             Assert.DoesNotContain("#bad#", File.ReadAllText(Path.Combine(dir, "site.dwg")));
@@ -75,13 +75,13 @@ namespace RecoverAll.Tests
             string report = Report(Path.Combine(dir, "host.dwg"), Path.Combine(dir, "site.dwg"), Path.Combine(dir, "survey-missing.dwg"));
             Assert.Contains("<td>host.dwg</td>", report);
             Assert.Contains("<td>site.dwg</td>", report);
-            Assert.Contains("Line 5: LINE 61 *Model_Space 0,0,0 #bad# 0,20,0 - unknown record: left out", report);
+            Assert.Contains("Line 4: LINE 61 *Model_Space Walls 0,0,0 #bad# 0,20,0 - unknown record: left out", report);
             Assert.Contains("<td>survey-missing.dwg</td>", report);
             Assert.Contains("The drawing file was not found.", report);
             Assert.Equal(2, report.Split(new[] { "src=\"Base64Image_OK\"" }, StringSplitOptions.None).Length - 1);
 
             File.WriteAllText(Path.Combine(dir, "start.dwg"), "SYSVAR CMDDIA 0\n");
-            File.WriteAllText(Path.Combine(dir, "plain.dwg"), "LINE 20 *Model_Space 0,0,0 1,1,0\nLINE 21 nowhere 0,0,0 1,1,0\n");
+            File.WriteAllText(Path.Combine(dir, "plain.dwg"), "LINE 20 *Model_Space 0 0,0,0 1,1,0\nLINE 21 nowhere 0 0,0,0 1,1,0\n");
             run = HostRun.Run(new[] { "--drawing", Path.Combine(dir, "start.dwg"), Plugin, "(RECOVERALL)" }, Path.Combine(dir, "plain.dwg") + "\n", false);
             Assert.Contains("Select the drawing to recover", run.output);
             Assert.Contains("Line 2: LINE 21 nowhere", File.ReadAllText(Path.Combine(dir, "plain.adt")));

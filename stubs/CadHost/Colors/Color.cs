@@ -1,4 +1,6 @@
 // Stand-in for the CAD system: an entity's colour (as its RGB value).
+using System;
+
 namespace Autodesk.AutoCAD.Colors
 {
     public sealed class Color
@@ -24,6 +26,10 @@ namespace Autodesk.AutoCAD.Colors
         public bool IsByLayer => ColorMethod == ColorMethod.ByLayer;
 
         public bool IsByBlock => ColorMethod == ColorMethod.ByBlock;
+
+        public EntityColor EntityColor => ColorMethod == ColorMethod.ByColor
+            ? new EntityColor(unchecked((int)0xC2000000) | (ColorValue.ToArgb() & 0xFFFFFF))
+            : new EntityColor(unchecked((int)0xC3000000) | (ushort)ColorIndex);
 
         public static Color FromColorIndex(ColorMethod colorMethod, short colorIndex)
         {
@@ -55,8 +61,9 @@ namespace Autodesk.AutoCAD.Colors
 
         public static Color FromEntityColor(EntityColor color)
         {
-            int rgb = color.IsByAci ? EntityColor.LookUpRgb((byte)color.Value) : color.Value;
-            return new Color(System.Drawing.Color.FromArgb(255, System.Drawing.Color.FromArgb(rgb)));
+            if (color.IsByAci)
+                return FromColorIndex(ColorMethod.ByAci, (short)(color.Value & 0xFFFF));
+            return new Color(System.Drawing.Color.FromArgb(255, System.Drawing.Color.FromArgb(color.Value)));
         }
 
         public override string ToString()

@@ -19,6 +19,8 @@ namespace Autodesk.AutoCAD.Colors
 
         public byte Alpha { get; }
 
+        public bool IsByAlpha => TransparencyMethod == TransparencyMethod.ByAlpha;
+
         public bool IsByLayer => TransparencyMethod == TransparencyMethod.ByLayer;
 
         public bool IsByBlock => TransparencyMethod == TransparencyMethod.ByBlock;

@@ -9,8 +9,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public abstract class Entity : DBObject
     {
         private Color color;
-        private ObjectId layerId;
-        private ObjectId linetypeId;
 
         /// <summary>The entity's own colour; ByLayer when it has none.</summary>
         public Color Color
@@ -19,46 +17,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             set { color = value; }
         }
 
-        public int ColorIndex => Color.ColorIndex;
-
-        /// <summary>The layer (layer "0" of the working drawing until one is set).</summary>
-        public ObjectId LayerId
-        {
-            get { return layerId.IsNull ? (Database ?? HostApplicationServices.WorkingDatabase).LayerZero : layerId; }
-            set { layerId = value; }
-        }
-
-        /// <summary>The layer's name; setting names a layer of the working drawing.</summary>
-        public string Layer
-        {
-            get { return ((LayerTableRecord)LayerId.Database.GetObject(LayerId)).Name; }
-            set
-            {
-                Database db = Database ?? HostApplicationServices.WorkingDatabase;
-                LayerId = db.GetObject(db.LayerTableId) is LayerTable t && t.Has(value) ? t[value]
-                    : throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound);
-            }
-        }
-
-        public ObjectId LinetypeId
-        {
-            get { return linetypeId.IsNull ? (Database ?? HostApplicationServices.WorkingDatabase).ByLayerLinetype : linetypeId; }
-            set { linetypeId = value; }
-        }
-
-        public string Linetype => ((LinetypeTableRecord)LinetypeId.Database.GetObject(LinetypeId)).Name;
-
-        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
-
-        public Transparency Transparency { get; set; } = new Transparency(TransparencyMethod.ByLayer);
-
         public string Material { get; set; } = "ByLayer";
-
-        public string PlotStyleName { get; set; } = "ByLayer";
-
-        public virtual void TransformBy(Matrix3d transform)
-        {
-        }
 
         /// <summary>There is no screen to redraw.</summary>
         public void RecordGraphicsModified(bool setModified)
@@ -79,11 +38,84 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
         }
 
-        public override object Clone()
+        public int ColorIndex
         {
-            var copy = (Entity)base.Clone();
-            copy.OwnerId = ObjectId.Null;
-            return copy;
+            get => Color.ColorIndex;
+            set => Color = Color.FromColorIndex(ColorMethod.ByAci, (short)value);
+        }
+
+        public EntityColor EntityColor => Color.EntityColor;
+
+        public Transparency Transparency { get; set; }
+
+        /// <summary>The layer by name; its id is looked up in the drawing's layer table.</summary>
+        public string Layer { get; set; } = "0";
+
+        public ObjectId LayerId
+        {
+            get => Database.Record(Database.LayerTableId, Layer);
+            set => Layer = ((SymbolTableRecord)value.Database.GetObject(value)).Name;
+        }
+
+        public string Linetype { get; set; } = "ByLayer";
+
+        public ObjectId LinetypeId
+        {
+            get => Database.Record(Database.LinetypeTableId, Linetype);
+            set => Linetype = ((SymbolTableRecord)value.Database.GetObject(value)).Name;
+        }
+
+        public double LinetypeScale { get; set; } = 1;
+
+        public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
+
+        public string PlotStyleName { get; set; } = "ByLayer";
+
+        public PlotStyleDescriptor PlotStyleNameId { get; set; } = new PlotStyleDescriptor(ObjectId.Null, PlotStyleNameType.PlotStyleNameByLayer);
+
+        public ObjectId MaterialId { get; set; }
+
+        public GraphicsInterface.Mapper MaterialMapper { get; set; }
+
+        public bool CastShadows { get; set; } = true;
+
+        public bool ReceiveShadows { get; set; } = true;
+
+        public bool Visible { get; set; } = true;
+
+        public virtual bool IsPlanar => true;
+
+        /// <summary>Takes the general properties (colour, layer, linetype, weight, ...) of another entity.</summary>
+        public void SetPropertiesFrom(Entity other)
+        {
+            Color = other.Color;
+            Layer = other.Layer;
+            Linetype = other.Linetype;
+            LinetypeScale = other.LinetypeScale;
+            LineWeight = other.LineWeight;
+            PlotStyleName = other.PlotStyleName;
+            Transparency = other.Transparency;
+            Visible = other.Visible;
+        }
+
+        /// <summary>Moves, turns or scales the entity's geometry.</summary>
+        public virtual void TransformBy(Matrix3d transform)
+        {
+            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable);
+        }
+
+        /// <summary>Breaks the entity into simpler entities (not in a drawing).</summary>
+        public virtual void Explode(DBObjectCollection entitySet)
+        {
+            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable);
+        }
+
+        /// <summary>The box around the entity's geometry.</summary>
+        public virtual Extents3d GeometricExtents => throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidExtents);
+
+        /// <summary>The size that depends on the annotation scale (text height of annotative objects) goes back to the stored one.</summary>
+        public virtual void ResetScaleDependentProperties()
+        {
         }
 
         public void Highlight()
@@ -100,6 +132,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static void Show(string what)
         {
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[highlighted " + what + "]");
+        }
+    
+        /// <summary>Takes the drawing's current layer, linetype, colour, weight and linetype scale.</summary>
+        public void SetDatabaseDefaults(Database database)
+        {
+            Layer = ((SymbolTableRecord)database.GetObject(database.Clayer)).Name;
+            Linetype = ((SymbolTableRecord)database.GetObject(database.Celtype)).Name;
+            Color = database.Cecolor;
+            LineWeight = database.Celweight;
+            LinetypeScale = database.Celtscale;
+            ObjectOwner = database;
         }
     }
 }

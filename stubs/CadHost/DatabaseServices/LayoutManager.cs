@@ -1,13 +1,12 @@
-// Stand-in for the CAD system: the layouts of the active drawing and which one is current: the model
-// tab ("Model", TILEMODE 1) or the paper layout (TILEMODE 0).
-using System;
-
+// Stand-in for the CAD system: the layouts of the working drawing and which one is current (CTAB): the model
+// tab ("Model", TILEMODE 1) or a paper layout (TILEMODE 0).
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class LayoutManager
     {
         public static LayoutManager Current { get; } = new LayoutManager();
 
+        /// <summary>The layouts are those of the working drawing.</summary>
         private static Database Db => HostApplicationServices.WorkingDatabase;
 
         public string CurrentLayout
@@ -15,19 +14,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
             get { return (string)Db.GetSystemVariable("CTAB"); }
             set
             {
-                Layout layout = (Layout)Db.GetObject(GetLayoutId(value));
+                ObjectId id = GetLayoutId(value);
+                if (id.IsNull)
+                    throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound);
+                Layout layout = (Layout)Db.GetObject(id);
                 Db.SetSystemVariable("CTAB", layout.LayoutName);
-                Db.SetSystemVariable("TILEMODE", layout.LayoutName == "Model" ? 1 : 0);
+                Db.SetSystemVariable("TILEMODE", layout.ModelType ? 1 : 0);
             }
         }
 
-        /// <summary>The layout of the name; an unknown name throws.</summary>
+        /// <summary>The layout of that name; the null id when there is none.</summary>
         public ObjectId GetLayoutId(string name)
         {
-            foreach (Layout l in Db.Layouts)
-                if (string.Equals(l.LayoutName, name, StringComparison.OrdinalIgnoreCase))
-                    return l.ObjectId;
-            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound);
+            var layouts = (DBDictionary)Db.GetObject(Db.LayoutDictionaryId);
+            return layouts.Contains(name) ? layouts.GetAt(name) : ObjectId.Null;
         }
     }
 }

@@ -1,9 +1,10 @@
-// Stand-in for the CAD system: a line from one point to another.
+// Stand-in for the CAD system: a line between two points.
 using Autodesk.AutoCAD.Geometry;
+using Autodesk.AutoCAD.GraphicsInterface;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class Line : Entity
+    public sealed class Line : Curve
     {
         public Line()
         {
@@ -15,14 +16,31 @@ namespace Autodesk.AutoCAD.DatabaseServices
             EndPoint = pointer2;
         }
 
-        public Point3d StartPoint { get; set; }
+        public Vector3d Normal { get; set; } = Vector3d.ZAxis;
 
-        public Point3d EndPoint { get; set; }
+        public double Length => StartPoint.DistanceTo(EndPoint);
 
         public override void TransformBy(Matrix3d transform)
         {
-            StartPoint = transform.Transform(StartPoint);
-            EndPoint = transform.Transform(EndPoint);
+            StartPoint = StartPoint.TransformBy(transform);
+            EndPoint = EndPoint.TransformBy(transform);
+            Normal = Normal.TransformBy(transform).GetNormal();
+        }
+
+        public override Extents3d GeometricExtents
+        {
+            get
+            {
+                var e = new Extents3d(StartPoint, StartPoint);
+                e.AddPoint(EndPoint);
+                return e;
+            }
+        }
+
+        public override bool WorldDraw(WorldDraw wd)
+        {
+            wd.Geometry.Polyline(new Point3dCollection(new[] { StartPoint, EndPoint }), Normal, System.IntPtr.Zero);
+            return true;
         }
     }
 }

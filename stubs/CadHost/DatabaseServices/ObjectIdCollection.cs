@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class ObjectIdCollection : IEnumerable<ObjectId>, System.IDisposable
+    public sealed class ObjectIdCollection : Autodesk.AutoCAD.Runtime.DisposableWrapper, IEnumerable<ObjectId>
     {
         private readonly List<ObjectId> ids = new List<ObjectId>();
 
@@ -51,10 +51,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         IEnumerator IEnumerable.GetEnumerator()
         {
             return GetEnumerator();
-        }
-
-        public void Dispose()
-        {
         }
     }
 }

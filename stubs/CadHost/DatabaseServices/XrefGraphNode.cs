@@ -1,16 +1,12 @@
-// Stand-in for the CAD system: a node of the external reference graph: its block (none for the host drawing).
+// Stand-in for the CAD system: a drawing in the graph of external references.
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class XrefGraphNode
     {
-        internal XrefGraphNode(string name, ObjectId blockTableRecordId)
-        {
-            Name = name;
-            BlockTableRecordId = blockTableRecordId;
-        }
+        public ObjectId BlockTableRecordId { get; internal set; }
 
-        public string Name { get; }
+        public XrefStatus XrefStatus { get; internal set; }
 
-        public ObjectId BlockTableRecordId { get; }
+        public string Name { get; internal set; }
     }
 }

@@ -127,7 +127,7 @@ namespace Autodesk.AutoCAD.Internal
                     case 62:
                         int aci = int.Parse(value, CultureInfo.InvariantCulture);
                         if (element != null && aci > 0 && aci < 256)
-                            element.Color = Autodesk.AutoCAD.Colors.Color.FromEntityColor(new Autodesk.AutoCAD.Colors.EntityColor(unchecked((int)0xC3000000) | aci));
+                            element.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.FromArgb(255, System.Drawing.Color.FromArgb(Autodesk.AutoCAD.Colors.EntityColor.LookUpRgb((byte)aci))));
                         break;
                     case 420:
                         if (element != null)

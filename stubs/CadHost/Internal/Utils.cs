@@ -108,5 +108,10 @@ namespace Autodesk.AutoCAD.Internal
                 .GetKeywords("\nConvert the meshes to solids [Convert/Cancel]", "Convert", "Cancel");
             return r.Status == PromptStatus.OK && r.StringResult == "Convert" ? MeshConversionType.EnclosedSolid : MeshConversionType.Cancel;
         }
+
+        /// <summary>Deletes the drawing's dimensional constraints; the stand-in's drawings hold none, so there is nothing to delete.</summary>
+        public static void DeleteDimConstraints(Database db, bool bDeleteAll)
+        {
+        }
     }
 }
