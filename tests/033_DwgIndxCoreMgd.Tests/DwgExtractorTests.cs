@@ -112,7 +112,7 @@ namespace DwgIndxCoreMgd.Tests
             Assert.Contains("\"name\":\"Model\",\"children\":[{\"type\":\"resource\",\"role\":\"graphics\",\"mime\":\"application/autodesk-f2d\",\"urn\":\"$file$/output/Model.f2d\"}]", bubble);
             Assert.Contains("\"urn\":\"$file$/output/objects_props.json.gz\"", bubble);
             Assert.Contains("\"xrefs\":[{\"name\":\"Survey\",\"path\":\"survey.dwg.txt\",\"status\":\"Resolved\"}]", bubble);
-            Assert.Equal(new[] { "Line 100 Walls", "Line 101 0", "BlockReference 102 0", "BlockReference 103 0" }, File.ReadAllLines(Output("Model.f2d")));
+            Assert.Equal(new[] { "AcDbLine 100 Walls", "AcDbLine 101 0", "AcDbBlockReference 102 0", "AcDbBlockReference 103 0" }, File.ReadAllLines(Output("Model.f2d")));
         }
 
         [Fact]
@@ -125,7 +125,7 @@ namespace DwgIndxCoreMgd.Tests
 
             output = Run("site.dwg.txt", "", "(dwf2f2ddwg \"" + Index + "\" \"" + Path.Combine(work, "survey.dwg.txt") + "\")", "(dwf2f2ddwg)",
                 "(dwf2f2ddwg \"" + Index + "\" \"" + Path.Combine(work, "none.dwg") + "\")");
-            Assert.Equal(new[] { "Line 101 0" }, File.ReadAllLines(Output("Layout1.f2d")));
+            Assert.Equal(new[] { "AcDbLine 101 0" }, File.ReadAllLines(Output("Layout1.f2d")));
             Assert.Contains("; error: too few arguments, expected 1", output);
             Assert.Contains("failed-gettypedvaluesfromresultbuffers-1", output);
             Assert.Contains("failed-rundwftof2dconverterdwg", output);

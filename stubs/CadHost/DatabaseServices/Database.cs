@@ -261,7 +261,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SDI", (short)0 },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
-            { "FILEDIA", (short)1 },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();

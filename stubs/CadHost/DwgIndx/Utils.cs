@@ -190,7 +190,7 @@ namespace Autodesk.AutoCAD.DwgIndx
             File.WriteAllText(Path.Combine(wp.OutputFolderPath, Bubble), new JavaScriptSerializer().Serialize(bubble));
         }
 
-        /// <summary>The 2D graphics of each layout that holds entities, into the folder.</summary>
+        /// <summary>The 2D graphics of each layout that holds entities (besides its own paper space view), into the folder.</summary>
         private static int WriteGraphics(Database db, string folder)
         {
             Directory.CreateDirectory(folder);
@@ -198,7 +198,7 @@ namespace Autodesk.AutoCAD.DwgIndx
             foreach (Layout layout in db.Objects.OfType<Layout>())
             {
                 var space = (BlockTableRecord)db.GetObject(layout.BlockTableRecordId);
-                var lines = space.Select(db.GetObject).OfType<Entity>().Where(e => !e.IsErased)
+                var lines = space.Select(db.GetObject).OfType<Entity>().Where(e => !e.IsErased && !(e is Viewport v && v.Number == 1))
                     .Select(e => e.GetRXClass().Name + " " + e.Handle + " " + e.Layer).ToList();
                 if (lines.Count == 0)
                     continue;

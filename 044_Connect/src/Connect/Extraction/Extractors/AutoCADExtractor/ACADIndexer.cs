@@ -133,6 +133,8 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
                 {
                     var entity = (Entity)tr.GetObject(entityId, OpenMode.ForRead);
                     string type = entity.GetRXClass().Name;
+                    if (type.StartsWith("AcDb", StringComparison.Ordinal))
+                        type = type.Substring(4);   // the class name without its library prefix: Line, Circle, BlockReference
                     var reference = entity as BlockReference;
                     if (!AddObject(props, textsOnly, entity, reference != null ? reference.Name : type, block.Handle.ToString(), type))
                         continue;
