@@ -25,7 +25,10 @@ namespace Galtarix.AscentCapture.ReportViewer
 			if (null != m_oCommand)
 			{
 				// Setting the field to null makes a second Dispose a no-op.
-				Marshal.ReleaseComObject(m_oCommand);
+				if (Marshal.IsComObject(m_oCommand))
+				{
+					Marshal.ReleaseComObject(m_oCommand);
+				}
 				m_oCommand = null;
 			}
 		}

@@ -36,7 +36,10 @@ namespace Galtarix.AscentCapture.ReportViewer
 					}
 					m_oDatabase.Close();
 				}
-				Marshal.ReleaseComObject(m_oDatabase);
+				if (Marshal.IsComObject(m_oDatabase))
+				{
+					Marshal.ReleaseComObject(m_oDatabase);
+				}
 				m_oDatabase = null;
 			}
 		}

@@ -13,7 +13,6 @@ using CrystalDecisions.Windows.Forms;
 using Galtarix.AscentCapture;
 using Galtarix.RENLETEC.Configuration;
 using Galtarix.RENLETEC.Error;
-using Galtarix.RENLETEC.ProcessService;
 using Galtarix.AscentCapture.ReportViewer;
 using Galtarix.AscentCapture.UserInterface;
 using Galtarix.RENLETEC.Forms;

@@ -213,7 +213,10 @@ namespace Galtarix.AscentCapture.ReportViewer
 			finally
 			{
 				oBoost.Cleanup();
-				Marshal.ReleaseComObject(oBoost);
+				if (Marshal.IsComObject(oBoost))
+				{
+					Marshal.ReleaseComObject(oBoost);
+				}
 
 				if (!bInteractive)
 				{
