@@ -24,7 +24,7 @@ namespace CrystalDecisions.Windows.Forms
 				float fColumn = astrColumns.Length == 0 ? oBounds.Width : (float)oBounds.Width / astrColumns.Length;
 				for (int i = 0; i < astrColumns.Length; i++)
 				{
-					oGraphics.DrawString(astrColumns[i], oBold, Brushes.Black, new RectangleF(oBounds.Left + i * fColumn, y, fColumn, 18));
+					oGraphics.DrawString(astrColumns[i], oBold, Brushes.Black, oBounds.Left + i * fColumn, y);
 				}
 				y += 20;
 				oGraphics.DrawLine(Pens.Black, oBounds.Left, y, oBounds.Right, y);
@@ -37,12 +37,11 @@ namespace CrystalDecisions.Windows.Forms
 					}
 					for (int i = 0; i < astrRow.Length; i++)
 					{
-						oGraphics.DrawString(astrRow[i], oText, Brushes.Black, new RectangleF(oBounds.Left + i * fColumn, y + 3, fColumn, 18));
+						oGraphics.DrawString(astrRow[i], oText, Brushes.Black, oBounds.Left + i * fColumn, y + 3);
 					}
 					y += 20;
 				}
-				string strFooter = oReport.PageLines(nPage).Last();
-				oGraphics.DrawString(strFooter, oText, Brushes.Black, oBounds.Right - oGraphics.MeasureString(strFooter, oText).Width, oBounds.Bottom - 16);
+				oGraphics.DrawString(oReport.PageLines(nPage).Last(), oText, Brushes.Black, oBounds.Left, oBounds.Bottom - 16);
 			}
 		}
 	}
