@@ -1,0 +1,158 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using CrystalDecisions.Windows.Forms;
+using Galtarix.AscentCapture.ReportViewer;
+
+
+namespace ReportViewer.Tests
+{
+	/// <summary>
+	/// Runs the report viewer from its start (ReportViewerMain.Main) on a UI thread of the test and
+	/// plays a script: each step waits until it is ready (a dialog of a type shown, or the main window
+	/// idle with its pages) and then acts on the UI thread. Message boxes are answered as they come
+	/// (the next queued answer, else Yes or OK) and their texts kept.
+	/// </summary>
+	public class Viewer : MarshalByRefObject
+	{
+		public readonly List<string> Messages = new List<string>();
+		public readonly Queue<DialogResult> Answers = new Queue<DialogResult>();
+		private readonly List<KeyValuePair<Func<bool>, Action>> m_oSteps = new List<KeyValuePair<Func<bool>, Action>>();
+
+		/// <summary>Waits for a shown form whose type has the name, then acts on it.</summary>
+		public Viewer When(string strFormType, Action<Form> oAction)
+		{
+			m_oSteps.Add(new KeyValuePair<Func<bool>, Action>(() => Shown(strFormType) != null, () => oAction(Shown(strFormType))));
+			return this;
+		}
+
+		/// <summary>Waits until the main window is alone on screen (and its report has its pages), then acts on it.</summary>
+		public Viewer Idle(Action<ReportViewerForm> oAction, bool bWithPages = true)
+		{
+			m_oSteps.Add(new KeyValuePair<Func<bool>, Action>(() =>
+			{
+				ReportViewerForm frmMain = Shown(typeof(ReportViewerForm).Name) as ReportViewerForm;
+				return frmMain != null && Application.OpenForms.Cast<Form>().Count(f => f.Visible) == 1 && (!bWithPages || Field<int>(frmMain, "m_nLastPageNumber") > 0);
+			}, () => oAction((ReportViewerForm)Shown(typeof(ReportViewerForm).Name))));
+			return this;
+		}
+
+		private static Form Shown(string strFormType)
+		{
+			return Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && f.GetType().Name == strFormType);
+		}
+
+		/// <summary>Runs the program's Main with the arguments; fails when a step fails or the script does not end in a minute.</summary>
+		public void Run(params string[] astrArgs)
+		{
+			Exception oFailure = null;
+			Thread oThread = new Thread(() =>
+			{
+				int nStep = 0;
+				DateTime dtmGiveUp = DateTime.Now.AddMinutes(1);
+				Control oInvoker = new Control();
+				oInvoker.CreateControl();
+				using (System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 50 })
+				{
+					oTimer.Tick += (s, e) =>
+					{
+						foreach (Form oBox in Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm" && f.Tag == null).ToList())
+						{
+							oBox.Tag = "answered";
+							Messages.Add((string)oBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oBox));
+							MessageBoxButtons eButtons = (MessageBoxButtons)oBox.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oBox);
+							oBox.DialogResult = Answers.Count > 0 ? Answers.Dequeue() : eButtons == MessageBoxButtons.YesNo ? DialogResult.Yes : DialogResult.OK;
+							return;
+						}
+						if (oFailure == null && DateTime.Now > dtmGiveUp)
+						{
+							oFailure = new TimeoutException("Step " + nStep + " did not get ready; open: " + string.Join(", ", Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => f.GetType().Name)));
+						}
+						if (oFailure != null)
+						{
+							foreach (Form oForm in Application.OpenForms.Cast<Form>().Reverse().ToList())
+							{
+								oForm.Close();
+							}
+							return;
+						}
+						if (nStep < m_oSteps.Count && m_oSteps[nStep].Key())
+						{
+							Action oAction = m_oSteps[nStep++].Value;
+							oInvoker.BeginInvoke(new Action(() =>
+							{
+								try
+								{
+									oAction();
+								}
+								catch (Exception oException)
+								{
+									oFailure = oException;
+								}
+							}));
+						}
+					};
+					oTimer.Start();
+					typeof(ReportViewerMain).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { astrArgs });
+				}
+				if (oFailure == null && nStep < m_oSteps.Count)
+				{
+					oFailure = new InvalidOperationException("The program ended before step " + nStep + "; messages: " + string.Join(" | ", Messages));
+				}
+			});
+			oThread.SetApartmentState(ApartmentState.STA);
+			oThread.Start();
+			oThread.Join();
+			if (oFailure != null)
+			{
+				System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(oFailure).Throw();
+			}
+		}
+
+		public static T Field<T>(object oObject, string strName)
+		{
+			return (T)oObject.GetType().GetField(strName, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oObject);
+		}
+
+		public static void Click(Form frmForm, string strMenuItem)
+		{
+			Field<MenuItem>(frmForm, strMenuItem).PerformClick();
+		}
+
+		public static T Find<T>(Control oParent, string strName) where T : Control
+		{
+			return (T)oParent.Controls.Find(strName, true)[0];
+		}
+
+		public static CrystalReportViewer ReportView(ReportViewerForm frmMain)
+		{
+			return Field<CrystalReportViewer>(frmMain, "m_oViewer");
+		}
+
+		public static ACReport Report(ReportViewerForm frmMain)
+		{
+			return Field<ACReport>(frmMain, "m_oACReport");
+		}
+
+		/// <summary>Picks the report by its title in the Select Report dialog and OKs it.</summary>
+		public static void Select(Form frmSelect, string strTitle)
+		{
+			ListBox lstReports = Find<ListBox>(frmSelect, "lstReports");
+			lstReports.SelectedIndex = lstReports.Items.Cast<object>().Select(o => o.ToString()).ToList().IndexOf(strTitle);
+			Find<Button>(frmSelect, "cmdOK").PerformClick();
+		}
+
+		/// <summary>Sets custom dates in the report parameters dialog and OKs it.</summary>
+		public static void Range(Form frmParameters, DateTime dtmStart, DateTime dtmEnd)
+		{
+			Find<DateTimePicker>(frmParameters, "ctlStartDate").Value = dtmStart.Date;
+			Find<DateTimePicker>(frmParameters, "ctlStartTime").Value = DateRangeItem.MinDate.Date + dtmStart.TimeOfDay;
+			Find<DateTimePicker>(frmParameters, "ctlEndDate").Value = dtmEnd.Date;
+			Find<DateTimePicker>(frmParameters, "ctlEndTime").Value = DateRangeItem.MinDate.Date + dtmEnd.TimeOfDay;
+			Find<Button>(frmParameters, "cmdOK").PerformClick();
+		}
+	}
+}
