@@ -29,13 +29,13 @@ namespace ReportViewer.Tests
 			return this;
 		}
 
-		/// <summary>Waits until the main window is alone on screen (and its report has its pages), then acts on it.</summary>
+		/// <summary>Waits until the main window is alone on screen (and its report has its pages, and its controls follow them), then acts on it.</summary>
 		public Viewer Idle(Action<ReportViewerForm> oAction, bool bWithPages = true)
 		{
 			m_oSteps.Add(new KeyValuePair<Func<bool>, Action>(() =>
 			{
 				ReportViewerForm frmMain = Shown(typeof(ReportViewerForm).Name) as ReportViewerForm;
-				return frmMain != null && Application.OpenForms.Cast<Form>().Count(f => f.Visible) == 1 && (!bWithPages || Field<int>(frmMain, "m_nLastPageNumber") > 0);
+				return frmMain != null && Application.OpenForms.Cast<Form>().Count(f => f.Visible) == 1 && (!bWithPages || (Field<int>(frmMain, "m_nLastPageNumber") > 0 && !Field<System.Windows.Forms.Timer>(frmMain, "tmrReportPending").Enabled));
 			}, () => oAction((ReportViewerForm)Shown(typeof(ReportViewerForm).Name))));
 			return this;
 		}
