@@ -13,8 +13,9 @@ namespace ReportViewer.Tests
 	/// <summary>
 	/// A test installation: the program folder (this test's output, with the Reports folder) as
 	/// ExePath, the server folder and stubs/SqlServer of part 049's tests, and a statistics database
-	/// with rows made for the reports: 45 module starts, batches and their passes in March 2025,
-	/// and three starts of module "Release" today.
+	/// with rows made for the reports: 45 module starts (each hour from 1 March 2025 00:30), 8
+	/// batches and their passes (each day from 1 March, 06:00), and three starts of module
+	/// "Release" today.
 	/// </summary>
 	static class Install
 	{
@@ -55,25 +56,27 @@ namespace ReportViewer.Tests
 				for (int i = 0; i < 45; i++)
 				{
 					oDb.ExecuteParameters("INSERT INTO StatsModuleLaunch (ModuleLaunchID, ModuleName, StationID, UserID, StartDateTime, EndDateTime) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)",
-						"L" + i, astrModules[i % 3], "ST-" + (i % 2 + 1), i % 4 == 0 ? "alice" : "bob", March.AddHours(i), March.AddHours(i).AddMinutes(20));
+						"L" + i, astrModules[i % 3], "ST-" + (i % 2 + 1), i % 4 == 0 ? "alice" : "bob", March.AddHours(i).AddMinutes(30), March.AddHours(i).AddMinutes(50));
 				}
 				for (int i = 0; i < 3; i++)
 				{
-					oDb.ExecuteParameters("INSERT INTO StatsModuleLaunch (ModuleLaunchID, ModuleName, StationID, UserID, StartDateTime) VALUES (@p0, 'Release', 'ST-3', 'carol', @p1)", "T" + i, DateTime.Today.AddMinutes(i));
+					oDb.ExecuteParameters("INSERT INTO StatsModuleLaunch (ModuleLaunchID, ModuleName, StationID, UserID, StartDateTime) VALUES (@p0, 'Release', 'ST-3', 'carol', @p1)", "T" + i, DateTime.Today.AddMinutes(i + 1));
 				}
 				for (int i = 0; i < 8; i++)
 				{
-					oDb.ExecuteParameters("INSERT INTO StatsBatch (ExternalBatchID, BatchName, BatchClassName, CreationDateTime) VALUES (@p0, @p1, @p2, @p3)", i + 1, "Batch " + (i + 1), i % 2 == 0 ? "Invoices" : "Orders", March.AddDays(i));
-					oDb.ExecuteParameters("INSERT INTO StatsBatchModule (BatchModuleID, ExternalBatchID, ModuleLaunchID, StartDateTime, PagesScanned) VALUES (@p0, @p1, @p2, @p3, @p4)", "M" + i, i + 1, "L" + i, March.AddDays(i), i + 3);
+					oDb.ExecuteParameters("INSERT INTO StatsBatch (ExternalBatchID, BatchName, BatchClassName, CreationDateTime) VALUES (@p0, @p1, @p2, @p3)", i + 1, "Batch " + (i + 1), i % 2 == 0 ? "Invoices" : "Orders", March.AddDays(i).AddHours(6));
+					oDb.ExecuteParameters("INSERT INTO StatsBatchModule (BatchModuleID, ExternalBatchID, ModuleLaunchID, StartDateTime, PagesScanned) VALUES (@p0, @p1, @p2, @p3, @p4)", "M" + i, i + 1, "L" + i, March.AddDays(i).AddHours(6), i + 3);
 				}
-				oDb.ExecuteParameters("INSERT INTO StatsAdministrative (AdministrativeID, ActionKey, ActionDateTime, UserID) VALUES ('A1', 2, @p0, 'alice')", March);
+				oDb.ExecuteParameters("INSERT INTO StatsAdministrative (AdministrativeID, ActionKey, ActionDateTime, UserID) VALUES ('A1', 2, @p0, 'alice')", March.AddHours(1));
 				if (bProfiles)
 				{
 					oDb.ExecuteParameters("UPDATE KGlobal SET EnableUserProfiles = 1");
 					oDb.ExecuteParameters("UPDATE UserProfile SET Pwd = @p0 WHERE ProfilePrimaryKey = 1", Password("admin pw"));
-					// The operator: the utility right and the report viewer module; the guest: the module alone.
+					// The operator: the report viewer module, and the utility right through the group Operators; the guest: the module alone.
 					oDb.ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Pwd, IsGroup) VALUES (2, 'operator', 'Operator', @p0, 0)", Password("op pw"));
-					oDb.ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (2, 3, 2)");
+					oDb.ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Pwd, IsGroup) VALUES (4, 'Operators', 'Operators', '', 1)");
+					oDb.ExecuteParameters("INSERT INTO ProfileMember (UserProfilePrimaryKey, GroupProfilePrimaryKey) VALUES (2, 4)");
+					oDb.ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (4, 3, 2)");
 					oDb.ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (2, 1, 7)");
 					oDb.ExecuteParameters("INSERT INTO UserProfile (ProfilePrimaryKey, UserID, Name, Pwd, IsGroup) VALUES (3, 'guest', 'Guest', @p0, 0)", Password("guest pw"));
 					oDb.ExecuteParameters("INSERT INTO ProfileRight (ProfilePrimaryKey, RightTableType, RightTablePrimaryKey) VALUES (3, 1, 7)");

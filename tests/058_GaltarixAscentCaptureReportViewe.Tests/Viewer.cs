@@ -19,13 +19,20 @@ namespace ReportViewer.Tests
 	public class Viewer : MarshalByRefObject
 	{
 		public readonly List<string> Messages = new List<string>();
+		/// <summary>What the program wrote to the console.</summary>
+		public string Output;
 		public readonly Queue<DialogResult> Answers = new Queue<DialogResult>();
 		private readonly List<KeyValuePair<Func<bool>, Action>> m_oSteps = new List<KeyValuePair<Func<bool>, Action>>();
 
-		/// <summary>Waits for a shown form whose type has the name, then acts on it.</summary>
+		/// <summary>Waits for a shown form whose type has the name (one that no earlier step acted on), then acts on it.</summary>
 		public Viewer When(string strFormType, Action<Form> oAction)
 		{
-			m_oSteps.Add(new KeyValuePair<Func<bool>, Action>(() => Shown(strFormType) != null, () => oAction(Shown(strFormType))));
+			m_oSteps.Add(new KeyValuePair<Func<bool>, Action>(() => Shown(strFormType) != null, () =>
+			{
+				Form frmShown = Shown(strFormType);
+				frmShown.Tag = "played";
+				oAction(frmShown);
+			}));
 			return this;
 		}
 
@@ -40,15 +47,69 @@ namespace ReportViewer.Tests
 			return this;
 		}
 
+		/// <summary>What the steps of Do noted.</summary>
+		public readonly List<string> Seen = new List<string>();
+
+		/// <summary>
+		/// A step named by text, for a viewer in another domain: on a form of the type, "logon"
+		/// (user, password), "select" (report title) or "cancel"; on the idle main window (type
+		/// null), "click" (menu item), "admin" (notes whether the user is an administrator) or "close".
+		/// </summary>
+		public Viewer Do(string strFormType, string strAction, params string[] astrArgs)
+		{
+			Action<Form> oAction = f =>
+			{
+				switch (strAction)
+				{
+					case "logon":
+						Field<TextBox>(f, "m_txtUser").Text = astrArgs[0];
+						Field<TextBox>(f, "m_txtPassword").Text = astrArgs[1];
+						f.DialogResult = DialogResult.OK;
+						break;
+					case "select":
+						Select(f, astrArgs[0]);
+						break;
+					case "cancel":
+						Find<Button>(f, "cmdCancel").PerformClick();
+						break;
+					case "click":
+						Click(f, astrArgs[0]);
+						break;
+					case "admin":
+						Seen.Add("admin " + ((ReportViewerForm)f).HasAdminRights);
+						break;
+					default:
+						f.Close();
+						break;
+				}
+			};
+			return strFormType == null ? Idle(oAction, false) : When(strFormType, oAction);
+		}
+
 		private static Form Shown(string strFormType)
 		{
-			return Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && f.GetType().Name == strFormType);
+			return Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && f.GetType().Name == strFormType && f.Tag == null);
+		}
+
+		/// <summary>
+		/// A viewer in an application domain of its own whose assemblies are not shadow-copied, so
+		/// that the native stand-ins beside them are found; strBase: its program folder (this
+		/// test's output by default).
+		/// </summary>
+		public static Viewer InOwnDomain(string strBase = null)
+		{
+			AppDomainSetup oSetup = new AppDomainSetup { ApplicationBase = strBase ?? AppDomain.CurrentDomain.BaseDirectory, ShadowCopyFiles = "false" };
+			AppDomain oDomain = AppDomain.CreateDomain("viewer" + Guid.NewGuid().ToString("N"), null, oSetup);
+			return (Viewer)oDomain.CreateInstanceAndUnwrap(typeof(Viewer).Assembly.FullName, typeof(Viewer).FullName);
 		}
 
 		/// <summary>Runs the program's Main with the arguments; fails when a step fails or the script does not end in a minute.</summary>
 		public void Run(params string[] astrArgs)
 		{
 			Exception oFailure = null;
+			System.IO.StringWriter oOutput = new System.IO.StringWriter();
+			System.IO.TextWriter oConsole = Console.Out;
+			Console.SetOut(oOutput);
 			Thread oThread = new Thread(() =>
 			{
 				int nStep = 0;
@@ -96,7 +157,22 @@ namespace ReportViewer.Tests
 						}
 					};
 					oTimer.Start();
-					typeof(ReportViewerMain).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { astrArgs });
+					try
+					{
+						if (AppDomain.CurrentDomain.IsDefaultAppDomain())
+						{
+							typeof(ReportViewerMain).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { astrArgs });
+						}
+						else
+						{
+							// The program as the entry assembly of its domain, as its process has it (the logon checks its module).
+							AppDomain.CurrentDomain.ExecuteAssembly(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ReportViewer.exe"), astrArgs);
+						}
+					}
+					catch (TargetInvocationException oException)
+					{
+						oFailure = oException.InnerException;
+					}
 				}
 				if (oFailure == null && nStep < m_oSteps.Count)
 				{
@@ -106,6 +182,8 @@ namespace ReportViewer.Tests
 			oThread.SetApartmentState(ApartmentState.STA);
 			oThread.Start();
 			oThread.Join();
+			Console.SetOut(oConsole);
+			Output = oOutput.ToString();
 			if (oFailure != null)
 			{
 				System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(oFailure).Throw();
