@@ -17,14 +17,17 @@ namespace Galtarix.AscentCapture.ReportViewer
 		private const string cm_strStartParameter = "ReportStart";
 		private const string cm_strEndParameter = "ReportEnd";
 		private readonly string m_strReportFilePath;
-		private ReportDocument m_oDocument = new ReportDocument();
+		// Kept as object (as the main window keeps its viewer), so that this class loads without the
+		// report engine; its absence shows when a report is opened.
+		private object m_oDocument;
 		private DateTime m_dtmStart;
 		private DateTime m_dtmEnd;
 
 		public ACReport(string strReportFilePath)
 		{
 			m_strReportFilePath = strReportFilePath;
-			m_oDocument.Load(strReportFilePath);
+			m_oDocument = new ReportDocument();
+			CrystalDocument.Load(strReportFilePath);
 			ReconnectDatabase();
 		}
 
@@ -36,18 +39,18 @@ namespace Galtarix.AscentCapture.ReportViewer
 		/// <summary>The report's title; its file name when it has none.</summary>
 		public string ReportTitle
 		{
-			get { return m_oDocument.Title.Length > 0 ? m_oDocument.Title : Path.GetFileNameWithoutExtension(m_strReportFilePath); }
+			get { return CrystalDocument.Title.Length > 0 ? CrystalDocument.Title : Path.GetFileNameWithoutExtension(m_strReportFilePath); }
 		}
 
 		public string Description
 		{
-			get { return m_oDocument.Description; }
+			get { return CrystalDocument.Description; }
 		}
 
 		/// <summary>The title of the date range that the report asks for; empty when it asks for none.</summary>
 		public string DateRangeTitle
 		{
-			get { return m_oDocument.DateRangeTitle; }
+			get { return CrystalDocument.DateRangeTitle; }
 		}
 
 		public DateTime Start
@@ -55,7 +58,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			get { return m_dtmStart; }
 			set
 			{
-				m_oDocument.SetParameterValue(cm_strStartParameter, value);
+				CrystalDocument.SetParameterValue(cm_strStartParameter, value);
 				m_dtmStart = value;
 			}
 		}
@@ -65,55 +68,55 @@ namespace Galtarix.AscentCapture.ReportViewer
 			get { return m_dtmEnd; }
 			set
 			{
-				m_oDocument.SetParameterValue(cm_strEndParameter, value);
+				CrystalDocument.SetParameterValue(cm_strEndParameter, value);
 				m_dtmEnd = value;
 			}
 		}
 
 		public bool Landscape
 		{
-			get { return m_oDocument.Orientation == PaperOrientation.Landscape; }
+			get { return CrystalDocument.Orientation == PaperOrientation.Landscape; }
 		}
 
 		/// <summary>The number of pages; the rows are read from the database when they are not yet read.</summary>
 		public int LastPage
 		{
-			get { return m_oDocument.PageCount; }
+			get { return CrystalDocument.PageCount; }
 		}
 
 		public ReportDocument CrystalDocument
 		{
-			get { return m_oDocument; }
+			get { return (ReportDocument)m_oDocument; }
 		}
 
 		/// <summary>The rows are read again when they are next shown.</summary>
 		public void Refresh()
 		{
-			m_oDocument.Refresh();
+			CrystalDocument.Refresh();
 		}
 
 		/// <summary>Logs the report on to the statistics database as the configuration names it.</summary>
 		public void ReconnectDatabase()
 		{
 			ConnectionParameters oParameters = ConnectionParameters.Create(new DorvolinConfig(), false);
-			m_oDocument.SetDatabaseLogon(oParameters.ConnectionString, oParameters.Password);
+			CrystalDocument.SetDatabaseLogon(oParameters.ConnectionString, oParameters.Password);
 		}
 
 		public void Print(PrinterSettings oSettings)
 		{
-			m_oDocument.PrintToPrinter(oSettings);
+			CrystalDocument.PrintToPrinter(oSettings);
 		}
 
 		public void ExportToDisk(ExportFormatType eType, string strFileName)
 		{
-			m_oDocument.ExportToDisk(eType, strFileName);
+			CrystalDocument.ExportToDisk(eType, strFileName);
 		}
 
 		public void Dispose()
 		{
 			if (m_oDocument != null)
 			{
-				m_oDocument.Dispose();
+				CrystalDocument.Dispose();
 				m_oDocument = null;
 			}
 		}

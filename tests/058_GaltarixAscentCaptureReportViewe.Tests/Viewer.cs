@@ -39,10 +39,14 @@ namespace ReportViewer.Tests
 		/// <summary>Waits until the main window is alone on screen (and its report has its pages, and its controls follow them), then acts on it.</summary>
 		public Viewer Idle(Action<ReportViewerForm> oAction, bool bWithPages = true)
 		{
+			// Alone for a few ticks in a row, so that the dialog last closed has returned to its caller.
+			int nQuietTicks = 0;
 			m_oSteps.Add(new KeyValuePair<Func<bool>, Action>(() =>
 			{
 				ReportViewerForm frmMain = Shown(typeof(ReportViewerForm).Name) as ReportViewerForm;
-				return frmMain != null && Application.OpenForms.Cast<Form>().Count(f => f.Visible) == 1 && (!bWithPages || (Field<int>(frmMain, "m_nLastPageNumber") > 0 && !Field<System.Windows.Forms.Timer>(frmMain, "tmrReportPending").Enabled));
+				bool bIdle = frmMain != null && Application.OpenForms.Cast<Form>().Count(f => f.Visible) == 1 && (!bWithPages || (Field<int>(frmMain, "m_nLastPageNumber") > 0 && !Field<System.Windows.Forms.Timer>(frmMain, "tmrReportPending").Enabled));
+				nQuietTicks = bIdle ? nQuietTicks + 1 : 0;
+				return nQuietTicks >= 6;
 			}, () => oAction((ReportViewerForm)Shown(typeof(ReportViewerForm).Name))));
 			return this;
 		}
@@ -117,17 +121,10 @@ namespace ReportViewer.Tests
 				Control oInvoker = new Control();
 				oInvoker.CreateControl();
 				using (System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 50 })
+				using (new System.Threading.Timer(o => AnswerMessageBoxes(), null, 100, 100))
 				{
 					oTimer.Tick += (s, e) =>
 					{
-						foreach (Form oBox in Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.GetType().Name == "MessageBoxForm" && f.Tag == null).ToList())
-						{
-							oBox.Tag = "answered";
-							Messages.Add((string)oBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oBox));
-							MessageBoxButtons eButtons = (MessageBoxButtons)oBox.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oBox);
-							oBox.DialogResult = Answers.Count > 0 ? Answers.Dequeue() : eButtons == MessageBoxButtons.YesNo ? DialogResult.Yes : DialogResult.OK;
-							return;
-						}
 						if (oFailure == null && DateTime.Now > dtmGiveUp)
 						{
 							oFailure = new TimeoutException("Step " + nStep + " did not get ready; open: " + string.Join(", ", Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => f.GetType().Name)));
@@ -181,12 +178,50 @@ namespace ReportViewer.Tests
 			});
 			oThread.SetApartmentState(ApartmentState.STA);
 			oThread.Start();
-			oThread.Join();
+			if (!oThread.Join(TimeSpan.FromMinutes(2)))
+			{
+				oThread.Abort();
+				oFailure = new TimeoutException("The program did not end; messages: " + string.Join(" | ", Messages.Select(m => m.Substring(0, Math.Min(60, m.Length)))) + "; open: " + string.Join(", ", Application.OpenForms.Cast<Form>().Select(f => f.GetType().Name + (f.Visible ? "+" : ""))));
+			}
 			Console.SetOut(oConsole);
 			Output = oOutput.ToString();
 			if (oFailure != null)
 			{
 				System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(oFailure).Throw();
+			}
+		}
+
+		/// <summary>
+		/// Answers the message boxes shown (from a timer thread, through the box's own thread, which
+		/// still runs a box's loop after the program's Application.Exit).
+		/// </summary>
+		private void AnswerMessageBoxes()
+		{
+			Form[] afrm;
+			try
+			{
+				afrm = Application.OpenForms.Cast<Form>().ToArray();
+			}
+			catch (InvalidOperationException)
+			{
+				return;
+			}
+			foreach (Form oBox in afrm.Where(f => f.GetType().Name == "MessageBoxForm" && f.IsHandleCreated))
+			{
+				oBox.BeginInvoke(new Action(() =>
+				{
+					lock (Messages)
+					{
+						if (oBox.IsDisposed || oBox.Tag != null)
+						{
+							return;
+						}
+						oBox.Tag = "answered";
+						Messages.Add((string)oBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oBox));
+						MessageBoxButtons eButtons = (MessageBoxButtons)oBox.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oBox);
+						oBox.DialogResult = Answers.Count > 0 ? Answers.Dequeue() : eButtons == MessageBoxButtons.YesNo ? DialogResult.Yes : DialogResult.OK;
+					}
+				}));
 			}
 		}
 

@@ -131,5 +131,28 @@ namespace ReportViewer.Tests
 			Assert.Equal(new[] { "The end of the date range must come after its start." }, oViewer.Messages);
 			Assert.Equal("Batch 3,Batch 5,Batch 4,Batch 6 | Batches created: " + Install.March.AddDays(2) + " - " + Install.March.AddDays(5).AddHours(12), strShown);
 		}
+
+		[Fact]
+		public void HelpAndAboutAreShown()
+		{
+			Install.Database();
+			string strAbout = null;
+			Viewer oViewer = new Viewer()
+				.When("SelectReportForm", f => Viewer.Find<Button>(f, "cmdCancel").PerformClick())
+				.Idle(f =>
+				{
+					Viewer.Click(f, "menuHelpTopics");
+					Viewer.Click(f, "menuHelpAbout");
+				}, false)
+				.When("AboutBoxForm", f =>
+				{
+					strAbout = f.Text;
+					f.Close();
+				})
+				.Idle(f => f.Close(), false);
+			oViewer.Run();
+			Assert.False(string.IsNullOrEmpty(strAbout));
+			Assert.Empty(oViewer.Messages);
+		}
 	}
 }
