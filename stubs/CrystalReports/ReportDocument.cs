@@ -233,7 +233,17 @@ namespace CrystalDecisions.CrystalReports.Engine
 				oDocument.DefaultPageSettings.Landscape = Orientation == PaperOrientation.Landscape;
 				oDocument.PrintPage += (oSender, oArgs) =>
 				{
-					CrystalDecisions.Windows.Forms.PageRenderer.Draw(oArgs.Graphics, this, nPage, oArgs.MarginBounds, -1);
+					// Drawn as an image of the page within the margins (Mono's printer places text and
+					// lines at different scales).
+					using (System.Drawing.Bitmap oPage = new System.Drawing.Bitmap(oArgs.MarginBounds.Width, oArgs.MarginBounds.Height))
+					{
+						using (System.Drawing.Graphics oGraphics = System.Drawing.Graphics.FromImage(oPage))
+						{
+							oGraphics.Clear(System.Drawing.Color.White);
+							CrystalDecisions.Windows.Forms.PageRenderer.Draw(oGraphics, this, nPage, new System.Drawing.Rectangle(System.Drawing.Point.Empty, oPage.Size), -1);
+						}
+						oArgs.Graphics.DrawImage(oPage, oArgs.MarginBounds);
+					}
 					oArgs.HasMorePages = ++nPage <= nTo;
 				};
 				oDocument.Print();
