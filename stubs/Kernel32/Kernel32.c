@@ -1,11 +1,13 @@
-/* Stand-in for Windows' kernel32.dll: the calls that parts 011 and 047 make.
+/* Stand-in for Windows' kernel32.dll: the calls that parts 011, 038, 047 and 058 make.
    GetPrivateProfileString reads a value of an INI file ("[section]" lines, then "key=value" lines;
    names compared without case, blanks around them dropped). The value, or the default when the file,
    section or key is missing, is copied into the buffer (cut to size - 1 characters); the result is
    the number of characters copied. LocalAlloc and LocalFree allocate fixed memory (zero-filled with
    LMEM_ZEROINIT) below 2 GB, as in the 32-bit process that part 047 is built for, whose code keeps
    such addresses in an Int32. SetLastError sets the error that Marshal.GetLastWin32Error reads
-   (errno under Mono). LoadLibraryEx loads a shared library by name and answers 0 when it can't. */
+   (errno under Mono). LoadLibraryEx loads a shared library by name and answers 0 when it can't.
+   For part 058's console mode AttachConsole and FreeConsole (a process here always writes to the
+   console it was started from), and for part 038's insert-media dialog GetDriveTypeA. */
 #define _GNU_SOURCE
 #include <stdio.h>
 #include <string.h>
@@ -16,6 +18,8 @@
 #include <stdint.h>
 #include <sys/mman.h>
 
+#define DRIVE_NO_ROOT_DIR 1
+#define DRIVE_FIXED 3
 #define LMEM_ZEROINIT 0x40
 
 static char *trim(char *s)
@@ -105,4 +109,22 @@ int LoadLibraryEx(const uint16_t *name, int file, int flags)
         path[i] = (char)name[i];
     path[i] = '\0';
     return dlopen(path, RTLD_NOW) != NULL;
+}
+
+/* The parent's console is the process's own standard output already: nothing to attach. */
+int AttachConsole(unsigned int dwProcessId)
+{
+	(void)dwProcessId;
+	return 1;
+}
+
+int FreeConsole(void)
+{
+	return 1;
+}
+
+/* No drive is a CD drive here: a root given is a fixed drive, anything else has no root. */
+unsigned int GetDriveTypeA(const char *lpRootPathName)
+{
+	return lpRootPathName != NULL && strlen(lpRootPathName) > 0 ? DRIVE_FIXED : DRIVE_NO_ROOT_DIR;
 }
