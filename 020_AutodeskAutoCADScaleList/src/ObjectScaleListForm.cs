@@ -362,7 +362,7 @@ namespace Autodesk.AutoCAD.ScaleList
 					foreach (ObjectId soId in ids)
 					{
 						DBObject dbObj = tr.GetObject(soId, OpenMode.ForRead);
-						if (dbObj.Annotative == AnnotativeStates.False)
+						if (dbObj.Annotative == AnnotativeStates.True)
 						{
 							List<ObjectContext> soContexts = new List<ObjectContext>();
 							soContexts = ObjectContexts.GetContexts(dbObj, "ACDB_ANNOTATIONSCALES");
@@ -403,7 +403,7 @@ namespace Autodesk.AutoCAD.ScaleList
 								if (!id.IsNull)
 								{
 									var attDef = (Entity)tr.GetObject(id, OpenMode.ForRead);
-									if (attDef != null &&  attDef.Annotative == AnnotativeStates.False)
+									if (attDef != null &&  attDef.Annotative == AnnotativeStates.True)
 									{
 										List<ObjectContext> soContexts = new List<ObjectContext>();
 										soContexts = ObjectContexts.GetContexts(attDef, "ACDB_ANNOTATIONSCALES");
@@ -526,7 +526,7 @@ namespace Autodesk.AutoCAD.ScaleList
 							foreach (ObjectId soId in ids)
 							{
 								DBObject dbObj = tr.GetObject(soId, OpenMode.ForWrite);
-								if (dbObj.Annotative == AnnotativeStates.False)
+								if (dbObj.Annotative == AnnotativeStates.True)
 								{
 									if (!ObjectContexts.HasContext(dbObj,context)) 
 									{
@@ -542,7 +542,7 @@ namespace Autodesk.AutoCAD.ScaleList
 										if (!id.IsNull)
 										{
 											var attDef = (Entity) tr.GetObject(id, OpenMode.ForWrite);
-											if (attDef != null && attDef.Annotative == AnnotativeStates.False &&
+											if (attDef != null && attDef.Annotative == AnnotativeStates.True &&
 												!ObjectContexts.HasContext(attDef,context))
 											{
 												ObjectContexts.AddContext(attDef,context);
@@ -567,7 +567,7 @@ namespace Autodesk.AutoCAD.ScaleList
 												if (member != null && member.Constant)
 												{
 													var attDefWr = (DBObject)member;
-													if (attDefWr.Annotative == AnnotativeStates.False &&
+													if (attDefWr.Annotative == AnnotativeStates.True &&
 														!ObjectContexts.HasContext(attDefWr, context))
 													{
 														ObjectContexts.AddContext(attDefWr, context);
@@ -643,7 +643,7 @@ namespace Autodesk.AutoCAD.ScaleList
 							foreach (ObjectId soId in ids)
 							{
 								DBObject dbObj = tr.GetObject(soId, OpenMode.ForWrite);
-								if (dbObj.Annotative == AnnotativeStates.False)
+								if (dbObj.Annotative == AnnotativeStates.True)
 								{
 									List<ObjectContext> soContexts = new List<ObjectContext>();
 									soContexts = ObjectContexts.GetContexts(dbObj, "ACDB_ANNOTATIONSCALES");
@@ -661,7 +661,7 @@ namespace Autodesk.AutoCAD.ScaleList
 										if (!id.IsNull)
 										{
 											var attDef = (Entity) tr.GetObject(id, OpenMode.ForWrite);
-											if (attDef != null && attDef.Annotative == AnnotativeStates.False)
+											if (attDef != null && attDef.Annotative == AnnotativeStates.True)
 											{
 												List<ObjectContext> soContexts = new List<ObjectContext>();
 												soContexts = ObjectContexts.GetContexts(attDef, "ACDB_ANNOTATIONSCALES");
@@ -686,7 +686,7 @@ namespace Autodesk.AutoCAD.ScaleList
 												if (member != null && member.Constant)
 												{
 													var attDefWr = (DBObject)member;
-													if (attDefWr.Annotative == AnnotativeStates.False)
+													if (attDefWr.Annotative == AnnotativeStates.True)
 													{
 														List<ObjectContext> soContexts = new List<ObjectContext>();
 														soContexts = ObjectContexts.GetContexts(attDefWr, "ACDB_ANNOTATIONSCALES");

@@ -6,6 +6,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public string Tag { get; internal set; }
 
+        /// <summary>A constant attribute has its value in the definition; the stand-in's are not constant.</summary>
+        public bool Constant { get; internal set; }
+
         internal string Write(string owner)
         {
             return "ATTDEF " + ObjectId.Handle + " " + owner + " " + Tag;

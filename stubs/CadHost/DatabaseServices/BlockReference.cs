@@ -22,6 +22,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId BlockTableRecord { get; }
 
+        /// <summary>The attributes of the insert: the stand-in's inserts have none.</summary>
+        public ObjectIdCollection AttributeCollection { get; } = new ObjectIdCollection();
+
         /// <summary>The name of the block inserted.</summary>
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 

@@ -13,6 +13,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId ObjectId { get; internal set; }
 
+        public AnnotativeStates Annotative { get; set; } = AnnotativeStates.NotApplicable;
+
+        /// <summary>The annotation scales of an annotative object.</summary>
+        internal List<ObjectContext> Contexts { get; private set; } = new List<ObjectContext>();
+
         public Database Database => ObjectId.Database;
 
         /// <summary>All xdata. Setting it replaces the groups of the applications that it names and keeps the others;
@@ -56,6 +61,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal DBObject Snapshot()
         {
             var copy = (DBObject)MemberwiseClone();
+            copy.Contexts = new List<ObjectContext>(Contexts);
             copy.CopyCollections();
             return copy;
         }

@@ -14,6 +14,10 @@
 //   ATTDEF <handle> <in block> <tag>         an attribute definition in a block definition
 //   XDATA <handle> <code> <value>            one xdata value of the object, in order; code 1001 starts
 //                                            an application's group, 1000 is a string
+//   SCALE, XREFSCALE                         annotation scales (see AnnotationScale); a drawing without
+//                                            them has the scale 1:1
+//   TEXT <handle> <text>                     a single-line text in model space
+//   ANNOSCALE <handle> <scale name>          the object is annotative and has that scale
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
 using System;
@@ -35,6 +39,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTFPS", 7.0 },
             { "INSUNITS", (short)1 },
             { "CMLSTYLE", "STANDARD" },
+            { "MEASUREMENT", (short)0 },
+            { "ANNOALLVISIBLE", (short)1 },
+            { "CANNOSCALE", "1:1" },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -45,6 +52,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
         private readonly DBDictionary mlineStyles = new DBDictionary();
         private ObjectId cmlstyle;
+        private readonly LayerTableRecord layerZero = new LayerTableRecord { Name = "0" };
 
         internal Database()
         {
@@ -54,7 +62,23 @@ namespace Autodesk.AutoCAD.DatabaseServices
             AddObject(mlineStyles, 0x17);
             EnterStyle(new MlineStyle { Name = "STANDARD", Elements = { { new MlineStyleElement(0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false },
                 { new MlineStyleElement(-0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false } } }, 0x18);
+            AddObject(layerZero, 0x10);
+            ObjectContextManager.Scales.Contexts.Add(new AnnotationScale { Name = "1:1", PaperUnits = 1, DrawingUnits = 1 });
             TransactionManager = new TransactionManager(this);
+        }
+
+        public ObjectContextManager ObjectContextManager { get; } = new ObjectContextManager();
+
+        /// <summary>The current layer: layer "0".</summary>
+        public ObjectId Clayer => layerZero.ObjectId;
+
+        private void AddScale(string[] parts, string line, bool temporary)
+        {
+            string name = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3].Trim();
+            var scales = ObjectContextManager.Scales.Contexts;
+            scales.Remove(ObjectContextManager.Scales.GetContext(name));
+            scales.Add(new AnnotationScale { Name = name, PaperUnits = double.Parse(parts[1], CultureInfo.InvariantCulture),
+                DrawingUnits = double.Parse(parts[2], CultureInfo.InvariantCulture), IsTemporaryScale = temporary });
         }
 
         /// <summary>The space that commands work in: model space.</summary>
@@ -183,6 +207,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal static Database Read(string path)
         {
             var db = new Database();
+            bool scales = false;
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -225,6 +250,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         }
                         db.AddEntity(s, ReadHandle(parts[1]), parts[2]);
                     }
+                    else if ((kind == "SCALE" || kind == "XREFSCALE") && parts.Length >= 4)
+                    {
+                        if (!scales)
+                            db.ObjectContextManager.Scales.Contexts.Clear();
+                        scales = true;
+                        db.AddScale(parts, line, kind == "XREFSCALE");
+                    }
+                    else if (kind == "TEXT" && parts.Length >= 3)
+                        db.AddEntity(new DBText { TextString = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
+                    else if (kind == "ANNOSCALE" && parts.Length >= 3)
+                    {
+                        DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        obj.Annotative = AnnotativeStates.True;
+                        obj.Contexts.Add(db.ObjectContextManager.Scales.GetContext(line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim())
+                            ?? throw new FormatException("no such annotation scale"));
+                    }
                     else if (kind == "MLSTYLE" && parts.Length >= 6)
                         db.EnterStyle(MlineStyle.FromRecord(line), ReadHandle(parts[1]));
                     else if (kind == "MLELEMENT" && parts.Length == 4)
@@ -257,7 +298,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
-                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT or MLINE");
+                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
+                        + "SCALE|XREFSCALE <paper> <drawing> <name>, TEXT <handle> <text> or ANNOSCALE <handle> <scale>");
                 }
             }
             foreach (var pair in xdata)
@@ -278,6 +320,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();
                 foreach (BlockTableRecord b in blocks.Where(b => b != modelSpace))
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
+                foreach (AnnotationScale scale in ObjectContextManager.Scales)
+                    w.WriteLine(scale.ToRecord());
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
                 foreach (BlockTableRecord b in blocks)
@@ -296,6 +340,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
                                 + Pt(s.Min.X, s.Min.Y, s.Min.Z) + " " + Pt(s.Max.X, s.Max.Y, s.Max.Z) + " " + s.Shape);
                         else if (e is AttributeDefinition a)
                             w.WriteLine(a.Write(b.Name));
+                        else if (e is DBText t)
+                            w.WriteLine("TEXT " + t.ObjectId.Handle + " " + t.TextString);
+                        foreach (ObjectContext c in e.Annotative == AnnotativeStates.True ? e.Contexts : new List<ObjectContext>())
+                            w.WriteLine("ANNOSCALE " + e.ObjectId.Handle + " " + c.Name);
                         foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }

@@ -6,9 +6,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly ObjectId[] ids;
 
+        public SubentityId SubentId { get; }
+
         public FullSubentityPath(ObjectId[] objectIds, SubentityId subentId)
         {
             ids = (ObjectId[])objectIds.Clone();
+            SubentId = subentId;
         }
 
         public ObjectId[] GetObjectIds()

@@ -14,6 +14,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return ids.Count - 1;
         }
 
+        public void Clear()
+        {
+            ids.Clear();
+        }
+
         public IEnumerator<ObjectId> GetEnumerator()
         {
             return ids.GetEnumerator();

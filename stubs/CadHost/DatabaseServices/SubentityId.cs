@@ -3,5 +3,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public struct SubentityId
     {
+        /// <summary>The position of the part in the entity.</summary>
+        public System.IntPtr IndexPtr { get; }
     }
 }

@@ -10,5 +10,12 @@ namespace Autodesk.AutoCAD.EditorInput
 
         /// <summary>The first pick ends the selection.</summary>
         public bool SingleOnly { get; set; }
+
+        /// <summary>The stand-in picks whole entities of model space on layer "0", which is never locked: these change nothing.</summary>
+        public bool AllowSubSelections { get; set; }
+
+        public bool RejectObjectsFromNonCurrentSpace { get; set; }
+
+        public bool RejectObjectsOnLockedLayers { get; set; }
     }
 }

@@ -12,6 +12,10 @@ namespace Autodesk.AutoCAD.EditorInput
             this.ids = ids;
         }
 
+        public int Count => ids.Length;
+
+        public SelectedObject this[int index] => new SelectedObject(ids[index]);
+
         public ObjectId[] GetObjectIds()
         {
             return (ObjectId[])ids.Clone();

@@ -2,6 +2,7 @@
 // through IExtensionApplication.Initialize, runs the named commands and LISP calls in turn, stops the
 // plug-ins with Terminate and, with --save, writes the drawing back. With --ribbon it makes the ribbon
 // items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
+// A command named with a leading '-' runs in its command-line form.
 //   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
 using System;
 using System.Collections.Generic;
@@ -129,8 +130,13 @@ namespace CadHost
                         ok = CallLisp(call, lisp, instances, output);
                     else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
                         ok = ribbon.Run(input, output);
-                    else if (commands.TryGetValue(call, out MethodInfo method))
+                    else if (commands.TryGetValue(call, out MethodInfo method) || call.StartsWith("-") && commands.TryGetValue(call.Substring(1), out method))
+                    {
+                        // A leading '-' runs the command's command-line form.
+                        editor.UseCommandLineInterface = call.StartsWith("-");
                         ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
+                        editor.UseCommandLineInterface = false;
+                    }
                     else
                     {
                         output.WriteLine("Unknown command \"" + call + "\".");

@@ -13,7 +13,7 @@ namespace Autodesk.AutoCAD.Internal
             return double.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture);
         }
 
-        public static string FormatInvariant(string format, params object[] args)
+        public static string FormatInvariant(this string format, params object[] args)
         {
             return string.Format(CultureInfo.InvariantCulture, format, args);
         }

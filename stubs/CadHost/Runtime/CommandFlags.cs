@@ -5,6 +5,8 @@ namespace Autodesk.AutoCAD.Runtime
     public enum CommandFlags
     {
         Modal = 0,
-        Transparent = 1
+        Transparent = 1,
+        UsePickSet = 2,
+        NoPaperSpace = 64
     }
 }

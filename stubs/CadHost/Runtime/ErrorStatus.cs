@@ -3,6 +3,7 @@ namespace Autodesk.AutoCAD.Runtime
 {
     public enum ErrorStatus
     {
+        InvalidInput = 4,
         NullObjectId = 5,
         WrongObjectType = 6,
         InvalidDxfCode = 35,
@@ -10,5 +11,6 @@ namespace Autodesk.AutoCAD.Runtime
         DuplicateRecordName = 53,
         UnknownHandle = 64,
         RegisteredApplicationIdNotFound = 95,
+
     }
 }
