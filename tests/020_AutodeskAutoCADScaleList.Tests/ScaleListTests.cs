@@ -171,5 +171,15 @@ namespace ScaleList.Tests
             var (_, drawing) = Run("OBJECTSCALE", "2C\n", Answer("OK"));   // the message box, and no dialog
             Assert.Empty(ScalesOf(drawing, "2C"));
         }
+
+        [Fact]
+        public void ObjectScaleOnTheCommandLineAddsAndDeletesNamedScalesAndRefusesAnUnknownOne()
+        {
+            var (output, drawing) = Run("-OBJECTSCALE", "2A 2B 2C\nAdd\n1:10\nAdd\n1:7\nDelete\n1:100\nDelete\n1:50\n\n");
+            Assert.Contains("1 object(s) are not annotative.", output);
+            Assert.Contains("Scale \"1:7\" not found.", output);
+            Assert.Equal(new[] { "1:10" }, ScalesOf(drawing, "2A"));
+            Assert.Equal(new[] { "1:10" }, ScalesOf(drawing, "2B"));
+        }
     }
 }

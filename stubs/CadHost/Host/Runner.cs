@@ -48,6 +48,7 @@ namespace CadHost
             }
 
             var editor = new Editor(input, output);
+            ObjectScaleCommandLine.Register();
             Database database;
             try
             {
