@@ -8,10 +8,17 @@ namespace Autodesk.Windows
     {
         internal Dictionary<int, Button> Buttons { get; } = new Dictionary<int, Button>();
 
+        internal CheckBox Verification { get; set; }
+
         public void EnableButton(int buttonId, bool enable)
         {
             if (Buttons.TryGetValue(buttonId, out Button button))
                 button.Enabled = enable;
+        }
+
+        public void ClickVerification(bool checkedState, bool setKeyboardFocusToCheckBox)
+        {
+            Verification.Checked = checkedState;
         }
     }
 }

@@ -1,6 +1,7 @@
 // Stand-in for the CAD system: a task dialog of the host's user interface library, shown as a plain
 // WinForms dialog: its main text, a verification check box and command buttons by id. Show returns
-// the id of the button that closed it (0 when it was closed otherwise). Dialogs kept in the host's
+// the id of the button that closed it (0 when it was closed otherwise); a callback that returns true
+// on a button's click keeps the dialog open. Dialogs kept in the host's
 // resource file are made by CreateFromFile from their id (see AcadTaskDialogs); those that a name
 // gives, with their values filled in, are:
 //   ExportLayoutFileCreated     the exported drawing was written: open it (1001) or not (1002)
@@ -64,16 +65,28 @@ namespace Autodesk.Windows
                 form.Controls.Add(text);
                 form.Controls.Add(check);
                 int result = 0, x = 440;
-                var active = new ActiveTaskDialog();
+                var active = new ActiveTaskDialog { Verification = check };
                 for (int i = Buttons.Count - 1; i >= 0; i--)
                 {
                     int id = Buttons[i].Key;
-                    var button = new Button { Name = "button" + id, Text = Buttons[i].Value, Size = new Size(100, 28) };
-                    x -= 112;
+                    var button = new Button { Name = "button" + id, Text = Buttons[i].Value, Size = new Size(Math.Max(100, TextRenderer.MeasureText(Buttons[i].Value, form.Font).Width + 20), 28) };
+                    x -= button.Width + 12;
                     button.Location = new Point(x, 162);
-                    button.Click += (s, e) => { result = id; form.Close(); };
+                    button.Click += (s, e) =>
+                    {
+                        if (Callback?.Invoke(active, new TaskDialogCallbackArgs(TaskDialogNotification.ButtonClicked, check.Checked, id), null) == true)
+                            return;
+                        result = id;
+                        form.Close();
+                    };
                     active.Buttons[id] = button;
                     form.Controls.Add(button);
+                }
+                if (x < 12)   // buttons wider than the dialog: it grows to hold them
+                {
+                    form.ClientSize = new Size(form.ClientSize.Width + 12 - x, form.ClientSize.Height);
+                    foreach (Button b in active.Buttons.Values)
+                        b.Left += 12 - x;
                 }
                 check.CheckedChanged += (s, e) => Callback?.Invoke(active, new TaskDialogCallbackArgs(TaskDialogNotification.VerificationClicked, check.Checked), null);
                 form.ShowDialog(owner);

@@ -14,6 +14,9 @@
 //   ATTDEF <handle> <in block> <tag>         an attribute definition in a block definition
 //   XDATA <handle> <code> <value>            one xdata value of the object, in order; code 1001 starts
 //                                            an application's group, 1000 is a string
+//   SCALE, XREFSCALE                         annotation scales (see AnnotationScale); a drawing without
+//                                            them has the host's (1:1, 1:2, 1:5, 1:10, 1:20, 1:50, 1:100, 2:1)
+//   ANNOSCALE <handle> <scale name>          the object is annotative and has that scale
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
 //   LAYER <handle> <name> [<colour index>] [OFF] [FROZEN] [LOCKED] [HIDDEN]
@@ -1321,6 +1324,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             var db = into ?? new Database();
             db.Filename = Path.GetFullPath(path);
             int readLines = 0, allLines = 0;
+            bool scales = false;
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -1361,6 +1365,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         var s = new Solid3d { Min = ReadPoint(parts[4]), Max = ReadPoint(parts[5]), Shape = string.Join(" ", parts.Skip(6)) };
                         s.Color = Autodesk.AutoCAD.Colors.Color.Parse(parts[3]);
                         db.AddEntity(s, ReadHandle(parts[1]), parts[2]);
+                    }
+                    else if ((kind == "SCALE" || kind == "XREFSCALE") && parts.Length >= 4)
+                    {
+                        if (!scales)
+                            db.ObjectContextManager.Scales.Contexts.Clear();
+                        scales = true;
+                        db.AddScale(parts, line, kind == "XREFSCALE");
+                    }
+                    else if (kind == "ANNOSCALE" && parts.Length >= 3)
+                    {
+                        DBObject obj = db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        obj.Annotative = AnnotativeStates.True;
+                        obj.AddContext(db.ObjectContextManager.Scales.GetContext(line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim())
+                            ?? throw new FormatException("no such annotation scale"));
                     }
                     else if (kind == "MLSTYLE" && parts.Length >= 6)
                         db.EnterStyle(MlineStyle.FromRecord(line), ReadHandle(parts[1]));
@@ -1483,14 +1501,25 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
-                        + "LAYER, LAYOUT, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, PROXY, PROPS, VIEWPORT, XREF or DWGVAR <dictionary> <key> <value>");
+                        + "LAYER, LAYOUT, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, PROXY, PROPS, VIEWPORT, XREF, DWGVAR <dictionary> <key> <value>, "
+                        + "SCALE|XREFSCALE <paper> <drawing> <name> or ANNOSCALE <handle> <scale>");
                 }
             }
             foreach (var pair in xdata)
                 pair.Key.XData = new ResultBuffer(pair.Value.ToArray());
+            if (scales && !db.ObjectContextManager.Scales.Contains(db.Cannoscale))
+                db.Cannoscale = (AnnotationScale)(db.ObjectContextManager.Scales.GetContext(db.Cannoscale.Name) ?? db.ObjectContextManager.Scales.First());
             if (audit != null && allLines > 0 && audit.Count == allLines)
                 throw new FormatException(path + ": nothing in it can be read");
             return db;
+        }
+
+        /// <summary>A scale of the drawing file's scale list: one of the same name goes.</summary>
+        private void AddScale(string[] parts, string line, bool temporary)
+        {
+            string name = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3].Trim();
+            ObjectContextManager.Scales.RemoveContext(name);
+            ObjectContextManager.Scales.AddContext(new AnnotationScale { Name = name, PaperUnits = ReadNumber(parts[1]), DrawingUnits = ReadNumber(parts[2]), IsTemporaryScale = temporary });
         }
 
         /// <summary>The drawing variables that plug-ins keep in named dictionaries, as "dictionary/key".</summary>
@@ -1535,6 +1564,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
                 foreach (BlockTableRecord b in blocks.Where(b => b.PathName != null && !b.IsErased))
                     w.WriteLine("XREF " + b.Name + " " + b.PathName);
+                foreach (AnnotationScale scale in ObjectContextManager.Scales)
+                    w.WriteLine(scale.ToRecord());
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
                 foreach (BlockTableRecord b in blocks)
@@ -1581,6 +1612,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                             + (e.Transparency.IsByLayer ? "BYLAYER" : e.Transparency.IsByBlock ? "BYBLOCK" : e.Transparency.Alpha.ToString(CultureInfo.InvariantCulture));
                         if (!(e is Viewport) && (props != "BYLAYER BYLAYER -1 BYLAYER" || !layerNamed && e.Layer != "0"))
                             w.WriteLine("PROPS " + e.ObjectId.Handle + " " + e.Layer + " " + props);
+                        foreach (string scale in e.Annotative == AnnotativeStates.True ? e.Contexts : new List<string>())
+                            w.WriteLine("ANNOSCALE " + e.ObjectId.Handle + " " + scale);
                         foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }

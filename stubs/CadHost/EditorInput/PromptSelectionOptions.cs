@@ -34,6 +34,9 @@ namespace Autodesk.AutoCAD.EditorInput
                 Keywords.Add(k);
         }
 
+        /// <summary>The stand-in picks whole entities: this changes nothing.</summary>
+        public bool AllowSubSelections { get; set; }
+
         public bool RejectObjectsFromNonCurrentSpace { get; set; }
 
         public bool RejectObjectsOnLockedLayers { get; set; }

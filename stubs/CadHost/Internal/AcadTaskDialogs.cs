@@ -1,10 +1,13 @@
 // Stand-in for the CAD system: the task dialogs kept in the host's resource file, which plug-ins show by id. The
-// stand-in holds the recover-all warning (Recover, 1001, goes on; Cancel, 1002, stops) and the layout export's
+// stand-in holds the scale list's reset question (metric 1001, imperial 1002, both 1003, Cancel 2), the recover-all
+// warning (Recover, 1001, goes on; Cancel, 1002, stops) and the layout export's
 // dialogs (shown by name: their texts are in AutodeskWindows/TaskDialog).
 namespace Autodesk.AutoCAD.Internal
 {
     public static class AcadTaskDialogs
     {
+        public const int ScaleListResetScaleList = 1;
+
         public const int RecoverAllWarning = 101;
 
         public const string ExportLayoutFileCreated = "ExportLayoutFileCreated";
@@ -19,6 +22,15 @@ namespace Autodesk.AutoCAD.Internal
 
         internal static Autodesk.Windows.TaskDialog Create(string source, int id)
         {
+            if (source == Source() && id == ScaleListResetScaleList)
+            {
+                var reset = new Autodesk.Windows.TaskDialog { WindowTitle = "Annotation Scale List", ContentText = "Reset the scale list to the default scales? Scales in use are kept." };
+                reset.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(1001, "Reset to metric scales"));
+                reset.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(1002, "Reset to imperial scales"));
+                reset.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(1003, "Reset to metric and imperial scales"));
+                reset.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(2, "Cancel"));
+                return reset;
+            }
             if (source != Source() || id != RecoverAllWarning)
                 return null;
             var dialog = new Autodesk.Windows.TaskDialog
