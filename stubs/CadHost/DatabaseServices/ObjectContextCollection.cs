@@ -9,6 +9,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly List<ObjectContext> contexts = new List<ObjectContext>();
 
+        /// <summary>The contexts in their order.</summary>
+        internal List<ObjectContext> Contexts => contexts;
+
         internal ObjectContextCollection(string name)
         {
             Name = name;

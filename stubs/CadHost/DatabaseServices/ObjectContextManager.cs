@@ -5,7 +5,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class ObjectContextManager
     {
+        internal const string AnnotationScales = "ACDB_ANNOTATIONSCALES";
+
         private readonly Dictionary<string, ObjectContextCollection> collections = new Dictionary<string, ObjectContextCollection>();
+
+        /// <summary>The annotation scales (the scale list; a drawing file's SCALE records take the place of these).</summary>
+        internal ObjectContextCollection Scales => collections[AnnotationScales];
 
         internal ObjectContextManager()
         {

@@ -27,6 +27,12 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public event PointMonitorEventHandler PointMonitor;
 
+        /// <summary>The pick-first set: there is none before a command here.</summary>
+        public PromptSelectionResult SelectImplied()
+        {
+            return new PromptSelectionResult(PromptStatus.Error, null);
+        }
+
         public void WriteMessage(string message, params object[] parameter)
         {
             output.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));
@@ -324,9 +330,13 @@ namespace Autodesk.AutoCAD.EditorInput
             return 1;
         }
 
-        /// <summary>True when prompts are to be answered on the command line rather than in dialogs (CMDDIA 0, or FILEDIA 0 for files).</summary>
-        public bool UseCommandLineInterface => (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("CMDDIA") == 0
+        /// <summary>True when prompts are to be answered on the command line rather than in dialogs (the command's command-line
+        /// form, started with a leading '-'; CMDDIA 0, or FILEDIA 0 for files).</summary>
+        public bool UseCommandLineInterface => CommandLineForm || (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("CMDDIA") == 0
             || (short)HostApplicationServices.WorkingDatabase.GetSystemVariable("FILEDIA") == 0;
+
+        /// <summary>The command runs in its command-line form.</summary>
+        internal bool CommandLineForm { get; set; }
 
         /// <summary>The viewport of the paper layout that is current (CVPORT); none on the model tab.</summary>
         public ObjectId CurrentViewportObjectId

@@ -11,5 +11,11 @@ namespace Autodesk.AutoCAD.EditorInput
         }
 
         public ObjectId ObjectId { get; }
+
+        /// <summary>The parts of the object that were picked; null: the object was picked whole.</summary>
+        public SelectedSubObject[] GetSubentities()
+        {
+            return null;
+        }
     }
 }
