@@ -1,7 +1,6 @@
 namespace Autodesk.AutoCAD.WebServices.Clients
 {
     using Autodesk.AutoCAD.Internal;
-    using Autodesk.AutoCAD.Internal.ExceptionHandling;
     using System;
     using System.Collections.Generic;
     using System.Linq;

@@ -7,9 +7,7 @@ using System.Security.AccessControl;
 namespace Autodesk.AutoCAD.WebServices.Clients
 {
   using Autodesk.AutoCAD.Internal;
-  using Autodesk.AutoCAD.Internal.InfoCenter;
   using System.Security;
-  using Autodesk.AutoCAD.Internal.ExceptionHandling;
   using Autodesk.AutoCAD.WebServices.Clients.RaaS;
   using Autodesk.AutoCAD.WebServices.Clients.Neon;
   using Autodesk.AutoCAD.WebServices.Clients.S3;

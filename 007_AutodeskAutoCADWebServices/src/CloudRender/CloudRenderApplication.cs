@@ -1,7 +1,6 @@
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
-using Autodesk.AutoCAD.Internal.InfoCenter;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.AutoCAD.WebServices.Clients;
 

@@ -3,6 +3,7 @@ using Autodesk.AutoCAD.ApplicationServices.Core;
 using System;
 using System.IO;
 using System.Windows.Forms;
+using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 
 
 namespace Autodesk.AutoCAD.WebServices.CloudRender

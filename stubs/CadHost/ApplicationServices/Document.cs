@@ -25,13 +25,28 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public TransactionManager TransactionManager => Database.TransactionManager;
 
+        public event CommandEventHandler CommandEnded;
+
+        public event CommandEventHandler CommandCancelled;
+
+        public event CommandEventHandler CommandFailed;
+
         /// <summary>
-        /// Puts the text on the command line as if typed. The stand-in runs only the commands of its own
-        /// command line, so the text is shown there and not run.
+        /// Puts the text on the command line as if typed. The stand-in runs the host's own commands that
+        /// plug-ins send (see CadHost.SentCommands), with their command events; any other text is shown
+        /// there and not run.
         /// </summary>
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
         {
             Editor.WriteMessage("\nCommand: " + command + "\n");
+            CadHost.SentCommands.Run(this, command);
+        }
+
+        /// <summary>Raises the event of the command's end: 0 ended, 1 cancelled, 2 failed.</summary>
+        internal void OnCommandDone(string globalCommandName, int outcome)
+        {
+            var e = new CommandEventArgs(globalCommandName);
+            (outcome == 0 ? CommandEnded : outcome == 1 ? CommandCancelled : CommandFailed)?.Invoke(this, e);
         }
 
         /// <summary>True when the drawing was opened from a file that may not be written.</summary>

@@ -22,6 +22,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId BlockTableRecord { get; }
 
+        /// <summary>The stand-in has no dynamic blocks: the definition is the block inserted.</summary>
+        public bool IsDynamicBlock => false;
+
+        public ObjectId DynamicBlockTableRecord => BlockTableRecord;
+
         /// <summary>The name of the block inserted.</summary>
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 

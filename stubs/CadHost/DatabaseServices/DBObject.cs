@@ -81,6 +81,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
             IsErased = erasing;
         }
 
+        /// <summary>True for an object of a class that a plug-in defines; the stand-in's objects are all its own.</summary>
+        public static bool IsCustomObject(ObjectId id)
+        {
+            return false;
+        }
+
         public void Dispose()
         {
         }

@@ -14,6 +14,7 @@
 //   ATTDEF <handle> <in block> <tag>         an attribute definition in a block definition
 //   XDATA <handle> <code> <value>            one xdata value of the object, in order; code 1001 starts
 //                                            an application's group, 1000 is a string
+//   VIEW <handle> <name>                     a named view
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
 using System;
@@ -35,6 +36,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTFPS", 7.0 },
             { "INSUNITS", (short)1 },
             { "CMLSTYLE", "STANDARD" },
+            { "DBMOD", (short)0 },
+            { "FILEDIA", (short)1 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -42,6 +45,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
         private readonly BlockTable blockTable = new BlockTable();
         private readonly RegAppTable regAppTable = new RegAppTable();
+        private readonly ViewTable viewTable = new ViewTable();
         private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
         private readonly DBDictionary mlineStyles = new DBDictionary();
         private ObjectId cmlstyle;
@@ -50,6 +54,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             AddObject(blockTable, 1);
             AddObject(regAppTable, 9);
+            AddObject(viewTable, 6);
             blockTable.Enter(modelSpace, 0x1F);
             AddObject(mlineStyles, 0x17);
             EnterStyle(new MlineStyle { Name = "STANDARD", Elements = { { new MlineStyleElement(0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false },
@@ -63,6 +68,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId BlockTableId => blockTable.ObjectId;
 
         public ObjectId RegAppTableId => regAppTable.ObjectId;
+
+        public ObjectId ViewTableId => viewTable.ObjectId;
+
+        /// <summary>The drawing's file, as the host names it: a Windows path (opened here under MONO_IOMAP); empty for a new drawing.</summary>
+        public string Filename { get; private set; } = "";
 
         public TransactionManager TransactionManager { get; }
 
@@ -182,7 +192,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal static Database Read(string path)
         {
-            var db = new Database();
+            var db = new Database { Filename = Path.GetFullPath(path).Replace('/', '\\') };
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -199,6 +209,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         db.SetSystemVariable(parts[1], line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
                     else if (kind == "IMAGE" && parts.Length >= 3)
                         db.AddEntity(new RasterImage { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
+                    else if (kind == "VIEW" && parts.Length >= 3)
+                        db.viewTable.Enter(new ViewTableRecord { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]));
                     else if (kind == "REGAPP" && parts.Length == 2)
                         db.regAppTable.Enter(new RegAppTableRecord { Name = parts[1] }, 0);
                     else if (kind == "BLOCK" && (parts.Length == 3 || parts.Length == 4 && parts[3].Equals("XREF", StringComparison.OrdinalIgnoreCase)))
@@ -256,7 +268,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 catch (System.Exception ex) when (!(ex is IOException))
                 {
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
-                        + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
+                        + "VIEW <handle> <name>, REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT or MLINE");
                 }
             }
@@ -273,6 +285,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 _ = CmlstyleID; // brings CMLSTYLE up to date with a renamed or removed style
                 foreach (var pair in systemVariables)
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
+                foreach (ObjectId id in viewTable)
+                    w.WriteLine("VIEW " + id.Handle + " " + ((ViewTableRecord)GetObject(id)).Name);
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
                 var blocks = blockTable.Select(id => (BlockTableRecord)GetObject(id)).ToList();

@@ -12,6 +12,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Color Color { get; set; }
 
+        /// <summary>True when the entity lies in a plane; a solid does not.</summary>
+        public virtual bool IsPlanar => true;
+
         public void Highlight()
         {
             Show(ObjectId.Handle.ToString());

@@ -13,5 +13,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>The host's key under HKEY_CURRENT_USER, where plug-ins keep their settings.</summary>
         public string UserRegistryProductRootKey => @"Software\CadHost";
+
+        /// <summary>The host's key under HKEY_LOCAL_MACHINE (release and language after the colon).</summary>
+        public string MachineRegistryProductRootKey => @"Software\CadHost\R25.1:409";
     }
 }

@@ -10,6 +10,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         internal string Shape { get; set; } = "";
 
+        public override bool IsPlanar => false;
+
         internal Point3d Min { get; set; }
 
         internal Point3d Max { get; set; }

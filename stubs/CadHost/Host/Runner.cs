@@ -1,6 +1,7 @@
 // Stand-in for the CAD system: the host's start. It opens one drawing, loads the plug-ins, starts them
 // through IExtensionApplication.Initialize, runs the named commands and LISP calls in turn, stops the
-// plug-ins with Terminate and, with --save, writes the drawing back. With --ribbon it makes the ribbon
+// plug-ins with Terminate and, with --save, writes the drawing back. Its own commands: DELAY (see
+// MainThread) and INFOCENTER (see InfoCenterToolBar). With --ribbon it makes the ribbon
 // items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
 //   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
 using System;
@@ -60,6 +61,13 @@ namespace CadHost
             bool readOnly = drawing != null && new FileInfo(drawing).IsReadOnly;
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument =
                 new Document(drawing == null ? "Drawing1.dwg" : Path.GetFileName(drawing), database, editor, readOnly);
+
+            MainThread.Mend();
+            // As on Windows, the programs beside the host (Dwg2Spd.exe) are found by name: its folder goes first on PATH.
+            string hostFolder = Path.GetDirectoryName(typeof(Runner).Assembly.Location);
+            if (!(Environment.GetEnvironmentVariable("PATH") ?? "").StartsWith(hostFolder + Path.PathSeparator))
+                Environment.SetEnvironmentVariable("PATH", hostFolder + Path.PathSeparator + Environment.GetEnvironmentVariable("PATH"));
+            Autodesk.Windows.ComponentManager.Start();
 
             ResolveEventHandler resolve = (s, e) => FindBeside(plugins, e.Name);
             AppDomain.CurrentDomain.AssemblyResolve += resolve;
@@ -129,6 +137,10 @@ namespace CadHost
                         ok = CallLisp(call, lisp, instances, output);
                     else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
                         ok = ribbon.Run(input, output);
+                    else if (call.Equals("DELAY", StringComparison.OrdinalIgnoreCase))
+                        ok = int.TryParse(editor.GetString("Enter delay time (in milliseconds)").StringResult, out int ms) && Guard(output, () => MainThread.Delay(ms));
+                    else if (call.Equals("INFOCENTER", StringComparison.OrdinalIgnoreCase))
+                        ok = Autodesk.Windows.ComponentManager.InfoCenterToolBar.Run(Autodesk.Windows.ComponentManager.InfoCenterPaletteManager, output);
                     else if (commands.TryGetValue(call, out MethodInfo method))
                         ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
                     else

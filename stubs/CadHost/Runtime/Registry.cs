@@ -5,5 +5,7 @@ namespace Autodesk.AutoCAD.Runtime
     public static class Registry
     {
         public static RegistryKey CurrentUser { get; } = new RegistryKey(Microsoft.Win32.Registry.CurrentUser);
+
+        public static RegistryKey LocalMachine { get; } = new RegistryKey(Microsoft.Win32.Registry.LocalMachine);
     }
 }

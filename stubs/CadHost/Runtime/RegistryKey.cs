@@ -17,6 +17,17 @@ namespace Autodesk.AutoCAD.Runtime
             return sub == null ? null : new RegistryKey(sub);
         }
 
+        public RegistryKey OpenSubKey(string name, Microsoft.Win32.RegistryKeyPermissionCheck permissionCheck, System.Security.AccessControl.RegistryRights rights)
+        {
+            Microsoft.Win32.RegistryKey sub = key.OpenSubKey(name, permissionCheck, rights);
+            return sub == null ? null : new RegistryKey(sub);
+        }
+
+        public object GetValue(string name)
+        {
+            return key.GetValue(name);
+        }
+
         public object GetValue(string name, object defaultValue)
         {
             return key.GetValue(name, defaultValue);

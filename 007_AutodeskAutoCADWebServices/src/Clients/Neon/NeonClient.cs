@@ -1,7 +1,6 @@
 namespace Autodesk.AutoCAD.WebServices.Clients.Neon
 {
   using Autodesk.AutoCAD.Internal;
-  using Autodesk.AutoCAD.Internal.ExceptionHandling;
   using System;
   using System.IO;
   using System.Net;

@@ -3,7 +3,6 @@ using System;
 namespace Autodesk.AutoCAD.WebServices.Clients.RaaS
 {
   using Autodesk.AutoCAD.Internal;
-  using Autodesk.AutoCAD.Internal.InfoCenter;
   using System;
   using System.Security.Cryptography;
 

@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Net;
 using Autodesk.AutoCAD.Internal;
-using Autodesk.AutoCAD.Internal.ExceptionHandling;
 using System.Text.Json;
 
 namespace Autodesk.AutoCAD.WebServices.Clients.S3

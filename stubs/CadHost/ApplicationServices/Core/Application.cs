@@ -4,5 +4,16 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
     public static class Application
     {
         public static DocumentCollection DocumentManager { get; internal set; } = new DocumentCollection();
+
+        /// <summary>A system variable of the active drawing.</summary>
+        public static object GetSystemVariable(string name)
+        {
+            return DocumentManager.MdiActiveDocument.Database.GetSystemVariable(name);
+        }
+
+        public static void SetSystemVariable(string name, object value)
+        {
+            DocumentManager.MdiActiveDocument.Database.SetSystemVariable(name, value);
+        }
     }
 }

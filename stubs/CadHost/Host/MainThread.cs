@@ -1,0 +1,42 @@
+// Stand-in for the CAD system: the host's main thread, which runs what plug-ins queue on its WPF
+// dispatcher while the host waits for input. DELAY (the host's command: it reads the milliseconds)
+// keeps it running for that long. Mono's WPF dispatcher leaves BeginInvoke(Delegate, params object[])
+// unimplemented; as on .NET, it queues the call at Normal priority here (a patch through Harmony).
+using System;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Threading;
+using HarmonyLib;
+
+namespace CadHost
+{
+    internal static class MainThread
+    {
+        private static bool mended;
+
+        internal static void Mend()
+        {
+            if (mended || Type.GetType("Mono.Runtime") == null)
+                return;
+            mended = true;
+            MethodInfo beginInvoke = typeof(Dispatcher).GetMethod("BeginInvoke", new[] { typeof(Delegate), typeof(object[]) });
+            new Harmony("CadHost.MainThread").Patch(beginInvoke, prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(BeginInvoke), BindingFlags.NonPublic | BindingFlags.Static)));
+        }
+
+        private static bool BeginInvoke(Dispatcher __instance, Delegate method, object[] args, ref DispatcherOperation __result)
+        {
+            __result = args == null || args.Length == 0 ? __instance.BeginInvoke(DispatcherPriority.Normal, method)
+                : __instance.BeginInvoke(DispatcherPriority.Normal, new Action(() => method.DynamicInvoke(args)));
+            return false;
+        }
+
+        /// <summary>Runs the main thread's queue for the milliseconds.</summary>
+        internal static void Delay(int milliseconds)
+        {
+            Dispatcher dispatcher = Dispatcher.CurrentDispatcher;
+            var frame = new DispatcherFrame();
+            using (new Timer(_ => dispatcher.BeginInvoke(DispatcherPriority.Normal, new Action(() => frame.Continue = false)), null, milliseconds, Timeout.Infinite))
+                Dispatcher.PushFrame(frame);
+        }
+    }
+}
