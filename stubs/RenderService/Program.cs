@@ -149,7 +149,7 @@ namespace RenderService
                 return "{\"error\":\"the file is larger than " + maxUpload + " bytes\"}";
             }
             File.WriteAllBytes(Path.Combine(data, "storage", Safe(name)), buffer.ToArray());
-            return "{}";
+            return "";
         }
 
         private static string Start(JsonObject job)
@@ -169,6 +169,7 @@ namespace RenderService
                     copy["Status"] = "Queued";
                     Renderings[id] = new Rendering { Request = copy, User = user };
                     started.Add(JsonNode.Parse(copy.ToJsonString()));
+                    Console.WriteLine("  rendering " + id + " " + (string)copy["Name"]);
                 }
             }
             return new JsonObject { ["is_success"] = "T", ["response"] = started }.ToJsonString();

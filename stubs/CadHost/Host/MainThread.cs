@@ -2,7 +2,10 @@
 // dispatcher while the host waits for input. DELAY (the host's command: it reads the milliseconds)
 // keeps it running for that long. Mono's WPF dispatcher leaves BeginInvoke(Delegate, params object[])
 // unimplemented; as on .NET, it queues the call at Normal priority here (a patch through Harmony).
+// Mono's shell start of a web address fails here; as Windows' shell does, it opens the address with the
+// desktop's browser (xdg-open, found on PATH).
 using System;
+using System.Diagnostics;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Threading;
@@ -20,7 +23,19 @@ namespace CadHost
                 return;
             mended = true;
             MethodInfo beginInvoke = typeof(Dispatcher).GetMethod("BeginInvoke", new[] { typeof(Delegate), typeof(object[]) });
-            new Harmony("CadHost.MainThread").Patch(beginInvoke, prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(BeginInvoke), BindingFlags.NonPublic | BindingFlags.Static)));
+            var harmony = new Harmony("CadHost.MainThread");
+            harmony.Patch(beginInvoke, prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(BeginInvoke), BindingFlags.NonPublic | BindingFlags.Static)));
+            harmony.Patch(typeof(Process).GetMethod("StartWithShellExecuteEx", BindingFlags.NonPublic | BindingFlags.Instance),
+                prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(OpenAddress), BindingFlags.NonPublic | BindingFlags.Static)));
+        }
+
+        private static bool OpenAddress(ProcessStartInfo startInfo, ref bool __result)
+        {
+            if (!Uri.TryCreate(startInfo.FileName, UriKind.Absolute, out Uri address) || (address.Scheme != "http" && address.Scheme != "https"))
+                return true;
+            Process.Start(new ProcessStartInfo("xdg-open", "\"" + address.AbsoluteUri + "\"") { UseShellExecute = false })?.Dispose();
+            __result = true;
+            return false;
         }
 
         private static bool BeginInvoke(Dispatcher __instance, Delegate method, object[] args, ref DispatcherOperation __result)

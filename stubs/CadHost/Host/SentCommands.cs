@@ -31,8 +31,17 @@ namespace CadHost
                 {
                     if (document.IsReadOnly || document.Database.Filename == "")
                         throw new IOException("the drawing can't be saved under its name");
-                    document.Database.Write(document.Database.Filename);
+                    object modified = document.Database.GetSystemVariable("DBMOD");
                     document.Database.SetSystemVariable("DBMOD", 0);
+                    try
+                    {
+                        document.Database.Write(document.Database.Filename);
+                    }
+                    catch
+                    {
+                        document.Database.SetSystemVariable("DBMOD", modified);
+                        throw;
+                    }
                 }));
         }
 

@@ -89,7 +89,7 @@ namespace Autodesk.AutoCAD.WebServices.Clients.S3
                     requestStream.Write(buffer, 0, bytesRead);
                 }
             }
-            GetStorageResponse(request);
+            GetStorageResponse(request).Close();
         }
 
         #region Public methods
