@@ -118,7 +118,7 @@ namespace AcCloudRender.Tests
         }
 
         [Fact]
-        public void RenderOnlineConvertsUploadsAndRendersTheChosenViewsAndTheBalloonOpensTheGallery()
+        public void RenderOnlineConvertsUploadsAndRendersTheChosenViewsAndTheMenuItemOpensTheGallery()
         {
             using (var service = new Service())
             {
@@ -130,7 +130,7 @@ namespace AcCloudRender.Tests
                 Process.Start("chmod", "+x \"" + Path.Combine(bin, "xdg-open") + "\"").WaitForExit();
                 Environment.SetEnvironmentVariable("PATH", bin + Path.PathSeparator + Environment.GetEnvironmentVariable("PATH"));
 
-                string output = Run(Drawing("tower.dwg.txt"), "Front, Side\nfront, Top\nYes\n14000\nB2\n", "RENDERONLINE", "DELAY", "INFOCENTER");
+                string output = Run(Drawing("tower.dwg.txt"), "Front, Side\nfront, Top\nYes\n14000\nM1\n", "RENDERONLINE", "DELAY", "INFOCENTER");
 
                 Assert.Contains("No view named \"Side\".", output);
                 var stages = Regex.Matches(output, @"Cloud Render tower\.dwg\.txt: (\w+)").Cast<Match>().Select(m => m.Groups[1].Value);
@@ -138,6 +138,7 @@ namespace AcCloudRender.Tests
                 Assert.Contains("Command: _-etransmit _create", output);
                 Assert.Contains("[balloon 1] Cloud Rendering: {0}", output);
                 Assert.Contains("[balloon 2] Cloud Render Complete: {0}", output);
+                Assert.Contains("M1 Complete", output);
                 Assert.True(File.Exists(Path.Combine(service.Data, "results", "ann", "tower.dwg.txt-Front.jpeg")));
                 Assert.True(File.Exists(Path.Combine(service.Data, "results", "ann", "tower.dwg.txt-Top.jpeg")));
                 Assert.StartsWith("SPD 1 tower.dwg.txt", File.ReadAllLines(Directory.GetFiles(Path.Combine(service.Data, "storage")).Single())[0]);

@@ -3,7 +3,7 @@
 // keeps it running for that long. Mono's WPF dispatcher leaves BeginInvoke(Delegate, params object[])
 // unimplemented; as on .NET, it queues the call at Normal priority here (a patch through Harmony).
 // Mono's shell start of a web address fails here; as Windows' shell does, it opens the address with the
-// desktop's browser (xdg-open, found on PATH).
+// desktop's browser (xdg-open, found on PATH). As in a WPF program, pack: addresses are known.
 using System;
 using System.Diagnostics;
 using System.Reflection;
@@ -19,6 +19,9 @@ namespace CadHost
 
         internal static void Mend()
         {
+            // As in any WPF program, pack: addresses (an assembly's resources) are known.
+            if (!UriParser.IsKnownScheme("pack"))
+                UriParser.Register(new GenericUriParser(GenericUriParserOptions.GenericAuthority), "pack", -1);
             if (mended || Type.GetType("Mono.Runtime") == null)
                 return;
             mended = true;
