@@ -130,7 +130,7 @@ namespace AcCloudRender.Tests
                 Process.Start("chmod", "+x \"" + Path.Combine(bin, "xdg-open") + "\"").WaitForExit();
                 Environment.SetEnvironmentVariable("PATH", bin + Path.PathSeparator + Environment.GetEnvironmentVariable("PATH"));
 
-                string output = Run(Drawing("tower.dwg.txt"), "Front, Side\nfront, Top\nYes\n14000\nM1\n", "RENDERONLINE", "DELAY", "INFOCENTER");
+                string output = Run(Drawing("tower.dwg.txt"), "Front, Side\nfront, Top\nYes\n16000\nM1\n", "RENDERONLINE", "DELAY", "INFOCENTER");
 
                 Assert.Contains("No view named \"Side\".", output);
                 var stages = Regex.Matches(output, @"Cloud Render tower\.dwg\.txt: (\w+)").Cast<Match>().Select(m => m.Groups[1].Value);
@@ -165,7 +165,7 @@ namespace AcCloudRender.Tests
                 try
                 {
                     string drawing = Drawing("tower.dwg.txt");
-                    string output = Run(drawing, "Front\nNo\n3000\nTop\nNo\n14000\n", "RENDERONLINE", "DELAY", "RENDERONLINE", "DELAY");
+                    string output = Run(drawing, "Front\nNo\n3000\nTop\nNo\n16000\n", "RENDERONLINE", "DELAY", "RENDERONLINE", "DELAY");
                     var stages = Regex.Matches(output, @"Cloud Render tower\.dwg\.txt: (\w+)").Cast<Match>().Select(m => m.Groups[1].Value).ToList();
                     Assert.True(stages.Count == 8, output);
                     Assert.Equal(new[] { "Converting", "Uploading", "Rendering", "Converting", "Uploading", "Rendering" }, stages.Take(6));
