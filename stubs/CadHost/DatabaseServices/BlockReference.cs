@@ -23,6 +23,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId BlockTableRecord { get; set; }
 
+        /// <summary>The stand-in has no dynamic blocks: the definition is the block inserted.</summary>
+        public bool IsDynamicBlock => false;
+
+        public ObjectId DynamicBlockTableRecord => BlockTableRecord;
+
         /// <summary>The name of the block inserted.</summary>
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 

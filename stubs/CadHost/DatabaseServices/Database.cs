@@ -14,6 +14,7 @@
 //   ATTDEF <handle> <in block> <tag>         an attribute definition in a block definition
 //   XDATA <handle> <code> <value>            one xdata value of the object, in order; code 1001 starts
 //                                            an application's group, 1000 is a string
+//   VIEW <handle> <name>                     a named view
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
 //   LAYER <handle> <name> [<colour index>] [OFF] [FROZEN] [LOCKED] [HIDDEN]
@@ -251,6 +252,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "WORLDVIEW", (short)1 },
             { "XCLIPFRAME", (short)0 },
             { "XREFEDITENABLED", (short)1 },
+            { "DBMOD", (short)0 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -266,6 +268,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
         private readonly BlockTable blockTable = new BlockTable();
         private readonly RegAppTable regAppTable = new RegAppTable();
+        private readonly ViewTable viewTable = new ViewTable();
         private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
         private readonly DBDictionary mlineStyles = new DBDictionary();
         private ObjectId cmlstyle;
@@ -351,6 +354,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId BlockTableId => blockTable.ObjectId;
 
         public ObjectId RegAppTableId => regAppTable.ObjectId;
+
+        /// <summary>The named views' table: handles 1 to 1F are all the drawing's own, so it takes a new handle when first asked for.</summary>
+        public ObjectId ViewTableId => viewTable.ObjectId.IsNull ? AddObject(viewTable, 0) : viewTable.ObjectId;
 
         public TransactionManager TransactionManager { get; }
 
@@ -1319,8 +1325,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal static Database Read(string path, List<string> audit = null, Database into = null)
         {
             var db = into ?? new Database();
-            db.Filename = Path.GetFullPath(path);
+            db.Filename = Path.GetFullPath(path).Replace('/', '\\');
             int readLines = 0, allLines = 0;
+            var views = new List<(long handle, string name)>();
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -1338,6 +1345,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         db.SetSystemVariable(parts[1], parts.Length == 2 ? "" : line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
                     else if (kind == "IMAGE" && parts.Length >= 3)
                         db.AddEntity(new RasterImage { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
+                    else if (kind == "VIEW" && parts.Length >= 3)
+                        views.Add((ReadHandle(parts[1]), line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim()));
                     else if (kind == "REGAPP" && parts.Length == 2)
                         db.regAppTable.Enter(new RegAppTableRecord { Name = parts[1] }, 0);
                     else if (kind == "BLOCK" && (parts.Length == 3 || parts.Length == 4 && parts[3].Equals("XREF", StringComparison.OrdinalIgnoreCase)))
@@ -1481,13 +1490,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         continue;
                     }
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
-                        + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
+                        + "VIEW <handle> <name>, REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
                         + "LAYER, LAYOUT, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, PROXY, PROPS, VIEWPORT, XREF or DWGVAR <dictionary> <key> <value>");
                 }
             }
             foreach (var pair in xdata)
                 pair.Key.XData = new ResultBuffer(pair.Value.ToArray());
+            if (views.Count > 0)
+            {
+                _ = db.ViewTableId; // the table takes its handle after the drawing's
+                views.ForEach(v => db.viewTable.Enter(new ViewTableRecord { Name = v.name }, v.handle));
+            }
             if (audit != null && allLines > 0 && audit.Count == allLines)
                 throw new FormatException(path + ": nothing in it can be read");
             return db;
@@ -1501,7 +1515,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Read(fileName, null, this);
         }
 
-        /// <summary>The file the drawing was read from or last saved to.</summary>
+        /// <summary>The file the drawing was read from or last saved to, as the host names it: a Windows path (opened here under MONO_IOMAP).</summary>
         public string Filename { get; private set; } = "";
 
         /// <summary>Writes the drawing to the file; with ISAVEBAK 1 a file that is there is kept as .bak first.</summary>
@@ -1510,7 +1524,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if ((short)GetSystemVariable("ISAVEBAK") == 1 && File.Exists(fileName))
                 File.Copy(fileName, Path.ChangeExtension(fileName, ".bak"), true);
             Write(fileName);
-            Filename = Path.GetFullPath(fileName);
+            Filename = Path.GetFullPath(fileName).Replace('/', '\\');
         }
 
         internal void Write(string path)
@@ -1523,6 +1537,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
                 foreach (var pair in DwgVars)
                     w.WriteLine("DWGVAR " + pair.Key.Replace("/", " ") + " " + pair.Value);
+                foreach (ObjectId id in viewTable)
+                    w.WriteLine("VIEW " + id.Handle + " " + ((ViewTableRecord)GetObject(id)).Name);
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
                 foreach (LayerTableRecord l in Layers)

@@ -83,6 +83,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public bool Visible { get; set; } = true;
 
+        /// <summary>True when the entity lies in a plane; a solid does not.</summary>
         public virtual bool IsPlanar => true;
 
         /// <summary>Takes the general properties (colour, layer, linetype, weight, ...) of another entity.</summary>

@@ -20,7 +20,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The host's key under HKEY_CURRENT_USER, where plug-ins keep their settings.</summary>
         public virtual string UserRegistryProductRootKey => @"Software\CadHost";
 
-        public virtual string MachineRegistryProductRootKey => @"Software\CadHost";
+        /// <summary>The host's key under HKEY_LOCAL_MACHINE (release and language after the colon).</summary>
+        public virtual string MachineRegistryProductRootKey => @"Software\CadHost\R25.1:409";
 
         /// <summary>The host's folders: the folder of the host program.</summary>
         public virtual string LocalRootFolder => System.AppDomain.CurrentDomain.BaseDirectory;
