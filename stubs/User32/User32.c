@@ -50,3 +50,10 @@ int SetForegroundWindow(void *hwnd)
 {
     return 0;
 }
+
+/* Part 028's listings ask whether Esc is down: there is no keyboard state here, so no key is. */
+short GetAsyncKeyState(int vKey)
+{
+    (void)vKey;
+    return 0;
+}

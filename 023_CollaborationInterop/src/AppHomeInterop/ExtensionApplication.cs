@@ -106,7 +106,7 @@ namespace AppHomeInterop
                     CipUtils.Instance().WaypointReachedWithAttributes(wp.Name, null, attributes);
                 }
             }
-            catch (Exception)
+            catch (System.Exception)
             {
 
             }
@@ -119,7 +119,7 @@ namespace AppHomeInterop
 
         public override string GetJSCallbackFuncName(JSCallbackIndex index)
         {
-            if (index == JSCallbackIndex.HOME_PAGE_ACTIVATED)
+            if (index == JSCallbackIndex.HomePageActivated)
             {
                 return "acad_home.homePageActivated";
             }

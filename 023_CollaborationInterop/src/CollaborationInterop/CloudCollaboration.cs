@@ -132,9 +132,9 @@ namespace CollaborationInterop
 
             AddFolderToCommonDialogs();
 
-            CollaborationUtils.AdpWaypoint wp = new CollaborationUtils.AdpWaypoint(CollaborationUtils.WaypointNames.OpeningDocUnlockPolicy);
-            wp.addAttribute(CollaborationUtils.WaypointAttributes.UnlockPolicy, syncLockOption.ToString());
-            wp.addAttribute(CollaborationUtils.WaypointAttributes.UnlockRespectModified, unlockRespectModified);
+            CollaborationUtils.AdpWaypoint wp = new CollaborationUtils.AdpWaypoint(CollaborationUtils.WaypointNames.CloudCollabSystemVariables);
+            wp.addAttribute(CollaborationUtils.WaypointAttributes.SyncLockOption, syncLockOption.ToString());
+            wp.addAttribute(CollaborationUtils.WaypointAttributes.UnlockModifiedOption, unlockRespectModified);
             wp.reached();
 
             // for drawings already opened, add database event handler to enable WSSync and WSLock
@@ -316,10 +316,10 @@ namespace CollaborationInterop
                     string dwgPath = Path.GetFullPath(doc.Database.Filename).ToLower(CultureInfo.InvariantCulture);
                     string dwgFolder = Path.GetDirectoryName(dwgPath);
 
-                    // The trailing backslash keeps a sibling folder such as "related data2" from
+                    // The trailing separator keeps a sibling folder such as "related data2" from
                     // matching the prefix test.
                     string relatedDataFolder =
-                        $"{dwgFolder}\\{Path.GetFileNameWithoutExtension(dwgPath)}\\{"Related data"}\\"
+                        (Path.Combine(dwgFolder, Path.GetFileNameWithoutExtension(dwgPath), "Related data") + Path.DirectorySeparatorChar)
                         .ToLower(CultureInfo.InvariantCulture);
                     
                     foreach (var filePath in designFiles)
@@ -570,7 +570,7 @@ namespace CollaborationInterop
 
                 //Check Availability
                 CollaborationUtils.ReturnCode reason = Drive.GetAvailability();
-                if (reason != CollaborationUtils.ReturnCode.CloudOk)
+                if (reason != CollaborationUtils.ReturnCode.Success)
                 {
                     drawingMap[fileName.ToLower(CultureInfo.InvariantCulture)] = FileLockState.CloudNotLocked;
                     EventNotifier.Instance.RaiseFileLockStateChanged(fileName, FileLockState.CloudNotLocked);
@@ -657,7 +657,7 @@ namespace CollaborationInterop
             {
                 //Check Availability
                 CollaborationUtils.ReturnCode reason = Drive.GetAvailability();
-                if (reason != CollaborationUtils.ReturnCode.CloudOk)
+                if (reason != CollaborationUtils.ReturnCode.Success)
                 {
                     //Downgrade & file status changed event
                     TryToDowngradeDoc(doc);
@@ -700,7 +700,7 @@ namespace CollaborationInterop
             var (result, lockedBySmartTechId, lockedTime) = Drive.LockFile(filePath, syncLockEnabled);
             switch (result)
             {
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockSuccess:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.Success:
                     {
                         //Add File Lock log before the file is saved for lock count collection
                         FileLockLogger.LockFile(filePath);
@@ -710,7 +710,7 @@ namespace CollaborationInterop
                         EventNotifier.Instance.RaiseFileLockStateChanged(filePath, FileLockState.CloudLockByMe);
                     }
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockSuccessFromOtherLocation:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockByMe:
                     {
                         //Add File Lock log before the file is saved for lock count collection
                         FileLockLogger.LockFile(filePath);
@@ -729,18 +729,18 @@ namespace CollaborationInterop
 
                     }
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockFailMine:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockByOthers:
                     TryToDowngradeDoc(doc);
                     drawingMap[filePath.ToLower(CultureInfo.InvariantCulture)] = FileLockState.CloudLockByOthers;
                     EventNotifier.Instance.RaiseFileLockStateChanged(filePath, FileLockState.CloudLockByOthers, lockedBySmartTechId, lockedTime); ;
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockFail:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.Fail:
                     TryToDowngradeDoc(doc);
                     drawingMap[filePath.ToLower(CultureInfo.InvariantCulture)] = FileLockState.CloudLockFail;
                     EventNotifier.Instance.RaiseFileLockStateChanged(filePath, FileLockState.CloudLockFail);
                     break;
                 // No entry is written, so the later unlock returns at once for this path.
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockErrorBlocked:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.Error:
                     // denote that sync and/or lock is not enabled
                     break;
                 default:
@@ -770,7 +770,7 @@ namespace CollaborationInterop
             var (result, lockedBySmartTechId, lockedTime) = Drive.LockFile(filePath, syncLockEnabled);
             switch (result)
             {
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockSuccess:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.Success:
                     {
                         //Add File Lock log before the file is saved for lock count collection
                         FileLockLogger.LockFile(filePath);
@@ -780,7 +780,7 @@ namespace CollaborationInterop
                         EventNotifier.Instance.RaiseFileLockStateChanged(filePath, FileLockState.CloudLockByMe);
                     }
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockSuccessFromOtherLocation:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockByMe:
                     {
                         if (!isFileLocked)
                         {
@@ -791,19 +791,19 @@ namespace CollaborationInterop
                         }
                     }
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockFailMine:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockByOthers:
                     // The veto is set before the state event is raised, so handlers of the event
                     // see the open as already refused.
                     e.Veto(FileOperationsEventArgs.VetoStatusType.VetoRead);
                     drawingMap[filePath.ToLower(CultureInfo.InvariantCulture)] = FileLockState.CloudLockByOthers;
                     EventNotifier.Instance.RaiseFileLockStateChanged(filePath, FileLockState.CloudLockByOthers, lockedBySmartTechId, lockedTime); ;
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockFail:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.Fail:
                     e.Veto(FileOperationsEventArgs.VetoStatusType.VetoRead);
                     drawingMap[filePath.ToLower(CultureInfo.InvariantCulture)] = FileLockState.CloudLockFail;
                     EventNotifier.Instance.RaiseFileLockStateChanged(filePath, FileLockState.CloudLockFail);
                     break;
-                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.LockErrorBlocked:
+                case DesktopConnectorInterop.DesktopConnectorDrive.LockFileResult.Error:
                     // denote that sync and/or lock is not enabled
                     // no op: internal operation, no cloud version found etc
                     break;
@@ -866,7 +866,7 @@ namespace CollaborationInterop
             if (DesktopConnectorInterop.DesktopConnectorDrive.IsFileInDrives(filePath))
             {
                 CollaborationUtils.ReturnCode reason = Drive.GetAvailability();
-                if (reason != CollaborationUtils.ReturnCode.CloudOk)
+                if (reason != CollaborationUtils.ReturnCode.Success)
                 {
                     // The entry stays in drawingMap, so a later close can retry the unlock.
                     EventNotifier.Instance.RaiseDesktopConnectorError(reason);
@@ -940,7 +940,7 @@ namespace CollaborationInterop
         {
             string strDocsFolder = string.Empty;
             CollaborationUtils.ReturnCode result = Drive.GetAvailability();
-            if (result == CollaborationUtils.ReturnCode.CloudOk)
+            if (result == CollaborationUtils.ReturnCode.Success)
                  strDocsFolder = Drive.WorkspaceRoot;
 
             if(string.IsNullOrEmpty(strDocsFolder))
@@ -963,7 +963,7 @@ namespace CollaborationInterop
                     return;
                 }
 
-                if (result == CollaborationUtils.ReturnCode.CloudOk)
+                if (result == CollaborationUtils.ReturnCode.Success)
                 {
                     using (RegistryKey profileKey = Autodesk.AutoCAD.Runtime.Registry.CurrentUser.OpenSubKey($@"{Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.UserRegistryProductRootKey}\Profiles"))
                     {

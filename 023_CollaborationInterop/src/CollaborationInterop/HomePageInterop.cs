@@ -89,7 +89,7 @@ namespace CollaborationInterop
                     // Files in the recent list open through the recent-document action. Its false
                     // result maps to FailedToOpenDrawing.
                     if (RecentDocument.FromPath(fileName) is not null)
-                        retCode = (forReadOnly ? Collection.OpenReadOnly : Collection.Open).Execute(fileName) ? ReturnCode.Success : ReturnCode.FailedToOpenDrawing;
+                        retCode = (forReadOnly ? Collection.OpenReadOnly : Collection.Open).Execute(fileName) ? ReturnCode.Success : ReturnCode.FailedOpenFileError;
                     else
                     {
                         if (isSheetSet)
@@ -175,6 +175,25 @@ namespace CollaborationInterop
                     }
                 }
             }
+        }
+
+        /// <summary>
+        /// Lets the user pick a drawing template and creates a new drawing from it; the template is
+        /// kept as the last one used (General\NewTabPageLastTemplate), which MRUTemplates.TryUpdate
+        /// moves to the front of the recent templates. False when no template is picked.
+        /// </summary>
+        public virtual bool CreateDrawingFromTemplate()
+        {
+            var ofd = new OpenFileDialog(strings.HOMEPAGE_TITLE_NEW_TEMPLATE, null!, "dwt", "SelectTemplate", OpenFileDialog.OpenFileDialogFlags.NoUrls);
+            if (ofd.ShowDialog() != System.Windows.Forms.DialogResult.OK)
+                return false;
+
+            string template = ofd.Filename;
+            Application.DocumentManager.Add(template);
+            IConfigurationSection profile = Application.UserConfigurationManager.OpenCurrentProfile();
+            (profile.ContainsSubsection("General") ? profile.OpenSubsection("General") : profile.CreateSubsection("General"))
+                .WriteProperty("NewTabPageLastTemplate", template);
+            return true;
         }
     }
 }

@@ -18,28 +18,28 @@ namespace CollaborationInterop
         /// </summary>
         public static void ShowDesktopConnectorErrorDialog(ReturnCode errCode)
         {
-            if ((errCode <= ReturnCode.Success || errCode >= ReturnCode.PermissionDeniedError)) return;
+            if ((errCode <= ReturnCode.Success || errCode >= ReturnCode.InternalError)) return;
 
             ErrorInfo? errInfo = null;
             switch (errCode)
             {
-                case ReturnCode.ConnectorApiRequiresUpdate:
+                case ReturnCode.DesktopConnectorApiRequiresUpdateError:
                     errInfo = ErrorMessagesResouces.DesktopConnectorApiRequiresUpdateMessage;
                     break;
-                case ReturnCode.ConnectorIPCApiRequiresUpdate:
-                case ReturnCode.ConnectorRequiresUpdate:
+                case ReturnCode.DesktopConnectorForcedUpdateError:
+                case ReturnCode.DesktopConnectorRequiresUpdateError:
                     errInfo = ErrorMessagesResouces.DesktopConnectorRequireUpdateMessage;
                     break;
-                case ReturnCode.ConnectorNotRunning:
+                case ReturnCode.DesktopConnectorNotRunningError:
                     errInfo = ErrorMessagesResouces.DesktopConnectorNotRunningMessage;
                     break;
-                case ReturnCode.ConnectorNotInstalled:
+                case ReturnCode.DesktopConnectorNotInstalledError:
                     errInfo = ErrorMessagesResouces.DesktopConnectorNotInstalledMessage;
                     break;
                 case ReturnCode.DesktopConnectorApiError:
                     errInfo = ErrorMessagesResouces.DesktopConnectorApiErrorMessage;
                     break;
-                case ReturnCode.NoInternetConnection:
+                case ReturnCode.NoInternetConnectionError:
                     errInfo = ErrorMessagesResouces.NoInternetConnectionErrorMessage;
                     break;
                 default:

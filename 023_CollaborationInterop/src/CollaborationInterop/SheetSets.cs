@@ -97,15 +97,15 @@ namespace CollaborationInterop
                         // Only the lock outcome is used; the second element of the returned tuple
                         // is ignored.
                         DesktopConnectorDrive.LockFileResult result = dcdrive.LockFile(dbpath, true).Item1;
-                        AdpWaypoint wp = new AdpWaypoint(WaypointNames.OPENED_DST_DATABASE);
-                        wp.addAttribute<bool>(WaypointAttributes.IS_CLOUD, true);
-                        wp.addAttribute<string>(WaypointAttributes.DC_OBJECT_ID, dcdrive.GetItemId(dbpath));
-                        wp.addAttribute<string>(WaypointAttributes.DC_PROJECT_ID, dcdrive.GetProjectId(dbpath));
+                        AdpWaypoint wp = new AdpWaypoint(WaypointNames.LockSheetSet);
+                        wp.addAttribute<bool>(WaypointAttributes.IsCloud, true);
+                        wp.addAttribute<string>(WaypointAttributes.DCItemId, dcdrive.GetItemId(dbpath));
+                        wp.addAttribute<string>(WaypointAttributes.ProjectId, dcdrive.GetProjectId(dbpath));
                         wp.reached();
                         // in offline mode, we don't check client-server lock
                         // and there is no chance for dst to get the lock later
-                        if (result != DesktopConnectorDrive.LockFileResult.Failed && 
-                            result != DesktopConnectorDrive.LockFileResult.InOffline)
+                        if (result != DesktopConnectorDrive.LockFileResult.Fail && 
+                            result != DesktopConnectorDrive.LockFileResult.Error)
                         {
                             // The database lock is taken only when the cloud lock did not fail and
                             // the drive is not offline, so a database whose cloud file could not
@@ -221,24 +221,24 @@ namespace CollaborationInterop
                         Action<WaypointNames> ConstructWaypoint = (WaypointNames wayPointIndex) =>
                         {
                             var wp = new AdpWaypoint(wayPointIndex);
-                            wp.addAttribute<bool>(WaypointAttributes.IS_CLOUD, dstIsCloud);
-                            wp.addAttribute<string>(WaypointAttributes.DC_OBJECT_ID, dstItemId);
-                            wp.addAttribute<string>(WaypointAttributes.DC_PROJECT_ID, dstProjectId);
+                            wp.addAttribute<bool>(WaypointAttributes.IsCloud, dstIsCloud);
+                            wp.addAttribute<string>(WaypointAttributes.DCItemId, dstItemId);
+                            wp.addAttribute<string>(WaypointAttributes.ProjectId, dstProjectId);
                             wp.reached();
                         };
 
                         if (eventcode == AcSmEvent.ACSM_DATABASE_OPENED)
                         {
-                            ConstructWaypoint(WaypointNames.OPEN_DST_COMPLETED);
+                            ConstructWaypoint(WaypointNames.OpenSheetSet);
                         }
                         else if (eventcode == AcSmEvent.ACSM_DATABASE_LOCKED)
                         {
                             // A database lock event is reported as a completed save.
-                            ConstructWaypoint(WaypointNames.SAVE_DST_COMPLETED);
+                            ConstructWaypoint(WaypointNames.AutoCadLockSheetSet);
                         }
                         else if (eventcode == AcSmEvent.ACSM_DATABASE_CREATED)
                         {
-                            ConstructWaypoint(WaypointNames.OPENED_NEW_DST_DATABASE);
+                            ConstructWaypoint(WaypointNames.CreateSheetSet);
                         }
                         break;
                     }

@@ -6,7 +6,6 @@ using Autodesk.AutoCAD.Runtime;
 using CollaborationUtils;
 using Newtonsoft.Json.Linq;
 using CollaborationInterop;
-using CollaborationLib;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Internal;
 using CollaborationJavaScript.Utils;
@@ -33,11 +32,11 @@ namespace CollaborationJavaScript
                 Interop.BindEvents();
                 // Binding events gives the page nothing to return, so the data is empty on
                 // success.
-                return ConverterUtils.ToJSONResult(ReturnCode.success, string.Empty);
+                return ConverterUtils.ToJSONResult(ReturnCode.Success, string.Empty);
             }
             catch (System.Exception ex)
             {
-                return ConverterUtils.ToJSONResult(ReturnCode.unknownException, ex.Message);
+                return ConverterUtils.ToJSONResult(ReturnCode.InternalError, ex.Message);
             }
         }
 
@@ -47,11 +46,11 @@ namespace CollaborationJavaScript
             try
             {
                 Interop.UnbindEvents();
-                return ConverterUtils.ToJSONResult(ReturnCode.success, string.Empty);
+                return ConverterUtils.ToJSONResult(ReturnCode.Success, string.Empty);
             }
             catch (System.Exception ex)
             {
-                return ConverterUtils.ToJSONResult(ReturnCode.unknownException, ex.Message);
+                return ConverterUtils.ToJSONResult(ReturnCode.InternalError, ex.Message);
             }
         }
 
@@ -64,13 +63,13 @@ namespace CollaborationJavaScript
                 bool ret = WSUtils.IsLoginValid();
                 if(!ret)
                     ret = WSUtils.Login();
-                // A failed sign-in is reported as unknownException with an empty message. Thrown
+                // A failed sign-in is reported as InternalError with an empty message. Thrown
                 // errors carry their message instead.
-                return ConverterUtils.ToJSONResult(ret ? ReturnCode.success : ReturnCode.unknownException, string.Empty);
+                return ConverterUtils.ToJSONResult(ret ? ReturnCode.Success : ReturnCode.InternalError, string.Empty);
             }
             catch (System.Exception ex)
             {
-                return ConverterUtils.ToJSONResult(ReturnCode.unknownException, ex.Message);
+                return ConverterUtils.ToJSONResult(ReturnCode.InternalError, ex.Message);
             }
         }
 
@@ -87,9 +86,9 @@ namespace CollaborationJavaScript
             }
             catch (System.Exception ex)
             {
-                // Every failure while parsing or opening is reported as OpenError, not
-                // unknownException.
-                return ConverterUtils.ToJSONResult(ReturnCode.OpenError, ex.Message);
+                // Every failure while parsing or opening is reported as FailedOpenFileError, not
+                // InternalError.
+                return ConverterUtils.ToJSONResult(ReturnCode.FailedOpenFileError, ex.Message);
             }
         }
 
@@ -102,13 +101,13 @@ namespace CollaborationJavaScript
                 // This refreshes the MRU list after a drawing is created. Its own JSON result is
                 // discarded, so a failed refresh does not change this reply.
                 UpdateMRUTemplates("");
-                return ConverterUtils.ToJSONResult(ReturnCode.success, "Drawing created.");
+                return ConverterUtils.ToJSONResult(ReturnCode.Success, "Drawing created.");
             }
             else
             {
                 // Cancelling also returns success, so the page can tell a cancel from a creation
                 // only by the message text.
-                return ConverterUtils.ToJSONResult(ReturnCode.success, "Aborted by user.");
+                return ConverterUtils.ToJSONResult(ReturnCode.Success, "Aborted by user.");
             }            
         }
 
@@ -118,7 +117,7 @@ namespace CollaborationJavaScript
             var mruList = MRUTemplates.GetList();
             // A null list is reported as an error. An empty list yields success with an empty
             // array.
-            if (mruList == null) return ConverterUtils.ToJSONResult(ReturnCode.JavaScriptError, "Failed to read templates from MRU");
+            if (mruList == null) return ConverterUtils.ToJSONResult(ReturnCode.InternalError, "Failed to read templates from MRU");
             var result = new JArray(
                 mruList
                 .Where(w => File.Exists(w))
@@ -130,7 +129,7 @@ namespace CollaborationJavaScript
                     };
                 }));
 
-            return ConverterUtils.ToJSONResult(ReturnCode.success, result);
+            return ConverterUtils.ToJSONResult(ReturnCode.Success, result);
         }
 
         [JavaScriptCallback("getSharedMRUTemplates")]
@@ -138,7 +137,7 @@ namespace CollaborationJavaScript
         {
             var mruList = MRUTemplates.GetSharedList();
             // Same contract and output shape as GetMRUTemplates, but it reads the shared list.
-            if (mruList == null) return ConverterUtils.ToJSONResult(ReturnCode.JavaScriptError, "Failed to read templates from MRU");
+            if (mruList == null) return ConverterUtils.ToJSONResult(ReturnCode.InternalError, "Failed to read templates from MRU");
             var result = new JArray(
                 mruList
                 .Where(w => File.Exists(w))
@@ -150,16 +149,16 @@ namespace CollaborationJavaScript
                     };
                 }));
 
-            return ConverterUtils.ToJSONResult(ReturnCode.success, result);
+            return ConverterUtils.ToJSONResult(ReturnCode.Success, result);
         }
         
         [JavaScriptCallback("updateMRUTemplates")]
         public static string UpdateMRUTemplates(string argsMsg = "")
         {
             var ret = CollaborationInterop.MRUTemplates.TryUpdate(out string msg);
-            var result = ret ? ReturnCode.success : ReturnCode.JavaScriptError;
+            var result = ret ? ReturnCode.Success : ReturnCode.InternalError;
             // On failure, the message returned to the page is the one produced by TryUpdate.
-            return ConverterUtils.ToJSONResult(result, result == ReturnCode.success ? "Template has been added to MRU List" : msg);
+            return ConverterUtils.ToJSONResult(result, result == ReturnCode.Success ? "Template has been added to MRU List" : msg);
         }
 
         /// <summary>
@@ -174,7 +173,7 @@ namespace CollaborationJavaScript
             if (!re.EndsWith("/", StringComparison.Ordinal)) re += "/";
             var w = new JObject();
             w.Add(new JProperty("url", re));
-            return ConverterUtils.ToJSONResult(ReturnCode.success, w);
+            return ConverterUtils.ToJSONResult(ReturnCode.Success, w);
         }
 
         /// <summary>
@@ -194,13 +193,13 @@ namespace CollaborationJavaScript
                 }
                 else
                 {
-                    return ConverterUtils.ToJSONResult(ReturnCode.unknownException, message);
+                    return ConverterUtils.ToJSONResult(ReturnCode.InternalError, message);
                 }
-                return ConverterUtils.ToJSONResult(ReturnCode.success, string.Empty);
+                return ConverterUtils.ToJSONResult(ReturnCode.Success, string.Empty);
             }
             catch (System.Exception ex)
             {
-                return ConverterUtils.ToJSONResult(ReturnCode.unknownException, ex.Message);
+                return ConverterUtils.ToJSONResult(ReturnCode.InternalError, ex.Message);
             }
         }
 
@@ -241,9 +240,9 @@ namespace CollaborationJavaScript
             }
             catch (Autodesk.AutoCAD.Runtime.Exception ex)
             {
-                ConverterUtils.ToJSONResult(ReturnCode.unknownException, ex.Message);
+                ConverterUtils.ToJSONResult(ReturnCode.InternalError, ex.Message);
             }
-            return ConverterUtils.ToJSONResult(ReturnCode.success, string.Empty);
+            return ConverterUtils.ToJSONResult(ReturnCode.Success, string.Empty);
         }
         /// <summary>
         /// This forwards directly to Interop and is not exposed to the page as a callback.

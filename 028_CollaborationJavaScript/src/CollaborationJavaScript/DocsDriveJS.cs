@@ -4,7 +4,6 @@ using CollaborationJavaScript.Models;
 using CollaborationJavaScript.Utils;
 using CollaborationUtils;
 using DesktopConnectorInterop;
-using DesktopConnectorInterop.Utils;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using System;

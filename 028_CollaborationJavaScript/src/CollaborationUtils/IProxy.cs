@@ -1,5 +1,4 @@
 using Autodesk.AutoCAD.DatabaseServices;
-using DesktopConnector;
 using System.Collections.Generic;
 
 namespace CollaborationUtils {

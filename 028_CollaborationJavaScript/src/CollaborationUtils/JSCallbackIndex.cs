@@ -5,7 +5,8 @@ namespace CollaborationUtils
         /// <summary>
         /// The value is explicit so adding entries does not renumber it.
         /// </summary>
-        HomePageActivated = 0
+        HomePageActivated = 0,
+        DocumentActivated = 1
     }
 
 }

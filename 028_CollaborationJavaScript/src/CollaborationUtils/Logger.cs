@@ -1,3 +1,4 @@
+using Serilog;
 using Serilog.Events;
 using System;
 using System.IO;
@@ -39,7 +40,7 @@ namespace CollaborationUtils {
         }
 
         public void Log(LogType logType, string message) {
-            _logger.Write(logType, message);
+            _logger.Write((LogEventLevel)logType, message);
         }
     }
 }

@@ -595,7 +595,7 @@ namespace DesktopConnectorInterop
             try
             {
                 bool succeeded = this.ExecuteCommand(itemPath, CommandId.Synchronize);
-                returnCode = succeeded ? ReturnCode.Success : ReturnCode.Fail_CommandSyncItem;
+                returnCode = succeeded ? ReturnCode.Success : ReturnCode.FailToSyncFolderOrFile;
             }
             catch (DesktopConnectorException e)
             {
@@ -611,7 +611,7 @@ namespace DesktopConnectorInterop
             try
             {
                 bool succeeded = this.ExecuteCommand(itemPath, CommandId.Download);
-                returnCode = succeeded ? ReturnCode.Success : ReturnCode.Fail_CommandDownload;
+                returnCode = succeeded ? ReturnCode.Success : ReturnCode.FailToDownloadFolderOrFile;
             }
             catch (DesktopConnectorException e)
             {
@@ -656,7 +656,7 @@ namespace DesktopConnectorInterop
                     {
                         CommandContext context = new CommandContext(folderItem.Id, items.Select(m => m.Id));
                         bool succeeded = wrapper.ExecuteCommand(context, CommandId.Download);
-                        returnCode = succeeded ? ReturnCode.Success : ReturnCode.Fail_CommandDownload;
+                        returnCode = succeeded ? ReturnCode.Success : ReturnCode.FailToDownloadFolderOrFile;
                     }
                 }
                 catch (DesktopConnectorException e)
@@ -720,7 +720,7 @@ namespace DesktopConnectorInterop
                     if (fileItem != null)
                     {
                         bool succeeded = wrapper.DeleteItem(fileItem.Id);
-                        returnCode = succeeded ? ReturnCode.Success : ReturnCode.Fail_DeleteFile;
+                        returnCode = succeeded ? ReturnCode.Success : ReturnCode.FailToDeleteFile;
                     }
                 }
                 catch (DesktopConnectorException e)

@@ -51,6 +51,7 @@ namespace DesktopConnectorInterop
         Collaborate = 0x0100,
         Control = 0x0200,
         AdminAccess = 0x0400,
+        LockFile = 0x0800,
         /// <summary>
         /// All is 0x023F and leaves out Publish, Download, Collaborate and AdminAccess.
         /// </summary>

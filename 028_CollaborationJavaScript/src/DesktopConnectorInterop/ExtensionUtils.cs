@@ -35,7 +35,7 @@ namespace DesktopConnectorInterop
         /// The match is exact and case-sensitive. An unmatched description, including null, gives
         /// Undefined; if two values share a description, the first in enum order wins.
         /// </summary>
-        public static DriveType Desc2DriveType(string description)
+        public static DriveType Desc2DriveType(this string description)
         {
             foreach (DriveType driveType in Enum.GetValues(typeof(DriveType)))
             {

@@ -35,7 +35,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         }
 
         /// <summary>True when the drawing was opened from a file that may not be written.</summary>
-        public bool IsReadOnly { get; }
+        public bool IsReadOnly { get; private set; }
 
         public DocumentLock LockDocument()
         {
@@ -46,6 +46,26 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public void CloseAndDiscard()
         {
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Close(this);
+        }
+
+        private readonly System.Collections.Generic.Stack<object> dbmods = new System.Collections.Generic.Stack<object>();
+
+        /// <summary>Keeps the drawing's modified flags (DBMOD) until PopDbmod puts them back.</summary>
+        public void PushDbmod()
+        {
+            dbmods.Push(Database.GetSystemVariable("DBMOD"));
+        }
+
+        public void PopDbmod()
+        {
+            Database.SetSystemVariable("DBMOD", dbmods.Pop());
+        }
+
+        /// <summary>Makes the open drawing read-only (it can no longer be saved to its file).</summary>
+        public void DowngradeDocOpen(bool bPromptForSave)
+        {
+            IsReadOnly = true;
+            Editor.WriteMessage("\n[" + Name + " is read-only]");
         }
     }
 }

@@ -22,7 +22,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public Document MdiActiveDocument
         {
             get { return active; }
-            internal set
+            set
             {
                 if (active != null)
                     DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(active));
@@ -40,6 +40,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public Document Open(string fileName, bool forReadOnly)
         {
             Document current = active;
+            if (!Autodesk.AutoCAD.Runtime.FileOperations.WillOpen(System.IO.Path.GetFullPath(fileName), forReadOnly))
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.FilerError);
             var audit = Autodesk.AutoCAD.Internal.Utils.RecoverRequestedMode ? new List<string>() : null;
             Database db;
             try
@@ -57,7 +59,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
             if (current != null)
                 behind.Add(current);
             active = null;
+            Autodesk.AutoCAD.Internal.RecentDocument.Opened(fileName);
             MdiActiveDocument = doc;
+            DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(doc));
             return doc;
         }
 
@@ -69,11 +73,37 @@ namespace Autodesk.AutoCAD.ApplicationServices
             active = behind.Count == 0 ? null : behind[behind.Count - 1];
             if (behind.Count > 0)
                 behind.RemoveAt(behind.Count - 1);
+            Closed(document);
         }
 
         public IEnumerator GetEnumerator()
         {
             return (active == null ? new List<Document>() : new List<Document> { active }).GetEnumerator();
+        }
+
+        public event DocumentCollectionEventHandler DocumentActivated;
+
+        public event DocumentDestroyedEventHandler DocumentDestroyed;
+
+        /// <summary>After a document closed: the document before it is active again, and its file is closed.</summary>
+        private void Closed(Document document)
+        {
+            DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(active));
+            DocumentDestroyed?.Invoke(this, new DocumentDestroyedEventArgs(document.Database.Filename));
+            Autodesk.AutoCAD.Runtime.FileOperations.HasClosed(document.Database.Filename, document.IsReadOnly, true);
+        }
+
+        /// <summary>A new drawing from the template file (named Drawing<n>.dwg, beside no file until it is saved), as the active document.</summary>
+        public Document Add(string templateFileName)
+        {
+            Database db = Database.Read(templateFileName);
+            var doc = new Document("Drawing" + (behind.Count + 2) + ".dwg", db, active?.Editor, false);
+            if (active != null)
+                behind.Add(active);
+            active = null;
+            MdiActiveDocument = doc;
+            DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(doc));
+            return doc;
         }
     }
 }

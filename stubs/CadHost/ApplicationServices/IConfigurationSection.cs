@@ -15,5 +15,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
         object ReadProperty(string name, object defaultValue);
 
         void WriteProperty(string name, object value);
+
+        /// <summary>Whether the section holds the property; Delete removes it.</summary>
+        bool Contains(string name);
+        void Delete(string name);
     }
 }

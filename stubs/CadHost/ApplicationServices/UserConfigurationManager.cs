@@ -63,6 +63,18 @@ namespace Autodesk.AutoCAD.ApplicationServices
             public void Dispose()
             {
             }
+
+            public bool Contains(string name)
+            {
+                using (RegistryKey key = Registry.CurrentUser.OpenSubKey(path))
+                    return key?.GetValue(name) != null;
+            }
+
+            public void Delete(string name)
+            {
+                using (RegistryKey key = Registry.CurrentUser.OpenSubKey(path, true))
+                    key?.DeleteValue(name, false);
+            }
         }
     }
 }

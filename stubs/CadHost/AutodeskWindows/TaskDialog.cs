@@ -62,5 +62,27 @@ namespace Autodesk.Windows
         {
             return Show((IWin32Window)null);
         }
+
+        /// <summary>The footer, the dialog's width and icon, hyperlinks and command links: the plain dialog shows none of them.</summary>
+        public string FooterText { get; set; }
+        public int Width { get; set; }
+        public bool EnableHyperlinks { get; set; }
+        public bool UseCommandLinks { get; set; }
+        public bool AllowDialogCancellation { get; set; }
+        public TaskDialogIcon MainIcon { get; set; }
+
+        private TaskDialogCommonButtons commonButtons;
+
+        /// <summary>The common buttons, shown after the command buttons (OK with the id 1).</summary>
+        public TaskDialogCommonButtons CommonButtons
+        {
+            get { return commonButtons; }
+            set
+            {
+                commonButtons = value;
+                if ((value & TaskDialogCommonButtons.Ok) != 0)
+                    Buttons.Add(new KeyValuePair<int, string>(1, "OK"));
+            }
+        }
     }
 }

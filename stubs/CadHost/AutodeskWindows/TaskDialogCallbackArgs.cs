@@ -12,5 +12,9 @@ namespace Autodesk.Windows
         public TaskDialogNotification Notification { get; }
 
         public bool VerificationFlagChecked { get; }
+
+        /// <summary>The hyperlink clicked and the button clicked: the plain dialog tells neither.</summary>
+        public string Hyperlink { get; }
+        public int ButtonId { get; }
     }
 }

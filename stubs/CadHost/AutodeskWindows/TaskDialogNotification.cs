@@ -6,5 +6,6 @@ namespace Autodesk.Windows
         Created = 0,
         ButtonClicked = 2,
         VerificationClicked = 8,
+        HyperlinkClicked = 3,
     }
 }

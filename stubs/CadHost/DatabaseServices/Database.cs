@@ -74,6 +74,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static readonly Dictionary<string, object> HostVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             { "SDI", (short)0 },
+            // The drawing's modified flags (not tracked: 0), the sheet set manager's open mode, the current profile's name.
+            { "DBMOD", (short)0 },
+            { "SSMOPENMODE", (short)1 },
+            { "CPROFILE", "<<Unnamed Profile>>" },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
         };
@@ -554,6 +558,28 @@ namespace Autodesk.AutoCAD.DatabaseServices
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }
             }
+        }
+
+        public event DatabaseIOEventHandler BeginSave;
+
+        public event DatabaseIOEventHandler SaveComplete;
+
+        public event System.EventHandler AbortSave;
+
+        /// <summary>Saves the drawing to the file (the host's QSAVE and SAVEAS), with the save events around it.</summary>
+        internal void Save(string fileName)
+        {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
+            try
+            {
+                SaveAs(fileName, true, DwgVersion.Current, null);
+            }
+            catch (System.Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
+            {
+                AbortSave?.Invoke(this, EventArgs.Empty);
+                throw;
+            }
+            SaveComplete?.Invoke(this, new DatabaseIOEventArgs(Filename));
         }
     }
 }

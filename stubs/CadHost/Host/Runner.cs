@@ -3,6 +3,8 @@
 // plug-ins with Terminate and, with --save, writes the drawing back. With --ribbon it makes the ribbon
 // items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
 //   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
+// A call "js:name JSON" calls the plug-ins' JavaScript callback of that name with the JSON argument, as
+// the host's web pages do, and prints what it answers.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -70,10 +72,14 @@ namespace CadHost
                 var assemblies = new List<Assembly>();
                 var commands = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
                 var lisp = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
+                var javaScript = new Dictionary<string, MethodInfo>();
                 // The host's own LISP functions (those of its services), then the plug-ins' commands and functions.
                 foreach (MethodInfo method in typeof(Runner).Assembly.GetTypes().SelectMany(t => t.GetMethods(BindingFlags.Public | BindingFlags.Static)))
                     foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
                         lisp[a.GlobalName] = method;
+                foreach (MethodInfo method in typeof(HostCommands).GetMethods(BindingFlags.Public | BindingFlags.Static))
+                    foreach (CommandMethodAttribute a in method.GetCustomAttributes(typeof(CommandMethodAttribute), false))
+                        commands[a.GlobalName] = method;
                 foreach (string path in plugins)
                 {
                     Type[] types;
@@ -96,6 +102,8 @@ namespace CadHost
                                     commands[a.GlobalName] = method;
                                 foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
                                     lisp[a.GlobalName] = method;
+                                foreach (JavaScriptCallbackAttribute a in method.GetCustomAttributes(typeof(JavaScriptCallbackAttribute), false))
+                                    javaScript[a.Name] = method;
                             }
                             catch (System.Exception ex) when (ex is IOException || ex is TypeLoadException)
                             {
@@ -127,6 +135,8 @@ namespace CadHost
                     bool ok;
                     if (call.TrimStart().StartsWith("("))
                         ok = CallLisp(call, lisp, instances, output);
+                    else if (call.StartsWith("js:"))
+                        ok = CallJavaScript(call.Substring(3), javaScript, output);
                     else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
                         ok = ribbon.Run(input, output);
                     else if (commands.TryGetValue(call, out MethodInfo method))
@@ -239,6 +249,38 @@ namespace CadHost
                 if (File.Exists(Path.Combine(dir, file)))
                     return Assembly.LoadFrom(Path.Combine(dir, file));
             return null;
+        }
+
+        /// <summary>Calls the JavaScript callback "name JSON" (the argument "{}" when none is given) and prints its answer.</summary>
+        private static bool CallJavaScript(string call, Dictionary<string, MethodInfo> javaScript, TextWriter output)
+        {
+            string[] parts = call.Trim().Split(new[] { ' ' }, 2);
+            if (!javaScript.TryGetValue(parts[0], out MethodInfo method))
+            {
+                output.WriteLine("; error: no JavaScript callback: " + parts[0]);
+                return false;
+            }
+            object result = null;
+            // The page's bridge waits for an asynchronous callback's answer; its continuations run on the thread pool.
+            var context = System.Threading.SynchronizationContext.Current;
+            System.Threading.SynchronizationContext.SetSynchronizationContext(null);
+            bool ok;
+            try
+            {
+                ok = Guard(output, () =>
+                {
+                    result = method.Invoke(null, new object[] { parts.Length > 1 ? parts[1] : "{}" });
+                    if (result is System.Threading.Tasks.Task<string> task)
+                        result = task.GetAwaiter().GetResult();
+                });
+            }
+            finally
+            {
+                System.Threading.SynchronizationContext.SetSynchronizationContext(context);
+            }
+            if (ok)
+                output.WriteLine(result);
+            return ok;
         }
     }
 }

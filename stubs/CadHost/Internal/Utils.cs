@@ -108,5 +108,16 @@ namespace Autodesk.AutoCAD.Internal
                 .GetKeywords("\nConvert the meshes to solids [Convert/Cancel]", "Convert", "Cancel");
             return r.Status == PromptStatus.OK && r.StringResult == "Convert" ? MeshConversionType.EnclosedSolid : MeshConversionType.Cancel;
         }
+
+        /// <summary>The drawing's modified flags (DBMOD).</summary>
+        public static int GetDbmodFromDocument(Autodesk.AutoCAD.ApplicationServices.Document doc)
+        {
+            return Convert.ToInt32(doc.Database.GetSystemVariable("DBMOD"));
+        }
+
+        public static void SetDbmod(int dbmod, Database db)
+        {
+            db.SetSystemVariable("DBMOD", (short)dbmod);
+        }
     }
 }

@@ -27,5 +27,15 @@ namespace Autodesk.AutoCAD.Runtime
         {
             return loaded.RemoveAll(n => string.Equals(n, fileName, StringComparison.OrdinalIgnoreCase)) > 0;
         }
+
+        public bool IsModuleLoaded(string moduleName)
+        {
+            return loaded.Exists(n => string.Equals(n, moduleName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public void LoadModule(string moduleName, bool fromCommandLine, bool suppressError)
+        {
+            LoadApp(moduleName, !suppressError, fromCommandLine);
+        }
     }
 }

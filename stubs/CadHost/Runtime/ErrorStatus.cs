@@ -16,5 +16,6 @@ namespace Autodesk.AutoCAD.Runtime
         WasErased = 103,
         UserBreak = 104,
         DwgNotRecoverable = 105,
+        FilerError = 3,
     }
 }

@@ -1,7 +1,7 @@
 // Stand-in for the CAD system: its wrapper of a registry key, handing on to the system registry.
 namespace Autodesk.AutoCAD.Runtime
 {
-    public sealed class RegistryKey
+    public sealed class RegistryKey : System.IDisposable
     {
         private readonly Microsoft.Win32.RegistryKey key;
 
@@ -21,5 +21,19 @@ namespace Autodesk.AutoCAD.Runtime
         {
             return key.GetValue(name, defaultValue);
         }
+
+        public RegistryKey OpenSubKey(string name) => OpenSubKey(name, false);
+
+        public string[] GetSubKeyNames() => key.GetSubKeyNames();
+
+        public string[] GetValueNames() => key.GetValueNames();
+
+        public object GetValue(string name) => key.GetValue(name);
+
+        public void SetValue(string name, object value) => key.SetValue(name, value);
+
+        public void DeleteValue(string name) => key.DeleteValue(name);
+
+        public void Dispose() => key.Dispose();
     }
 }

@@ -4,5 +4,7 @@ namespace Autodesk.AutoCAD.Runtime
     public static class SystemObjects
     {
         public static DynamicLinker DynamicLinker { get; } = new DynamicLinker();
+
+        public static Variables Variables { get; } = new Variables();
     }
 }

@@ -26,5 +26,18 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[alert] " + message + "\n");
         }
+
+        /// <summary>A system variable of the active drawing, or null when there is none of that name.</summary>
+        public static object TryGetSystemVariable(string name)
+        {
+            try
+            {
+                return GetSystemVariable(name);
+            }
+            catch (System.ArgumentException)
+            {
+                return null;
+            }
+        }
     }
 }

@@ -1,0 +1,21 @@
+// Stand-in for the CAD system: its sheet set helpers. A sheet set is a .dst file; the sheet set manager
+// (a palette of the host, not rebuilt) is told on the command line which sheet set it opens.
+using System;
+
+namespace Autodesk.AutoCAD.Internal
+{
+    public static class AcSmUtils
+    {
+        public static bool IsSheetSet(string path)
+        {
+            return path != null && path.EndsWith(".dst", StringComparison.OrdinalIgnoreCase);
+        }
+
+        public static void OpenSheetSet(string path)
+        {
+            if (!System.IO.File.Exists(path))
+                throw new System.IO.FileNotFoundException("No sheet set " + path, path);
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[sheet set manager: " + path + "]");
+        }
+    }
+}
