@@ -261,6 +261,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static readonly Dictionary<string, object> HostVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             { "SDI", (short)0 },
+            // The sheet set manager's open mode, the current profile's name.
+            { "SSMOPENMODE", (short)1 },
+            { "CPROFILE", "<<Unnamed Profile>>" },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
         };
@@ -1601,6 +1604,31 @@ namespace Autodesk.AutoCAD.DatabaseServices
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }
             }
+        }
+
+        public event DatabaseIOEventHandler BeginSave;
+
+        public event DatabaseIOEventHandler SaveComplete;
+
+        public event System.EventHandler AbortSave;
+
+        /// <summary>Saves the drawing to the file (the host's QSAVE and SAVEAS), with the save events around it; a saved drawing is unmodified (DBMOD 0).</summary>
+        internal void Save(string fileName)
+        {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
+            object modified = GetSystemVariable("DBMOD");
+            SetSystemVariable("DBMOD", (short)0);
+            try
+            {
+                SaveAs(fileName, true, DwgVersion.Current, null);
+            }
+            catch (System.Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
+            {
+                SetSystemVariable("DBMOD", modified);
+                AbortSave?.Invoke(this, EventArgs.Empty);
+                throw;
+            }
+            SaveComplete?.Invoke(this, new DatabaseIOEventArgs(Filename));
         }
     }
 }

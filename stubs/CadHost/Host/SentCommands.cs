@@ -2,7 +2,7 @@
 // (Document.SendStringToExecute), run as the CAD system runs them, with their command events:
 //   _-etransmit _create <zip>   packs the drawing file into the zip (the drawing alone: the stand-in's
 //                               drawings have no references to bring along)
-//   _qsave                      writes the drawing to its file and marks it unmodified (DBMOD 0)
+//   _qsave                      saves the drawing to its file, as the host's QSAVE does (unmodified: DBMOD 0)
 // Other text is only shown on the command line.
 using System;
 using System.IO;
@@ -31,17 +31,7 @@ namespace CadHost
                 {
                     if (document.IsReadOnly || document.Database.Filename == "")
                         throw new IOException("the drawing can't be saved under its name");
-                    object modified = document.Database.GetSystemVariable("DBMOD");
-                    document.Database.SetSystemVariable("DBMOD", 0);
-                    try
-                    {
-                        document.Database.Write(document.Database.Filename);
-                    }
-                    catch
-                    {
-                        document.Database.SetSystemVariable("DBMOD", modified);
-                        throw;
-                    }
+                    document.Database.Save(document.Database.Filename);
                 }));
         }
 

@@ -113,5 +113,16 @@ namespace Autodesk.AutoCAD.Internal
         public static void DeleteDimConstraints(Database db, bool bDeleteAll)
         {
         }
+
+        /// <summary>The drawing's modified flags (DBMOD).</summary>
+        public static int GetDbmodFromDocument(Autodesk.AutoCAD.ApplicationServices.Document doc)
+        {
+            return Convert.ToInt32(doc.Database.GetSystemVariable("DBMOD"));
+        }
+
+        public static void SetDbmod(int dbmod, Database db)
+        {
+            db.SetSystemVariable("DBMOD", (short)dbmod);
+        }
     }
 }

@@ -2,6 +2,7 @@
 // is signed in, and the server (Staging or Production) that the host's web services use, are settings
 // under HKEY_CURRENT_USER\Software\CadHost\WebServices: LoginUserName (none: not signed in) and Server
 // (Production when unset). The token that the sign-in would hand out is made from the user's name.
+// Login signs in the user of the session, until the host ends, when no one is signed in.
 using Microsoft.Win32;
 
 namespace Autodesk.AutoCAD.Internal
@@ -13,6 +14,8 @@ namespace Autodesk.AutoCAD.Internal
             Staging,
             Production
         }
+
+        private static string signedIn;
 
         private static string Setting(string name)
         {
@@ -28,7 +31,7 @@ namespace Autodesk.AutoCAD.Internal
         /// <summary>The signed-in user's name; null when no one is signed in.</summary>
         public static string GetLoginUserName()
         {
-            return Setting("LoginUserName");
+            return Setting("LoginUserName") ?? signedIn;
         }
 
         public static Server GetServer()
@@ -40,6 +43,16 @@ namespace Autodesk.AutoCAD.Internal
         public static string GetO2tk(string scope)
         {
             return IsLoggedIn() ? "o2tk." + GetLoginUserName() : null;
+        }
+
+        public static bool IsLoginValid() => IsLoggedIn();
+
+        /// <summary>Signs in: with no one signed in, the user of the session, until the host ends.</summary>
+        public static bool Login()
+        {
+            if (!IsLoggedIn())
+                signedIn = System.Environment.UserName;
+            return true;
         }
     }
 }
