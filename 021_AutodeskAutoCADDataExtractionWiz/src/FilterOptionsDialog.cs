@@ -383,7 +383,7 @@ public class FilterOptionsDialog : Form
         }
         reportView.RowFilter = rowFilter;
         base.DialogResult = DialogResult.OK;
-        ((Control)this).Close();
+        Close();
     }
 
     /// <summary>

@@ -11,6 +11,10 @@ namespace Autodesk.AutoCAD.ApplicationServices
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
 
+        public static Autodesk.AutoCAD.Windows.Window MainWindow => Core.Application.MainWindow;
+
+        public static object GetSystemVariable(string name) => Core.Application.GetSystemVariable(name);
+
         /// <summary>The application's data that its user interface binds to (system variables).</summary>
         public static Autodesk.AutoCAD.Windows.Data.DataBindings UIBindings { get; } = new Autodesk.AutoCAD.Windows.Data.DataBindings();
 
@@ -18,6 +22,31 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static DialogResult ShowModalDialog(Form formToShow)
         {
             return ShowModalDialog(null, formToShow);
+        }
+
+        public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow, bool persistSizeAndPosition)
+        {
+            return ShowModalDialog(owner, formToShow);
+        }
+
+        /// <summary>The owner is a native window handle: the stand-in's main window has none.</summary>
+        public static DialogResult ShowModalDialog(System.IntPtr owner, Form formToShow, bool persistSizeAndPosition)
+        {
+            return ShowModalDialog(null, formToShow);
+        }
+
+        /// <summary>The context menu items that plug-ins added for each kind of object.</summary>
+        internal static System.Collections.Generic.List<System.Tuple<System.Type, Autodesk.AutoCAD.Windows.ContextMenuExtension>> ObjectContextMenus { get; }
+            = new System.Collections.Generic.List<System.Tuple<System.Type, Autodesk.AutoCAD.Windows.ContextMenuExtension>>();
+
+        public static void AddObjectContextMenuExtension(System.Type rxClass, Autodesk.AutoCAD.Windows.ContextMenuExtension extension)
+        {
+            ObjectContextMenus.Add(System.Tuple.Create(rxClass, extension));
+        }
+
+        public static void RemoveObjectContextMenuExtension(System.Type rxClass, Autodesk.AutoCAD.Windows.ContextMenuExtension extension)
+        {
+            ObjectContextMenus.RemoveAll(m => m.Item1 == rxClass && m.Item2 == extension);
         }
 
         public static DialogResult ShowModalDialog(IWin32Window owner, Form formToShow)

@@ -34,6 +34,24 @@ namespace Autodesk.AutoCAD.ApplicationServices
             Editor.WriteMessage("\nCommand: " + command + "\n");
         }
 
+        /// <summary>Raised when a command ends, fails or is cancelled; the stand-in runs no commands of the host's own.</summary>
+        public event CommandEventHandler CommandEnded;
+
+        public event CommandEventHandler CommandFailed;
+
+        public event CommandEventHandler CommandCancelled;
+
+        internal void OnCommandEnded(string command) => CommandEnded?.Invoke(this, new CommandEventArgs(command));
+
+        internal void OnCommandFailed(string command) => CommandFailed?.Invoke(this, new CommandEventArgs(command));
+
+        internal void OnCommandCancelled(string command) => CommandCancelled?.Invoke(this, new CommandEventArgs(command));
+
+        public DocumentLock LockDocument()
+        {
+            return new DocumentLock();
+        }
+
         /// <summary>True when the drawing was opened from a file that may not be written.</summary>
         public bool IsReadOnly { get; }
     }

@@ -30,6 +30,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
             }
         }
 
+        public int Count => active == null ? 0 : 1;
+
         public IEnumerator GetEnumerator()
         {
             return (active == null ? new List<Document>() : new List<Document> { active }).GetEnumerator();

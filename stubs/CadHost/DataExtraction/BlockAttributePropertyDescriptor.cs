@@ -4,7 +4,7 @@ namespace Autodesk.AutoCAD.DataExtraction
     public sealed class BlockAttributePropertyDescriptor : DxPropertyDescriptor
     {
         internal BlockAttributePropertyDescriptor(string tag)
-            : base(tag, tag)
+            : base(tag, tag, "Attribute")
         {
         }
     }

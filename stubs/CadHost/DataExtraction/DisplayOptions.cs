@@ -6,6 +6,11 @@ namespace Autodesk.AutoCAD.DataExtraction
     {
         None = 0,
         SubEntityHierarchy = 1,
-        CurrentDisplay = 2
+        CurrentDisplay = 2,
+        BlockOnly = 4,
+        NonBlockOnly = 8,
+        ExcludeBlock = 16,
+        DisplayUsedTypeOnly = 32,
+        IncludingCurrentDrawing = 64
     }
 }

@@ -2,12 +2,15 @@
 // host's drawing loader and lists each block defined there as a type of object (in use when model
 // space inserts it; inside the blocks it inserts with ExtractNestedBlocks, inside external references
 // with ExtractBlocksInXRefs), with its general properties and its attributes; other entities are
-// listed by their class. Types of the same name from several drawings are one type.
+// listed by their class (lines and circles with their geometry). Types of the same name from several
+// drawings are one type. An extraction reads the selected properties of each object of a selected
+// type into a table, one row an object.
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DataExtraction
 {
@@ -17,6 +20,19 @@ namespace Autodesk.AutoCAD.DataExtraction
             "Position.X", "Position.Y", "Position.Z", "Normal.X", "Normal.Y", "Normal.Z", "Rotation", "ScaleFactors.X", "ScaleFactors.Y", "ScaleFactors.Z" };
 
         private static readonly string[] EntityProperties = { "AcDxObjectTypeName", "Color", "Layer", "Linetype", "LineWeight", "PlotStyleName" };
+
+        private static readonly Dictionary<Type, string[]> Geometry = new Dictionary<Type, string[]>
+        {
+            { typeof(Line), new[] { "StartPoint.X", "StartPoint.Y", "StartPoint.Z", "EndPoint.X", "EndPoint.Y", "EndPoint.Z", "Length" } },
+            { typeof(Circle), new[] { "Center.X", "Center.Y", "Center.Z", "Radius", "Diameter", "Circumference", "Area" } },
+            { typeof(BlockReference), new[] { "Position.X", "Position.Y", "Position.Z", "Normal.X", "Normal.Y", "Normal.Z", "Rotation", "ScaleFactors.X", "ScaleFactors.Y", "ScaleFactors.Z" } },
+        };
+
+        public event DxProgressHandler OnProgress;
+
+        public event DxErrorHandler OnError;
+
+        public System.Data.DataTable ExtractedData { get; private set; }
 
         internal DxDrawingDataExtractor()
         {
@@ -29,12 +45,12 @@ namespace Autodesk.AutoCAD.DataExtraction
         public bool DiscoverTypesAndProperties(string rootPath)
         {
             DiscoveredTypesAndProperties.Clear();
-            foreach (IDxFileReference file in Settings.DrawingList.Files)
+            foreach (string file in Drawings(rootPath))
             {
                 Database db;
                 try
                 {
-                    db = Database.Read(file.Resolve(rootPath));
+                    db = Open(file);
                 }
                 catch (System.Exception ex) when (ex is IOException || ex is FormatException || ex is UnauthorizedAccessException)
                 {
@@ -87,9 +103,135 @@ namespace Autodesk.AutoCAD.DataExtraction
             if (found == null)
             {
                 DiscoveredTypesAndProperties.Add(found = new DxTypeDescriptor(type, name));
-                found.PropertyList.AddRange(properties.Select(p => new DxPropertyDescriptor(p, p.Replace('.', ' '))));
+                string[] geometry = Geometry.TryGetValue(type, out string[] g) ? g : new string[0];
+                found.PropertyList.AddRange(properties.Select(p => geometry.Contains(p) ? new DxPropertyDescriptor(p, p.Replace('.', ' '), "Geometry", typeof(double))
+                    : new DxPropertyDescriptor(p, p.Replace('.', ' '))));
+                found.PropertyList.AddRange(geometry.Where(p => !properties.Contains(p)).Select(p => new DxPropertyDescriptor(p, p.Replace('.', ' '), "Geometry", typeof(double))));
             }
             return found;
+        }
+
+        /// <summary>The drawings of the list: its files, then those of its folders.</summary>
+        private IEnumerable<string> Drawings(string rootPath)
+        {
+            foreach (IDxFileReference file in Settings.DrawingList.Files)
+                yield return file.Resolve(rootPath);
+            foreach (IDxFolder folder in Settings.DrawingList.Folders)
+                foreach (string file in ((DxFolder)folder).Drawings(rootPath))
+                    yield return file;
+        }
+
+        /// <summary>The open drawing itself when it is the file, else the file read.</summary>
+        private static Database Open(string file)
+        {
+            Database working = HostApplicationServices.WorkingDatabase;
+            if (working != null && working.Filename.Length > 0 && string.Equals(Path.GetFullPath(file), working.Filename, StringComparison.OrdinalIgnoreCase))
+                return working;
+            return Database.Read(file);
+        }
+
+        /// <summary>True when the drawings of the last scan share their units (INSUNITS).</summary>
+        public bool IsDrawingHaveSameUnits()
+        {
+            var units = new HashSet<UnitsValue>();
+            foreach (string file in Drawings(Environment.CurrentDirectory))
+                try
+                {
+                    units.Add(Open(file).Insunits);
+                }
+                catch (System.Exception ex) when (ex is IOException || ex is FormatException || ex is UnauthorizedAccessException)
+                {
+                }
+            return units.Count <= 1;
+        }
+
+        public bool ExtractData(string rootPath)
+        {
+            var table = new System.Data.DataTable("Extraction");
+            table.Columns.Add("AcDxObjectTypeGlobalName", typeof(string));
+            table.Columns.Add("AcDxObjectTypeName", typeof(string));
+            foreach (var column in Settings.Columns)
+                if (!table.Columns.Contains(column.Value))
+                {
+                    IDxPropertyDescriptor p = DiscoveredTypesAndProperties.Where(t => t.GlobalName == column.Key).SelectMany(t => t.Properties).FirstOrDefault(d => d.GlobalName == column.Value);
+                    table.Columns.Add(column.Value, p?.PropertyType ?? typeof(string));
+                }
+            var files = Drawings(rootPath).ToList();
+            var selected = new HashSet<long>(Settings.SelectedObjects.Select(h => h.Value));
+            for (int i = 0; i < files.Count; i++)
+            {
+                var progress = new DxProgressEventArgs(files[i], i + 1, files.Count);
+                OnProgress?.Invoke(this, progress);
+                if (progress.CancelExport)
+                    return false;
+                Database db;
+                try
+                {
+                    db = Open(files[i]);
+                }
+                catch (System.Exception ex) when (ex is IOException || ex is FormatException || ex is UnauthorizedAccessException)
+                {
+                    OnError?.Invoke(this, new DxErrorEventArgs(files[i], ex.Message));
+                    continue;
+                }
+                foreach (ObjectId id in (BlockTableRecord)db.GetObject(db.CurrentSpaceId))
+                {
+                    if (selected.Count > 0 && !selected.Contains(id.Handle.Value))
+                        continue;
+                    var entity = db.GetObject(id) as Entity;
+                    string type = entity is BlockReference r ? r.Name : entity?.GetType().Name;
+                    var columns = Settings.Columns.Where(c => string.Equals(c.Key, type, StringComparison.OrdinalIgnoreCase)).Select(c => c.Value).ToList();
+                    if (entity == null || entity is AttributeDefinition || columns.Count == 0)
+                        continue;
+                    System.Data.DataRow row = table.NewRow();
+                    row["AcDxObjectTypeGlobalName"] = row["AcDxObjectTypeName"] = type;
+                    foreach (string property in columns)
+                        row[property] = Value(entity, property) ?? (object)DBNull.Value;
+                    table.Rows.Add(row);
+                }
+            }
+            ExtractedData = table;
+            return true;
+        }
+
+        /// <summary>The value of the property of the entity; null where it has none.</summary>
+        private static object Value(Entity e, string property)
+        {
+            switch (property)
+            {
+                case "AcDxObjectTypeName": return e is BlockReference r0 ? r0.Name : e.GetType().Name;
+                case "Layer": return e.Layer;
+                case "Color": return e.Color?.ToString() ?? "ByLayer";
+                case "Linetype": case "LineWeight": return "ByLayer";
+                case "PlotStyleName": return "ByColor";
+            }
+            string[] parts = property.Split('.');
+            Func<Point3d, object> axis = p => parts.Length < 2 ? null : parts[1] == "X" ? p.X : parts[1] == "Y" ? p.Y : parts[1] == "Z" ? (object)p.Z : null;
+            if (e is BlockReference r)
+            {
+                switch (parts[0])
+                {
+                    case "Position": return axis(r.Position);
+                    case "Normal": return axis(new Point3d(r.Normal.X, r.Normal.Y, r.Normal.Z));
+                    case "Rotation": return r.Rotation * 180 / Math.PI;
+                    case "ScaleFactors": return 1.0;
+                }
+                return r.Attributes.TryGetValue(property, out string value) ? value : null;
+            }
+            if (e is Line l)
+                return parts[0] == "StartPoint" ? axis(l.StartPoint) : parts[0] == "EndPoint" ? axis(l.EndPoint) : parts[0] == "Length" ? l.StartPoint.GetVectorTo(l.EndPoint).Length : (object)null;
+            if (e is Circle c)
+            {
+                switch (parts[0])
+                {
+                    case "Center": return axis(c.Center);
+                    case "Radius": return c.Radius;
+                    case "Diameter": return 2 * c.Radius;
+                    case "Circumference": return 2 * Math.PI * c.Radius;
+                    case "Area": return Math.PI * c.Radius * c.Radius;
+                }
+            }
+            return null;
         }
     }
 }

@@ -19,6 +19,9 @@ namespace Autodesk.AutoCAD.DataExtraction
         /// <summary>When not empty, a scan looks at these objects of model space only.</summary>
         public List<Handle> SelectedObjects { get; set; } = new List<Handle>();
 
+        /// <summary>The preview image of each block by name; the stand-in's drawings have none.</summary>
+        public Dictionary<string, System.Drawing.Bitmap> BlockToImageMap { get; } = new Dictionary<string, System.Drawing.Bitmap>();
+
         /// <summary>The selected columns: a type's global name and one of its properties' global name.</summary>
         internal List<KeyValuePair<string, string>> Columns { get; } = new List<KeyValuePair<string, string>>();
 

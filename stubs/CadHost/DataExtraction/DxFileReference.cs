@@ -7,18 +7,27 @@ namespace Autodesk.AutoCAD.DataExtraction
 {
     public sealed class DxFileReference : IDxFileReference
     {
-        private readonly string path;
+        private string path;
 
         public DxFileReference(string rootPath, string filePath)
         {
+            Set(rootPath, filePath);
+        }
+
+        /// <summary>Points the reference at another file (an empty one names none).</summary>
+        public void Set(string rootPath, string filePath)
+        {
             RootPath = rootPath ?? "";
+            path = "";
+            if (string.IsNullOrEmpty(filePath))
+                return;
             string full = Path.GetFullPath(Path.Combine(RootPath, filePath));
             string root = RootPath.Length == 0 ? "" : Path.GetFullPath(RootPath).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
             path = root.Length > 1 && full.StartsWith(root, StringComparison.OrdinalIgnoreCase) ? full.Substring(root.Length) : full;
         }
 
         /// <summary>The folder that the reference was made from.</summary>
-        internal string RootPath { get; }
+        internal string RootPath { get; private set; }
 
         public string Resolve(string rootPath)
         {

@@ -20,6 +20,9 @@ namespace Autodesk.AutoCAD.DataExtraction
 
         public IEnumerable<IDxPropertyDescriptor> Properties => PropertyList;
 
+        public IEnumerable<KeyValuePair<string, IDxPropertyDescriptor>> PropertyMap
+            => PropertyList.ConvertAll(p => new KeyValuePair<string, IDxPropertyDescriptor>(p.GlobalName, p));
+
         public string DisplayName { get; }
 
         public string GlobalName { get; }

@@ -12,6 +12,15 @@ namespace Autodesk.AutoCAD.DataExtraction
         FilePath = 8,
         FileReference = 16,
         Line = 32,
-        Header = 64
+        Header = 64,
+        /// <summary>The wizard's names: the objects themselves, blocks in references (and those nested in them).</summary>
+        IncludeObjects = 128,
+        IncludeReferences = ExtractBlocksInXRefs,
+        RecurseIntoReferences = ExtractNestedBlocks,
+        kAllBlockNestLevels = ExtractNestedBlocks,
+        kExtractFromXrefBlocks = ExtractBlocksInXRefs,
+        kCountXrefBlocks = 256,
+        /// <summary>Only model space is read, not the blocks' definitions.</summary>
+        kModelSpaceOnly = 512
     }
 }

@@ -12,5 +12,15 @@ namespace Autodesk.AutoCAD.DataExtraction
         bool DiscoverTypesAndProperties(string rootPath);
 
         List<IDxTypeDescriptor> DiscoveredTypesAndProperties { get; }
+
+        /// <summary>Reads the selected columns of the objects of the selected types from each drawing into ExtractedData;
+        /// false when the progress handler cancels.</summary>
+        bool ExtractData(string rootPath);
+
+        System.Data.DataTable ExtractedData { get; }
+
+        event DxProgressHandler OnProgress;
+
+        event DxErrorHandler OnError;
     }
 }

@@ -1,14 +1,18 @@
 // Stand-in for the CAD system: the drawings (and folders of drawings) that an extraction reads.
-using System.Collections.Generic;
-
 namespace Autodesk.AutoCAD.DataExtraction
 {
     public interface IDxFileList
     {
-        IEnumerable<IDxFileReference> Files { get; }
+        IDxFileReference[] Files { get; }
 
-        IEnumerable<IDxFolder> Folders { get; }
+        IDxFolder[] Folders { get; }
 
         void AddFile(IDxFileReference file);
+
+        void AddFolder(IDxFolder folder);
+
+        void RemoveFile(IDxFileReference file);
+
+        void RemoveFolder(IDxFolder folder);
     }
 }

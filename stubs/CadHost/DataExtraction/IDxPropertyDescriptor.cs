@@ -8,6 +8,12 @@ namespace Autodesk.AutoCAD.DataExtraction
 
         string GlobalName { get; }
 
-        string DisplayName { get; }
+        string DisplayName { get; set; }
+
+        /// <summary>The group that the wizard lists the property under (General, Geometry, Attribute).</summary>
+        string Category { get; }
+
+        /// <summary>The type of the property's values.</summary>
+        System.Type PropertyType { get; }
     }
 }

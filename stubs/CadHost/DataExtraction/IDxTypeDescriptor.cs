@@ -14,6 +14,9 @@ namespace Autodesk.AutoCAD.DataExtraction
 
         IEnumerable<IDxPropertyDescriptor> Properties { get; }
 
+        /// <summary>The properties by their global names.</summary>
+        IEnumerable<KeyValuePair<string, IDxPropertyDescriptor>> PropertyMap { get; }
+
         string DisplayName { get; }
 
         string GlobalName { get; }

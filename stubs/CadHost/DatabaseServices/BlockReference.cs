@@ -22,6 +22,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId BlockTableRecord { get; }
 
+        /// <summary>The values of the block's attributes, by tag.</summary>
+        internal System.Collections.Generic.Dictionary<string, string> Attributes { get; private set; } = new System.Collections.Generic.Dictionary<string, string>();
+
+        internal override void CopyCollections()
+        {
+            Attributes = new System.Collections.Generic.Dictionary<string, string>(Attributes);
+        }
+
         /// <summary>The name of the block inserted.</summary>
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 

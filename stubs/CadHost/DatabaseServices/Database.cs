@@ -16,6 +16,9 @@
 //                                            an application's group, 1000 is a string
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
+//   LINE, CIRCLE                             lines and circles in model space (see Line and Circle)
+//   ATTRIB <insert handle> <tag> <value>     the value of an attribute of a block reference
+//   DATALINK, TABLE, CELL, CELLLINK          data links and tables (see DataLink and Table)
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -35,6 +38,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VTFPS", 7.0 },
             { "INSUNITS", (short)1 },
             { "CMLSTYLE", "STANDARD" },
+            { "BLOCKEDITOR", (short)0 },
+            { "CVPORT", (short)2 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -55,6 +60,49 @@ namespace Autodesk.AutoCAD.DatabaseServices
             EnterStyle(new MlineStyle { Name = "STANDARD", Elements = { { new MlineStyleElement(0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false },
                 { new MlineStyleElement(-0.5, Colors.Color.FromColor(System.Drawing.Color.White)), false } } }, 0x18);
             TransactionManager = new TransactionManager(this);
+        }
+
+        /// <summary>The full path of the drawing's file; "" for a drawing never saved.</summary>
+        public string Filename { get; private set; } = "";
+
+        public DataLinkManager DataLinkManager => new DataLinkManager(this);
+
+        private ObjectId tableStyles;
+
+        /// <summary>The table styles, with Standard (made when first asked for).</summary>
+        public ObjectId TableStyleDictionaryId
+        {
+            get
+            {
+                if (tableStyles.IsNull)
+                {
+                    var dictionary = new DBDictionary();
+                    tableStyles = AddObject(dictionary, 0);
+                    dictionary.SetAt("Standard", new TableStyle());
+                }
+                return tableStyles;
+            }
+        }
+
+        /// <summary>The current table style: Standard.</summary>
+        public ObjectId Tablestyle => ((DBDictionary)GetObject(TableStyleDictionaryId)).GetAt("Standard");
+
+        /// <summary>Model space is shown: the UCS is the world's.</summary>
+        public bool TileMode => true;
+
+        public Vector3d Ucsxdir => new Vector3d(1, 0, 0);
+
+        public Vector3d Ucsydir => new Vector3d(0, 1, 0);
+
+        public Vector3d Pucsxdir => Ucsxdir;
+
+        public Vector3d Pucsydir => Ucsydir;
+
+        /// <summary>The layer of the name, made when first asked for.</summary>
+        internal ObjectId LayerFor(string name)
+        {
+            DBObject layer = objects.Values.FirstOrDefault(o => o is LayerTableRecord l && string.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase));
+            return layer?.ObjectId ?? AddObject(new LayerTableRecord { Name = name }, 0);
         }
 
         /// <summary>The space that commands work in: model space.</summary>
@@ -182,7 +230,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal static Database Read(string path)
         {
-            var db = new Database();
+            var db = new Database { Filename = Path.GetFullPath(path) };
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -239,6 +287,31 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         m.Vertices.AddRange(parts.Skip(3).Select(ReadPoint));
                         db.AddEntity(m, ReadHandle(parts[1]), null);
                     }
+                    else if (kind == "LINE" && parts.Length == 5)
+                        db.AddEntity(new Line { Layer = parts[2], StartPoint = ReadPoint(parts[3]), EndPoint = ReadPoint(parts[4]) }, ReadHandle(parts[1]), null);
+                    else if (kind == "CIRCLE" && parts.Length == 5)
+                        db.AddEntity(new Circle { Layer = parts[2], Center = ReadPoint(parts[3]), Radius = double.Parse(parts[4], CultureInfo.InvariantCulture) }, ReadHandle(parts[1]), null);
+                    else if (kind == "ATTRIB" && parts.Length >= 3)
+                        ((BlockReference)db.GetObject(new ObjectId(db, ReadHandle(parts[1])))).Attributes[parts[2].ToUpperInvariant()] =
+                            parts.Length > 3 ? line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] : "";
+                    else if (kind == "DATALINK" && parts.Length >= 4)
+                        db.AddObject(new DataLink { Name = parts[2], ConnectionString = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] }, ReadHandle(parts[1]));
+                    else if (kind == "TABLE" && parts.Length == 6)
+                    {
+                        var t = new Table { Position = ReadPoint(parts[2]), TableStyle = db.Tablestyle };
+                        t.SetSize(int.Parse(parts[3], CultureInfo.InvariantCulture), int.Parse(parts[4], CultureInfo.InvariantCulture));
+                        db.AddEntity(t, ReadHandle(parts[1]), null);
+                    }
+                    else if ((kind == "CELL" || kind == "CELLLINK") && parts.Length >= 4)
+                    {
+                        var t = (Table)db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        int row = int.Parse(parts[2], CultureInfo.InvariantCulture), column = int.Parse(parts[3], CultureInfo.InvariantCulture);
+                        string value = parts.Length > 4 ? line.Split(new[] { ' ', '\t' }, 5, StringSplitOptions.RemoveEmptyEntries)[4] : "";
+                        if (kind == "CELL")
+                            t.SetText(row, column, value);
+                        else
+                            t.SetLink(row, column, new ObjectId(db, ReadHandle(value)));
+                    }
                     else if (kind == "ATTDEF" && parts.Length == 4)
                         db.AddEntity(new AttributeDefinition { Tag = parts[3].ToUpperInvariant() }, ReadHandle(parts[1]), parts[2]);
                     else if (kind == "XDATA" && parts.Length >= 4)
@@ -257,7 +330,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 {
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
-                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT or MLINE");
+                        + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
+                        + "LINE <handle> <layer> <start> <end>, CIRCLE <handle> <layer> <center> <radius>, ATTRIB <insert handle> <tag> <value>, "
+                        + "DATALINK <handle> <name> <connection>, TABLE <handle> <position> <rows> <columns> <style>, CELL or CELLLINK <table handle> <row> <column> <text or link handle>");
                 }
             }
             foreach (var pair in xdata)
@@ -280,6 +355,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("BLOCK " + b.ObjectId.Handle + " " + b.Name + (b.IsFromExternalReference ? " XREF" : ""));
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
+                foreach (DataLink link in objects.Values.OfType<DataLink>().Where(l => !l.IsErased))
+                    w.WriteLine("DATALINK " + link.ObjectId.Handle + " " + link.Name.Replace(' ', '_') + " " + link.ConnectionString);
                 foreach (BlockTableRecord b in blocks)
                     foreach (Entity e in b.Entities.Select(GetObject))
                     {
@@ -296,6 +373,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
                                 + Pt(s.Min.X, s.Min.Y, s.Min.Z) + " " + Pt(s.Max.X, s.Max.Y, s.Max.Z) + " " + s.Shape);
                         else if (e is AttributeDefinition a)
                             w.WriteLine(a.Write(b.Name));
+                        else if (e is Line l)
+                            w.WriteLine("LINE " + l.ObjectId.Handle + " " + l.Layer + " " + Pt(l.StartPoint.X, l.StartPoint.Y, l.StartPoint.Z) + " " + Pt(l.EndPoint.X, l.EndPoint.Y, l.EndPoint.Z));
+                        else if (e is Circle c)
+                            w.WriteLine("CIRCLE " + c.ObjectId.Handle + " " + c.Layer + " " + Pt(c.Center.X, c.Center.Y, c.Center.Z) + " " + Num(c.Radius));
+                        else if (e is Table t && !t.IsErased)
+                            foreach (string record in t.Records(((TableStyle)GetObject(t.TableStyle)).Name))
+                                w.WriteLine(record);
+                        if (e is BlockReference withAttributes)
+                            foreach (var attribute in withAttributes.Attributes)
+                                w.WriteLine("ATTRIB " + e.ObjectId.Handle + " " + attribute.Key + " " + attribute.Value);
                         foreach (TypedValue v in e.XData?.AsArray() ?? new TypedValue[0])
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }

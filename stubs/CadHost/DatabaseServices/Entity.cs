@@ -12,6 +12,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Color Color { get; set; }
 
+        public string Layer { get; set; } = "0";
+
         public void Highlight()
         {
             Show(ObjectId.Handle.ToString());

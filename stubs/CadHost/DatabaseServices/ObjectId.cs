@@ -11,7 +11,25 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Handle = new Handle(handle);
         }
 
+        /// <summary>An id made from a native pointer: the stand-in has none, so it is the null id.</summary>
+        public ObjectId(System.IntPtr pointer)
+        {
+            Database = null;
+            Handle = new Handle(0);
+        }
+
         public static ObjectId Null => default(ObjectId);
+
+        public bool IsErased
+        {
+            get
+            {
+                ObjectId id = this;
+                return !IsNull && Database.Objects.Any(o => o.ObjectId == id && o.IsErased);
+            }
+        }
+
+        public bool IsEffectivelyErased => IsErased;
 
         public bool IsNull => Database == null;
 

@@ -8,6 +8,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly List<ObjectId> ids = new List<ObjectId>();
 
+        public ObjectIdCollection()
+        {
+        }
+
+        public ObjectIdCollection(ObjectId[] values)
+        {
+            ids.AddRange(values);
+        }
+
+        public ObjectId this[int index] => ids[index];
+
         public int Add(ObjectId value)
         {
             ids.Add(value);

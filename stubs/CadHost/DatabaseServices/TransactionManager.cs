@@ -15,6 +15,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal Database Database { get; }
 
+        /// <summary>Notes the new object in the innermost open transaction.</summary>
+        public void AddNewlyCreatedDBObject(DBObject obj, bool add)
+        {
+            TopTransaction?.AddNewlyCreatedDBObject(obj, add);
+        }
+
         public Transaction StartTransaction()
         {
             var t = new Transaction(this);

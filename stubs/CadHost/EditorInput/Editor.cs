@@ -58,6 +58,41 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
+        /// <summary>The objects selected before the command (the pickfirst set); set by the host's context menu.</summary>
+        internal ObjectId[] Implied { get; set; } = new ObjectId[0];
+
+        public PromptSelectionResult SelectImplied()
+        {
+            return Implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(Implied));
+        }
+
+        /// <summary>The pickfirst set when there is one (it is then cleared), else a selection prompt.</summary>
+        public PromptSelectionResult GetSelection()
+        {
+            PromptSelectionResult implied = SelectImplied();
+            Implied = new ObjectId[0];
+            return implied.Status == PromptStatus.OK ? implied : GetSelection(new PromptSelectionOptions());
+        }
+
+        public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
+        {
+            return GetSelection(options);
+        }
+
+        /// <summary>Drags the jig's entity: the point that places it is typed.</summary>
+        public PromptResult Drag(EntityJig jig)
+        {
+            return new PromptResult(jig.Run(this), null);
+        }
+
+        public PromptResult GetString(PromptStringOptions options)
+        {
+            string answer = Ask(options.Message + (string.IsNullOrEmpty(options.DefaultValue) ? "" : " <" + options.DefaultValue + ">") + ": ");
+            if (answer == null)
+                return new PromptResult(PromptStatus.Cancel, null);
+            return new PromptResult(PromptStatus.OK, answer.Length == 0 ? options.DefaultValue : answer);
+        }
+
         public PromptResult GetString(string message)
         {
             string answer = Ask(message + ": ");

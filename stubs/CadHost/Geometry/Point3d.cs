@@ -20,6 +20,14 @@ namespace Autodesk.AutoCAD.Geometry
 
         internal double Z { get; }
 
+        public static bool operator ==(Point3d a, Point3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
+
+        public static bool operator !=(Point3d a, Point3d b) => !(a == b);
+
+        public override bool Equals(object obj) => obj is Point3d p && p == this;
+
+        public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
+
         public Vector3d GetVectorTo(Point3d point)
         {
             return new Vector3d(point.X - X, point.Y - Y, point.Z - Z);

@@ -36,7 +36,7 @@ namespace Autodesk.AutoCAD.Geometry
             return X * v.X + Y * v.Y + Z * v.Z;
         }
 
-        internal Vector3d CrossProduct(Vector3d v)
+        public Vector3d CrossProduct(Vector3d v)
         {
             return new Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X);
         }

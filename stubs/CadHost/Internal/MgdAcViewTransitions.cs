@@ -7,7 +7,7 @@ namespace Autodesk.AutoCAD.Internal
 {
     public static class MgdAcViewTransitions
     {
-        private static Database Db => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database;
+        private static DatabaseServices.Database Db => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database;
 
         public static void GetSettings(ref bool enable2d, ref bool enable3d, ref bool enableDuringScripts, ref uint timeMs, ref double fps)
         {

@@ -32,7 +32,7 @@ namespace Autodesk.AutoCAD.Internal
         /// <summary>A style that a multiline of the drawing uses may not be changed, renamed or deleted.</summary>
         public static bool IsStyleAlterable(string name)
         {
-            Database db = Doc.Database;
+            DatabaseServices.Database db = Doc.Database;
             return !db.Objects.OfType<Mline>().Any(m => !m.IsErased && string.Equals(((MlineStyle)db.GetObject(m.Style)).Name, name, StringComparison.OrdinalIgnoreCase));
         }
 

@@ -5,6 +5,7 @@ namespace Autodesk.AutoCAD.Runtime
     public enum CommandFlags
     {
         Modal = 0,
-        Transparent = 1
+        Transparent = 1,
+        NoBlockEditor = 0x8000000
     }
 }

@@ -12,6 +12,12 @@ namespace Autodesk.AutoCAD.Runtime
             GlobalName = globalName;
         }
 
+        /// <summary>With the help topic, which the stand-in has no use for.</summary>
+        public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags, string helpTopic)
+            : this(groupName, globalName, localizedNameId, flags)
+        {
+        }
+
         /// <summary>With a context menu type and a help file and topic, which the stand-in has no use for.</summary>
         public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags, Type contextMenuExtensionType, string helpFileName, string helpTopic)
             : this(groupName, globalName, localizedNameId, flags)

@@ -23,6 +23,12 @@ namespace Autodesk.AutoCAD.Runtime
             return true;
         }
 
+        /// <summary>Loads a native module: there are none here, so it is only listed as loaded.</summary>
+        public void LoadModule(string fileName, bool printErrors, bool workOnFailure)
+        {
+            LoadApp(fileName, printErrors, false);
+        }
+
         public bool UnloadApp(string fileName, bool printErrors)
         {
             return loaded.RemoveAll(n => string.Equals(n, fileName, StringComparison.OrdinalIgnoreCase)) > 0;

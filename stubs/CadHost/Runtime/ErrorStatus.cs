@@ -4,6 +4,8 @@ namespace Autodesk.AutoCAD.Runtime
     public enum ErrorStatus
     {
         NullObjectId = 5,
+        FileNotFound = 81,
+        NoDocument = 156,
         WrongObjectType = 6,
         InvalidDxfCode = 35,
         KeyNotFound = 52,

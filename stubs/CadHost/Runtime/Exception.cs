@@ -6,6 +6,9 @@ namespace Autodesk.AutoCAD.Runtime
         public Exception(ErrorStatus errorStatus)
             : base("e" + errorStatus)
         {
+            ErrorStatus = errorStatus;
         }
+
+        public ErrorStatus ErrorStatus { get; }
     }
 }

@@ -4,5 +4,8 @@ namespace Autodesk.AutoCAD.Runtime
     public static class SystemObjects
     {
         public static DynamicLinker DynamicLinker { get; } = new DynamicLinker();
+
+        /// <summary>The host's services by name: those of the modules loaded (the stand-in's table and data link modules are its own).</summary>
+        public static System.Collections.Generic.HashSet<string> ServiceDictionary { get; } = new System.Collections.Generic.HashSet<string> { "AcadAcTable", "AcadDataLink" };
     }
 }

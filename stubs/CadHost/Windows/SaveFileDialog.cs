@@ -16,13 +16,20 @@ namespace Autodesk.AutoCAD.Windows
                 FileName = defaultName,
                 DefaultExt = extension,
                 Filter = "*." + extension + "|*." + extension,
-                AddExtension = true
+                AddExtension = true,
+                OverwritePrompt = (flags & SaveFileDialogFlags.DoNotWarnIfFileExist) == 0
             };
         }
 
         [System.Flags]
         public enum SaveFileDialogFlags
         {
+            None = 0,
+            DoNotWarnIfFileExist = 1,
+            PromptOverwrite = 2,
+            NoUrls = 4,
+            NoFtpSites = 8,
+            SetFilenameForLegacyTable = 16
         }
 
         public string Filename => dialog.FileName;

@@ -9,5 +9,8 @@ namespace Autodesk.AutoCAD.Windows
         }
 
         public string Text { get; }
+
+        /// <summary>The stand-in's windows are not native: no handle.</summary>
+        public System.IntPtr Handle => System.IntPtr.Zero;
     }
 }

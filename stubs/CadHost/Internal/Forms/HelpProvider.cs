@@ -9,13 +9,21 @@ namespace Autodesk.AutoCAD.Internal.Forms
         public string HelpTopic { get; set; }
 
         /// <summary>F1 on the control shows the control's topic.</summary>
-        public void Add(Control control, string helpId)
+        public void Add(System.ComponentModel.Component component, string helpId)
         {
+            if (!(component is Control control))
+                return;
             control.HelpRequested += (s, e) =>
             {
                 Autodesk.AutoCAD.ApplicationServices.Application.InvokeHelp(null, helpId);
                 e.Handled = true;
             };
+        }
+
+        /// <summary>The control's tooltip.</summary>
+        public void SetToolTip(Control control, string text)
+        {
+            new ToolTip().SetToolTip(control, text);
         }
 
         public void InvokeHelp()

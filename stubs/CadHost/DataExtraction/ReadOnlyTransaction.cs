@@ -1,0 +1,27 @@
+// Stand-in for the CAD system: a transaction that only reads the drawing.
+using System;
+using Autodesk.AutoCAD.DatabaseServices;
+
+namespace Autodesk.AutoCAD.DataExtraction
+{
+    public sealed class ReadOnlyTransaction : IDisposable
+    {
+        private readonly Database database;
+
+        public ReadOnlyTransaction(Database database)
+        {
+            this.database = database;
+        }
+
+        public DBObject GetObject(ObjectId id)
+        {
+            if (id.IsNull)
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectId);
+            return id.Database.GetObject(id);
+        }
+
+        public void Dispose()
+        {
+        }
+    }
+}

@@ -1,0 +1,10 @@
+// Stand-in for the CAD system: whether an object scales with the annotation scale.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public enum AnnotativeStates
+    {
+        NotApplicable = 0,
+        True = 1,
+        False = 2
+    }
+}

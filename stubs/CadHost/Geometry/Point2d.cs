@@ -1,0 +1,16 @@
+// Stand-in for the CAD system: a point in a plane.
+namespace Autodesk.AutoCAD.Geometry
+{
+    public struct Point2d
+    {
+        public Point2d(double x, double y)
+        {
+            X = x;
+            Y = y;
+        }
+
+        public double X { get; }
+
+        public double Y { get; }
+    }
+}
