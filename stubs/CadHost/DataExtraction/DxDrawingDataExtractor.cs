@@ -115,9 +115,10 @@ namespace Autodesk.AutoCAD.DataExtraction
         private IEnumerable<string> Drawings(string rootPath)
         {
             foreach (IDxFileReference file in Settings.DrawingList.Files)
-                yield return file.Resolve(rootPath);
+                if (file.Resolve(rootPath).Length > 0)
+                    yield return file.Resolve(rootPath);
             foreach (IDxFolder folder in Settings.DrawingList.Folders)
-                foreach (string file in ((DxFolder)folder).Drawings(rootPath))
+                foreach (string file in ((DxFolder)folder).Drawings(rootPath).Where(f => f.Length > 0))
                     yield return file;
         }
 

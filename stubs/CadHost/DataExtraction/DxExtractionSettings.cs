@@ -163,7 +163,7 @@ namespace Autodesk.AutoCAD.DataExtraction
 
         private static DxFileReference Rebase(IDxFileReference file, string root)
         {
-            return new DxFileReference(root, file.Resolve((file as DxFileReference)?.RootPath ?? root));
+            return new DxFileReference(root, ((DxFileReference)file).FullPath(((DxFileReference)file).RootPath));
         }
 
         public void Save(string fileName)

@@ -31,7 +31,21 @@ namespace Autodesk.AutoCAD.DataExtraction
 
         public string Resolve(string rootPath)
         {
-            return Path.GetFullPath(Path.Combine(rootPath ?? "", path));
+            if (path.Length == 0)
+                return "";
+            foreach (string root in new[] { rootPath ?? "", RootPath })
+            {
+                string full = Path.GetFullPath(Path.Combine(root, path));
+                if (File.Exists(full) || Directory.Exists(full))
+                    return full;
+            }
+            return "";
+        }
+
+        /// <summary>The full path that the reference names, whether or not the file is there.</summary>
+        internal string FullPath(string rootPath)
+        {
+            return path.Length == 0 ? "" : Path.GetFullPath(Path.Combine(rootPath ?? "", path));
         }
 
         /// <summary>The reference as the template holds it.</summary>

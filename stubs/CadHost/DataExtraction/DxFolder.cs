@@ -34,7 +34,10 @@ namespace Autodesk.AutoCAD.DataExtraction
 
         public IEnumerator<FileInfo> GetEnumerator(string rootPath)
         {
-            var dir = new DirectoryInfo(Folder.Resolve(rootPath));
+            string folder = Folder.Resolve(rootPath);
+            if (folder.Length == 0)
+                return Enumerable.Empty<FileInfo>().GetEnumerator();
+            var dir = new DirectoryInfo(folder);
             if (!dir.Exists)
                 return Enumerable.Empty<FileInfo>().GetEnumerator();
             string pattern = UsingWildcard && !string.IsNullOrEmpty(WildcardPattern) ? WildcardPattern : "*.dwg";

@@ -387,8 +387,8 @@ namespace Autodesk.AutoCAD.DataExtraction
                 pendingSort = value;
             else if (kind == "RCOLUMN")
             {
-                string[] f = value.Split('\t');
-                if (f.Length < 8)
+                string[] f = (value + "\t\t\t\t\t\t\t").Split('\t'); // the template's lines are trimmed: empty last fields are gone
+                if (f[0].Length == 0)
                     return false;
                 columns.Add(new DxColumn2(f[0], f[4], Format(typeof(string))) { Flags = (DxColumn2Flags)int.Parse(f[1], CultureInfo.InvariantCulture),
                     CombineMode = (DxCombineMode)int.Parse(f[2], CultureInfo.InvariantCulture), SubTotalMode = (DxSubTotalMode)int.Parse(f[3], CultureInfo.InvariantCulture),

@@ -1,0 +1,102 @@
+using System;
+using System.IO;
+using CadHostTests;
+using Xunit;
+
+namespace DataExtractionWizard.Tests
+{
+    /// <summary>
+    /// -DATAEXTRACTION runs through the CadHost runner on two drawings made for it (doors and a
+    /// window with attributes, lines and circles): the template's answers are the lines of the input.
+    /// </summary>
+    public class DataExtractionTests : IDisposable
+    {
+        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
+        static readonly string Plugin = Path.Combine(Dir, "Autodesk.AutoCAD.DataExtractionWizard.dll");
+        readonly string work = Path.Combine(Path.GetTempPath(), "p021-" + Guid.NewGuid().ToString("N"));
+
+        public DataExtractionTests()
+        {
+            Directory.CreateDirectory(Path.Combine(work, "dwgs"));
+            File.Copy(Path.Combine(Dir, "doors-a.dwg"), Path.Combine(work, "dwgs", "a.dwg"));
+            File.Copy(Path.Combine(Dir, "doors-b.dwg"), Path.Combine(work, "dwgs", "b.dwg"));
+            File.WriteAllText(Path.Combine(work, "host.dwg"), "SYSVAR INSUNITS 4\n");
+        }
+
+        public void Dispose()
+        {
+            Directory.Delete(work, true);
+        }
+
+        /// <summary>A template of the doors and windows of the drawings, output to out.csv beside it.</summary>
+        string Template(string name, string drawingB = "dwgs/b.dwg", string extra = "")
+        {
+            string path = Path.Combine(work, name);
+            File.WriteAllText(path, "TYPE DOOR\nTYPE WINDOW\nPROPERTY WIDTH\nPROPERTY MAKER\nFILE dwgs/a.dwg\nFILE " + drawingB + "\n"
+                + "OUTPUT OuputFlags ExportFile\nOUTPUT FileName " + Path.Combine(work, "out.csv") + "\nOUTPUT FileOutputType CSV_SYSTEMDEFAULT\n" + extra);
+            return path;
+        }
+
+        string Run(string input)
+        {
+            var run = HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "-DATAEXTRACTION" }, input, false);
+            Assert.Equal(0, run.code);
+            return run.output;
+        }
+
+        string Csv => File.ReadAllText(Path.Combine(work, "out.csv")).Replace("\r", "");
+
+        [Fact]
+        public void CommandLineExtractsTheTemplatesBlocksFromBothDrawingsIntoCsv()
+        {
+            string output = Run(Template("doors.dxex") + "\n");
+
+            Assert.Contains("The data was written to", output);
+            Assert.Equal("Count,Name,WIDTH,MAKER\n2,DOOR,900,Acme\n1,WINDOW,1200,\n1,DOOR,800,Bolt\n", Csv);
+        }
+
+        [Fact]
+        public void OlderTemplateIsSavedAsDxexThatASecondRunLoads()
+        {
+            string dxex = Path.Combine(work, "saved.dxex");
+            Run(Template("doors.dxe") + "\n" + dxex + "\n");
+            string first = Csv;
+            File.Delete(Path.Combine(work, "out.csv"));
+
+            Run(dxex + "\n");
+
+            Assert.Contains("FILE dwgs" + Path.DirectorySeparatorChar + "b.dwg", File.ReadAllText(dxex));
+            Assert.Equal(first, Csv);
+        }
+
+        [Fact]
+        public void RefinedReportKeepsIdenticalRowsApartSortsAndFilters()
+        {
+            Run(Template("refined.dxex", extra: "RAGGREGATE 0\nRSORT [WIDTH] DESC\nRCOLUMN AcDxCount\t1\t0\t0\tCount\nRCOLUMN AcDxObjectTypeName\t0\t0\t0\tName\n"
+                + "RCOLUMN WIDTH\t0\t0\t0\tWidth\t([WIDTH]<>'1200')\nRCOLUMN MAKER\t0\t0\t0\tMaker\n") + "\n");
+
+            Assert.Equal("Name,Width,Maker\nDOOR,900,Acme\nDOOR,900,Acme\nDOOR,800,Bolt\n", Csv);
+        }
+
+        [Fact]
+        public void TemplateWithAMissingDrawingIsRefusedAndAMissingTemplateAskedAgain()
+        {
+            string output = Run("nothere.dxex\n" + Template("missing.dxex", "dwgs/missing.dwg") + "\n");
+
+            Assert.Contains("The name is not valid.", output);
+            Assert.Contains("The template names drawings that are not found.", output);
+            Assert.False(File.Exists(Path.Combine(work, "out.csv")));
+        }
+
+        [Fact]
+        public void ExistingOutputFileIsKeptWhenOverwriteIsDeclined()
+        {
+            File.WriteAllText(Path.Combine(work, "out.csv"), "old");
+
+            string output = Run(Template("doors.dxex") + "\nNo\n");
+
+            Assert.Contains("Overwrite it?", output);
+            Assert.Equal("old", Csv);
+        }
+    }
+}
