@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Windows.Forms;
 using CadHostTests;
 using Xunit;
 
@@ -45,6 +47,41 @@ namespace DataExtractionWizard.Tests
         }
 
         string Csv => File.ReadAllText(Path.Combine(work, "out.csv")).Replace("\r", "");
+
+        static Control[] All(Control parent) => parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c))).ToArray();
+
+        /// <summary>Clicks the button of the form whose text (without its mnemonic) is the text.</summary>
+        static Action<Form> Click(string text) => f => All(f).OfType<Button>().First(b => b.Text.Replace("&", "") == text).PerformClick();
+
+        /// <summary>Types the file name into the file dialog and saves.</summary>
+        static Action<Form> SaveAs(string file) => f =>
+        {
+            All(f).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = file;
+            Click("Save")(f);
+        };
+
+        [Fact]
+        public void ContextMenuUpgradesALegacyTableToOneLinkedToASavedTemplate()
+        {
+            string drawing = Path.Combine(work, "legacy.dwg");
+            File.WriteAllText(drawing, "REGAPP ACDXLEGACY\nTABLE 300 20,20,0 3 3 Standard\nCELL 300 0 0 Doors\nCELL 300 2 1 DOOR\nXDATA 300 1001 ACDXLEGACY\n"
+                + "XDATA 300 1000 TYPE DOOR\nXDATA 300 1000 PROPERTY WIDTH\nXDATA 300 1000 FILE dwgs/a.dwg\nXDATA 300 1000 FILE dwgs/b.dwg\nXDATA 300 1000 OUTPUT TableTitle Doors\n");
+            string dxex = Path.Combine(work, "upgraded.dxex");
+
+            var run = HostRun.Run(new[] { "--drawing", drawing, Plugin, "CONTEXTMENU" }, "300\n1\n", true, Click("Yes"), SaveAs(dxex));
+
+            Assert.Equal(0, run.code);
+            Assert.Equal(0, run.unused);
+            Assert.Contains("1 Data Extraction > Upgrade Data Extraction Table", run.output);
+            Assert.Contains("TYPE DOOR", File.ReadAllText(dxex));
+            Assert.Matches("DATALINK [0-9A-F]+ Data_Extraction_-_upgraded.dxex " + System.Text.RegularExpressions.Regex.Escape(dxex), run.drawing);
+            Assert.DoesNotContain("XDATA 300", run.drawing);
+            Assert.Contains("CELL 300 0 0 Doors", run.drawing);
+            Assert.Contains("CELL 300 1 0 Count", run.drawing);
+            Assert.Contains("CELL 300 2 1 DOOR", run.drawing);
+            Assert.Contains("CELL 300 2 2 900", run.drawing);
+            Assert.Contains("CELL 300 3 2 800", run.drawing);
+        }
 
         [Fact]
         public void CommandLineExtractsTheTemplatesBlocksFromBothDrawingsIntoCsv()

@@ -1,6 +1,6 @@
 // Stand-in for the CAD system: the data link adapter of data extraction: a linked table's data is the
 // output table of the extraction that the link's template (its connection string) describes, run
-// again over its drawings.
+// again over its drawings (the template's selected properties of its selected types).
 using System.Data;
 using System.IO;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -20,7 +20,12 @@ namespace Autodesk.AutoCAD.DataExtraction
             DxExtractionSettings settings = DxExtractionSettings.FromFile(file, true, false);
             IDxDrawingDataExtractor extractor = settings.DrawingDataExtractor;
             string root = Path.GetDirectoryName(Path.GetFullPath(file));
-            if (!extractor.DiscoverTypesAndProperties(root) || !extractor.ExtractData(root))
+            if (!extractor.DiscoverTypesAndProperties(root))
+                return null;
+            // As the wizard does before it extracts: the selected types' selected properties, with the object's name.
+            var properties = new System.Collections.Generic.List<string>(settings.WizardSettings.SelectedPropertyNames) { "AcDxObjectTypeName" };
+            extractor.Settings.SetSelectedTypesAndProperties(extractor.DiscoveredTypesAndProperties, settings.WizardSettings.SelectedTypeNames, properties);
+            if (!extractor.ExtractData(root))
                 return null;
             var report = settings.Report as DxReport ?? new DxReport(null, null);
             report.CreateReport(extractor.ExtractedData, extractor.DiscoveredTypesAndProperties);

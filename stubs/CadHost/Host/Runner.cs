@@ -2,6 +2,7 @@
 // through IExtensionApplication.Initialize, runs the named commands and LISP calls in turn, stops the
 // plug-ins with Terminate and, with --save, writes the drawing back. With --ribbon it makes the ribbon
 // items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
+// CONTEXTMENU opens the context menu of a picked object (see ContextMenu).
 //   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
 using System;
 using System.Collections.Generic;
@@ -129,6 +130,8 @@ namespace CadHost
                         ok = CallLisp(call, lisp, instances, output);
                     else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
                         ok = ribbon.Run(input, output);
+                    else if (call.Equals("CONTEXTMENU", StringComparison.OrdinalIgnoreCase))
+                        ok = ContextMenu.Run(input, output);
                     else if (commands.TryGetValue(call, out MethodInfo method))
                         ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
                     else
