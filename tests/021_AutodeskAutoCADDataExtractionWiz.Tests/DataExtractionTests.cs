@@ -67,10 +67,12 @@ namespace DataExtractionWizard.Tests
             File.WriteAllText(drawing, "REGAPP ACDXLEGACY\nTABLE 300 20,20,0 3 3 Standard\nCELL 300 0 0 Doors\nCELL 300 2 1 DOOR\nXDATA 300 1001 ACDXLEGACY\n"
                 + "XDATA 300 1000 TYPE DOOR\nXDATA 300 1000 PROPERTY WIDTH\nXDATA 300 1000 FILE dwgs/a.dwg\nXDATA 300 1000 FILE dwgs/b.dwg\nXDATA 300 1000 OUTPUT TableTitle Doors\n");
             string dxex = Path.Combine(work, "upgraded.dxex");
+            // The plug-in registers its menu once a process, as the host loads it once; the runs before this one ended it.
+            typeof(Autodesk.AutoCAD.DataExtractionWizard.MyApplication).GetField("m_menu", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
 
             var run = HostRun.Run(new[] { "--drawing", drawing, Plugin, "CONTEXTMENU" }, "300\n1\n", true, Click("Yes"), SaveAs(dxex));
 
-            Assert.Equal(0, run.code);
+            Assert.True(run.code == 0, run.output);
             Assert.Equal(0, run.unused);
             Assert.Contains("1 Data Extraction > Upgrade Data Extraction Table", run.output);
             Assert.Contains("TYPE DOOR", File.ReadAllText(dxex));
