@@ -305,6 +305,7 @@ namespace AcDxPublishUi.Tests
         public void ATemplatesDrawingTemplateStandsForTheOpenDrawingWhichTheScanReads()
         {
             Write("blocks.dxex", "EXTRACTFLAGS FileReference", "FILE plan.dwt", "TYPE DOOR");
+            Write("plan.dwt", "; a drawing template: a template's reference resolves to a file that is there");
             string listed = null, blocks = null;
             Run(new[] { "--drawing", site, Call(template, true) },
                 f =>
