@@ -79,6 +79,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
             Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.WorkingDatabase = active?.Database;
             Closed(document);
         }
+        public int Count => active == null ? 0 : 1;
 
         public IEnumerator GetEnumerator()
         {

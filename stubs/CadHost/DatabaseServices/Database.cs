@@ -39,6 +39,8 @@
 //                                            space view); OFF, and the layers frozen in it
 //   XREF <block> <path>                      the file that an external reference block comes from
 //   DWGVAR <dictionary> <key> <value>        a drawing variable that a plug-in keeps in a named dictionary
+//   ATTRIB <insert handle> <tag> <value>     the value of an attribute of a block reference
+//   DATALINK, TABLE, CELL, CELLLINK          data links and tables in model space (see DataLink and Table)
 // Handles 1 to 1F are the drawing's own (tables, dictionaries, layer 0, linetypes, styles, layouts, spaces).
 using System;
 using System.Collections.Generic;
@@ -616,6 +618,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId TableStyleDictionaryId => tableStyles.ObjectId;
 
+        public DataLinkManager DataLinkManager => new DataLinkManager(this);
+
+        public Vector3d Ucsxdir => new Vector3d(1, 0, 0);
+
+        public Vector3d Ucsydir => new Vector3d(0, 1, 0);
+
+        public Vector3d Pucsxdir => Ucsxdir;
+
+        public Vector3d Pucsydir => Ucsydir;
+
         public ObjectId LayerZero => layerTable["0"];
 
         /// <summary>The visual style of views that name none.</summary>
@@ -1074,7 +1086,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public int Surfv { get => (short)GetSystemVariable("SURFV"); set => SetSystemVariable("SURFV", (short)value); }
 
-        public ObjectId Tablestyle { get => Header("TABLESTYLE", ObjectId.Null); set => header["TABLESTYLE"] = value; }
+        /// <summary>The current table style: every drawing has the style Standard (made when first asked for, at a new handle).</summary>
+        public ObjectId Tablestyle
+        {
+            get
+            {
+                if (!header.ContainsKey("TABLESTYLE") && tableStyles.Count == 0)
+                    header["TABLESTYLE"] = tableStyles.SetAt("Standard", new TableStyle());
+                return Header("TABLESTYLE", ObjectId.Null);
+            }
+            set => header["TABLESTYLE"] = value;
+        }
 
         public double Thickness { get => (double)GetSystemVariable("THICKNESS"); set => SetSystemVariable("THICKNESS", value); }
 
@@ -1388,6 +1410,27 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         m.Vertices.AddRange(parts.Skip(3).Select(ReadPoint));
                         db.AddEntity(m, ReadHandle(parts[1]), null);
                     }
+                    else if (kind == "ATTRIB" && parts.Length >= 3)
+                        ((BlockReference)db.GetObject(new ObjectId(db, ReadHandle(parts[1])))).Attributes[parts[2].ToUpperInvariant()] =
+                            parts.Length > 3 ? line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] : "";
+                    else if (kind == "DATALINK" && parts.Length >= 4)
+                        db.AddObject(new DataLink { Name = parts[2], ConnectionString = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] }, ReadHandle(parts[1]));
+                    else if (kind == "TABLE" && parts.Length == 6)
+                    {
+                        var t = new Table { Position = ReadPoint(parts[2]), TableStyle = db.Tablestyle };
+                        t.SetSize(int.Parse(parts[3], CultureInfo.InvariantCulture), int.Parse(parts[4], CultureInfo.InvariantCulture));
+                        db.AddEntity(t, ReadHandle(parts[1]), null);
+                    }
+                    else if ((kind == "CELL" || kind == "CELLLINK") && parts.Length >= 4)
+                    {
+                        var t = (Table)db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        int row = int.Parse(parts[2], CultureInfo.InvariantCulture), column = int.Parse(parts[3], CultureInfo.InvariantCulture);
+                        string value = parts.Length > 4 ? line.Split(new[] { ' ', '\t' }, 5, StringSplitOptions.RemoveEmptyEntries)[4] : "";
+                        if (kind == "CELL")
+                            t.SetText(row, column, value);
+                        else
+                            t.SetLink(row, column, new ObjectId(db, ReadHandle(value)));
+                    }
                     else if (kind == "ATTDEF" && parts.Length == 4)
                         db.AddEntity(new AttributeDefinition { Tag = parts[3].ToUpperInvariant() }, ReadHandle(parts[1]), parts[2]);
                     else if (kind == "LAYER" && parts.Length >= 3)
@@ -1495,7 +1538,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
                         + "VIEW <handle> <name>, REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
-                        + "LAYER, LAYOUT, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, PROXY, PROPS, VIEWPORT, XREF or DWGVAR <dictionary> <key> <value>");
+                        + "LAYER, LAYOUT, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, PROXY, PROPS, VIEWPORT, XREF, DWGVAR <dictionary> <key> <value>, "
+                        + "ATTRIB <insert handle> <tag> <value>, DATALINK <handle> <name> <connection>, TABLE <handle> <position> <rows> <columns> <style>, "
+                        + "CELL or CELLLINK <table handle> <row> <column> <text or link handle>");
                 }
             }
             foreach (var pair in xdata)
@@ -1556,6 +1601,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("XREF " + b.Name + " " + b.PathName);
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
+                foreach (DataLink link in objects.Values.OfType<DataLink>().Where(l => !l.IsErased))
+                    w.WriteLine("DATALINK " + link.ObjectId.Handle + " " + link.Name.Replace(' ', '_') + " " + link.ConnectionString);
                 foreach (BlockTableRecord b in blocks)
                     foreach (Entity e in b.Entities.Select(GetObject).Where(e => !e.IsErased))
                     {
@@ -1594,6 +1641,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
                                 + (vp.FrozenLayers.Any() ? " FROZEN=" + string.Join(",", vp.FrozenLayers.Select(id => ((LayerTableRecord)GetObject(id)).Name)) : ""));
                         else if (e is ProxyEntity proxy)
                             w.WriteLine("PROXY " + proxy.ObjectId.Handle + " " + space + " " + proxy.Layer + " " + proxy.OriginalClassName + string.Concat(proxy.Graphics.Select(p => " " + P(p))));
+                        else if (e is Table table)
+                            foreach (string record in table.Records(((TableStyle)GetObject(table.TableStyle)).Name))
+                                w.WriteLine(record);
+                        if (e is BlockReference withAttributes)
+                            foreach (var attribute in withAttributes.Attributes)
+                                w.WriteLine("ATTRIB " + e.ObjectId.Handle + " " + attribute.Key + " " + attribute.Value);
                         // Records with a layer of their own name it there; PROPS gives the others' layer, and each one's own properties.
                         bool layerNamed = e is Line || e is Circle || e is Arc || e is Polyline || e is DBText || e is RotatedDimension || e is Viewport || e is ProxyEntity;
                         string props = e.Color + " " + e.Linetype.ToUpperInvariant() + " " + (int)e.LineWeight + " "

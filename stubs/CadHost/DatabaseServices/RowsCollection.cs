@@ -1,13 +1,19 @@
 // Stand-in for the CAD system: the rows of a table.
+using System.Collections.Generic;
+
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class RowsCollection
+    public sealed class RowsCollection
     {
-        internal RowsCollection(int count)
+        private readonly List<Row> rows;
+
+        internal RowsCollection(List<Row> rows)
         {
-            Count = count;
+            this.rows = rows;
         }
 
-        public int Count { get; internal set; }
+        public int Count => rows.Count;
+
+        public Row this[int index] => rows[index];
     }
 }

@@ -1,5 +1,7 @@
-// Stand-in for the CAD system: a table style: per row type its text, colours, alignment, grid and format.
+// Stand-in for the CAD system: a table style: per row type its text, colours, alignment, grid and format,
+// and its cell styles (Title, Header, Data). Every drawing has the style Standard; the stand-in's styles have no template.
 using System.Collections.Generic;
+using System.Collections.Specialized;
 using Autodesk.AutoCAD.Colors;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -10,7 +12,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         private T Get<T>(string key, T defaultValue) => values.TryGetValue(key, out object v) ? (T)v : defaultValue;
 
+        public string Name { get; set; } = "Standard";
+
         public string Description { get; set; } = "";
+
+        public AnnotativeStates Annotative { get; set; } = AnnotativeStates.False;
+
+        public StringCollection CellStyles { get; } = new StringCollection { "_TITLE", "_HEADER", "_DATA" };
+
+        public ObjectId Template => ObjectId.Null;
+
+        /// <summary>Data for the data style, Label for the others.</summary>
+        public CellClass CellClass(string cellStyle) => cellStyle == "_DATA" ? DatabaseServices.CellClass.Data : DatabaseServices.CellClass.Label;
 
         public int BitFlags { get; set; }
 
@@ -24,13 +37,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public bool IsHeaderSuppressed { get; set; }
 
-        public double TextHeight(RowType rowType) => Get("TextHeight" + rowType, 0.18);
+        public double TextHeight(RowType rowType) => Get("TextHeight" + rowType, rowType == RowType.TitleRow ? 0.25 : 0.18);
 
         public double TextHeight(string cellStyle) => Get("TextHeight" + cellStyle, 0.18);
 
         public void SetTextHeight(double height, int rowTypes) => values["TextHeight" + (RowType)rowTypes] = height;
 
         public ObjectId TextStyle(RowType rowType) => Get("TextStyle" + rowType, ObjectId.Null);
+
+        public ObjectId TextStyle(string cellStyle) => Get("TextStyle" + cellStyle, ObjectId.Null);
 
         public void SetTextStyle(ObjectId id, int rowTypes) => values["TextStyle" + (RowType)rowTypes] = id;
 

@@ -58,6 +58,27 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
+        /// <summary>The objects selected before the command (the pickfirst set); set by the host's context menu.</summary>
+        internal ObjectId[] Implied { get; set; } = new ObjectId[0];
+
+        public PromptSelectionResult SelectImplied()
+        {
+            return Implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(Implied));
+        }
+
+        /// <summary>The pickfirst set when there is one (it is then cleared), else a selection prompt.</summary>
+        public PromptSelectionResult GetSelection()
+        {
+            PromptSelectionResult implied = SelectImplied();
+            Implied = new ObjectId[0];
+            return implied.Status == PromptStatus.OK ? implied : GetSelection(new PromptSelectionOptions());
+        }
+
+        public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
+        {
+            return GetSelection(options);
+        }
+
         public PromptResult GetString(string message)
         {
             string answer = Ask(message + ": ");
@@ -154,11 +175,6 @@ namespace Autodesk.AutoCAD.EditorInput
             if (e2.ToolTipText.Length > 0)
                 WriteMessage("[tooltip: " + e2.ToolTipText + "]\n");
             return path.ToArray();
-        }
-
-        public PromptSelectionResult GetSelection()
-        {
-            return GetSelection(new PromptSelectionOptions());
         }
 
         /// <summary>All entities of model space and paper space that pass the filter; Error when there are none.</summary>

@@ -3,6 +3,7 @@
 // plug-ins with Terminate and, with --save, writes the drawing back. Its own commands: DELAY (see
 // MainThread) and INFOCENTER (see InfoCenterToolBar). With --ribbon it makes the ribbon
 // items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
+// CONTEXTMENU opens the context menu of a picked object (see ContextMenu).
 //   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
 // A call "js:name JSON" calls the plug-ins' JavaScript callback of that name with the JSON argument, as
 // the host's web pages do, and prints what it answers.
@@ -151,6 +152,8 @@ namespace CadHost
                         ok = int.TryParse(editor.GetString("Enter delay time (in milliseconds)").StringResult, out int ms) && Guard(output, () => MainThread.Delay(ms));
                     else if (call.Equals("INFOCENTER", StringComparison.OrdinalIgnoreCase))
                         ok = Autodesk.Windows.ComponentManager.InfoCenterToolBar.Run(Autodesk.Windows.ComponentManager.InfoCenterPaletteManager, output);
+                    else if (call.Equals("CONTEXTMENU", StringComparison.OrdinalIgnoreCase))
+                        ok = ContextMenu.Run(input, output);
                     else if (commands.TryGetValue(call, out MethodInfo method))
                         ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
                     else

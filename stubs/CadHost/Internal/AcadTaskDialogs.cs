@@ -1,6 +1,10 @@
 // Stand-in for the CAD system: the task dialogs kept in the host's resource file, which plug-ins show by id. The
 // stand-in holds the recover-all warning (Recover, 1001, goes on; Cancel, 1002, stops) and the layout export's
-// dialogs (shown by name: their texts are in AutodeskWindows/TaskDialog).
+// dialogs (shown by name: their texts are in AutodeskWindows/TaskDialog), the names of part 021's dialogs (shown
+// by their name, see TaskDialog) and its dialogs for names that are refused (shown as WinForms message boxes).
+using System;
+using System.Windows.Forms;
+
 namespace Autodesk.AutoCAD.Internal
 {
     public static class AcadTaskDialogs
@@ -31,6 +35,31 @@ namespace Autodesk.AutoCAD.Internal
             dialog.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(1001, "Recover"));
             dialog.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(1002, "Cancel"));
             return dialog;
+        }
+
+        public const string AcDxWizardQuitWizard = "AcDxWizardQuitWizard";
+        public const string AcDxWizardUnsavedDrawing = "AcDxWizardUnsavedDrawing";
+        public const string AcDxWizardDataExtractionFilesNotFound = "AcDxWizardDataExtractionFilesNotFound";
+        public const string AcDxWizardRemoveDrawing = "AcDxWizardRemoveDrawing";
+        public const string AcDxWizardRemoveDrawings = "AcDxWizardRemoveDrawings";
+        public const string AcDxWizardRemoveFolder = "AcDxWizardRemoveFolder";
+
+        /// <summary>The button of the unsaved drawing dialog that saves the drawing (Yes).</summary>
+        public const int AcDxWizardUnsavedDrawing_SaveDrawingButon = 6;
+
+        public static void ShowDuplicateNameErrorTD(string title, string name, IntPtr owner)
+        {
+            MessageBox.Show("The name \"" + name + "\" is already in use.", title, MessageBoxButtons.OK, MessageBoxIcon.Error);
+        }
+
+        public static void ShowInvalidNameEmptyNameTD(string title, string what, IntPtr owner)
+        {
+            MessageBox.Show("The " + what + " may not be empty.", title, MessageBoxButtons.OK, MessageBoxIcon.Error);
+        }
+
+        public static void ShowInvalidNameUnsupportedCharactersTD(string title, string what, IntPtr owner)
+        {
+            MessageBox.Show("The " + what + " holds characters that are not allowed.", title, MessageBoxButtons.OK, MessageBoxIcon.Error);
         }
     }
 }

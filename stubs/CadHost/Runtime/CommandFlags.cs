@@ -12,5 +12,6 @@ namespace Autodesk.AutoCAD.Runtime
         NoTileMode = 16,
         NoPaperSpace = 32,
         NoInternalLock = 64,
+        NoBlockEditor = 0x8000000
     }
 }

@@ -24,6 +24,8 @@ namespace Autodesk.AutoCAD.Runtime
         WasErased = 23,
         NoDatabase = 24,
         NullObjectId = 5,
+        FileNotFound = 81,
+        NoDocument = 156,
         WrongObjectType = 6,
         InvalidDxfCode = 35,
         KeyNotFound = 52,

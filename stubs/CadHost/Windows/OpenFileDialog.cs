@@ -9,7 +9,12 @@ namespace Autodesk.AutoCAD.Windows
         [System.Flags]
         public enum OpenFileDialogFlags
         {
+            None = 0,
+            DefaultIsFolder = 0x1,
+            ForceDefaultFolder = 0x2,
             NoUrls = 0x40,
+            NoFtpSites = 0x80,
+            DoNotTransferRemoteFiles = 0x100,
             AllowMultiple = 0x1000,
         }
 

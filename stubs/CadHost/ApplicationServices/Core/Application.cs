@@ -10,10 +10,26 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>The host's main window: there is none, so dialogs have no owner.</summary>
         public static Autodesk.AutoCAD.Windows.Window MainWindow { get; } = new Autodesk.AutoCAD.Windows.Window("CadHost");
 
-        /// <summary>A system variable of the active drawing.</summary>
+        /// <summary>A system variable of the active drawing; DWGNAME, DWGPREFIX and DWGTITLED come from its file.</summary>
         public static object GetSystemVariable(string name)
         {
-            return DocumentManager.MdiActiveDocument.Database.GetSystemVariable(name);
+            var db = DocumentManager.MdiActiveDocument?.Database;
+            if (db == null)
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NoDocument);
+            switch (name.ToUpperInvariant())
+            {
+                case "DWGNAME": return db.Filename.Length == 0 ? DocumentManager.MdiActiveDocument.Name : System.IO.Path.GetFileName(db.Filename);
+                case "DWGPREFIX": return db.Filename.Length == 0 ? "" : System.IO.Path.GetDirectoryName(db.Filename) + System.IO.Path.DirectorySeparatorChar;
+                case "DWGTITLED": return (short)(db.Filename.Length == 0 ? 0 : 1);
+            }
+            try
+            {
+                return db.GetSystemVariable(name);
+            }
+            catch (System.ArgumentException)
+            {
+                throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.KeyNotFound);
+            }
         }
 
         public static void SetSystemVariable(string name, object value)
@@ -54,7 +70,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             {
                 return GetSystemVariable(name);
             }
-            catch (System.ArgumentException)
+            catch (Autodesk.AutoCAD.Runtime.Exception)
             {
                 return null;
             }

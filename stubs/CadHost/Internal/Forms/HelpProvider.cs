@@ -9,8 +9,10 @@ namespace Autodesk.AutoCAD.Internal.Forms
         public string HelpTopic { get; set; }
 
         /// <summary>F1 on the control shows the control's topic.</summary>
-        public void Add(Control control, string helpId)
+        public void Add(System.ComponentModel.Component component, string helpId)
         {
+            if (!(component is Control control))
+                return;
             control.HelpRequested += (s, e) =>
             {
                 Autodesk.AutoCAD.ApplicationServices.Application.InvokeHelp(null, helpId);
