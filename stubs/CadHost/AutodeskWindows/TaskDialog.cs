@@ -6,9 +6,11 @@
 // gives, with their values filled in, are:
 //   ExportLayoutFileCreated     the exported drawing was written: open it (1001) or not (1002)
 //   ExportLayoutFileCreatedSDI  the exported drawing was written (OK, 1)
+// Any other name shows the name and the values it was given, with Yes, No and Cancel and a check box.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Autodesk.Windows
@@ -45,12 +47,14 @@ namespace Autodesk.Windows
         /// <summary>The dialog of that name, its {names} replaced by the values.</summary>
         public static TaskDialog CreateFromFile(string source, string id, Dictionary<string, string> values)
         {
-            if (!Dialogs.TryGetValue(id, out var found))
-                throw new ArgumentException("No task dialog " + id + " in " + source);
+            bool named = Dialogs.TryGetValue(id, out var found);
+            if (!named)
+                found = (id + (values == null ? "" : "\n" + string.Join("\n", values.Select(p => p.Key + ": " + p.Value))),
+                    new[] { ((int)TaskDialogResult.Yes, "Yes"), ((int)TaskDialogResult.No, "No"), ((int)TaskDialogResult.Cancel, "Cancel") });
             string text = found.Text;
-            foreach (var pair in values)
+            foreach (var pair in named ? values : new Dictionary<string, string>())
                 text = text.Replace("{" + pair.Key + "}", pair.Value);
-            var dialog = new TaskDialog { WindowTitle = "CadHost", ContentText = text };
+            var dialog = new TaskDialog { WindowTitle = "CadHost", ContentText = text, VerificationText = named ? null : "Do not show this again" };
             foreach (var button in found.Buttons)
                 dialog.Buttons.Add(new KeyValuePair<int, string>(button.Id, button.Label));
             return dialog;
@@ -97,6 +101,28 @@ namespace Autodesk.Windows
         public int Show(IntPtr hwndOwner)
         {
             return Show((IWin32Window)null);
+        }
+
+        /// <summary>The footer, the dialog's width and icon, hyperlinks and command links: the plain dialog shows none of them.</summary>
+        public string FooterText { get; set; }
+        public int Width { get; set; }
+        public bool EnableHyperlinks { get; set; }
+        public bool UseCommandLinks { get; set; }
+        public bool AllowDialogCancellation { get; set; }
+        public TaskDialogIcon MainIcon { get; set; }
+
+        private TaskDialogCommonButtons commonButtons;
+
+        /// <summary>The common buttons, shown after the command buttons (OK with the id 1).</summary>
+        public TaskDialogCommonButtons CommonButtons
+        {
+            get { return commonButtons; }
+            set
+            {
+                commonButtons = value;
+                if ((value & TaskDialogCommonButtons.Ok) != 0)
+                    Buttons.Add(new KeyValuePair<int, string>(1, "OK"));
+            }
         }
     }
 }

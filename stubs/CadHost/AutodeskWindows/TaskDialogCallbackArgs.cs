@@ -14,6 +14,8 @@ namespace Autodesk.Windows
 
         public bool VerificationFlagChecked { get; }
 
+        /// <summary>The hyperlink clicked: the plain dialog has none.</summary>
+        public string Hyperlink { get; }
         public int ButtonId { get; }
     }
 }

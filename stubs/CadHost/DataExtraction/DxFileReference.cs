@@ -7,22 +7,45 @@ namespace Autodesk.AutoCAD.DataExtraction
 {
     public sealed class DxFileReference : IDxFileReference
     {
-        private readonly string path;
+        private string path;
 
         public DxFileReference(string rootPath, string filePath)
         {
+            Set(rootPath, filePath);
+        }
+
+        /// <summary>Points the reference at another file (an empty one names none).</summary>
+        public void Set(string rootPath, string filePath)
+        {
             RootPath = rootPath ?? "";
+            path = "";
+            if (string.IsNullOrEmpty(filePath))
+                return;
             string full = Path.GetFullPath(Path.Combine(RootPath, filePath));
             string root = RootPath.Length == 0 ? "" : Path.GetFullPath(RootPath).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
             path = root.Length > 1 && full.StartsWith(root, StringComparison.OrdinalIgnoreCase) ? full.Substring(root.Length) : full;
         }
 
         /// <summary>The folder that the reference was made from.</summary>
-        internal string RootPath { get; }
+        internal string RootPath { get; private set; }
 
         public string Resolve(string rootPath)
         {
-            return Path.GetFullPath(Path.Combine(rootPath ?? "", path));
+            if (path.Length == 0)
+                return "";
+            foreach (string root in new[] { rootPath ?? "", RootPath })
+            {
+                string full = Path.GetFullPath(Path.Combine(root, path));
+                if (File.Exists(full) || Directory.Exists(full))
+                    return full;
+            }
+            return "";
+        }
+
+        /// <summary>The full path that the reference names, whether or not the file is there.</summary>
+        internal string FullPath(string rootPath)
+        {
+            return path.Length == 0 ? "" : Path.GetFullPath(Path.Combine(rootPath ?? "", path));
         }
 
         /// <summary>The reference as the template holds it.</summary>

@@ -23,6 +23,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId BlockTableRecord { get; set; }
 
+        /// <summary>The stand-in has no dynamic blocks: the definition is the block inserted.</summary>
+        public bool IsDynamicBlock => false;
+
+        public ObjectId DynamicBlockTableRecord => BlockTableRecord;
+
+        /// <summary>The values of the block's attributes, by tag.</summary>
+        internal System.Collections.Generic.Dictionary<string, string> Attributes { get; private set; } = new System.Collections.Generic.Dictionary<string, string>();
+
         /// <summary>The name of the block inserted.</summary>
         public string Name => ((BlockTableRecord)Database.GetObject(BlockTableRecord)).Name;
 
@@ -126,6 +134,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             AttributeCollection old = AttributeCollection;
             AttributeCollection = new AttributeCollection();
             AttributeCollection.AddRange(old);
+            Attributes = new System.Collections.Generic.Dictionary<string, string>(Attributes);
         }
     }
 }

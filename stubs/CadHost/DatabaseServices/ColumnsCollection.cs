@@ -1,13 +1,19 @@
 // Stand-in for the CAD system: the columns of a table.
+using System.Collections.Generic;
+
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class ColumnsCollection
+    public sealed class ColumnsCollection
     {
-        internal ColumnsCollection(int count)
+        private readonly List<Column> columns;
+
+        internal ColumnsCollection(List<Column> columns)
         {
-            Count = count;
+            this.columns = columns;
         }
 
-        public int Count { get; internal set; }
+        public int Count => columns.Count;
+
+        public Column this[int index] => columns[index];
     }
 }

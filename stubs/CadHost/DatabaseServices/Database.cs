@@ -17,6 +17,7 @@
 //   SCALE, XREFSCALE                         annotation scales (see AnnotationScale); a drawing without
 //                                            them has the host's (1:1, 1:2, 1:5, 1:10, 1:20, 1:50, 1:100, 2:1)
 //   ANNOSCALE <handle> <scale name>          the object is annotative and has that scale
+//   VIEW <handle> <name>                     a named view
 //   MLSTYLE, MLELEMENT, MLINE                multiline styles and multilines (see MlineStyle and Mline);
 //                                            a style named STANDARD takes the place of the default one
 //   LAYER <handle> <name> [<colour index>] [OFF] [FROZEN] [LOCKED] [HIDDEN]
@@ -41,6 +42,8 @@
 //                                            space view); OFF, and the layers frozen in it
 //   XREF <block> <path>                      the file that an external reference block comes from
 //   DWGVAR <dictionary> <key> <value>        a drawing variable that a plug-in keeps in a named dictionary
+//   ATTRIB <insert handle> <tag> <value>     the value of an attribute of a block reference
+//   DATALINK, TABLE, CELL, CELLLINK          data links and tables in model space (see DataLink and Table)
 // Handles 1 to 1F are the drawing's own (tables, dictionaries, layer 0, linetypes, styles, layouts, spaces).
 using System;
 using System.Collections.Generic;
@@ -254,6 +257,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "WORLDVIEW", (short)1 },
             { "XCLIPFRAME", (short)0 },
             { "XREFEDITENABLED", (short)1 },
+            { "DBMOD", (short)0 },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -262,6 +266,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static readonly Dictionary<string, object> HostVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
         {
             { "SDI", (short)0 },
+            // The sheet set manager's open mode, the current profile's name.
+            { "SSMOPENMODE", (short)1 },
+            { "CPROFILE", "<<Unnamed Profile>>" },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
         };
@@ -269,6 +276,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
         private readonly BlockTable blockTable = new BlockTable();
         private readonly RegAppTable regAppTable = new RegAppTable();
+        private readonly ViewTable viewTable = new ViewTable();
         private readonly BlockTableRecord modelSpace = new BlockTableRecord { Name = BlockTableRecord.ModelSpace };
         private readonly DBDictionary mlineStyles = new DBDictionary();
         private ObjectId cmlstyle;
@@ -354,6 +362,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId BlockTableId => blockTable.ObjectId;
 
         public ObjectId RegAppTableId => regAppTable.ObjectId;
+
+        /// <summary>The named views' table: handles 1 to 1F are all the drawing's own, so it takes a new handle when first asked for.</summary>
+        public ObjectId ViewTableId => viewTable.ObjectId.IsNull ? AddObject(viewTable, 0) : viewTable.ObjectId;
 
         public TransactionManager TransactionManager { get; }
 
@@ -609,6 +620,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId MLeaderStyleDictionaryId => mleaderStyles.ObjectId;
 
         public ObjectId TableStyleDictionaryId => tableStyles.ObjectId;
+
+        public DataLinkManager DataLinkManager => new DataLinkManager(this);
+
+        public Vector3d Ucsxdir => new Vector3d(1, 0, 0);
+
+        public Vector3d Ucsydir => new Vector3d(0, 1, 0);
+
+        public Vector3d Pucsxdir => Ucsxdir;
+
+        public Vector3d Pucsydir => Ucsydir;
 
         public ObjectId LayerZero => layerTable["0"];
 
@@ -1068,7 +1089,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public int Surfv { get => (short)GetSystemVariable("SURFV"); set => SetSystemVariable("SURFV", (short)value); }
 
-        public ObjectId Tablestyle { get => Header("TABLESTYLE", ObjectId.Null); set => header["TABLESTYLE"] = value; }
+        /// <summary>The current table style: every drawing has the style Standard (made when first asked for, at a new handle).</summary>
+        public ObjectId Tablestyle
+        {
+            get
+            {
+                if (!header.ContainsKey("TABLESTYLE") && tableStyles.Count == 0)
+                    header["TABLESTYLE"] = tableStyles.SetAt("Standard", new TableStyle());
+                return Header("TABLESTYLE", ObjectId.Null);
+            }
+            set => header["TABLESTYLE"] = value;
+        }
 
         public double Thickness { get => (double)GetSystemVariable("THICKNESS"); set => SetSystemVariable("THICKNESS", value); }
 
@@ -1322,9 +1353,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal static Database Read(string path, List<string> audit = null, Database into = null)
         {
             var db = into ?? new Database();
-            db.Filename = Path.GetFullPath(path);
+            db.Filename = Path.GetFullPath(path).Replace('/', '\\');
             int readLines = 0, allLines = 0;
             bool scales = false;
+            var views = new List<(long handle, string name)>();
             var xdata = new Dictionary<DBObject, List<TypedValue>>();
             int lineNo = 0;
             foreach (string raw in File.ReadAllLines(path))
@@ -1342,6 +1374,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         db.SetSystemVariable(parts[1], parts.Length == 2 ? "" : line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim());
                     else if (kind == "IMAGE" && parts.Length >= 3)
                         db.AddEntity(new RasterImage { Name = line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim() }, ReadHandle(parts[1]), null);
+                    else if (kind == "VIEW" && parts.Length >= 3)
+                        views.Add((ReadHandle(parts[1]), line.Split(new[] { ' ', '\t' }, 3, StringSplitOptions.RemoveEmptyEntries)[2].Trim()));
                     else if (kind == "REGAPP" && parts.Length == 2)
                         db.regAppTable.Enter(new RegAppTableRecord { Name = parts[1] }, 0);
                     else if (kind == "BLOCK" && (parts.Length == 3 || parts.Length == 4 && parts[3].Equals("XREF", StringComparison.OrdinalIgnoreCase)))
@@ -1393,6 +1427,27 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         var m = new Mline { Style = db.GetObject(new ObjectId(db, ReadHandle(parts[2]))).ObjectId };
                         m.Vertices.AddRange(parts.Skip(3).Select(ReadPoint));
                         db.AddEntity(m, ReadHandle(parts[1]), null);
+                    }
+                    else if (kind == "ATTRIB" && parts.Length >= 3)
+                        ((BlockReference)db.GetObject(new ObjectId(db, ReadHandle(parts[1])))).Attributes[parts[2].ToUpperInvariant()] =
+                            parts.Length > 3 ? line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] : "";
+                    else if (kind == "DATALINK" && parts.Length >= 4)
+                        db.AddObject(new DataLink { Name = parts[2], ConnectionString = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] }, ReadHandle(parts[1]));
+                    else if (kind == "TABLE" && parts.Length == 6)
+                    {
+                        var t = new Table { Position = ReadPoint(parts[2]), TableStyle = db.Tablestyle };
+                        t.SetSize(int.Parse(parts[3], CultureInfo.InvariantCulture), int.Parse(parts[4], CultureInfo.InvariantCulture));
+                        db.AddEntity(t, ReadHandle(parts[1]), null);
+                    }
+                    else if ((kind == "CELL" || kind == "CELLLINK") && parts.Length >= 4)
+                    {
+                        var t = (Table)db.GetObject(new ObjectId(db, ReadHandle(parts[1])));
+                        int row = int.Parse(parts[2], CultureInfo.InvariantCulture), column = int.Parse(parts[3], CultureInfo.InvariantCulture);
+                        string value = parts.Length > 4 ? line.Split(new[] { ' ', '\t' }, 5, StringSplitOptions.RemoveEmptyEntries)[4] : "";
+                        if (kind == "CELL")
+                            t.SetText(row, column, value);
+                        else
+                            t.SetLink(row, column, new ObjectId(db, ReadHandle(value)));
                     }
                     else if (kind == "ATTDEF" && parts.Length == 4)
                         db.AddEntity(new AttributeDefinition { Tag = parts[3].ToUpperInvariant() }, ReadHandle(parts[1]), parts[2]);
@@ -1499,9 +1554,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         continue;
                     }
                     throw new FormatException(path + "(" + lineNo + "): " + ex.Message + " - expected SYSVAR <name> <value>, IMAGE <handle> <name>, "
-                        + "REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
+                        + "VIEW <handle> <name>, REGAPP <name>, BLOCK <handle> <name> [XREF], INSERT <handle> <block> <x,y,z> [<rotation> [<normal> [<in block>]]], "
                         + "SOLID <handle> <in block> <colour> <min> <max> <shape>, ATTDEF <handle> <in block> <tag>, XDATA <handle> <code> <value>, MLSTYLE, MLELEMENT, MLINE, "
                         + "LAYER, LAYOUT, LINE, CIRCLE, ARC, PLINE, TEXT, DIMENSION, PROXY, PROPS, VIEWPORT, XREF, DWGVAR <dictionary> <key> <value>, "
+                        + "ATTRIB <insert handle> <tag> <value>, DATALINK <handle> <name> <connection>, TABLE <handle> <position> <rows> <columns> <style>, "
+                        + "CELL or CELLLINK <table handle> <row> <column> <text or link handle>, "
                         + "SCALE|XREFSCALE <paper> <drawing> <name> or ANNOSCALE <handle> <scale>");
                 }
             }
@@ -1509,6 +1566,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 pair.Key.XData = new ResultBuffer(pair.Value.ToArray());
             if (scales && !db.ObjectContextManager.Scales.Contains(db.Cannoscale))
                 db.Cannoscale = (AnnotationScale)(db.ObjectContextManager.Scales.GetContext(db.Cannoscale.Name) ?? db.ObjectContextManager.Scales.First());
+            if (views.Count > 0)
+            {
+                _ = db.ViewTableId; // the table takes its handle after the drawing's
+                views.ForEach(v => db.viewTable.Enter(new ViewTableRecord { Name = v.name }, v.handle));
+            }
             if (audit != null && allLines > 0 && audit.Count == allLines)
                 throw new FormatException(path + ": nothing in it can be read");
             return db;
@@ -1530,7 +1592,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Read(fileName, null, this);
         }
 
-        /// <summary>The file the drawing was read from or last saved to.</summary>
+        /// <summary>The file the drawing was read from or last saved to, as the host names it: a Windows path (opened here under MONO_IOMAP).</summary>
         public string Filename { get; private set; } = "";
 
         /// <summary>Writes the drawing to the file; with ISAVEBAK 1 a file that is there is kept as .bak first.</summary>
@@ -1539,7 +1601,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if ((short)GetSystemVariable("ISAVEBAK") == 1 && File.Exists(fileName))
                 File.Copy(fileName, Path.ChangeExtension(fileName, ".bak"), true);
             Write(fileName);
-            Filename = Path.GetFullPath(fileName);
+            Filename = Path.GetFullPath(fileName).Replace('/', '\\');
         }
 
         internal void Write(string path)
@@ -1552,6 +1614,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine("SYSVAR " + pair.Key + " " + Convert.ToString(pair.Value, CultureInfo.InvariantCulture));
                 foreach (var pair in DwgVars)
                     w.WriteLine("DWGVAR " + pair.Key.Replace("/", " ") + " " + pair.Value);
+                foreach (ObjectId id in viewTable)
+                    w.WriteLine("VIEW " + id.Handle + " " + ((ViewTableRecord)GetObject(id)).Name);
                 foreach (ObjectId id in regAppTable)
                     w.WriteLine("REGAPP " + ((RegAppTableRecord)GetObject(id)).Name);
                 foreach (LayerTableRecord l in Layers)
@@ -1568,6 +1632,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     w.WriteLine(scale.ToRecord());
                 foreach (DBDictionaryEntry style in mlineStyles)
                     w.WriteLine(((MlineStyle)GetObject(style.Value)).ToRecords());
+                foreach (DataLink link in objects.Values.OfType<DataLink>().Where(l => !l.IsErased))
+                    w.WriteLine("DATALINK " + link.ObjectId.Handle + " " + link.Name.Replace(' ', '_') + " " + link.ConnectionString);
                 foreach (BlockTableRecord b in blocks)
                     foreach (Entity e in b.Entities.Select(GetObject).Where(e => !e.IsErased))
                     {
@@ -1606,6 +1672,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
                                 + (vp.FrozenLayers.Any() ? " FROZEN=" + string.Join(",", vp.FrozenLayers.Select(id => ((LayerTableRecord)GetObject(id)).Name)) : ""));
                         else if (e is ProxyEntity proxy)
                             w.WriteLine("PROXY " + proxy.ObjectId.Handle + " " + space + " " + proxy.Layer + " " + proxy.OriginalClassName + string.Concat(proxy.Graphics.Select(p => " " + P(p))));
+                        else if (e is Table table)
+                            foreach (string record in table.Records(((TableStyle)GetObject(table.TableStyle)).Name))
+                                w.WriteLine(record);
+                        if (e is BlockReference withAttributes)
+                            foreach (var attribute in withAttributes.Attributes)
+                                w.WriteLine("ATTRIB " + e.ObjectId.Handle + " " + attribute.Key + " " + attribute.Value);
                         // Records with a layer of their own name it there; PROPS gives the others' layer, and each one's own properties.
                         bool layerNamed = e is Line || e is Circle || e is Arc || e is Polyline || e is DBText || e is RotatedDimension || e is Viewport || e is ProxyEntity;
                         string props = e.Color + " " + e.Linetype.ToUpperInvariant() + " " + (int)e.LineWeight + " "
@@ -1618,6 +1690,31 @@ namespace Autodesk.AutoCAD.DatabaseServices
                             w.WriteLine("XDATA " + e.ObjectId.Handle + " " + v.TypeCode + " " + Convert.ToString(v.Value, CultureInfo.InvariantCulture));
                     }
             }
+        }
+
+        public event DatabaseIOEventHandler BeginSave;
+
+        public event DatabaseIOEventHandler SaveComplete;
+
+        public event System.EventHandler AbortSave;
+
+        /// <summary>Saves the drawing to the file (the host's QSAVE and SAVEAS), with the save events around it; a saved drawing is unmodified (DBMOD 0).</summary>
+        internal void Save(string fileName)
+        {
+            BeginSave?.Invoke(this, new DatabaseIOEventArgs(fileName));
+            object modified = GetSystemVariable("DBMOD");
+            SetSystemVariable("DBMOD", (short)0);
+            try
+            {
+                SaveAs(fileName, true, DwgVersion.Current, null);
+            }
+            catch (System.Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
+            {
+                SetSystemVariable("DBMOD", modified);
+                AbortSave?.Invoke(this, EventArgs.Empty);
+                throw;
+            }
+            SaveComplete?.Invoke(this, new DatabaseIOEventArgs(Filename));
         }
     }
 }

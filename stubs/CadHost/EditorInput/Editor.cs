@@ -28,11 +28,6 @@ namespace Autodesk.AutoCAD.EditorInput
         public event PointMonitorEventHandler PointMonitor;
 
         /// <summary>The pick-first set: there is none before a command here.</summary>
-        public PromptSelectionResult SelectImplied()
-        {
-            return new PromptSelectionResult(PromptStatus.Error, null);
-        }
-
         public void WriteMessage(string message, params object[] parameter)
         {
             output.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));
@@ -62,6 +57,27 @@ namespace Autodesk.AutoCAD.EditorInput
                     return new PromptResult(PromptStatus.OK, keyword);
                 WriteMessage("\nInvalid option keyword.");
             }
+        }
+
+        /// <summary>The objects selected before the command (the pickfirst set); set by the host's context menu.</summary>
+        internal ObjectId[] Implied { get; set; } = new ObjectId[0];
+
+        public PromptSelectionResult SelectImplied()
+        {
+            return Implied.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(Implied));
+        }
+
+        /// <summary>The pickfirst set when there is one (it is then cleared), else a selection prompt.</summary>
+        public PromptSelectionResult GetSelection()
+        {
+            PromptSelectionResult implied = SelectImplied();
+            Implied = new ObjectId[0];
+            return implied.Status == PromptStatus.OK ? implied : GetSelection(new PromptSelectionOptions());
+        }
+
+        public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
+        {
+            return GetSelection(options);
         }
 
         public PromptResult GetString(string message)
@@ -160,11 +176,6 @@ namespace Autodesk.AutoCAD.EditorInput
             if (e2.ToolTipText.Length > 0)
                 WriteMessage("[tooltip: " + e2.ToolTipText + "]\n");
             return path.ToArray();
-        }
-
-        public PromptSelectionResult GetSelection()
-        {
-            return GetSelection(new PromptSelectionOptions());
         }
 
         /// <summary>All entities of model space and paper space that pass the filter; Error when there are none.</summary>

@@ -4,7 +4,10 @@ namespace Autodesk.AutoCAD.EditorInput
     [System.Flags]
     public enum UserInputControls
     {
-        Accept3dCoordinates = 0x80,
-        NullResponseAccepted = 0x8,
+        GovernedByOrthoMode = 1,
+        NullResponseAccepted = 2,
+        NoNegativeResponseAccepted = 4,
+        NoZeroResponseAccepted = 8,
+        Accept3dCoordinates = 128
     }
 }

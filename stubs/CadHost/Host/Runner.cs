@@ -1,9 +1,13 @@
 // Stand-in for the CAD system: the host's start. It opens one drawing, loads the plug-ins, starts them
 // through IExtensionApplication.Initialize, runs the named commands and LISP calls in turn, stops the
-// plug-ins with Terminate and, with --save, writes the drawing back. With --ribbon it makes the ribbon
+// plug-ins with Terminate and, with --save, writes the drawing back. Its own commands: DELAY (see
+// MainThread) and INFOCENTER (see InfoCenterToolBar). With --ribbon it makes the ribbon
 // items that the file names once the plug-ins have started, and RIBBON acts on them (see Ribbon).
 // A command named with a leading '-' runs in its command-line form.
+// CONTEXTMENU opens the context menu of a picked object (see ContextMenu).
 //   mono CadHost.exe [--drawing FILE] [--save FILE] [--ribbon FILE] <plugin.dll>... <COMMAND or "(lispfunction args)">...
+// A call "js:name JSON" calls the plug-ins' JavaScript callback of that name with the JSON argument, as
+// the host's web pages do, and prints what it answers.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -63,6 +67,13 @@ namespace CadHost
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument =
                 new Document(drawing == null ? "Drawing1.dwg" : Path.GetFileName(drawing), database, editor, readOnly);
 
+            MainThread.Mend();
+            // As on Windows, the programs beside the host (Dwg2Spd.exe) are found by name: its folder goes first on PATH.
+            string hostFolder = Path.GetDirectoryName(typeof(Runner).Assembly.Location);
+            if (!(Environment.GetEnvironmentVariable("PATH") ?? "").StartsWith(hostFolder + Path.PathSeparator))
+                Environment.SetEnvironmentVariable("PATH", hostFolder + Path.PathSeparator + Environment.GetEnvironmentVariable("PATH"));
+            Autodesk.Windows.ComponentManager.Start();
+
             ResolveEventHandler resolve = (s, e) => FindBeside(plugins, e.Name);
             AppDomain.CurrentDomain.AssemblyResolve += resolve;
             int status = 0;
@@ -72,10 +83,14 @@ namespace CadHost
                 var assemblies = new List<Assembly>();
                 var commands = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
                 var lisp = new Dictionary<string, MethodInfo>(StringComparer.OrdinalIgnoreCase);
+                var javaScript = new Dictionary<string, MethodInfo>();
                 // The host's own LISP functions (those of its services), then the plug-ins' commands and functions.
                 foreach (MethodInfo method in typeof(Runner).Assembly.GetTypes().SelectMany(t => t.GetMethods(BindingFlags.Public | BindingFlags.Static)))
                     foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
                         lisp[a.GlobalName] = method;
+                foreach (MethodInfo method in typeof(HostCommands).GetMethods(BindingFlags.Public | BindingFlags.Static))
+                    foreach (CommandMethodAttribute a in method.GetCustomAttributes(typeof(CommandMethodAttribute), false))
+                        commands[a.GlobalName] = method;
                 foreach (string path in plugins)
                 {
                     Type[] types;
@@ -98,6 +113,8 @@ namespace CadHost
                                     commands[a.GlobalName] = method;
                                 foreach (LispFunctionAttribute a in method.GetCustomAttributes(typeof(LispFunctionAttribute), false))
                                     lisp[a.GlobalName] = method;
+                                foreach (JavaScriptCallbackAttribute a in method.GetCustomAttributes(typeof(JavaScriptCallbackAttribute), false))
+                                    javaScript[a.Name] = method;
                             }
                             catch (System.Exception ex) when (ex is IOException || ex is TypeLoadException)
                             {
@@ -129,8 +146,16 @@ namespace CadHost
                     bool ok;
                     if (call.TrimStart().StartsWith("("))
                         ok = CallLisp(call, lisp, instances, output);
+                    else if (call.StartsWith("js:"))
+                        ok = CallJavaScript(call.Substring(3), javaScript, output);
                     else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
                         ok = ribbon.Run(input, output);
+                    else if (call.Equals("DELAY", StringComparison.OrdinalIgnoreCase))
+                        ok = int.TryParse(editor.GetString("Enter delay time (in milliseconds)").StringResult, out int ms) && Guard(output, () => MainThread.Delay(ms));
+                    else if (call.Equals("INFOCENTER", StringComparison.OrdinalIgnoreCase))
+                        ok = Autodesk.Windows.ComponentManager.InfoCenterToolBar.Run(Autodesk.Windows.ComponentManager.InfoCenterPaletteManager, output);
+                    else if (call.Equals("CONTEXTMENU", StringComparison.OrdinalIgnoreCase))
+                        ok = ContextMenu.Run(input, output);
                     else if (commands.TryGetValue(call, out MethodInfo method) || call.StartsWith("-") && commands.TryGetValue(call.Substring(1), out method))
                     {
                         // A leading '-' runs the command's command-line form.
@@ -251,6 +276,38 @@ namespace CadHost
                 if (File.Exists(Path.Combine(dir, file)))
                     return Assembly.LoadFrom(Path.Combine(dir, file));
             return null;
+        }
+
+        /// <summary>Calls the JavaScript callback "name JSON" (the argument "{}" when none is given) and prints its answer.</summary>
+        private static bool CallJavaScript(string call, Dictionary<string, MethodInfo> javaScript, TextWriter output)
+        {
+            string[] parts = call.Trim().Split(new[] { ' ' }, 2);
+            if (!javaScript.TryGetValue(parts[0], out MethodInfo method))
+            {
+                output.WriteLine("; error: no JavaScript callback: " + parts[0]);
+                return false;
+            }
+            object result = null;
+            // The page's bridge waits for an asynchronous callback's answer; its continuations run on the thread pool.
+            var context = System.Threading.SynchronizationContext.Current;
+            System.Threading.SynchronizationContext.SetSynchronizationContext(null);
+            bool ok;
+            try
+            {
+                ok = Guard(output, () =>
+                {
+                    result = method.Invoke(null, new object[] { parts.Length > 1 ? parts[1] : "{}" });
+                    if (result is System.Threading.Tasks.Task<string> task)
+                        result = task.GetAwaiter().GetResult();
+                });
+            }
+            finally
+            {
+                System.Threading.SynchronizationContext.SetSynchronizationContext(context);
+            }
+            if (ok)
+                output.WriteLine(result);
+            return ok;
         }
     }
 }

@@ -1,6 +1,7 @@
 // Stand-in for the CAD system: the host's helpers: the text and graphics screens (one command line
-// here), wildcard matching of names and the undo's regeneration.
+// here), wildcard matching of names, the undo's regeneration and its file helpers.
 using System;
+using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -17,7 +18,7 @@ namespace Autodesk.AutoCAD.Internal
         {
         }
 
-        public static void SetUndoRequiresRegen(Database db)
+        public static void SetUndoRequiresRegen(DatabaseServices.Database db)
         {
         }
 
@@ -33,6 +34,14 @@ namespace Autodesk.AutoCAD.Internal
                     m.Value.Length > 1 ? m.Value.Replace("[~", "[^") : m.Value == "*" ? ".*" : m.Value == "?" ? "." : m.Value == "#" ? "[0-9]" : m.Value == "@" ? "[A-Za-z]" : Regex.Escape(m.Value)) + "$";
                 return Regex.IsMatch(name, regex, RegexOptions.IgnoreCase) != not;
             });
+        }
+
+        /// <summary>True when the two paths name the same file.</summary>
+        public static bool AreFilesSame(string file1, string file2)
+        {
+            if (string.IsNullOrEmpty(file1) || string.IsNullOrEmpty(file2))
+                return false;
+            return string.Equals(Path.GetFullPath(file1), Path.GetFullPath(file2), StringComparison.OrdinalIgnoreCase);
         }
     }
 }

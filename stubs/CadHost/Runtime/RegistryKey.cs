@@ -1,7 +1,7 @@
 // Stand-in for the CAD system: its wrapper of a registry key, handing on to the system registry.
 namespace Autodesk.AutoCAD.Runtime
 {
-    public sealed class RegistryKey
+    public sealed class RegistryKey : System.IDisposable
     {
         private readonly Microsoft.Win32.RegistryKey key;
 
@@ -17,9 +17,32 @@ namespace Autodesk.AutoCAD.Runtime
             return sub == null ? null : new RegistryKey(sub);
         }
 
+        public RegistryKey OpenSubKey(string name, Microsoft.Win32.RegistryKeyPermissionCheck permissionCheck, System.Security.AccessControl.RegistryRights rights)
+        {
+            Microsoft.Win32.RegistryKey sub = key.OpenSubKey(name, permissionCheck, rights);
+            return sub == null ? null : new RegistryKey(sub);
+        }
+
+        public object GetValue(string name)
+        {
+            return key.GetValue(name);
+        }
+
         public object GetValue(string name, object defaultValue)
         {
             return key.GetValue(name, defaultValue);
         }
+
+        public RegistryKey OpenSubKey(string name) => OpenSubKey(name, false);
+
+        public string[] GetSubKeyNames() => key.GetSubKeyNames();
+
+        public string[] GetValueNames() => key.GetValueNames();
+
+        public void SetValue(string name, object value) => key.SetValue(name, value);
+
+        public void DeleteValue(string name) => key.DeleteValue(name);
+
+        public void Dispose() => key.Dispose();
     }
 }
