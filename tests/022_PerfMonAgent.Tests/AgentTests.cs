@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
+using System.Threading;
 using System.Xml.Linq;
 using Microsoft.Win32;
 using PerfMonAgent.Command;
@@ -117,11 +118,17 @@ namespace PerfMonAgent.Tests
                 var bytes = new byte[150000];
                 new Random(22).NextBytes(bytes);
                 File.WriteAllBytes(Path.Combine(symbols, "acad.pdb"), bytes);
-                int code = Setup.RunWithWindows(() =>
+                int code;
+                // The monitor holds its stop event open before /stop sets it; here /stop comes first, and
+                // the event would go when the garbage collector takes /stop's handle: hold it meanwhile.
+                using (new EventWaitHandle(false, EventResetMode.ManualReset, "AcPerfMonAgent" + traced.Id))
                 {
-                    Assert.Equal(0, Agent("/stop", "/pid=" + traced.Id));
-                    return Agent("/monitor", "/config=" + file);
-                }, answer, messages);
+                    code = Setup.RunWithWindows(() =>
+                    {
+                        Assert.Equal(0, Agent("/stop", "/pid=" + traced.Id));
+                        return Agent("/monitor", "/config=" + file);
+                    }, answer, messages);
+                }
                 traced.Kill();
                 Assert.False(File.Exists(file));
                 Assert.False(Directory.EnumerateFiles(Setup.Sessions).Any());

@@ -100,9 +100,20 @@ namespace Galtarix.Licensing.Tests
 
         public string Address => "http://127.0.0.1:" + Port + "/LicenseServerService";
 
-        public string Output
+        string Output
         {
             get { lock (output) return output.ToString(); }
+        }
+
+        /// <summary>
+        /// Asserts that the stand-in wrote the text. Its lines come in on another thread, maybe after
+        /// the answer that the caller already holds: wait for them (bounded).
+        /// </summary>
+        public void AssertWrote(string text)
+        {
+            for (int i = 0; i < 100 && !Output.Contains(text); i++)
+                Thread.Sleep(100);
+            Assert.Contains(text, Output);
         }
 
         public void Dispose()
@@ -133,7 +144,8 @@ namespace Galtarix.Licensing.Tests
                 .Replace("localhost:3581", "localhost:" + Port).Replace("\"60\"", "\"1\"").Replace("\"1200\"", "\"" + aliveSec + "\""));
             domain = AppDomain.CreateDomain("proxy", null, new AppDomainSetup { ApplicationBase = Setup.Dir, ConfigurationFile = config });
             run = Task.Factory.StartNew(() => domain.ExecuteAssembly(Setup.ProxyExe, new[] { "-runlocally" }), TaskCreationOptions.LongRunning);
-            for (int i = 0; i < 300 && !run.IsCompleted && !Setup.Listens(Port); i++)
+            // The start opens the WCF service first and the Remoting channel after it: wait for both.
+            for (int i = 0; i < 300 && !run.IsCompleted && !(Setup.Listens(Port) && Setup.Listens(Setup.RemotingPort)); i++)
                 Thread.Sleep(100);
             Assert.False(run.IsCompleted, "The proxy did not start.");
         }

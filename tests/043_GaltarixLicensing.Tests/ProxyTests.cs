@@ -44,8 +44,8 @@ namespace Galtarix.Licensing.Tests
                 {
                     client.InitWithName("ACUI");
                     Assert.False(client.HasLicense(15));
-                    Assert.Contains("Ping proxy-one: " + SALicSession.BuildHostKey() + " ACUI key 0", platform.Output);
-                    Assert.Contains("GetServerInfo proxy-one", platform.Output);
+                    platform.AssertWrote("Ping proxy-one: " + SALicSession.BuildHostKey() + " ACUI key 0");
+                    platform.AssertWrote("GetServerInfo proxy-one");
 
                     Thread.Sleep(4000);
                     LicClientException dropped = Assert.Throws<LicClientException>(() => client.HasLicense(15));
@@ -86,7 +86,7 @@ namespace Galtarix.Licensing.Tests
 
                 Assert.Null(execute(LicOperationEnum.SetLicenseName, new object[] { 15, "Scan station" }));
                 Assert.Null(execute(LicOperationEnum.loeDispose, new object[0]));
-                Assert.Contains("ClientDispose proxy-one: station1 Scan key 0", platform.Output);
+                platform.AssertWrote("ClientDispose proxy-one: station1 Scan key 0");
                 Assert.Equal(9004, execute(LicOperationEnum.HasLicense, new object[] { 15 }).Error);
             }
         }
