@@ -66,6 +66,9 @@ namespace PerfMonAgent.Tests
                 Assert.True(File.Exists(Path.Combine(sessions, "NT%20Kernel%20Logger")));
                 // The monitor has started when it has read (and deleted) the config that start left.
                 Setup.WaitFor(() => !Directory.EnumerateFiles(Setup.Temp).Any(file => File.ReadAllText(file).StartsWith("<Config")));
+                // It opens the traced process next (a process that is gone by then stops it with an
+                // exception), and nothing outside shows when it has: give it time under load.
+                Thread.Sleep(3000);
                 traced.Kill();
                 traced.WaitForExit();
                 Setup.WaitFor(() => File.Exists(result) && !Directory.EnumerateFiles(sessions).Any());
