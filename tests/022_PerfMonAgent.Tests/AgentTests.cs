@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
+using System.Threading;
 using System.Xml.Linq;
 using Microsoft.Win32;
 using PerfMonAgent.Command;
@@ -65,6 +66,9 @@ namespace PerfMonAgent.Tests
                 Assert.True(File.Exists(Path.Combine(sessions, "NT%20Kernel%20Logger")));
                 // The monitor has started when it has read (and deleted) the config that start left.
                 Setup.WaitFor(() => !Directory.EnumerateFiles(Setup.Temp).Any(file => File.ReadAllText(file).StartsWith("<Config")));
+                // It opens the traced process next (a process that is gone by then stops it with an
+                // exception), and nothing outside shows when it has: give it time under load.
+                Thread.Sleep(3000);
                 traced.Kill();
                 traced.WaitForExit();
                 Setup.WaitFor(() => File.Exists(result) && !Directory.EnumerateFiles(sessions).Any());
@@ -117,11 +121,17 @@ namespace PerfMonAgent.Tests
                 var bytes = new byte[150000];
                 new Random(22).NextBytes(bytes);
                 File.WriteAllBytes(Path.Combine(symbols, "acad.pdb"), bytes);
-                int code = Setup.RunWithWindows(() =>
+                int code;
+                // The monitor holds its stop event open before /stop sets it; here /stop comes first, and
+                // the event would go when the garbage collector takes /stop's handle: hold it meanwhile.
+                using (new EventWaitHandle(false, EventResetMode.ManualReset, "AcPerfMonAgent" + traced.Id))
                 {
-                    Assert.Equal(0, Agent("/stop", "/pid=" + traced.Id));
-                    return Agent("/monitor", "/config=" + file);
-                }, answer, messages);
+                    code = Setup.RunWithWindows(() =>
+                    {
+                        Assert.Equal(0, Agent("/stop", "/pid=" + traced.Id));
+                        return Agent("/monitor", "/config=" + file);
+                    }, answer, messages);
+                }
                 traced.Kill();
                 Assert.False(File.Exists(file));
                 Assert.False(Directory.EnumerateFiles(Setup.Sessions).Any());
