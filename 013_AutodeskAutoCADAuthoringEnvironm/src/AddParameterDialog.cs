@@ -362,6 +362,54 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
         }
 
         /// <summary>
+        /// populates the list with the block graph's input parameters that the properties table
+        /// has no column of yet and that no lookup table sets
+        /// </summary>
+        private void RefreshParameterListForPropertiesTable()
+        {
+            ParameterList.Items.Clear();
+
+            using (Transaction trans = mBlockTable.Database.TransactionManager.StartTransaction())
+            {
+                EvalGraph graph = (EvalGraph)trans.GetObject(mBlockTable.OwnerId, OpenMode.ForRead);
+                System.Array nodes = graph.GetAllNodes();
+                foreach (uint nodeId in nodes)
+                {
+                    using (DBObject dbObj = graph.GetNode(nodeId, OpenMode.ForRead, trans))
+                    {
+                        BlockParameter parameter = dbObj as BlockParameter;
+                        if (parameter == null || parameter.PropertyDescription.Length == 0)
+                            continue;
+                        if ((AcAeNetServices.GetBlockParameterType(parameter) & AcAeNetServices.BlockParameterType.Input) != AcAeNetServices.BlockParameterType.Input)
+                            continue;
+                        // Skip parameters already in the table and those set by a lookup table
+                        BlockParameterPropertyDescriptor desc = parameter.PropertyDescription[0];
+                        if (mBlockTable.Columns.ContainsColumn(dbObj.Id, desc.PropertyName) || IsUsedInAnyLookupTable(graph, nodes, nodeId, trans))
+                            continue;
+
+                        ListViewItem item = new ListViewItem(parameter.Name);
+                        item.SubItems.Add(GetBlockParameterTypeName(parameter));
+                        ItemDescription itemDesc = new ItemDescription();
+                        itemDesc.mNodeId = nodeId;
+                        itemDesc.msParamName = parameter.Name;
+                        itemDesc.mPropDesc = desc;
+                        itemDesc.mObjId = dbObj.Id;
+                        item.Tag = itemDesc;
+                        ParameterList.Items.Add(item);
+                    }
+                }
+                trans.Commit();
+            }
+
+            if (ParameterList.Items.Count > 0)
+            {
+                ParameterList.Items[0].Selected = true;
+                ParameterList.Focus();
+            }
+            OkBtn.Enabled = (ParameterList.SelectedItems.Count > 0);
+        }
+
+        /// <summary>
         /// Returns the block parameter type name (from the parameter or user)
         /// </summary>
         string GetBlockParameterTypeName(BlockParameter parameter)

@@ -1808,7 +1808,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             this.moveUpToolStripMenuItem = new ToolStripMenuItem();
             this.moveDownToolStripMenuItem = new ToolStripMenuItem();
             this.label1 = new System.Windows.Forms.Label();
-            this.toolStrip1 = new Autodesk.AutoCAD.Internal.Forms.EventFixToolStrip();
+            this.toolStrip1 = new EventFixToolStrip();
             this.mAddPropBtn = new System.Windows.Forms.ToolStripButton();
             this.mNewPropBtn = new System.Windows.Forms.ToolStripButton();
             this.toolStripSeparator1 = new System.Windows.Forms.ToolStripSeparator();
@@ -1819,7 +1819,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             this.mMustMatch = new System.Windows.Forms.CheckBox();
             this.mCustomGridLabel = new System.Windows.Forms.Label();
             this.mOkBtn = new System.Windows.Forms.Button();
-            this.mCancelBtn = new Autodesk.AutoCAD.Internal.Forms.FocusableButton();
+            this.mCancelBtn = new FocusableButton();
             this.mHelpBtn = new System.Windows.Forms.Button();
             this.mColumnHeaderMenu = new System.Windows.Forms.ContextMenuStrip(this.components);
             this.sortColumnToolStripMenuItem = new ToolStripMenuItem();
@@ -1842,8 +1842,8 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             this.lastValueToolStripMenuItem = new ToolStripMenuItem();
             ToolStripMenuItem rowsToolStripMenuItem = new ToolStripMenuItem();
             this.toolStrip1.SuspendLayout();
-            this.mMainGrid.BeginInit();
-            this.mCustomGrid.BeginInit();
+            ((System.ComponentModel.ISupportInitialize)this.mMainGrid).BeginInit();
+            ((System.ComponentModel.ISupportInitialize)this.mCustomGrid).BeginInit();
             this.mColumnHeaderMenu.SuspendLayout();
             this.mCellMenu.SuspendLayout();
             this.mLastValueMenu.SuspendLayout();
@@ -2165,8 +2165,8 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             this.HelpRequested += new System.Windows.Forms.HelpEventHandler(this.BlockPropertiesTableDialog_HelpRequested);
             this.toolStrip1.ResumeLayout(false);
             this.toolStrip1.PerformLayout();
-            this.mMainGrid.EndInit();
-            this.mCustomGrid.EndInit();
+            ((System.ComponentModel.ISupportInitialize)this.mMainGrid).EndInit();
+            ((System.ComponentModel.ISupportInitialize)this.mCustomGrid).EndInit();
             this.mColumnHeaderMenu.ResumeLayout(false);
             this.mCellMenu.ResumeLayout(false);
             this.mLastValueMenu.ResumeLayout(false);

@@ -371,7 +371,7 @@ internal class LookupDialog : System.Windows.Forms.Form
 		// return value
 		bCanClose = true;
 
-		if (validationStatus != ValidationError.None) 
+		if (validationStatus != ValidationError.Success) 
 		{
 			bCanClose = false;
 
@@ -423,7 +423,7 @@ internal class LookupDialog : System.Windows.Forms.Form
 		Validate(false, out validationStatus);
 
 		// No errors, notify user
-		if (validationStatus == ValidationError.None)
+		if (validationStatus == ValidationError.Success)
 		{
 			Autodesk.Windows.TaskDialog.CreateFromFile(AcadTaskDialogs.Source(),
 				AcadTaskDialogs.AcAuthEnvironNoErrorsFound, null

@@ -4,11 +4,6 @@ using System.ComponentModel;
 
 namespace Autodesk.AutoCAD.AuthoringEnvironment
 {
-    internal interface IPasteText
-    {
-        void PasteText(String text);
-    }
-
     class PasteTextBoxEditingControl : TextBox, IPasteText, IDataGridViewEditingControl
     {
         private const int WM_PASTE = 0x0302;

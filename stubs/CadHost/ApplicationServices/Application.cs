@@ -94,6 +94,13 @@ namespace Autodesk.AutoCAD.ApplicationServices
             }
         }
 
+        public static bool? ShowModalWindow(object window) => Core.Application.ShowModalWindow(window);
+
+        /// <summary>A system variable of the active drawing.</summary>
+        public static object GetSystemVariable(string name) => DocumentManager.MdiActiveDocument.Database.GetSystemVariable(name);
+
+        public static void SetSystemVariable(string name, object value) => DocumentManager.MdiActiveDocument.Database.SetSystemVariable(name, value);
+
         /// <summary>There is no help viewer here: the topic asked for is written to the command line.</summary>
         public static void InvokeHelp(string helpFile, string helpTopic)
         {

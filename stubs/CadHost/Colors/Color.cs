@@ -72,5 +72,22 @@ namespace Autodesk.AutoCAD.Colors
                 return IsByLayer ? "BYLAYER" : IsByBlock ? "BYBLOCK" : ColorIndex.ToString(System.Globalization.CultureInfo.InvariantCulture);
             return ColorValue.R + "," + ColorValue.G + "," + ColorValue.B;
         }
+
+        public static Color FromRgb(byte red, byte green, byte blue) => FromColor(System.Drawing.Color.FromArgb(red, green, blue));
+
+        public byte Red => ColorValue.R;
+
+        public byte Green => ColorValue.G;
+
+        public byte Blue => ColorValue.B;
+
+        public bool IsByAci => ColorMethod == ColorMethod.ByAci;
+
+        public bool IsByColor => ColorMethod == ColorMethod.ByColor;
+
+        public bool IsNone => ColorMethod == ColorMethod.None;
+
+        /// <summary>The colour's name as lists show it: ByLayer, ByBlock, the palette index or r,g,b.</summary>
+        public string ColorNameForDisplay => IsByLayer ? "ByLayer" : IsByBlock ? "ByBlock" : ToString();
     }
 }

@@ -12,5 +12,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
     
         public bool Constant { get; set; }
+
+        /// <summary>A multiline attribute; the stand-in's are single-line.</summary>
+        public bool IsMTextAttributeDefinition { get; internal set; }
 }
 }

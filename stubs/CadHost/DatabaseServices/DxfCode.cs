@@ -6,6 +6,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         Operator = -4,
         LayerName = 8,
         ExtendedDataAsciiString = 1000,
-        ExtendedDataRegAppName = 1001
+        ExtendedDataRegAppName = 1001,
+        Text = 1,
+        Real = 40,
+        Int16 = 70,
+        Int32 = 90
     }
 }

@@ -2,6 +2,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
@@ -42,5 +43,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Dispose()
         {
         }
+
+        /// <summary>Two buffers are equal when they hold the same values in the same order.</summary>
+        public override bool Equals(object obj) => obj is ResultBuffer other && values.Count == other.values.Count
+            && values.Zip(other.values, (a, b) => a.TypeCode == b.TypeCode && Equals(a.Value, b.Value)).All(same => same);
+
+        public override int GetHashCode() => values.Count;
     }
 }

@@ -53,5 +53,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
     
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) => GetObject(id, mode, openErased);
+
+        public OpenCloseTransaction StartOpenCloseTransaction()
+        {
+            var t = new OpenCloseTransaction(this);
+            open.Add(t);
+            return t;
+        }
 }
 }

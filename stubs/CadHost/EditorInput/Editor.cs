@@ -27,6 +27,12 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public event PointMonitorEventHandler PointMonitor;
 
+        /// <summary>The pick-first set: there is none before a command here.</summary>
+        public PromptSelectionResult SelectImplied()
+        {
+            return new PromptSelectionResult(PromptStatus.Error, null);
+        }
+
         public void WriteMessage(string message, params object[] parameter)
         {
             output.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));

@@ -20,7 +20,7 @@ namespace Autodesk.AutoCAD.Internal
         internal static Autodesk.Windows.TaskDialog Create(string source, int id)
         {
             if (source != Source() || id != RecoverAllWarning)
-                return null;
+                return source == Source() ? AuthoringTaskDialogs.Create(id) : null;
             var dialog = new Autodesk.Windows.TaskDialog
             {
                 WindowTitle = "Recover All",
@@ -32,5 +32,26 @@ namespace Autodesk.AutoCAD.Internal
             dialog.Buttons.Add(new System.Collections.Generic.KeyValuePair<int, string>(1002, "Cancel"));
             return dialog;
         }
+
+        public const int AcAuthEnvironLookupParameterNotDefined = 10;
+        public const int AcAuthEnvironNoErrorsFound = 11;
+        public const int AcAuthEnvironBTableInvalidCharacter = 20;
+        public const int AcAuthEnvironBTableOutofValueSet = 21;
+        public const int AcAuthEnvironBTableNoErrorsFound = 22;
+        public const int AcAuthEnvironBTableAuditCellNotMatchConstant = 23;
+        public const int AcAuthEnvironBTableAuditDunplicateRow = 24;
+        public const int AcAuthEnvironBTableAuditDunplicateRow_DeleteRowButon = 2401;
+        public const int AcAuthEnvironBTableAuditReferenceNotFound = 25;
+        public const int AcAuthEnvironBTableAuditEmptyCell = 26;
+        public const int AcAuthEnvironBTableAuditDefinitionNotMatch = 27;
+        public const int AcAuthEnvironBTableAuditDefinitionNotMatch_AddRowButon = 2701;
+        public const int AcAuthEnvironBTableAuditNotInValueSet = 28;
+        public const int AcAuthEnvironBTableAuditNotInValueSet_UpdateValueButon = 2801;
+        public const int AcAuthEnvironBTableAuditNotInValueSetAndReadOnly = 29;
+        public const int AcAuthEnvironBTableAuditCellEvalError = 30;
+        public const int AcAuthEnvironBTableErrorClosing = 31;
+        public const int AcAuthEnvironBTableErrorClosing_SaveTheBTableButon = 3101;
+        public const int AcAuthEnvironBTablePasteError = 32;
+        public const int AcAuthEnvironBTablePasteError_ContinuePasteButon = 3201;
     }
 }

@@ -21,5 +21,11 @@ namespace Autodesk.AutoCAD.Runtime
         {
             return key.GetValue(name, defaultValue);
         }
+
+        public RegistryKey OpenSubKey(string name) => OpenSubKey(name, false);
+
+        public RegistryKey CreateSubKey(string name) => new RegistryKey(key.CreateSubKey(name));
+
+        public void SetValue(string name, object value) => key.SetValue(name, value);
     }
 }

@@ -3,6 +3,12 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
 {
     public static class Application
     {
+        /// <summary>A WPF window shown modally; Mono has no WPF, so the window's own ShowDialog runs where there is one.</summary>
+        public static bool? ShowModalWindow(object window)
+        {
+            return (bool?)window.GetType().GetMethod("ShowDialog", System.Type.EmptyTypes).Invoke(window, null);
+        }
+
         public static DocumentCollection DocumentManager { get; internal set; } = new DocumentCollection();
 
         public static UserConfigurationManager UserConfigurationManager { get; } = new UserConfigurationManager();

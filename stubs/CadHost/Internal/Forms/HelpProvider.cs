@@ -37,5 +37,25 @@ namespace Autodesk.AutoCAD.Internal.Forms
         {
             toolTip.SetToolTip(control, caption);
         }
+
+        /// <summary>The tooltip whose content the dialog gives when it is asked for (NeedToolTip).</summary>
+        public Autodesk.Internal.Windows.ToolTip ToolTip { get; } = new Autodesk.Internal.Windows.ToolTip();
+
+        /// <summary>The control's tooltip comes from ToolTip's NeedToolTip when the mouse rests on it.</summary>
+        public void SetToolTip(Control control)
+        {
+            control.MouseHover += (s, e) => ToolTip.Request(control, control is DataGridView grid ? HoveredColumn(grid) : null);
+        }
+
+        public void SetToolTip(ToolStripItem item)
+        {
+            item.MouseHover += (s, e) => ToolTip.Request(item.Owner, item);
+        }
+
+        private static object HoveredColumn(DataGridView grid)
+        {
+            var hit = grid.HitTest(grid.PointToClient(Control.MousePosition).X, grid.PointToClient(Control.MousePosition).Y);
+            return hit.ColumnIndex >= 0 ? grid.Columns[hit.ColumnIndex] : null;
+        }
     }
 }
