@@ -261,6 +261,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SDI", (short)0 },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
+            { "CPROFILE", "<<Unnamed Profile>>" },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();

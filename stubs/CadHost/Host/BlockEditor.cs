@@ -49,9 +49,9 @@ namespace CadHost
                         break;
                     case "PROP":
                         var owner = (BlockParameter)Node(graph, node);
-                        var type = (DwgDataType)Enum.Parse(typeof(DwgDataType), "Dwg" + p[5].Substring(0, 1) + p[5].Substring(1).ToLowerInvariant(), true);
-                        var property = new BlockParameterPropertyDescriptor { PropertyName = p[2], ConnectionName = p[3], PropertyType = (short)type, UnitsType = int.Parse(p[6], CultureInfo.InvariantCulture) };
-                        int i = 7;
+                        var type = (DwgDataType)Enum.Parse(typeof(DwgDataType), "Dwg" + p[4], true);
+                        var property = new BlockParameterPropertyDescriptor { PropertyName = p[2], ConnectionName = p[3], PropertyType = (short)type, UnitsType = int.Parse(p[5], CultureInfo.InvariantCulture) };
+                        int i = 6;
                         if (p.Length > i && p[i] != "LIST" && p[i] != "INCREMENT")
                             owner.Values[property.PropertyName] = BlockPropertiesTableRowCollection.Value(type, p[i++]);
                         if (p.Length > i + 1 && p[i] == "LIST")

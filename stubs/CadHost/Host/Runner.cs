@@ -103,7 +103,7 @@ namespace CadHost
                             }
                         }
                     }
-                    foreach (Type type in types.Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract))
+                    foreach (Type type in types.Where(IsApplication))
                     {
                         var app = (IExtensionApplication)Activator.CreateInstance(type);
                         apps.Add(app);
@@ -218,6 +218,19 @@ namespace CadHost
             if (!instances.TryGetValue(method.DeclaringType, out object instance))
                 instances[method.DeclaringType] = instance = Activator.CreateInstance(method.DeclaringType);
             return instance;
+        }
+
+        /// <summary>A plug-in class that implements IExtensionApplication; a class that can't be loaded here (one whose fields are WPF's under Mono) is none.</summary>
+        private static bool IsApplication(Type type)
+        {
+            try
+            {
+                return typeof(IExtensionApplication).IsAssignableFrom(type) && type.IsClass && !type.IsAbstract;
+            }
+            catch (TypeLoadException)
+            {
+                return false;
+            }
         }
 
         /// <summary>Runs a plug-in call; an exception is reported on the command line and the host goes on.</summary>
