@@ -245,7 +245,7 @@ namespace CadHost
             {
                 if (ex is TargetInvocationException && ex.InnerException != null)
                     ex = ex.InnerException;
-                output.WriteLine("; error: " + ex.GetType().Name + ": " + ex.Message);
+                output.WriteLine("; error: " + ex.GetType().Name + ": " + ex.Message + (Environment.GetEnvironmentVariable("P013B_TRACE") != null ? ex.ToString() : ""));
                 return false;
             }
         }
