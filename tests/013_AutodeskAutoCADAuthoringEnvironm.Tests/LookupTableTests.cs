@@ -5,6 +5,9 @@ using System.Windows.Forms;
 using CadHostTests;
 using Xunit;
 
+// The host runs one drawing at a time: the tests take turns.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace AuthoringEnvironment.Tests
 {
     /// <summary>
