@@ -16,14 +16,14 @@ namespace AuthoringEnvironment.Tests
     /// </summary>
     public class LookupTableTests
     {
-        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
-        static readonly string Plugin = Path.Combine(Dir, "Autodesk.AutoCAD.AuthoringEnvironment.dll");
-        static readonly string Block = "(bedit \"" + Path.Combine(Dir, "door.block.txt") + "\")";
+        internal static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
+        internal static readonly string Plugin = Path.Combine(Dir, "Autodesk.AutoCAD.AuthoringEnvironment.dll");
+        internal static readonly string Block = "(bedit \"" + Path.Combine(Dir, "door.block.txt") + "\")";
 
-        static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
+        internal static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
 
         /// <summary>The grid's visible cells, row by row ("a|b / c|d").</summary>
-        static string Dump(DataGridView grid) => string.Join(" / ", grid.Rows.Cast<DataGridViewRow>()
+        internal static string Dump(DataGridView grid) => string.Join(" / ", grid.Rows.Cast<DataGridViewRow>()
             .Select(r => string.Join("|", r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).Select(c => c.FormattedValue))));
 
         static void Set(DataGridView grid, int column, int row, string value)

@@ -13,14 +13,12 @@ namespace AuthoringEnvironment.Tests
     /// </summary>
     public class PropertiesTableTests
     {
-        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
-        static readonly string Plugin = Path.Combine(Dir, "Autodesk.AutoCAD.AuthoringEnvironment.dll");
-        static readonly string Block = "(bedit \"" + Path.Combine(Dir, "door.block.txt") + "\")";
+        static readonly string Plugin = LookupTableTests.Plugin;
+        static readonly string Block = LookupTableTests.Block;
 
-        static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
+        static T Find<T>(Form form, string name) where T : Control => LookupTableTests.Find<T>(form, name);
 
-        static string Dump(DataGridView grid) => string.Join(" / ", grid.Rows.Cast<DataGridViewRow>()
-            .Select(r => string.Join("|", r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).Select(c => c.FormattedValue))));
+        static string Dump(DataGridView grid) => LookupTableTests.Dump(grid);
 
         static string Headers(DataGridView grid) => string.Join("|", grid.Columns.Cast<DataGridViewColumn>().OrderBy(c => c.DisplayIndex).Select(c => c.HeaderText + ":" + c.GetType().Name));
 
