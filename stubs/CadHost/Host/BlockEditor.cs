@@ -25,13 +25,6 @@ namespace CadHost
 {
     public static class BlockEditor
     {
-        /// <summary>The dialogs of the block editor name their images by WPF's pack URIs: the scheme is registered as the host's WPF does when it starts (Mono has no WPF).</summary>
-        static BlockEditor()
-        {
-            if (!UriParser.IsKnownScheme("pack"))
-                UriParser.Register(new GenericUriParser(GenericUriParserOptions.GenericAuthority), "pack", -1);
-        }
-
         [LispFunction("bedit")]
         public static object OpenBlock(ResultBuffer args)
         {
