@@ -117,6 +117,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
             }
         }
 
+        public static bool? ShowModalWindow(object window) => Core.Application.ShowModalWindow(window);
+
         public static void SetSystemVariable(string name, object value) => DocumentManager.MdiActiveDocument.Database.SetSystemVariable(name, value);
 
         /// <summary>There is no help viewer here: the topic asked for is written to the command line.</summary>

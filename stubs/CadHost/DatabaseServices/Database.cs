@@ -271,6 +271,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "CPROFILE", "<<Unnamed Profile>>" },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
+            { "CPROFILE", "<<Unnamed Profile>>" },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();

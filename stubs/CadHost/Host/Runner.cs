@@ -122,7 +122,7 @@ namespace CadHost
                             }
                         }
                     }
-                    foreach (Type type in types.Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract))
+                    foreach (Type type in types.Where(IsApplication))
                     {
                         var app = (IExtensionApplication)Activator.CreateInstance(type);
                         apps.Add(app);
@@ -252,6 +252,19 @@ namespace CadHost
             return instance;
         }
 
+        /// <summary>A plug-in class that implements IExtensionApplication; a class that can't be loaded here (one whose fields are WPF's under Mono) is none.</summary>
+        private static bool IsApplication(Type type)
+        {
+            try
+            {
+                return typeof(IExtensionApplication).IsAssignableFrom(type) && type.IsClass && !type.IsAbstract;
+            }
+            catch (TypeLoadException)
+            {
+                return false;
+            }
+        }
+
         /// <summary>Runs a plug-in call; an exception is reported on the command line and the host goes on.</summary>
         internal static bool Guard(TextWriter output, Action action)
         {
@@ -264,7 +277,7 @@ namespace CadHost
             {
                 if (ex is TargetInvocationException && ex.InnerException != null)
                     ex = ex.InnerException;
-                output.WriteLine("; error: " + ex.GetType().Name + ": " + ex.Message);
+                output.WriteLine("; error: " + ex.GetType().Name + ": " + ex.Message + (Environment.GetEnvironmentVariable("P013B_TRACE") != null ? ex.ToString() : ""));
                 return false;
             }
         }

@@ -18,7 +18,7 @@ namespace Autodesk.AutoCAD.Internal
         {
         }
 
-        public static void SetUndoRequiresRegen(DatabaseServices.Database db)
+        public static void SetUndoRequiresRegen(Autodesk.AutoCAD.DatabaseServices.Database db)
         {
         }
 

@@ -22,9 +22,9 @@ namespace Autodesk.AutoCAD.Internal
 
         private static string KeyName => HostApplicationServices.Current.UserRegistryProductRootKey + @"\Scale List";
 
-        private static ObjectContextCollection Scales(DatabaseServices.Database db) => db.ObjectContextManager.GetContextCollection(ObjectContextManager.AnnotationScales);
+        private static ObjectContextCollection Scales(Autodesk.AutoCAD.DatabaseServices.Database db) => db.ObjectContextManager.GetContextCollection(ObjectContextManager.AnnotationScales);
 
-        private static DatabaseServices.Database Working => HostApplicationServices.WorkingDatabase;
+        private static Autodesk.AutoCAD.DatabaseServices.Database Working => HostApplicationServices.WorkingDatabase;
 
         /// <summary>
         /// Fills the lists with the default list of the measurement system (0 imperial, 1 metric): the built-in one,
@@ -92,7 +92,7 @@ namespace Autodesk.AutoCAD.Internal
         /// </summary>
         public static void updateScaleList(List<string> oldNames, List<string> names, List<double> paper, List<double> drawing, int count)
         {
-            DatabaseServices.Database db = Working;
+            Autodesk.AutoCAD.DatabaseServices.Database db = Working;
             ObjectContextCollection scales = Scales(db);
             var list = new List<ObjectContext>();
             for (int i = 0; i < count; i++)
@@ -168,14 +168,14 @@ namespace Autodesk.AutoCAD.Internal
         }
 
         /// <summary>The names of the scales in use: those of annotative objects and the current one (Cannoscale).</summary>
-        public static void GetReferencedScaleNames(DatabaseServices.Database db, ObjectIdCollection ids, List<string> names, int[] count)
+        public static void GetReferencedScaleNames(Autodesk.AutoCAD.DatabaseServices.Database db, ObjectIdCollection ids, List<string> names, int[] count)
         {
             foreach (AnnotationScale s in Used(db))
                 names.Add(s.Name);
             count[0] = names.Count;
         }
 
-        private static List<ObjectContext> Used(DatabaseServices.Database db)
+        private static List<ObjectContext> Used(Autodesk.AutoCAD.DatabaseServices.Database db)
         {
             var used = db.Objects.Where(o => o.Annotative == AnnotativeStates.True).SelectMany(o => o.Contexts).Select(Scales(db).GetContext).ToList();
             used.Add(db.Cannoscale);
@@ -183,7 +183,7 @@ namespace Autodesk.AutoCAD.Internal
         }
 
         /// <summary>The name of the drawing's first scale of paper units equal to drawing units.</summary>
-        public static string GetUnitScaleName(DatabaseServices.Database db)
+        public static string GetUnitScaleName(Autodesk.AutoCAD.DatabaseServices.Database db)
         {
             return Scales(db).Cast<AnnotationScale>().FirstOrDefault(s => s.PaperUnits == s.DrawingUnits)?.Name ?? "1:1";
         }

@@ -36,7 +36,7 @@ namespace Autodesk.AutoCAD.Internal
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[" + message + "]");
         }
 
-        private static DatabaseServices.Database Db => HostApplicationServices.WorkingDatabase;
+        private static Autodesk.AutoCAD.DatabaseServices.Database Db => HostApplicationServices.WorkingDatabase;
 
         public static bool SetApplicationStatusBarProgressMeter(string label, int minPos, int maxPos)
         {
@@ -115,7 +115,7 @@ namespace Autodesk.AutoCAD.Internal
         }
 
         /// <summary>Deletes the drawing's dimensional constraints; the stand-in's drawings hold none, so there is nothing to delete.</summary>
-        public static void DeleteDimConstraints(DatabaseServices.Database db, bool bDeleteAll)
+        public static void DeleteDimConstraints(Autodesk.AutoCAD.DatabaseServices.Database db, bool bDeleteAll)
         {
         }
 
@@ -125,7 +125,7 @@ namespace Autodesk.AutoCAD.Internal
             return Convert.ToInt32(doc.Database.GetSystemVariable("DBMOD"));
         }
 
-        public static void SetDbmod(int dbmod, DatabaseServices.Database db)
+        public static void SetDbmod(int dbmod, Autodesk.AutoCAD.DatabaseServices.Database db)
         {
             db.SetSystemVariable("DBMOD", (short)dbmod);
         }
@@ -133,13 +133,13 @@ namespace Autodesk.AutoCAD.Internal
         /// <summary>The table style manager: lists the drawing's styles (the stand-in's styles are not edited).</summary>
         public static void InvokeTableStyleDialog()
         {
-            DatabaseServices.Database db = HostApplicationServices.WorkingDatabase;
+            Autodesk.AutoCAD.DatabaseServices.Database db = HostApplicationServices.WorkingDatabase;
             var styles = (DBDictionary)db.GetObject(db.TableStyleDictionaryId);
             MessageBox.Show("Table styles: " + string.Join(", ", styles.Select(e => e.Key)), "Table Style");
         }
 
         /// <summary>The data link manager: picks one of the drawing's data links.</summary>
-        public static DialogResult InvokeDataLinkManagerDialog(DatabaseServices.Database db, int mode, IWin32Window owner, ref ObjectId dataLink)
+        public static DialogResult InvokeDataLinkManagerDialog(Autodesk.AutoCAD.DatabaseServices.Database db, int mode, IWin32Window owner, ref ObjectId dataLink)
         {
             var links = db.DataLinkManager.GetDataLink().Select(id => (DataLink)db.GetObject(id)).ToList();
             using (var form = new Form { Text = "Data Link Manager", Width = 320, Height = 240, FormBorderStyle = FormBorderStyle.FixedDialog })
@@ -184,7 +184,7 @@ namespace Autodesk.AutoCAD.Internal
             }
         }
 
-        public static void WriteUndoBoundary(DatabaseServices.Database db, UndoBoundaryEnum boundary, string commandName)
+        public static void WriteUndoBoundary(Autodesk.AutoCAD.DatabaseServices.Database db, UndoBoundaryEnum boundary, string commandName)
         {
         }
 

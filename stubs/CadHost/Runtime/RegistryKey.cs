@@ -35,6 +35,8 @@ namespace Autodesk.AutoCAD.Runtime
 
         public RegistryKey OpenSubKey(string name) => OpenSubKey(name, false);
 
+        public RegistryKey CreateSubKey(string name) => new RegistryKey(key.CreateSubKey(name));
+
         public string[] GetSubKeyNames() => key.GetSubKeyNames();
 
         public string[] GetValueNames() => key.GetValueNames();
