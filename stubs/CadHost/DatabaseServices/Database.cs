@@ -271,7 +271,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "CPROFILE", "<<Unnamed Profile>>" },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
-            { "CPROFILE", "<<Unnamed Profile>>" },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
