@@ -456,7 +456,9 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             // placeholder. When a single trailing row is removed and the two counts become equal,
             // the table row at i has no grid row left. It is dropped, and the grid row that is the
             // placeholder again is blanked.
-            if (e.RowCount == 1 && e.RowIndex == mMainGrid.Rows.Count && e.RowIndex == mTable.Rows .Count)
+            // Mono also takes the new row out, and puts it back, when the grid is bound, shown or gets
+            // a column: only the removal of a row being edited is the user's cancel.
+            if (mMainGrid.IsCurrentRowDirty && e.RowCount == 1 && e.RowIndex == mMainGrid.Rows.Count && e.RowIndex == mTable.Rows .Count)
             {
                 int i = e.RowIndex - 1;
                 if (i < 0)

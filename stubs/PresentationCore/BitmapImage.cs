@@ -4,11 +4,17 @@ namespace System.Windows.Media.Imaging
 {
     public sealed class BitmapImage : BitmapSource
     {
+        public BitmapImage()
+        {
+        }
+
         public BitmapImage(Uri uriSource)
         {
             UriSource = uriSource ?? throw new ArgumentNullException(nameof(uriSource));
         }
 
         public Uri UriSource { get; }
+
+        protected override Freezable CreateInstanceCore() => new BitmapImage();
     }
 }

@@ -5,6 +5,9 @@ using System.Windows.Forms;
 using CadHostTests;
 using Xunit;
 
+// The host runs one drawing at a time: the tests take turns.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace AuthoringEnvironment.Tests
 {
     /// <summary>
@@ -14,13 +17,13 @@ namespace AuthoringEnvironment.Tests
     public class LookupTableTests
     {
         static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
-        static readonly string Plugin = Path.Combine(Dir, "Autodesk.AutoCAD.AuthoringEnvironment.dll");
-        static readonly string Block = "(bedit \"" + Path.Combine(Dir, "door.block.txt") + "\")";
+        internal static readonly string Plugin = Path.Combine(Dir, "Autodesk.AutoCAD.AuthoringEnvironment.dll");
+        internal static readonly string Block = "(bedit \"" + Path.Combine(Dir, "door.block.txt") + "\")";
 
-        static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
+        internal static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
 
         /// <summary>The grid's visible cells, row by row ("a|b / c|d").</summary>
-        static string Dump(DataGridView grid) => string.Join(" / ", grid.Rows.Cast<DataGridViewRow>()
+        internal static string Dump(DataGridView grid) => string.Join(" / ", grid.Rows.Cast<DataGridViewRow>()
             .Select(r => string.Join("|", r.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).Select(c => c.FormattedValue))));
 
         static void Set(DataGridView grid, int column, int row, string value)

@@ -93,5 +93,23 @@ namespace Interfere.Tests
             });
             Assert.False(pairChecked);
         }
+
+        [Fact]
+        public void TheResultsDialogStepsThroughThePairsWithNextAndBack()
+        {
+            var shown = new System.Collections.Generic.List<string>();
+            var run = Run("SYSVAR CMDDIA 1\n", "20 25\n21\n", "INTERFERE", f =>
+            {
+                Control label = f.Controls.Find("labelCurrentIndex", true).Single();
+                shown.Add(f.Controls.Find("labelResultsCount", true).Single().Text);
+                foreach (string button in new[] { "btNext", "btNext", "btNext", "btBack" })
+                {
+                    ((Button)f.Controls.Find(button, true).Single()).PerformClick();
+                    shown.Add(label.Visible ? label.Text : "all");
+                }
+                ((Button)f.Controls.Find("btClose", true).Single()).PerformClick();
+            });
+            Assert.Equal(new[] { "2", "1 of 2", "2 of 2", "all", "2 of 2" }, shown);
+        }
     }
 }

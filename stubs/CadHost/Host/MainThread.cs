@@ -4,10 +4,13 @@
 // unimplemented; as on .NET, it queues the call at Normal priority here (a patch through Harmony).
 // Mono's shell start of a web address fails here; as Windows' shell does, it opens the address with the
 // desktop's browser (xdg-open, found on PATH). As in a WPF program, pack: addresses are known.
+// Mono's DependencyObject.SetValue calls no property-changed callback; as WPF does, it calls the
+// property's callback here when the value changes (part 010's adaptive bitmap loads its image so).
 using System;
 using System.Diagnostics;
 using System.Reflection;
 using System.Threading;
+using System.Windows;
 using System.Windows.Threading;
 using HarmonyLib;
 
@@ -30,6 +33,20 @@ namespace CadHost
             harmony.Patch(beginInvoke, prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(BeginInvoke), BindingFlags.NonPublic | BindingFlags.Static)));
             harmony.Patch(typeof(Process).GetMethod("StartWithShellExecuteEx", BindingFlags.NonPublic | BindingFlags.Instance),
                 prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(OpenAddress), BindingFlags.NonPublic | BindingFlags.Static)));
+            harmony.Patch(typeof(DependencyObject).GetMethod("SetValue", new[] { typeof(DependencyProperty), typeof(object) }),
+                prefix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(OldValue), BindingFlags.NonPublic | BindingFlags.Static)),
+                postfix: new HarmonyMethod(typeof(MainThread).GetMethod(nameof(PropertyChanged), BindingFlags.NonPublic | BindingFlags.Static)));
+        }
+
+        private static void OldValue(DependencyObject __instance, DependencyProperty dp, out object __state)
+        {
+            __state = __instance.GetValue(dp);
+        }
+
+        private static void PropertyChanged(DependencyObject __instance, DependencyProperty dp, object value, object __state)
+        {
+            if (!Equals(__state, value))
+                dp.GetMetadata(__instance)?.PropertyChangedCallback?.Invoke(__instance, new DependencyPropertyChangedEventArgs(dp, __state, value));
         }
 
         private static bool OpenAddress(ProcessStartInfo startInfo, ref bool __result)
