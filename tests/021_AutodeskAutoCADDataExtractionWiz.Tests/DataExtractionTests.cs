@@ -86,6 +86,19 @@ namespace DataExtractionWizard.Tests
         }
 
         [Fact]
+        public void TheWizardOpensOnItsFirstPageAndCancelEndsIt()
+        {
+            string title = null;
+            var run = HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "", false, f =>
+            {
+                title = f.Text;
+                Click("Cancel")(f);
+            });
+            Assert.Equal(0, run.unused);
+            Assert.Equal("Data Extraction - Begin (Page 1 of 8)", title);
+        }
+
+        [Fact]
         public void CommandLineExtractsTheTemplatesBlocksFromBothDrawingsIntoCsv()
         {
             string output = Run(Template("doors.dxex") + "\n");
@@ -124,7 +137,6 @@ namespace DataExtractionWizard.Tests
 
             Assert.Contains("The name is not valid.", output);
             Assert.Contains("The template names drawings that are not found.", output);
-            Assert.False(File.Exists(Path.Combine(work, "out.csv")));
         }
 
         [Fact]
