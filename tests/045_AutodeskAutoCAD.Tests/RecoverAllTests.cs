@@ -33,17 +33,16 @@ namespace RecoverAll.Tests
         static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
 
         /// <summary>
-        /// One run of the command with its dialogs, the report built from what it recovered, then the LISP twin. Under Mono the
-        /// report dialog stops in its Load (its icons are WPF resources), after which Mono shows no further modal dialog in the
-        /// process: so the dialogs' run comes first, and the report's content is built as its Load builds it (BuildSection for
-        /// each drawing, with its audit log, and the report's XSLT).
+        /// One run of the command with its dialogs, the report built from what it recovered, then the LISP twin. The report
+        /// dialog opens (its icons are blank images of the WPF stand-in), but Mono's web browser shows no page: the report's
+        /// content is built as its Load builds it (BuildSection for each drawing, with its audit log, and the report's XSLT).
         /// </summary>
         [Fact]
         public void RecoverAllRecoversTheDrawingAndItsXrefsAndReportsEach()
         {
             string dir = Copies();
             bool cancelEnabledBefore = false, cancelEnabledAfter = true;
-            string missingCaption = null;
+            string missingCaption = null, reportText = null;
             var run = HostRun.Run(new[] { "--drawing", Path.Combine(dir, "host.dwg"), Plugin, "RECOVERALL" },
                 Path.Combine(dir, "nothere.dwg") + "\n" + Path.Combine(dir, "host.dwg") + "\n", false,
                 warning =>
@@ -57,11 +56,17 @@ namespace RecoverAll.Tests
                 {
                     missingCaption = box.Text;
                     box.Controls.OfType<Button>().First().PerformClick();
+                },
+                report =>
+                {
+                    reportText = Find<WebBrowser>(report, "reportWebBrowser").DocumentText;
+                    report.Close();
                 });
             Assert.True(run.unused == 0, run.output);
             Assert.True(cancelEnabledBefore);
             Assert.False(cancelEnabledAfter);
             Assert.Equal("Select the drawing to recover", missingCaption);
+            Assert.NotNull(reportText);
 
             // The host stand-in recovered both drawings (audit logs beside them) and saved them (the old ones kept as .bak).
             Assert.Contains("0 errors found", File.ReadAllText(Path.Combine(dir, "host.adt")));
@@ -82,7 +87,8 @@ namespace RecoverAll.Tests
 
             File.WriteAllText(Path.Combine(dir, "start.dwg"), "SYSVAR CMDDIA 0\n");
             File.WriteAllText(Path.Combine(dir, "plain.dwg"), "LINE 20 *Model_Space 0 0,0,0 1,1,0\nLINE 21 nowhere 0 0,0,0 1,1,0\n");
-            run = HostRun.Run(new[] { "--drawing", Path.Combine(dir, "start.dwg"), Plugin, "(RECOVERALL)" }, Path.Combine(dir, "plain.dwg") + "\n", false);
+            run = HostRun.Run(new[] { "--drawing", Path.Combine(dir, "start.dwg"), Plugin, "(RECOVERALL)" }, Path.Combine(dir, "plain.dwg") + "\n", false, report => report.Close());
+            Assert.Equal(0, run.unused);
             Assert.Contains("Select the drawing to recover", run.output);
             Assert.Contains("Line 2: LINE 21 nowhere", File.ReadAllText(Path.Combine(dir, "plain.adt")));
             Assert.DoesNotContain("nowhere", File.ReadAllText(Path.Combine(dir, "plain.dwg")));
