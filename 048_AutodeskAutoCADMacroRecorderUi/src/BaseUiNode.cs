@@ -8,7 +8,6 @@ using Autodesk.AutoCAD.Ribbon;
 using Autodesk.AutoCAD.MacroRecorder;
 using System.Runtime.CompilerServices;
 using Autodesk.AutoCAD.Windows;
-using Autodesk.AutoCAD.SeldaNor;
 using Autodesk.Windows.Themes;
 using Autodesk.Windows.Media;
 using Autodesk.AutoCAD.ApplicationServices;

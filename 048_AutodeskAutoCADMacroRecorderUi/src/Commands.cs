@@ -816,5 +816,8 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
         {
             RecorderModalessWindow.Instance().ToggleWindow();
         }
+
+        /// <summary>The selection node that the reselect command (_ACMRRESELECT) selects again.</summary>
+        internal static ISelectObjectsNode ReselectNode { get; set; }
     }
 }

@@ -4,7 +4,6 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Runtime;
-using Autodesk.AutoCAD.Windows.ToolPalette;
 using acaddoc = Autodesk.AutoCAD.ApplicationServices.Document;
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 

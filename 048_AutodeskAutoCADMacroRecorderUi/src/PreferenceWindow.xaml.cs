@@ -19,6 +19,8 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 {
     public partial class PreferenceWindow : Window, IComponentConnector
     {
+        private HelpProvider m_helpProvider;
+
         /// <summary>
         /// Constructor
         /// </summary>

@@ -17,6 +17,16 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             InitializeComponent();
         }
 
+        /// <summary>Playing back and the other actions are offered only while the recorder is idle.</summary>
+        private void m_uiServices_StateChanged(object sender, UiStateChangeEventArgs ea)
+        {
+            UIDocData docData = m_uiServices.GetDocData();
+            bool idle = docData != null && docData.Mode == RecordingMode.Idle;
+            b2.IsEnabled = idle;
+            b6.IsEnabled = idle;
+            b7.IsEnabled = idle;
+        }
+
 
         private void OnUnload(object sender, RoutedEventArgs e)
         {

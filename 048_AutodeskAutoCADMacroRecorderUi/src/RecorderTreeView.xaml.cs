@@ -14,7 +14,7 @@ using System.ComponentModel;
 using Autodesk.AutoCAD.MacroRecorder;
 using Autodesk.AutoCAD.Runtime;
 
-using Autodesk.AutoCAD.MacroRecorderUi.RibbonItemFactory;
+using static Autodesk.AutoCAD.MacroRecorderUi.RibbonItemFactory;
 
 namespace Autodesk.AutoCAD.MacroRecorderUi
 {

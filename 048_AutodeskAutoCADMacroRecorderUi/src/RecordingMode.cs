@@ -9,7 +9,10 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
     {
         Idle,
         Recording,
-        Playback
+        Playback,
+        // Names under which the commands and the tree read the idle mode.
+        NotRunning = Idle,
+        Stopped = Idle
     }
 
 }

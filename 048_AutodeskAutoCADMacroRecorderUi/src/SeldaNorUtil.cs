@@ -31,7 +31,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
         /// active node. With a UI node, it is the parent of that node's INode. When neither gives a
         /// parent, it is the root.
         /// </summary>
-        static internal void AddMessageNode(string message, IUiNode uiNode)
+        static internal void AddMessageNode(string message, IUiNode uiNode = null)
         {
             Autodesk.AutoCAD.MacroRecorder.IRecorder rec = RecorderServices.Instance().GetDocumentData().MacroRecorder;
             if (!DebugUtil.Verify(rec != null && rec.RootNode != null))
@@ -65,6 +65,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
         internal enum RelativeState
         {
             AllPointsRelative = 0,
+            AllPointsAreRelative = AllPointsRelative,
             SomePointsRelative = 1,
             NonePointsRelative = 2,
             NonePointsCanRelative = 3
@@ -348,10 +349,9 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             {
                 System.Diagnostics.ProcessStartInfo startProc =
                     new System.Diagnostics.ProcessStartInfo(exeFilePath);
-                // ArgumentList passes each path as its own argument, quoted as needed. A null path
-                // becomes an empty argument, so the output path keeps the second position.
-                startProc.ArgumentList.Add(inputFilePath ?? string.Empty);
-                startProc.ArgumentList.Add(outputFilePath ?? string.Empty);
+                // Each path is passed as its own quoted argument. A null path becomes an empty
+                // argument, so the output path keeps the second position.
+                startProc.Arguments = "\"" + (inputFilePath ?? string.Empty) + "\" \"" + (outputFilePath ?? string.Empty) + "\"";
                 startProc.CreateNoWindow = true;
                 startProc.UseShellExecute = false;
                 startProc.RedirectStandardOutput = true;
@@ -366,7 +366,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     return proc.ExitCode == 0;
                 }
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 return false;
             }
@@ -391,6 +391,12 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
         {
             // Returns the window that had focus before, or zero if the call failed.
             return SetFocus(Application.MainWindow.Handle);
+        }
+
+        /// <summary>The ribbon item's tool tip: its text is the resource of the key, else the key.</summary>
+        internal static RibbonToolTip GetToolTip(string key)
+        {
+            return new RibbonToolTip { Content = LocalResources.ResourceManager.GetString(key, LocalResources.Culture) ?? key };
         }
     }
 }

@@ -1,5 +1,7 @@
 using System;
 using Autodesk.AutoCAD.MacroRecorder;
+using Autodesk.AutoCAD.Internal;
+using Autodesk.AutoCAD.Internal.PreviousInput;
 using Autodesk.AutoCAD.Windows;
 using System.Windows.Controls;
 

@@ -1,5 +1,6 @@
 using Autodesk.AutoCAD.Windows;
 using Autodesk.AutoCAD.MacroRecorder;
+using Autodesk.AutoCAD.Internal;
 using System.Windows.Controls;
 
 namespace Autodesk.AutoCAD.MacroRecorderUi

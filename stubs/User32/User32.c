@@ -50,3 +50,30 @@ int SetForegroundWindow(void *hwnd)
 {
     return 0;
 }
+
+/* Part 048: there is no mouse cursor and no native window with the focus here. The cursor's position
+   can't be read or set (FALSE); SetFocus finds no window (NULL), and a window's long values are 0. */
+int GetCursorPos(void *point)
+{
+    return 0;
+}
+
+int SetCursorPos(int x, int y)
+{
+    return 0;
+}
+
+void *SetFocus(void *hwnd)
+{
+    return NULL;
+}
+
+int GetWindowLong(void *hwnd, int index)
+{
+    return 0;
+}
+
+int SetWindowLong(void *hwnd, int index, int value)
+{
+    return 0;
+}

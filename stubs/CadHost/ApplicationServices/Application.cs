@@ -99,5 +99,22 @@ namespace Autodesk.AutoCAD.ApplicationServices
         {
             DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\nHelp: " + (helpFile ?? "") + "#" + helpTopic + "\n");
         }
+
+        public static Autodesk.AutoCAD.Windows.Window MainWindow => Core.Application.MainWindow;
+
+        public static object GetSystemVariable(string name)
+        {
+            return Core.Application.GetSystemVariable(name);
+        }
+
+        public static void SetSystemVariable(string name, object value)
+        {
+            Core.Application.SetSystemVariable(name, value);
+        }
+
+        public static bool? ShowModalWindow(System.IntPtr owner, object window, bool persistSizeAndPosition)
+        {
+            return Core.Application.ShowModalWindow(owner, window, persistSizeAndPosition);
+        }
     }
 }

@@ -47,5 +47,15 @@ namespace Autodesk.AutoCAD.ApplicationServices
         {
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Close(this);
         }
+
+        public event CommandEventHandler CommandWillStart;
+
+        public event CommandEventHandler CommandEnded;
+
+        /// <summary>The host tells the listeners that a command starts, or has ended.</summary>
+        internal void OnCommand(string globalCommandName, bool ended)
+        {
+            (ended ? CommandEnded : CommandWillStart)?.Invoke(this, new CommandEventArgs(globalCommandName.ToUpperInvariant()));
+        }
     }
 }

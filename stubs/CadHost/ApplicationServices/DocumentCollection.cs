@@ -75,5 +75,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         {
             return (active == null ? new List<Document>() : new List<Document> { active }).GetEnumerator();
         }
+
+        /// <summary>Whether the user may switch documents (there is one document here).</summary>
+        public bool DocumentActivationEnabled { get; set; } = true;
     }
 }

@@ -71,5 +71,8 @@ namespace Autodesk.Windows
         protected virtual void OnInitialized(object sender, EventArgs e)
         {
         }
+
+        /// <summary>The name under which a change of the large image is told.</summary>
+        public const string LargeImagePropertyName = "LargeImage";
     }
 }

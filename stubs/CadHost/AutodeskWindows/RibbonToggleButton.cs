@@ -2,7 +2,7 @@
 // library). A click, or code, sets IsChecked; each change calls OnCheckStateChanged.
 namespace Autodesk.Windows
 {
-    public class RibbonToggleButton : RibbonCommandItem
+    public class RibbonToggleButton : RibbonButton
     {
         private bool isChecked;
 

@@ -67,6 +67,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "VSCURRENT", "2D Wireframe" },
             { "GRIPS", (short)2 },
             { "GTAUTO", (short)1 },
+            { "LASTPOINT", Point3d.Origin },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -78,6 +79,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
             { "FILEDIA", (short)1 },
+            // The action recorder's folder of macros (the folder "Actions" beside the host) and its settings.
+            { "ACTRECPATH", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Actions") },
+            { "ACTUI", (short)6 },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();

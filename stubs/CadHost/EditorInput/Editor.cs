@@ -38,6 +38,9 @@ namespace Autodesk.AutoCAD.EditorInput
             WriteMessage(prompt);
             string answer = input.ReadLine();
             output.WriteLine(answer ?? "*Cancel*");
+            // 'NAME runs that command transparently; then the prompt asks again.
+            if (answer != null && answer.Trim().StartsWith("'") && CadHost.Runner.RunCommand(answer.Trim().Substring(1), true))
+                return Ask(prompt);
             return answer?.Trim();
         }
 
@@ -369,6 +372,17 @@ namespace Autodesk.AutoCAD.EditorInput
         /// <summary>There is no screen to update.</summary>
         public void UpdateScreen()
         {
+        }
+
+        /// <summary>Runs the commands, each by its global name, as the command line does; their prompts read the input.</summary>
+        public void Command(params object[] parameter)
+        {
+            foreach (object command in parameter)
+            {
+                WriteMessage("\nCommand: " + command + "\n");
+                if (!CadHost.Runner.RunCommand(Convert.ToString(command), false))
+                    throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput);
+            }
         }
     }
 }

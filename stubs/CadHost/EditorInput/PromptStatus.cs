@@ -7,6 +7,7 @@ namespace Autodesk.AutoCAD.EditorInput
         OK = 5100,
         Error = -5001,
         Cancel = -5002,
-        Keyword = -5005
+        Keyword = -5005,
+        Other = -5006
     }
 }

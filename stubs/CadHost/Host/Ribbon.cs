@@ -9,7 +9,8 @@
 //   <item number> <member>[.<member>]... [<value>]
 // A true/false member is clicked (turned over); a text or number member is typed (the value); any other
 // member is chosen: the value is the number of an entry of the item's list of that kind. Without a
-// value, any other member is only shown. Each action shows the member as it then stands.
+// value, any other member is only shown. Each action shows the member as it then stands. "Click" on a
+// button runs its command handler.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -104,6 +105,12 @@ namespace CadHost
                     string[] path = parts[1].Split('.');
                     foreach (string name in path.Take(path.Length - 1))
                         owner = Member(owner.GetType(), name).GetValue(owner);
+                    if (owner is Autodesk.Windows.RibbonButton button && path.Last() == "Click")
+                    {
+                        output.WriteLine("Ribbon: " + number + " Click");
+                        button.Click();
+                        return;
+                    }
                     var m = Member(owner.GetType(), path.Last());
                     if (m.Type == typeof(bool))
                         m.SetValue(owner, !(bool)m.GetValue(owner));

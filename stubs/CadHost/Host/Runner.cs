@@ -88,7 +88,16 @@ namespace CadHost
                     }
                     foreach (Type type in types)
                     {
-                        foreach (MethodInfo method in type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static))
+                        MethodInfo[] methods;
+                        try
+                        {
+                            methods = type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static);
+                        }
+                        catch (TypeLoadException)
+                        {
+                            continue; // Its members name types that can't be loaded here (WPF under Mono): no commands.
+                        }
+                        foreach (MethodInfo method in methods)
                         {
                             try
                             {
@@ -103,7 +112,7 @@ namespace CadHost
                             }
                         }
                     }
-                    foreach (Type type in types.Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract))
+                    foreach (Type type in types.Where(t => t.IsClass && !t.IsAbstract && IsExtensionApplication(t)))
                     {
                         var app = (IExtensionApplication)Activator.CreateInstance(type);
                         apps.Add(app);
@@ -121,6 +130,9 @@ namespace CadHost
                 }
 
                 var instances = new Dictionary<Type, object>();
+                pluginCommands = commands;
+                runCommand = name => commands.TryGetValue(name, out MethodInfo m) ? RunCommand(name, ((CommandMethodAttribute)m.GetCustomAttributes(typeof(CommandMethodAttribute), false).First(a => ((CommandMethodAttribute)a).GlobalName.Equals(name, StringComparison.OrdinalIgnoreCase))).Flags, () => m.Invoke(InstanceFor(m, instances), null), output)
+                    : added.TryGetValue(name, out var c) && RunCommand(name, c.Flags, () => c.Callback(), output);
                 foreach (string call in calls)
                 {
                     output.WriteLine("Command: " + call);
@@ -129,8 +141,8 @@ namespace CadHost
                         ok = CallLisp(call, lisp, instances, output);
                     else if (ribbon != null && call.Equals("RIBBON", StringComparison.OrdinalIgnoreCase))
                         ok = ribbon.Run(input, output);
-                    else if (commands.TryGetValue(call, out MethodInfo method))
-                        ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
+                    else if (HasCommand(call))
+                        ok = RunCommand(call, false);
                     else
                     {
                         output.WriteLine("Unknown command \"" + call + "\".");
@@ -244,6 +256,71 @@ namespace CadHost
                 if (File.Exists(Path.Combine(dir, file)))
                     return Assembly.LoadFrom(Path.Combine(dir, file));
             return null;
+        }
+
+        /// <summary>False also for a type that can't be loaded here (its members name WPF, under Mono).</summary>
+        private static bool IsExtensionApplication(Type type)
+        {
+            try
+            {
+                return typeof(IExtensionApplication).IsAssignableFrom(type);
+            }
+            catch (TypeLoadException)
+            {
+                return false;
+            }
+        }
+
+        private static readonly List<(string Name, CommandFlags Flags)> running = new List<(string, CommandFlags)>();
+        private static readonly Dictionary<string, (CommandFlags Flags, Autodesk.AutoCAD.Internal.CommandCallback Callback)> added =
+            new Dictionary<string, (CommandFlags, Autodesk.AutoCAD.Internal.CommandCallback)>(StringComparer.OrdinalIgnoreCase);
+        private static Func<string, bool> runCommand = name => false;
+        private static Dictionary<string, MethodInfo> pluginCommands = new Dictionary<string, MethodInfo>();
+
+        internal static bool HasCommand(string globalName)
+        {
+            return pluginCommands.ContainsKey(globalName) || added.ContainsKey(globalName);
+        }
+
+        /// <summary>The commands that run now, the outermost first (a transparent one runs inside another).</summary>
+        internal static IReadOnlyList<(string Name, CommandFlags Flags)> RunningCommands => running;
+
+        /// <summary>A command that a plug-in or a host module adds while the host runs (Utils.AddCommand); null removes it.</summary>
+        internal static void SetCommand(string globalName, CommandFlags flags, Autodesk.AutoCAD.Internal.CommandCallback callback)
+        {
+            if (callback == null)
+                added.Remove(globalName);
+            else
+                added[globalName] = (flags, callback);
+        }
+
+        /// <summary>
+        /// Runs a command by its global name (a leading "_" is dropped), as the command line does: from
+        /// code (Editor.Command) or typed at a prompt as 'NAME (transparent). False when no plug-in has
+        /// the command or it failed.
+        /// </summary>
+        internal static bool RunCommand(string name, bool transparent)
+        {
+            return runCommand(name.TrimStart('_'));
+        }
+
+        /// <summary>Runs a command, telling the document's listeners when it starts and when it has ended.</summary>
+        private static bool RunCommand(string name, CommandFlags flags, Action command, TextWriter output)
+        {
+            Document document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
+            running.Add((name.ToUpperInvariant(), flags));
+            try
+            {
+                document?.OnCommand(name, false);
+                bool ok = Guard(output, command);
+                if (ok)
+                    document?.OnCommand(name, true);
+                return ok;
+            }
+            finally
+            {
+                running.RemoveAt(running.Count - 1);
+            }
         }
     }
 }

@@ -108,5 +108,45 @@ namespace Autodesk.AutoCAD.Internal
                 .GetKeywords("\nConvert the meshes to solids [Convert/Cancel]", "Convert", "Cancel");
             return r.Status == PromptStatus.OK && r.StringResult == "Convert" ? MeshConversionType.EnclosedSolid : MeshConversionType.Cancel;
         }
+
+        /// <summary>True when the command runs now, at any depth.</summary>
+        public static bool IsCommandActive(string globalName)
+        {
+            return CadHost.Runner.RunningCommands.Any(c => c.Name.Equals(globalName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        /// <summary>True when a command with any of the flags runs now, at any depth.</summary>
+        public static bool IsInCommandStack(Autodesk.AutoCAD.Runtime.CommandFlags flags)
+        {
+            return CadHost.Runner.RunningCommands.Any(c => (c.Flags & flags) != 0);
+        }
+
+        /// <summary>Adds a command while the host runs; it runs as the plug-ins' commands do.</summary>
+        public static void AddCommand(string groupName, string globalName, string localName, Autodesk.AutoCAD.Runtime.CommandFlags flags, CommandCallback func)
+        {
+            CadHost.Runner.SetCommand(globalName, flags, func);
+        }
+
+        public static bool IsCommandDefined(string globalName)
+        {
+            return CadHost.Runner.HasCommand(globalName);
+        }
+
+        public static void RemoveCommand(string groupName, string globalName)
+        {
+            CadHost.Runner.SetCommand(globalName, 0, null);
+        }
+
+        /// <summary>The options dialog is the host's; there is none here: the page asked for is named on the command line.</summary>
+        public static void InvokeOptionsDialog(string tab, bool modeless, int helpId, bool showTab)
+        {
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\nOptions: " + tab + "\n");
+        }
+
+        /// <summary>The bitmap's size as an image of the graphics system (no pixels are drawn here).</summary>
+        public static Autodesk.AutoCAD.GraphicsInterface.ImageBGRA32 ConvertBitmapToAcGiImageBGRA32(System.Drawing.Bitmap bitmap)
+        {
+            return new Autodesk.AutoCAD.GraphicsInterface.ImageBGRA32(bitmap?.Width ?? 0, bitmap?.Height ?? 0);
+        }
     }
 }

@@ -12,5 +12,7 @@ namespace Autodesk.AutoCAD.Runtime
         NoTileMode = 16,
         NoPaperSpace = 32,
         NoInternalLock = 64,
+        ActionMacro = 0x400000,
+        NoActionRecording = 0x800000,
     }
 }

@@ -6,10 +6,11 @@ namespace Autodesk.AutoCAD.Runtime
     [AttributeUsage(AttributeTargets.Method, AllowMultiple = true)]
     public sealed class CommandMethodAttribute : Attribute
     {
-        /// <summary>The group, the localized name and the flags are the host's business; the stand-in has no use for them.</summary>
+        /// <summary>The group and the localized name are the host's business; the stand-in has no use for them.</summary>
         public CommandMethodAttribute(string groupName, string globalName, string localizedNameId, CommandFlags flags)
         {
             GlobalName = globalName;
+            Flags = flags;
         }
 
         /// <summary>Without a localized name.</summary>
@@ -31,5 +32,7 @@ namespace Autodesk.AutoCAD.Runtime
         }
 
         public string GlobalName { get; }
+
+        public CommandFlags Flags { get; }
     }
 }

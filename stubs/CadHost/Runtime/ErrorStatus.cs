@@ -3,6 +3,7 @@ namespace Autodesk.AutoCAD.Runtime
 {
     public enum ErrorStatus
     {
+        OK = 0,
         NullObjectId = 5,
         WrongObjectType = 6,
         InvalidDxfCode = 35,

@@ -1,7 +1,7 @@
 // Stand-in for the CAD system: its wrapper of a registry key, handing on to the system registry.
 namespace Autodesk.AutoCAD.Runtime
 {
-    public sealed class RegistryKey
+    public sealed class RegistryKey : System.IDisposable
     {
         private readonly Microsoft.Win32.RegistryKey key;
 
@@ -20,6 +20,26 @@ namespace Autodesk.AutoCAD.Runtime
         public object GetValue(string name, object defaultValue)
         {
             return key.GetValue(name, defaultValue);
+        }
+
+        public string[] GetValueNames()
+        {
+            return key.GetValueNames();
+        }
+
+        public Microsoft.Win32.RegistryValueKind GetValueKind(string name)
+        {
+            return key.GetValueKind(name);
+        }
+
+        public object GetValue(string name)
+        {
+            return key.GetValue(name);
+        }
+
+        public void Dispose()
+        {
+            key.Dispose();
         }
     }
 }

@@ -26,5 +26,37 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         {
             DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n[alert] " + message + "\n");
         }
+
+        public static event SystemVariableChangedEventHandler SystemVariableChanged;
+
+        /// <summary>The host's idle time between commands (none here: the commands run one after another).</summary>
+        public static event System.EventHandler Idle;
+
+        public static event BeginQuitEventHandler BeginQuit;
+
+        public static event System.EventHandler QuitAborted;
+
+        /// <summary>Shows a WPF window modally over the host (WPF isn't there under Mono).</summary>
+        public static bool? ShowModalWindow(System.IntPtr owner, object window, bool persistSizeAndPosition)
+        {
+            return (bool?)window.GetType().GetMethod("ShowDialog", System.Type.EmptyTypes).Invoke(window, null);
+        }
+
+        /// <summary>Shows a WPF window without blocking the host (WPF isn't there under Mono).</summary>
+        public static void ShowModelessWindow(System.IntPtr owner, object window, bool persistSizeAndPosition)
+        {
+            window.GetType().GetMethod("Show", System.Type.EmptyTypes).Invoke(window, null);
+        }
+
+        /// <summary>Over another WPF window.</summary>
+        public static bool? ShowModalWindow(object owner, object window, bool persistSizeAndPosition)
+        {
+            return ShowModalWindow(System.IntPtr.Zero, window, persistSizeAndPosition);
+        }
+
+        public static bool? ShowModalWindow(object window)
+        {
+            return ShowModalWindow(System.IntPtr.Zero, window, true);
+        }
     }
 }

@@ -1,0 +1,9 @@
+// Stand-in at run time under Mono for WPF's System.Windows.Markup.IStyleConnector (PresentationFramework), which Mono lacks: only the type, so that
+// the classes that name it load; WPF's windows don't run here.
+namespace System.Windows.Markup
+{
+    public interface IStyleConnector
+    {
+        void Connect(int connectionId, object target);
+    }
+}

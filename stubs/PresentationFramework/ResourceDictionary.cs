@@ -1,0 +1,8 @@
+// Stand-in at run time under Mono for WPF's System.Windows.ResourceDictionary (PresentationFramework), which Mono lacks: only the type, so that
+// the classes that name it load; WPF's windows don't run here.
+namespace System.Windows
+{
+    public class ResourceDictionary
+    {
+    }
+}
