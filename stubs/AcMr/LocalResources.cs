@@ -7,7 +7,7 @@ namespace Autodesk.AutoCAD.MacroRecorder
         public const string ERROR_FILE_READONLY = "The file {0} is read-only.";
         public const string ERROR_FILE_OSRESERVED = "The file name {0} is reserved by the system.";
         internal const string ERROR_NO_FOLDER = "The action macro folder {0} cannot be reached (ACTRECPATH).";
-        internal const string ERROR_INVALID_NAME = "The action macro name is not valid ({0}).";
+        internal const string ERROR_INVALID_NAME = "The action macro name is not valid: it is empty, too long or holds characters that a name can't hold.";
         internal const string ERROR_COMMAND_NAME = "The action macro name is the name of a command.";
         internal const string ERROR_FILE_EXISTS = "The file {0} exists already.";
         internal const string ERROR_VALUE_TYPE = "The value is not of the type that the input needs.";

@@ -16,7 +16,6 @@ namespace Autodesk.AutoCAD.MacroRecorder
         public const string MacroFileExt = ".actmx";
         private const int NameLimit = 31;
         private readonly List<MacroProxy> proxies = new List<MacroProxy>();
-        private int newMacros;
 
         public event MacroNameCollectionEventHandler MacroCollectionModified;
 
@@ -44,9 +43,12 @@ namespace Autodesk.AutoCAD.MacroRecorder
             }
         }
 
-        /// <summary>Reads the macros of the folder and makes each a command.</summary>
+        /// <summary>Reads the macros of the folder and makes each a command (those of an earlier start are dropped).</summary>
         internal void Load()
         {
+            foreach (MacroProxy proxy in proxies)
+                Autodesk.AutoCAD.Internal.Utils.RemoveCommand("ACMR", proxy.Name);
+            proxies.Clear();
             if (!Directory.Exists(Folder))
                 return;
             foreach (string file in Directory.GetFiles(Folder, "*" + MacroFileExt).OrderBy(f => f, StringComparer.OrdinalIgnoreCase))
@@ -63,9 +65,11 @@ namespace Autodesk.AutoCAD.MacroRecorder
 
         public IMacroNode CreateNewMacro()
         {
+            // The first free name ActMacro001, ActMacro002, ...
             string name;
+            int n = 0;
             do
-                name = "ActMacro" + (++newMacros).ToString("000");
+                name = "ActMacro" + (++n).ToString("000");
             while (HasMacro(name) || File.Exists(GetDefaultSavePath(name)));
             var macro = new MacroNode(name);
             proxies.Add(new MacroProxy(this, name, macro));
@@ -133,9 +137,16 @@ namespace Autodesk.AutoCAD.MacroRecorder
                 RecorderServices.Instance().TaskDialogUtilities.Error(false, ex.Message);
                 return false;
             }
-            if (oldName != proxy.Name)
-                Autodesk.AutoCAD.Internal.Utils.RemoveCommand("ACMR", oldName);
             Attach(proxy);
+            if (!string.Equals(oldName, proxy.Name, StringComparison.OrdinalIgnoreCase))
+            {
+                // Saved under a new name: the old name's command, file and place in the list go.
+                Autodesk.AutoCAD.Internal.Utils.RemoveCommand("ACMR", oldName);
+                if (File.Exists(GetDefaultSavePath(oldName)))
+                    File.Delete(GetDefaultSavePath(oldName));
+                RemoveFromMru(oldName);
+                FireMacroCollectionModified(this, new MacroProxyModifiedEventArgs(proxy, MacroProxyModifiedEventArgs.EventId.Renamed) { OriginalMacroName = oldName });
+            }
             FireMacroCollectionModified(this, new MacroProxyModifiedEventArgs(proxy, MacroProxyModifiedEventArgs.EventId.macroFileSaved));
             AddToMru(proxy.Name);
             return true;
@@ -161,9 +172,8 @@ namespace Autodesk.AutoCAD.MacroRecorder
             string name;
             int n = 1;
             do
-                name = macro.Name + " - Copy" + (n++ == 1 ? "" : " (" + n + ")");
+                name = macro.Name + "Copy" + (n++ == 1 ? "" : n.ToString());
             while (HasMacro(name) || File.Exists(GetDefaultSavePath(name)));
-            name = name.Replace(" ", "").Replace("(", "").Replace(")", "");
             File.Copy(source.PathName, GetDefaultSavePath(name));
             return LoadMacro(GetDefaultSavePath(name));
         }

@@ -52,7 +52,7 @@ namespace Autodesk.AutoCAD.MacroRecorder
 
         public void InvalidName(bool modal, object owner, MacroNameStatus status)
         {
-            Show(string.Format(LocalResources.ERROR_INVALID_NAME, status));
+            Show(LocalResources.ERROR_INVALID_NAME);
         }
 
         public void ConflictWithCommandName(bool modal, object owner)

@@ -29,11 +29,13 @@ namespace Autodesk.Windows
                 ShowText = button.ShowText;
         }
 
-        /// <summary>A click: the command handler runs with the button.</summary>
-        public void Click()
+        /// <summary>A click: the command handler runs with the button; false when the button is disabled.</summary>
+        public bool Click()
         {
-            if (CommandHandler != null && CommandHandler.CanExecute(this))
-                CommandHandler.Execute(this);
+            if (!IsEnabled || CommandHandler == null || !CommandHandler.CanExecute(this))
+                return false;
+            CommandHandler.Execute(this);
+            return true;
         }
     }
 }

@@ -108,7 +108,8 @@ namespace CadHost
                     if (owner is Autodesk.Windows.RibbonButton button && path.Last() == "Click")
                     {
                         output.WriteLine("Ribbon: " + number + " Click");
-                        button.Click();
+                        if (!button.Click())
+                            output.WriteLine("Ribbon: " + number + " is disabled");
                         return;
                     }
                     var m = Member(owner.GetType(), path.Last());
