@@ -812,6 +812,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 			Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(message, items);
 		}
 
+        [CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTVIEWER", /*MSG0*/"ACTVIEWER", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTVIEWER")]
         public static void ACTVIEWER()
         {
             RecorderModalessWindow.Instance().ToggleWindow();
