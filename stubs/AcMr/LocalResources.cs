@@ -11,7 +11,7 @@ namespace Autodesk.AutoCAD.MacroRecorder
         internal const string ERROR_COMMAND_NAME = "The action macro name is the name of a command.";
         internal const string ERROR_FILE_EXISTS = "The file {0} exists already.";
         internal const string ERROR_VALUE_TYPE = "The value is not of the type that the input needs.";
-        internal const string QUESTION_REPLACE = "An action macro named {0} exists already. Replace it?";
+        internal const string QUESTION_REPLACE = "An action macro {0} exists already. Replace it?";
         internal const string QUESTION_DELETE = "Delete {0}?";
         internal const string PAUSE_FOR_INPUT = "Pause for user input:";
     }

@@ -67,7 +67,7 @@ namespace Autodesk.AutoCAD.MacroRecorder
 
         public NameAlreadyExistsChoice NameAlreadyExists(bool modal, object owner, string name)
         {
-            return Ask(string.Format(LocalResources.QUESTION_REPLACE, name)) ? NameAlreadyExistsChoice.Ok : NameAlreadyExistsChoice.DoNotReplaceMacro;
+            return Ask(string.Format(LocalResources.QUESTION_REPLACE, string.IsNullOrEmpty(name) ? "of that name" : "named " + name)) ? NameAlreadyExistsChoice.Ok : NameAlreadyExistsChoice.DoNotReplaceMacro;
         }
 
         public ConfirmDeletionOfActionMacroChoice ConfirmDeletionOfActionMacro(bool modal, string name)
