@@ -49,8 +49,8 @@ namespace LayerTools.Tests
         /// <summary>The layer of the entity in the saved drawing (null when it is gone).</summary>
         static string LayerOf(string drawing, string handle)
         {
-            Match m = Regex.Match(drawing, "^PROPS " + handle + " (\\S+)", RegexOptions.Multiline);
-            return m.Success ? m.Groups[1].Value : Regex.IsMatch(drawing, "^\\w+ " + handle + " ", RegexOptions.Multiline) ? "0" : null;
+            Match m = Regex.Match(drawing, "^LINE " + handle + " \\S+ (\\S+)", RegexOptions.Multiline);
+            return m.Success ? m.Groups[1].Value : null;
         }
 
         static string Line(string drawing, string handle) => Regex.Match(drawing, "^LINE " + handle + " (.*)$", RegexOptions.Multiline).Groups[1].Value.Trim();
@@ -95,7 +95,7 @@ namespace LayerTools.Tests
         public void LayfrzInAViewportOfTheLayoutFreezesTheLayerThereOnly()
         {
             var run = RunWith("SYSVAR TILEMODE 0\nSYSVAR CTAB Layout1\nSYSVAR CVPORT 2\n", "23\n\n", "LAYFRZ");
-            Assert.Contains("VIEWPORT 31 2 100,100,0 5,5 0,0,0 2 0 FROZEN=Notes", run.drawing);
+            Assert.Contains("VIEWPORT 31 Layout1 0 100,100,0 40 40 5,5 20 FROZEN=Notes", run.drawing);
             Assert.Equal("", Layer(run.drawing, "Notes"));
         }
 
@@ -110,7 +110,7 @@ namespace LayerTools.Tests
         [Fact]
         public void LayonAndLaythwTurnOnAndThawAllLayers()
         {
-            var run = RunWith("LAYER 11 Doors OFF\nLAYER 12 Notes FROZEN OFF\n", "", "LAYON", "(C:LAYTHW)");
+            var run = RunWith("LAYER 41 Doors OFF\nLAYER 42 Notes FROZEN OFF\n", "", "LAYON", "(C:LAYTHW)");
             Assert.Contains("Layer \"Notes\" is frozen: its objects will not display.", run.output);
             Assert.Equal("", Layer(run.drawing, "Doors"));
             Assert.Equal("", Layer(run.drawing, "Notes"));
@@ -133,7 +133,7 @@ namespace LayerTools.Tests
             Assert.Equal("LOCKED", Layer(run.drawing, "Walls"));
             Assert.Contains("Layer \"Walls\" is locked already.", run.output);
 
-            run = RunWith("LAYER 10 Walls LOCKED\n", "21\n21\n", "LAYULK", "LAYULK");
+            run = RunWith("LAYER 40 Walls LOCKED\n", "21\n21\n", "LAYULK", "LAYULK");
             Assert.Equal("", Layer(run.drawing, "Walls"));
             Assert.Contains("Layer \"Walls\" is unlocked already.", run.output);
         }
@@ -150,7 +150,7 @@ namespace LayerTools.Tests
         [Fact]
         public void LaymchLeavesObjectsOnLockedLayersOut()
         {
-            var run = RunWith("LAYER 12 Notes LOCKED\n", "22 24\nN\nWalls\n", "(C:-LAYMCH)");
+            var run = RunWith("LAYER 42 Notes LOCKED\n", "22 24\nN\nWalls\n", "(C:-LAYMCH)");
             Assert.Contains("1 were on a locked layer.", run.output);
             Assert.Equal("Walls", LayerOf(run.drawing, "22"));
             Assert.Equal("Notes", LayerOf(run.drawing, "24"));
@@ -191,9 +191,9 @@ namespace LayerTools.Tests
         {
             var run = RunWith("SYSVAR TILEMODE 0\nSYSVAR CTAB Layout1\nSYSVAR CVPORT 2\n", "20 21\n", "CHSPACE");
             Assert.Contains("2 object(s) changed from MODEL space to PAPER space.", run.output);
-            Assert.Equal("*Paper_Space 90,90,0 110,90,0", Line(run.drawing, "20"));
-            Assert.Equal("*Paper_Space 110,90,0 110,110,0", Line(run.drawing, "21"));
-            Assert.Equal("*Model_Space 2,0,0 4,0,0", Line(run.drawing, "22"));
+            Assert.Equal("Layout1 Walls 90,90,0 110,90,0", Line(run.drawing, "20"));
+            Assert.Equal("Layout1 Walls 110,90,0 110,110,0", Line(run.drawing, "21"));
+            Assert.Equal("Model Doors 2,0,0 4,0,0", Line(run.drawing, "22"));
         }
 
         [Fact]
@@ -214,11 +214,11 @@ namespace LayerTools.Tests
             var run = Run("20 22\n?\n\nNotes\n0,0\n5,5\n", "-COPYTOLAYER");
             Assert.Contains("0\nDoors\nNotes\nWalls\n", run.output.Replace("\r", ""));
             Assert.Contains("2 object(s) copied and placed on layer \"Notes\".", run.output);
-            Assert.Equal("*Model_Space 0,0,0 10,0,0", Line(run.drawing, "20"));
+            Assert.Equal("Model Walls 0,0,0 10,0,0", Line(run.drawing, "20"));
             var copies = Regex.Matches(run.drawing, "^LINE (\\w+) (.*)$", RegexOptions.Multiline).Cast<Match>()
                 .Where(m => LayerOf(run.drawing, m.Groups[1].Value) == "Notes").Select(m => m.Groups[2].Value).ToList();
-            Assert.Contains("*Model_Space 5,5,0 15,5,0", copies);
-            Assert.Contains("*Model_Space 7,5,0 9,5,0", copies);
+            Assert.Contains("Model Notes 5,5,0 15,5,0", copies);
+            Assert.Contains("Model Notes 7,5,0 9,5,0", copies);
         }
 
         [Fact]
@@ -227,8 +227,8 @@ namespace LayerTools.Tests
             var run = Run("24\nNew\nN\nNew\nY\nD\n0,0,3\n", "(C:-COPYTOLAYER)");
             Assert.Equal("", Layer(run.drawing, "New"));
             Assert.Equal(2, Regex.Matches(run.output, "Layer \"New\" does not exist").Count);
-            string copy = Regex.Match(run.drawing, "^PROPS (\\w+) New ", RegexOptions.Multiline).Groups[1].Value;
-            Assert.Equal("*Model_Space 5,6,3 8,6,3", Line(run.drawing, copy));
+            string copy = Regex.Match(run.drawing, "^LINE (\\w+) \\S+ New ", RegexOptions.Multiline).Groups[1].Value;
+            Assert.Equal("Model New 5,6,3 8,6,3", Line(run.drawing, copy));
         }
     }
 }

@@ -1,7 +1,10 @@
 // Stand-in for the CAD system: a task dialog of the host's user interface library, shown as a plain
 // WinForms dialog: its main text, a verification check box and command buttons by id. Show returns
 // the id of the button that closed it (0 when it was closed otherwise). Dialogs kept in the host's
-// resource file are made by CreateFromFile from their id (see AcadTaskDialogs).
+// resource file are made by CreateFromFile from their id (see AcadTaskDialogs); those that a name
+// gives, with their values filled in, are:
+//   ExportLayoutFileCreated     the exported drawing was written: open it (1001) or not (1002)
+//   ExportLayoutFileCreatedSDI  the exported drawing was written (OK, 1)
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -26,9 +29,29 @@ namespace Autodesk.Windows
 
         public static TaskDialog CreateFromFile(string source, int id, object callbackData)
         {
-            TaskDialog dialog = Autodesk.AutoCAD.Internal.Scripts.AcadTaskDialogs.Create(source, id);
+            TaskDialog dialog = Autodesk.AutoCAD.Internal.AcadTaskDialogs.Create(source, id);
             if (dialog == null)
                 throw new ArgumentException("No task dialog " + id + " in " + source);
+            return dialog;
+        }
+
+        private static readonly Dictionary<string, (string Text, (int Id, string Label)[] Buttons)> Dialogs = new Dictionary<string, (string, (int, string)[])>
+        {
+            { "ExportLayoutFileCreated", ("The layout was exported to {FullPathAndFileName}.", new[] { (1001, "Open the drawing"), (1002, "Close") }) },
+            { "ExportLayoutFileCreatedSDI", ("The layout was exported to {FullPathAndFileName}.", new[] { (1, "OK") }) },
+        };
+
+        /// <summary>The dialog of that name, its {names} replaced by the values.</summary>
+        public static TaskDialog CreateFromFile(string source, string id, Dictionary<string, string> values)
+        {
+            if (!Dialogs.TryGetValue(id, out var found))
+                throw new ArgumentException("No task dialog " + id + " in " + source);
+            string text = found.Text;
+            foreach (var pair in values)
+                text = text.Replace("{" + pair.Key + "}", pair.Value);
+            var dialog = new TaskDialog { WindowTitle = "CadHost", ContentText = text };
+            foreach (var button in found.Buttons)
+                dialog.Buttons.Add(new KeyValuePair<int, string>(button.Id, button.Label));
             return dialog;
         }
 

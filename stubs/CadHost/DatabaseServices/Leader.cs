@@ -1,8 +1,12 @@
-// Stand-in for the CAD system: a leader, with its overall scale.
+// Stand-in for the CAD system: a leader line.
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class Leader : Entity
+    public class Leader : Curve
     {
         public double Dimscale { get; set; } = 1;
+
+        public void EvaluateLeader()
+        {
+        }
     }
 }

@@ -1,7 +1,8 @@
-// Stand-in for the CAD system: a linetype (its name alone).
+// Stand-in for the CAD system: a linetype (its name and description; its pattern is not kept: lines are drawn solid).
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class LinetypeTableRecord : SymbolTableRecord
     {
+        public string AsciiDescription { get; set; } = "";
     }
 }

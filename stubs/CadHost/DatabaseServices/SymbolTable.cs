@@ -34,6 +34,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (string.IsNullOrEmpty(value.Name) || Has(value.Name))
                 throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.DuplicateRecordName);
             ObjectId id = Database.AddObject(value, 0);
+            value.OwnerId = ObjectId;
             records.Add(value.Name, id);
             order.Add(id);
             return id;
@@ -43,8 +44,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal void Enter(SymbolTableRecord value, long handle)
         {
             ObjectId id = Database.AddObject(value, handle);
+            value.OwnerId = ObjectId;
             records.Add(value.Name, id);
             order.Add(id);
+        }
+
+        /// <summary>Enters a record that is in the drawing already (a clone).</summary>
+        internal void Adopt(SymbolTableRecord value)
+        {
+            records.Add(value.Name, value.ObjectId);
+            order.Add(value.ObjectId);
         }
 
         internal override void CopyCollections()

@@ -12,5 +12,7 @@ namespace Autodesk.AutoCAD.Geometry
         public double X { get; }
 
         public double Y { get; }
+
+        public override string ToString() => string.Format(System.Globalization.CultureInfo.InvariantCulture, "({0},{1})", X, Y);
     }
 }

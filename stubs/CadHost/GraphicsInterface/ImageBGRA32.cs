@@ -1,9 +1,10 @@
-// Stand-in for the CAD system: an image in the graphics system's pixel layout (blue, green, red, alpha).
+// Stand-in for the CAD system: an image of 32-bit pixels.
+
 namespace Autodesk.AutoCAD.GraphicsInterface
 {
     public class ImageBGRA32
     {
-        internal ImageBGRA32(int width, int height)
+        public ImageBGRA32(int width, int height)
         {
             Width = width;
             Height = height;

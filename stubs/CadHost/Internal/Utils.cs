@@ -109,6 +109,11 @@ namespace Autodesk.AutoCAD.Internal
             return r.Status == PromptStatus.OK && r.StringResult == "Convert" ? MeshConversionType.EnclosedSolid : MeshConversionType.Cancel;
         }
 
+        /// <summary>Deletes the drawing's dimensional constraints; the stand-in's drawings hold none, so there is nothing to delete.</summary>
+        public static void DeleteDimConstraints(Database db, bool bDeleteAll)
+        {
+        }
+
         /// <summary>True when the command runs now, at any depth.</summary>
         public static bool IsCommandActive(string globalName)
         {

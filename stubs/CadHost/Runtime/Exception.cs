@@ -9,6 +9,12 @@ namespace Autodesk.AutoCAD.Runtime
             ErrorStatus = errorStatus;
         }
 
+        public Exception(ErrorStatus errorStatus, string message)
+            : base(message)
+        {
+            ErrorStatus = errorStatus;
+        }
+
         public ErrorStatus ErrorStatus { get; }
     }
 }

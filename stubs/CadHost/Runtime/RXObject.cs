@@ -5,12 +5,22 @@ using System.Runtime.InteropServices;
 
 namespace Autodesk.AutoCAD.Runtime
 {
-    public abstract class RXObject
+    public abstract class RXObject : DisposableWrapper
     {
-        public static RXClass GetClass(Type type)
+        protected RXObject()
         {
-            return new RXClass(type);
         }
+
+        protected RXObject(IntPtr unmanagedPointer, bool autoDelete)
+            : base(unmanagedPointer, autoDelete)
+        {
+        }
+
+        /// <summary>The runtime class of the object.</summary>
+        public RXClass GetRXClass() => RXClass.For(GetType());
+
+        /// <summary>The runtime class of an API type.</summary>
+        public static RXClass GetClass(Type type) => RXClass.For(type);
 
         /// <summary>The object that the pointer (from QueryX) stands for.</summary>
         public static RXObject Create(IntPtr unmanagedPointer, bool autoDelete)

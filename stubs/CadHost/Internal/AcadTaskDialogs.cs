@@ -1,10 +1,15 @@
-// Stand-in for the CAD system: the task dialogs kept in the host's resource file, by id. The stand-in
-// holds the recover-all warning: Recover (1001) goes on, Cancel (1002) stops.
-namespace Autodesk.AutoCAD.Internal.Scripts
+// Stand-in for the CAD system: the task dialogs kept in the host's resource file, which plug-ins show by id. The
+// stand-in holds the recover-all warning (Recover, 1001, goes on; Cancel, 1002, stops) and the layout export's
+// dialogs (shown by name: their texts are in AutodeskWindows/TaskDialog).
+namespace Autodesk.AutoCAD.Internal
 {
     public static class AcadTaskDialogs
     {
         public const int RecoverAllWarning = 101;
+
+        public const string ExportLayoutFileCreated = "ExportLayoutFileCreated";
+
+        public const string ExportLayoutFileCreatedSDI = "ExportLayoutFileCreatedSDI";
 
         /// <summary>The host's resource file of task dialogs.</summary>
         public static string Source()
