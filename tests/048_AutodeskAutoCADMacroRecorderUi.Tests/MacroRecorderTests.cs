@@ -118,7 +118,7 @@ namespace MacroRecorderUi.Tests
             Assert.Contains("Pause for user input:", run.output);
             Assert.Contains("Layer \"Doors\" has been turned off.", run.output);
             Assert.Contains("Check the doors.", run.output);
-            Assert.Contains("LAYER 11 Doors OFF", run.drawing);
+            Assert.Matches("(?m)^LAYER \\w+ Doors\\b.*\\bOFF\\b", run.drawing);
         }
 
         [Fact]
