@@ -262,7 +262,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SDI", (short)0 },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
-            { "FILEDIA", (short)1 },
             // The action recorder's folder of macros (the folder "Actions" beside the host) and its settings.
             { "ACTRECPATH", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Actions") },
             { "ACTUI", (short)6 },
