@@ -251,7 +251,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "WORLDVIEW", (short)1 },
             { "XCLIPFRAME", (short)0 },
             { "XREFEDITENABLED", (short)1 },
-            { "LASTPOINT", Point3d.Origin },
         };
 
         private readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(Defaults, StringComparer.OrdinalIgnoreCase);
@@ -262,7 +261,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "SDI", (short)0 },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
-            // The action recorder's folder of macros (the folder "Actions" beside the host) and its settings.
+            // The last point given (not saved in the drawing); the action recorder's folder of macros (the folder
+            // "Actions" beside the host) and its settings.
+            { "LASTPOINT", Point3d.Origin },
             { "ACTRECPATH", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Actions") },
             { "ACTUI", (short)6 },
         };
