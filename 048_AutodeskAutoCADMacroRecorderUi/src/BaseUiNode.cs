@@ -8,10 +8,10 @@ using Autodesk.AutoCAD.Ribbon;
 using Autodesk.AutoCAD.MacroRecorder;
 using System.Runtime.CompilerServices;
 using Autodesk.AutoCAD.Windows;
-using Autodesk.AutoCAD.SeldaNor;
 using Autodesk.Windows.Themes;
 using Autodesk.Windows.Media;
 using Autodesk.AutoCAD.ApplicationServices;
+using MenuItem = System.Windows.Controls.MenuItem;
 
 namespace Autodesk.AutoCAD.MacroRecorderUi
 {

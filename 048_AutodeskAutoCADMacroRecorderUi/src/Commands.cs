@@ -812,9 +812,13 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 			Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(message, items);
 		}
 
+        [CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTVIEWER", /*MSG0*/"ACTVIEWER", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTVIEWER")]
         public static void ACTVIEWER()
         {
             RecorderModalessWindow.Instance().ToggleWindow();
         }
+
+        /// <summary>The selection node that the reselect command (_ACMRRESELECT) selects again.</summary>
+        internal static ISelectObjectsNode ReselectNode { get; set; }
     }
 }

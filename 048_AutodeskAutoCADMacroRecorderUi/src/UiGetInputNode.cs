@@ -1,6 +1,9 @@
 using System;
 using Autodesk.AutoCAD.MacroRecorder;
+using Autodesk.AutoCAD.Internal;
+using Autodesk.AutoCAD.Internal.PreviousInput;
 using Autodesk.AutoCAD.Windows;
+using MenuItem = System.Windows.Controls.MenuItem;
 using System.Windows.Controls;
 
 namespace Autodesk.AutoCAD.MacroRecorderUi

@@ -1,5 +1,6 @@
 using System;
 using Autodesk.AutoCAD.Windows;
+using MenuItem = System.Windows.Controls.MenuItem;
 using Autodesk.AutoCAD.MacroRecorder;
 using System.Windows.Controls;
 

@@ -1,5 +1,7 @@
 using Autodesk.AutoCAD.Windows;
+using MenuItem = System.Windows.Controls.MenuItem;
 using Autodesk.AutoCAD.MacroRecorder;
+using Autodesk.AutoCAD.Internal;
 using System.Windows.Controls;
 
 namespace Autodesk.AutoCAD.MacroRecorderUi

@@ -82,5 +82,13 @@ namespace Autodesk.AutoCAD.ApplicationServices
             IsReadOnly = true;
             Editor.WriteMessage("\n[" + Name + " is read-only]");
         }
+
+        public event CommandEventHandler CommandWillStart;
+
+        /// <summary>The host tells the listeners that a command starts (OnCommandDone, that it has ended).</summary>
+        internal void OnCommandWillStart(string globalCommandName)
+        {
+            CommandWillStart?.Invoke(this, new CommandEventArgs(globalCommandName));
+        }
     }
 }

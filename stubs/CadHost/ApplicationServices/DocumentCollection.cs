@@ -110,5 +110,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
             DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(doc));
             return doc;
         }
+
+        /// <summary>Whether the user may switch documents (there is one document here).</summary>
+        public bool DocumentActivationEnabled { get; set; } = true;
     }
 }

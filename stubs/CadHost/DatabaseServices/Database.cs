@@ -271,6 +271,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "CPROFILE", "<<Unnamed Profile>>" },
             { "AUDITCTL", (short)0 },
             { "ISAVEBAK", (short)1 },
+            // The last point given (not saved in the drawing); the action recorder's folder of macros (the folder
+            // "Actions" beside the host) and its settings.
+            { "LASTPOINT", Point3d.Origin },
+            { "ACTRECPATH", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Actions") },
+            { "ACTUI", (short)6 },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();

@@ -22,5 +22,10 @@ namespace Autodesk.AutoCAD.Internal
             string text = "[waypoint " + name + (attributes == null ? "" : string.Concat(attributes.Select(a => " " + a.Key + "=" + a.Value))) + "]";
             Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\n" + text);
         }
+
+        /// <summary>A ribbon button's command (part 048): not logged.</summary>
+        public void LogRibbonItemCommandExecute(string command, string tabName, string panelName, bool contextual, int dockState, string extra)
+        {
+        }
     }
 }

@@ -12,6 +12,8 @@ namespace Autodesk.AutoCAD.Runtime
         NoTileMode = 16,
         NoPaperSpace = 32,
         NoInternalLock = 64,
+        ActionMacro = 0x400000,
+        NoActionRecording = 0x800000,
         NoBlockEditor = 0x8000000
     }
 }

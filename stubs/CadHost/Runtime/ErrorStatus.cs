@@ -3,6 +3,7 @@ namespace Autodesk.AutoCAD.Runtime
 {
     public enum ErrorStatus
     {
+        OK = 0,
         NotImplemented = 3,
         InvalidInput = 4,
         NotApplicable = 7,

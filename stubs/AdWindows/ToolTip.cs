@@ -1,16 +1,16 @@
 // Stand-in for the CAD system's user interface library: a tooltip whose content its owner gives when
-// asked (NeedToolTip), shown as a WinForms tooltip at the mouse.
+// asked (NeedToolTip), shown as a WinForms tooltip at the mouse; a WPF tool tip in part 048's XAML.
 using System;
 using System.Windows.Forms;
 
 namespace Autodesk.Internal.Windows
 {
-    public class ToolTip
+    public class ToolTip : System.Windows.Controls.ToolTip
     {
         private readonly System.Windows.Forms.ToolTip tip = new System.Windows.Forms.ToolTip();
         private Control shownOn;
 
-        public object Content { get; set; }
+        public new object Content { get; set; }
 
         public event EventHandler<NeedToolTipEventArgs> NeedToolTip;
 
