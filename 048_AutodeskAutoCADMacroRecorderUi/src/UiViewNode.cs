@@ -1,4 +1,5 @@
 using Autodesk.AutoCAD.Windows;
+using MenuItem = System.Windows.Controls.MenuItem;
 using Autodesk.AutoCAD.MacroRecorder;
 using System.Windows.Controls;
 

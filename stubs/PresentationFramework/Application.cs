@@ -1,5 +1,5 @@
-// Stands in for WPF's System.Windows.Application (PresentationFramework), which Mono lacks: only its
-// resource streams. The WPF resource assemblies that pack://application addresses name are not in the
+// Stands in for WPF's System.Windows.Application (PresentationFramework), which Mono lacks: only the type, so that the classes
+// that name it load (WPF's windows don't run here), and its resource streams. The WPF resource assemblies that pack://application addresses name are not in the
 // project, and nothing here decodes or holds images: each address gives a blank (transparent) 16 by 16
 // GIF image, as stubs/PresentationCore gives a blank bitmap.
 using System.Drawing;

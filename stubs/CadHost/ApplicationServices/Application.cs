@@ -126,5 +126,10 @@ namespace Autodesk.AutoCAD.ApplicationServices
         {
             DocumentManager.MdiActiveDocument?.Editor.WriteMessage("\nHelp: " + (helpFile ?? "") + "#" + helpTopic + "\n");
         }
+
+        public static bool? ShowModalWindow(System.IntPtr owner, object window, bool persistSizeAndPosition)
+        {
+            return Core.Application.ShowModalWindow(owner, window, persistSizeAndPosition);
+        }
     }
 }

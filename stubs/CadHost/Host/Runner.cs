@@ -105,7 +105,16 @@ namespace CadHost
                     }
                     foreach (Type type in types)
                     {
-                        foreach (MethodInfo method in type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static))
+                        MethodInfo[] methods;
+                        try
+                        {
+                            methods = type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static);
+                        }
+                        catch (TypeLoadException)
+                        {
+                            continue; // Its members name types that can't be loaded here (WPF under Mono): no commands.
+                        }
+                        foreach (MethodInfo method in methods)
                         {
                             try
                             {
@@ -140,6 +149,9 @@ namespace CadHost
                 }
 
                 var instances = new Dictionary<Type, object>();
+                pluginCommands = commands;
+                runCommand = name => commands.TryGetValue(name, out MethodInfo m) ? RunCommand(name, ((CommandMethodAttribute)m.GetCustomAttributes(typeof(CommandMethodAttribute), false).First(a => ((CommandMethodAttribute)a).GlobalName.Equals(name, StringComparison.OrdinalIgnoreCase))).Flags, () => m.Invoke(InstanceFor(m, instances), null), output)
+                    : added.TryGetValue(name, out var c) && RunCommand(name, c.Flags, () => c.Callback(), output);
                 foreach (string call in calls)
                 {
                     output.WriteLine("Command: " + call);
@@ -156,11 +168,11 @@ namespace CadHost
                         ok = Autodesk.Windows.ComponentManager.InfoCenterToolBar.Run(Autodesk.Windows.ComponentManager.InfoCenterPaletteManager, output);
                     else if (call.Equals("CONTEXTMENU", StringComparison.OrdinalIgnoreCase))
                         ok = ContextMenu.Run(input, output);
-                    else if (commands.TryGetValue(call, out MethodInfo method) || call.StartsWith("-") && commands.TryGetValue(call.Substring(1), out method))
+                    else if (HasCommand(call) || call.StartsWith("-") && HasCommand(call.Substring(1)))
                     {
                         // A leading '-' runs the command's command-line form.
                         editor.CommandLineForm = call.StartsWith("-");
-                        ok = Guard(output, () => method.Invoke(InstanceFor(method, instances), null));
+                        ok = RunCommand(HasCommand(call) ? call : call.Substring(1), false);
                         editor.CommandLineForm = false;
                     }
                     else
@@ -321,6 +333,57 @@ namespace CadHost
             if (ok)
                 output.WriteLine(result);
             return ok;
+        }
+
+        private static readonly List<(string Name, CommandFlags Flags)> running = new List<(string, CommandFlags)>();
+        private static readonly Dictionary<string, (CommandFlags Flags, Autodesk.AutoCAD.Internal.CommandCallback Callback)> added =
+            new Dictionary<string, (CommandFlags, Autodesk.AutoCAD.Internal.CommandCallback)>(StringComparer.OrdinalIgnoreCase);
+        private static Func<string, bool> runCommand = name => false;
+        private static Dictionary<string, MethodInfo> pluginCommands = new Dictionary<string, MethodInfo>();
+
+        internal static bool HasCommand(string globalName)
+        {
+            return pluginCommands.ContainsKey(globalName) || added.ContainsKey(globalName);
+        }
+
+        /// <summary>The commands that run now, the outermost first (a transparent one runs inside another).</summary>
+        internal static IReadOnlyList<(string Name, CommandFlags Flags)> RunningCommands => running;
+
+        /// <summary>A command that a plug-in or a host module adds while the host runs (Utils.AddCommand); null removes it.</summary>
+        internal static void SetCommand(string globalName, CommandFlags flags, Autodesk.AutoCAD.Internal.CommandCallback callback)
+        {
+            if (callback == null)
+                added.Remove(globalName);
+            else
+                added[globalName] = (flags, callback);
+        }
+
+        /// <summary>
+        /// Runs a command by its global name (a leading "_" is dropped), as the command line does: from
+        /// code (Editor.Command) or typed at a prompt as 'NAME (transparent). False when no plug-in has
+        /// the command or it failed.
+        /// </summary>
+        internal static bool RunCommand(string name, bool transparent)
+        {
+            return runCommand(name.TrimStart('_'));
+        }
+
+        /// <summary>Runs a command, telling the document's listeners when it starts and when it has ended.</summary>
+        private static bool RunCommand(string name, CommandFlags flags, Action command, TextWriter output)
+        {
+            Document document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
+            running.Add((name.ToUpperInvariant(), flags));
+            try
+            {
+                document?.OnCommandWillStart(name.ToUpperInvariant());
+                bool ok = Guard(output, command);
+                document?.OnCommandDone(name.ToUpperInvariant(), ok ? 0 : 2);
+                return ok;
+            }
+            finally
+            {
+                running.RemoveAt(running.Count - 1);
+            }
         }
     }
 }

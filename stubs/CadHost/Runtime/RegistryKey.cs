@@ -46,5 +46,7 @@ namespace Autodesk.AutoCAD.Runtime
         public void DeleteValue(string name) => key.DeleteValue(name);
 
         public void Dispose() => key.Dispose();
+
+        public Microsoft.Win32.RegistryValueKind GetValueKind(string name) => key.GetValueKind(name);
     }
 }

@@ -12,10 +12,12 @@ namespace Autodesk.AutoCAD.Windows
             None = 0,
             DefaultIsFolder = 0x1,
             ForceDefaultFolder = 0x2,
+            NavigateToUrls = 0x4,
             NoUrls = 0x40,
             NoFtpSites = 0x80,
             DoNotTransferRemoteFiles = 0x100,
             AllowMultiple = 0x1000,
+            FileMustExist = 0x2000,
         }
 
         private readonly System.Windows.Forms.OpenFileDialog dialog;
