@@ -77,5 +77,32 @@ namespace AuthoringEnvironment.Tests
             Assert.Equal("The table has duplicate rows.", audit);
             Assert.Equal("800|Not Flipped|40 / 900|Flipped|50 / ||", second);
         }
+
+        [Fact]
+        public void NewParameterRefusesABadNameAndAddsItsColumn()
+        {
+            string headers = null;
+            bool stayed = false;
+            var run = HostRun.Run(new[] { Plugin, Block, "(btable)" }, "", false, f =>
+            {
+                ((ToolStrip)f.Controls.Find("toolStrip1", true).Single()).Items["mNewPropBtn"].PerformClick();
+                headers = Headers(Find<DataGridView>(f, "mMainGrid"));
+                Find<Button>(f, "mCancelBtn").PerformClick();
+            }, f =>
+            {
+                var type = Find<ComboBox>(f, "mTypeComboBox");
+                type.SelectedItem = type.Items.Cast<object>().Single(i => i.ToString() == "Distance");
+                Find<TextBox>(f, "textBox1").Text = "2nd leaf";
+                Find<TextBox>(f, "textBox2").Text = "2100";
+                Find<Button>(f, "button1").PerformClick();
+                stayed = f.Visible;
+                Find<TextBox>(f, "textBox1").Text = "Height";
+                Find<Button>(f, "button1").PerformClick();
+            });
+            Assert.Equal(0, run.unused);
+            Assert.True(stayed);
+            Assert.Contains("Invalid or duplicate parameter name: 2nd leaf", run.output);
+            Assert.Equal("Width:ListValueSetColumn|Swing:ListValueSetColumn|Height:DataGridViewPasteTextBoxColumn", headers);
+        }
     }
 }
