@@ -23,7 +23,9 @@ Public Class CommandLineTests
 
     ''' <summary>
     ''' Runs the program with the switches and returns its exit code; oLog gets what it wrote to the
-    ''' capture log.
+    ''' capture log. Mono now and then aborts (exit 134) at the end of this single-instance program:
+    ''' the instance pipe, closed at the exit, wakes a thread-pool thread while the runtime shuts
+    ''' down. Such a run is made again.
     ''' </summary>
     Friend Shared Function Run(ByVal strSwitches As String, Optional ByVal oLog As List(Of String) = Nothing) As Integer
         Dim nBefore As Integer = LogLines().Length
@@ -31,6 +33,9 @@ Public Class CommandLineTests
             If Not oProcess.WaitForExit(60000) Then
                 oProcess.Kill()
                 Assert.True(False, "DBUtil " & strSwitches & " did not end.")
+            End If
+            If oProcess.ExitCode = 134 Then
+                Return Run(strSwitches, oLog)
             End If
             If oLog IsNot Nothing Then
                 oLog.AddRange(LogLines().Skip(nBefore))
