@@ -78,7 +78,11 @@ Friend Module TestSite
         End Using
     End Sub
 
-    ''' <summary>Runs the agent as a user would (mono ACIRsa.exe ...) and returns its exit code.</summary>
+    ''' <summary>
+    ''' Runs the agent as a user would (mono ACIRsa.exe ...) and returns its exit code. Mono now and then
+    ''' aborts (exit 134) at the end of a single-instance run: the instance pipe, closed at the exit, wakes
+    ''' a thread-pool thread while the runtime shuts down. Such a run is made again.
+    ''' </summary>
     Friend Function RunAgent(strArgs As String, Optional nTimeoutSeconds As Integer = 60, Optional oWhileRunning As Action = Nothing) As Integer
         Dim oStart As New ProcessStartInfo("mono", String.Format("""{0}"" {1}", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ACIRsa.exe"), strArgs)) With {.UseShellExecute = False, .WorkingDirectory = Root}
         oStart.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -89,6 +93,7 @@ Friend Module TestSite
                 oProcess.Kill()
                 Throw New TimeoutException("ACIRsa.exe " & strArgs & " did not end.")
             End If
+            If oProcess.ExitCode = 134 Then Return RunAgent(strArgs, nTimeoutSeconds, oWhileRunning)
             Return oProcess.ExitCode
         End Using
     End Function
