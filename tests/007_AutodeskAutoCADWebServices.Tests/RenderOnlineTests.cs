@@ -136,8 +136,8 @@ namespace AcCloudRender.Tests
                 var stages = Regex.Matches(output, @"Cloud Render tower\.dwg\.txt: (\w+)").Cast<Match>().Select(m => m.Groups[1].Value);
                 Assert.Equal(new[] { "Converting", "Uploading", "Rendering", "Completed" }, stages);
                 Assert.Contains("Command: _-etransmit _create", output);
-                Assert.Contains("[balloon 1] Cloud Rendering: {0}", output);
-                Assert.Contains("[balloon 2] Cloud Render Complete: {0}", output);
+                Assert.Contains("[balloon 1] Cloud Rendering - tower.dwg.txt is being rendered.", output);
+                Assert.Contains("[balloon 2] Cloud Render Complete - tower.dwg.txt is rendered.", output);
                 Assert.Contains("M1 Complete", output);
                 Assert.True(File.Exists(Path.Combine(service.Data, "results", "ann", "tower.dwg.txt-Front.jpeg")));
                 Assert.True(File.Exists(Path.Combine(service.Data, "results", "ann", "tower.dwg.txt-Top.jpeg")));
@@ -189,7 +189,7 @@ namespace AcCloudRender.Tests
                 SignIn("ann");
                 string output = Run(Drawing("tower.dwg.txt"), "\nNo\n3000\n", "RENDERONLINE", "DELAY");
                 Assert.Matches(@"Cloud Render tower\.dwg\.txt: Failed \(.*413", output);
-                Assert.Contains("[balloon 1] Cloud Render Failed: {0} - An error occurred when rendering the drawing.", output);
+                Assert.Contains("[balloon 1] Cloud Render Failed - An error occurred when rendering the drawing.", output);
                 Assert.False(Directory.Exists(Path.Combine(service.Data, "results")));
 
                 SignIn(null);
