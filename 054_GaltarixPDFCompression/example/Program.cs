@@ -15,6 +15,7 @@ internal static class Program
 
         IPDFCompressionSettings settings = compressor.CreatePDFCompressionSettings();
         string compressed = Path.Combine(args[3], "compressed.pdf");
+        File.Delete(compressed);
         int pages;
         try
         {
@@ -23,6 +24,11 @@ internal static class Program
         catch (Exception)
         {
             Console.WriteLine("CompressPDF failed: {0}", compressor.GetLastErrorMessage());
+            return 1;
+        }
+        if (!File.Exists(compressed))
+        {
+            Console.WriteLine("CompressPDF wrote nothing: {0} is no PDF that the library opens", args[1]);
             return 1;
         }
         Console.WriteLine("CompressPDF: {0} page(s) compressed, {1} -> {2} bytes", pages, new FileInfo(args[1]).Length, new FileInfo(compressed).Length);
