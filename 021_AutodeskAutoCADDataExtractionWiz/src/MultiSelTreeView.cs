@@ -32,12 +32,16 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             // Selected nodes that have been removed from the tree are dropped before painting.
             ValidateSelections();
 
+            // A colour is set only when it changes: Mono's tree repaints the node on each set, even of
+            // the same colour, so this paint would ask for the next one without end.
             if (_nodeList.Contains(e.Node))
             {
-                e.Node.BackColor = SystemColors.Highlight;
-                e.Node.ForeColor = SystemColors.HighlightText;
+                if (e.Node.BackColor != SystemColors.Highlight)
+                    e.Node.BackColor = SystemColors.Highlight;
+                if (e.Node.ForeColor != SystemColors.HighlightText)
+                    e.Node.ForeColor = SystemColors.HighlightText;
             }
-            else
+            else if (!e.Node.BackColor.IsEmpty || !e.Node.ForeColor.IsEmpty)
             {
                 e.Node.BackColor = Color.Empty;
                 e.Node.ForeColor = Color.Empty;

@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.Collections.Generic;
 using System.Data;
 using System.Drawing;
+using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -469,11 +470,11 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 		private void UpdateTableLookColumnPos()
 		{
             List<String> global = new List<String>();
-            DataGridViewColumn col = dataGridView.Columns.GetFirstColumn(DataGridViewElementStates.None);
+            DataGridViewColumn col = NextColumn(null);
 			while (col != null)
 			{
 				global.Add(col.DataPropertyName);
-				col = dataGridView.Columns.GetNextColumn(col, DataGridViewElementStates.None, DataGridViewElementStates.None);
+				col = NextColumn(col);
 			}
 			m_refineData.TableLook.ChangeColumnPos(global);
 		}
@@ -1046,7 +1047,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 		/// </summary>
 		int GetColumnAbsoluteIdx(DataGridViewColumn col)
 		{
-			DataGridViewColumn current = dataGridView.Columns.GetFirstColumn(DataGridViewElementStates.None);
+			DataGridViewColumn current = NextColumn(null);
             int i = 0;
 			while (current != null)
 			{
@@ -1055,7 +1056,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 					break;
 				}
 				i++;
-				current = dataGridView.Columns.GetNextColumn(current, DataGridViewElementStates.None, DataGridViewElementStates.None);
+				current = NextColumn(current);
 			}
 			if (current == null)
 			{
@@ -1063,9 +1064,16 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 			}
 			return i;
 		}
+		/// <summary>The grid's column after the given one (the first for null) in display order, as the
+		/// column collection's GetNextColumn gives it on .NET; Mono's GetFirstColumn and GetNextColumn give null.</summary>
+		DataGridViewColumn NextColumn(DataGridViewColumn after)
+		{
+			return dataGridView.Columns.Cast<DataGridViewColumn>().Where(c => after == null || c.DisplayIndex > after.DisplayIndex)
+				.OrderBy(c => c.DisplayIndex).FirstOrDefault();
+		}
 		void UpdateLinkColsDisplay()
 		{
-            DataGridViewColumn col = dataGridView.Columns.GetFirstColumn(DataGridViewElementStates.None);
+            DataGridViewColumn col = NextColumn(null);
 			int colcount = 0;
 			while (col != null)
 			{
@@ -1088,7 +1096,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 					((TextAndMultiImageHeaderCell)(col.HeaderCell)).RemoveImage(
 						(int)RefineDataPanel.DisplayImageEnum.External);
 				}
-				col = dataGridView.Columns.GetNextColumn(col, DataGridViewElementStates.None, DataGridViewElementStates.None);
+				col = NextColumn(col);
 				colcount++;
 			}
 		}

@@ -150,10 +150,11 @@ namespace Autodesk.AutoCAD.DataExtraction
             }
         }
 
-        /// <summary>Makes the drawing references relative to the folder of the template's new file name.</summary>
+        /// <summary>The template takes its new file name; its drawing references are made relative to its folder.</summary>
         public void AdjustFileReferencesPerNewDxeFileName(string newFileName)
         {
-            string root = Path.GetDirectoryName(Path.GetFullPath(newFileName));
+            Filename = Path.GetFullPath(newFileName);
+            string root = Path.GetDirectoryName(Filename);
             var files = DrawingDataExtractor.Settings.DrawingList.Files.ToList();
             var list = new DxFileList();
             foreach (IDxFileReference file in files)

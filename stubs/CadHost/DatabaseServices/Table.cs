@@ -12,8 +12,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class Table : Entity
     {
-        private List<Row> rows = new List<Row>();
-        private List<Column> columns = new List<Column>();
+        // A new table has one cell, as the host's has.
+        private List<Row> rows = new List<Row> { new Row() };
+        private List<Column> columns = new List<Column> { new Column() };
         private Dictionary<(int, int), string> texts = new Dictionary<(int, int), string>();
         private Dictionary<(int, int), ObjectId> links = new Dictionary<(int, int), ObjectId>();
         private List<CellRange> merges = new List<CellRange>();
