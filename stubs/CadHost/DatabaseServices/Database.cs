@@ -1448,9 +1448,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
                         db.AddObject(new DataLink { Name = parts[2], ConnectionString = line.Split(new[] { ' ', '\t' }, 4, StringSplitOptions.RemoveEmptyEntries)[3] }, ReadHandle(parts[1]));
                     else if (kind == "TABLE" && parts.Length == 6)
                     {
-                        var t = new Table { Position = ReadPoint(parts[2]), TableStyle = db.Tablestyle };
+                        var t = new Table { Position = ReadPoint(parts[2]) };
                         t.SetSize(int.Parse(parts[3], CultureInfo.InvariantCulture), int.Parse(parts[4], CultureInfo.InvariantCulture));
                         db.AddEntity(t, ReadHandle(parts[1]), null);
+                        t.TableStyle = db.Tablestyle; // after the table has its handle: the style Standard may be made at a new one
                     }
                     else if ((kind == "CELL" || kind == "CELLLINK") && parts.Length >= 4)
                     {

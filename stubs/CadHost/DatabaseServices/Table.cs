@@ -35,10 +35,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public CellCollection Cells => new CellCollection(this);
 
-        /// <summary>The cells picked in the table (the stand-in picks its first cell with the table).</summary>
+        /// <summary>The cells picked in the table (the stand-in picks, with the table, its first cell that a data link
+        /// fills, else its first cell).</summary>
         public bool HasSubSelection => rows.Count > 0 && columns.Count > 0;
 
-        public CellRange SubSelection => CellRange.Create(this, 0, 0, 0, 0);
+        public CellRange SubSelection
+        {
+            get
+            {
+                var linked = links.Where(l => !l.Value.IsNull).Select(l => l.Key).OrderBy(k => k).ToList();
+                return linked.Count > 0 ? CellRange.Create(this, linked[0].Item1, linked[0].Item2, linked[0].Item1, linked[0].Item2) : CellRange.Create(this, 0, 0, 0, 0);
+            }
+        }
 
         public double Height
         {

@@ -2,7 +2,8 @@
 // command reads the object's handle (it becomes the pickfirst selection), lets each context menu
 // extension that plug-ins added for the object's class prepare its items (Popup), lists the enabled
 // items with their numbers ("2 Data Extraction > Upgrade ...") and clicks the item whose number or
-// text the next line names (an empty line clicks none).
+// text the next line names (an empty line clicks none). A data extraction table also has the host's
+// own item "Data Extraction > Edit Data Extraction".
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -38,6 +39,8 @@ namespace CadHost
                     menu.OnPopup();
                     Collect(menu.MenuItems, "", items);
                 }
+                if (Autodesk.AutoCAD.DataExtraction.DxTableWrapper2.IsDxTable(id) && EditDataExtraction() is MenuItem edit)
+                    items.Add(new KeyValuePair<string, MenuItem>("Data Extraction > Edit Data Extraction", edit));
                 for (int i = 0; i < items.Count; i++)
                     output.WriteLine((i + 1) + " " + items[i].Key);
                 output.Write("Item: ");
@@ -58,6 +61,23 @@ namespace CadHost
             {
                 doc.Editor.Implied = new ObjectId[0];
             }
+        }
+
+        /// <summary>
+        /// The host's own item for a data extraction table: its data extraction module hands the edit to the
+        /// loaded wizard (Commands.EditDataExtraction, which takes the picked table from the pickfirst set).
+        /// Null when no loaded plug-in holds the wizard.
+        /// </summary>
+        private static MenuItem EditDataExtraction()
+        {
+            System.Reflection.MethodInfo edit = AppDomain.CurrentDomain.GetAssemblies()
+                .Select(a => a.GetType("Autodesk.AutoCAD.DataExtractionWizard.Commands", false)?.GetMethod("EditDataExtraction", Type.EmptyTypes))
+                .FirstOrDefault(m => m != null && m.IsStatic);
+            if (edit == null)
+                return null;
+            var item = new MenuItem("Edit Data Extraction");
+            item.Click += (s, e) => edit.Invoke(null, null);
+            return item;
         }
 
         /// <summary>The enabled items that do something (those without a submenu), by their path.</summary>
