@@ -149,5 +149,170 @@ namespace DataExtractionWizard.Tests
             Assert.Contains("Overwrite it?", output);
             Assert.Equal("old", Csv);
         }
+    
+        static Button Button(Form f, string text) => All(f).OfType<Button>().First(b => b.Text.Replace("&", "") == text);
+
+        static T Named<T>(Form f, string name) where T : Control => All(f).OfType<T>().First(c => c.Name == name);
+
+        /// <summary>Keeps checked the rows of the page's grid that the test names (the others are unchecked).</summary>
+        static void Keep(Form f, Func<DataGridViewRow, bool> keep)
+        {
+            var grid = All(f).OfType<DataGridView>().First(g => g.Visible);
+            foreach (DataGridViewRow row in grid.Rows)
+                ((System.Data.DataRowView)row.DataBoundItem).Row[grid.Columns[0].DataPropertyName] = keep(row);
+        }
+
+        static bool Holds(DataGridViewRow row, string text) => row.Cells.Cast<DataGridViewCell>().Any(c => c.Value as string == text);
+
+        /// <summary>
+        /// DATAEXTRACTION from its first page: a new extraction saved as doors.dxex, drawing a.dwg and the live folder
+        /// more (b.dwg), the blocks DOOR and WINDOW, their attributes, sorted by WIDTH descending, the width 1200
+        /// filtered out, identical rows combined, output to a table (its point from the input) and to doors.csv.
+        /// </summary>
+        (int code, string output, string drawing, int unused) RunNewExtraction()
+        {
+            Directory.CreateDirectory(Path.Combine(work, "more"));
+            File.Move(Path.Combine(work, "dwgs", "b.dwg"), Path.Combine(work, "more", "b.dwg"));
+            Action<Form> wizard = f =>
+            {
+                Button(f, "Next >").PerformClick();
+                Named<CheckBox>(f, "includeCurrentDrawingCheckBox").Checked = false;
+                Button(f, "Add drawings...").PerformClick();
+                Button(f, "Add folder...").PerformClick();
+                Button(f, "Next >").PerformClick();
+                Keep(f, r => Holds(r, "DOOR") || Holds(r, "WINDOW"));
+                Button(f, "Next >").PerformClick();
+                Keep(f, r => Holds(r, "Attribute"));
+                Button(f, "Next >").PerformClick();
+                Button(f, "Sort").PerformClick();
+                var grid = All(f).OfType<DataGridView>().First(g => g.Visible);
+                int width = grid.Columns.Cast<DataGridViewColumn>().First(c => c.HeaderText == "WIDTH").Index;
+                // The right button on a cell of the column, then the filter item of its menu.
+                typeof(DataGridView).GetMethod("OnCellMouseDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                    .Invoke(grid, new object[] { new DataGridViewCellMouseEventArgs(width, 0, 0, 0, new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)) });
+                grid.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Name == "filterOptionsMenuItem").PerformClick();
+                Button(f, "Next >").PerformClick();
+                Named<CheckBox>(f, "autocadTableCheckBox").Checked = true;
+                Named<CheckBox>(f, "exportFileCheckBox").Checked = true;
+                Named<TextBox>(f, "fileNameTextBox").Text = Path.Combine(work, "doors.csv");
+                Button(f, "Next >").PerformClick();
+                Button(f, "Next >").PerformClick();
+                Button(f, "Finish").PerformClick();
+            };
+            Action<Form> folder = f =>
+            {
+                All(f).OfType<TextBox>().First().Text = Path.Combine(work, "more");
+                All(f).OfType<CheckBox>().First(c => c.Text.StartsWith("Automatically include")).Checked = true;
+                Click("OK")(f);
+            };
+            Action<Form> sort = f =>
+            {
+                All(f).OfType<DataGridView>().First().Rows.Add("WIDTH", "Descending");
+                Click("OK")(f);
+            };
+            Action<Form> filter = f =>
+            {
+                All(f).OfType<ListView>().First().Items.Cast<ListViewItem>().First(i => i.Text == "1200").Checked = false;
+                Click("OK")(f);
+            };
+            return HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "10,20\n", true,
+                wizard, SaveAs(Path.Combine(work, "doors.dxex")), Open(Path.Combine(work, "dwgs", "a.dwg")), folder, sort, filter);
+        }
+
+        /// <summary>Types the file name into the file dialog and opens it.</summary>
+        static Action<Form> Open(string file) => f =>
+        {
+            All(f).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = file;
+            Click("Open")(f);
+        };
+
+        const string Doors = "Count,Name,WIDTH,MAKER\n2,DOOR,900,Acme\n1,DOOR,800,Bolt\n";
+
+        string DoorsCsv => File.ReadAllText(Path.Combine(work, "doors.csv")).Replace("\r", "");
+
+        [Fact]
+        public void WizardRunsThroughItsPagesToATableAndACsvFile()
+        {
+            var run = RunNewExtraction();
+
+            Assert.True(run.code == 0 && run.unused == 0, run.output);
+            Assert.Equal(Doors, DoorsCsv);
+            Assert.Contains("RSORT [WIDTH] DESC", File.ReadAllText(Path.Combine(work, "doors.dxex")));
+            Assert.Matches("TABLE ([0-9A-F]+) 10,20,0 4 4 Standard", run.drawing);
+            Assert.Contains(" 2 1 DOOR\n", run.drawing);
+            Assert.Contains(" 3 3 Bolt\n", run.drawing);
+        }
+
+        [Fact]
+        public void TemplateSavedByTheWizardIsEditedForASecondRun()
+        {
+            RunNewExtraction();
+            File.Delete(Path.Combine(work, "doors.csv"));
+            Action<Form> wizard = f =>
+            {
+                Named<RadioButton>(f, "editButton").Checked = true;
+                Named<Button>(f, "editBrowseButton").PerformClick();
+                while (!Button(f, "Finish").Visible)
+                    Button(f, "Next >").PerformClick();
+                Button(f, "Finish").PerformClick();
+            };
+
+            var run = HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "30,40\n", true,
+                wizard, Open(Path.Combine(work, "doors.dxex")));
+
+            Assert.True(run.code == 0 && run.unused == 0, run.output);
+            Assert.Equal(Doors, DoorsCsv);
+            Assert.Matches("TABLE ([0-9A-F]+) 30,40,0 4 4 Standard", run.drawing);
+        }
+
+        [Fact]
+        public void NoDrawingChosenIsRefused()
+        {
+            string title = null;
+            bool next = true;
+            Action<Form> wizard = f =>
+            {
+                Button(f, "Next >").PerformClick();
+                Named<CheckBox>(f, "includeCurrentDrawingCheckBox").Checked = false;
+                next = Button(f, "Next >").Enabled;
+                Button(f, "Next >").PerformClick();
+                title = f.Text;
+                Button(f, "Cancel").PerformClick();
+            };
+
+            var run = HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "", false,
+                wizard, SaveAs(Path.Combine(work, "none.dxex")), Click("Yes"));
+
+            Assert.Equal(0, run.unused);
+            Assert.False(next);
+            Assert.Equal("Data Extraction - Define Data Source (Page 2 of 8)", title);
+        }
+
+        [Fact]
+        public void EditOfAnExtractionTableUpdatesItThroughItsTemplate()
+        {
+            string drawing = Path.Combine(work, "placed.dwg");
+            File.WriteAllText(drawing, "DATALINK 101 Data_Extraction_-_doors.dxex " + Template("doors.dxex", extra: "OUTPUT TableStyleName Standard\n") + "\nTABLE 102 10,20,0 2 4 Standard\nCELL 102 0 0 Count\nCELLLINK 102 0 0 101\n");
+            string title = null;
+            Action<Form> wizard = f =>
+            {
+                title = f.Text;
+                while (!Button(f, "Finish").Visible)
+                {
+                    if (f.Text.Contains("Refine"))
+                        Named<CheckBox>(f, "groupCheckBox").Checked = false;
+                    Button(f, "Next >").PerformClick();
+                }
+                Button(f, "Finish").PerformClick();
+            };
+
+            var run = HostRun.Run(new[] { "--drawing", drawing, Plugin, "CONTEXTMENU" }, "102\nEdit Data Extraction\n", true, wizard);
+
+            Assert.True(run.code == 0 && run.unused == 0, run.output);
+            Assert.Equal("Data Extraction - Define Data Source (Page 1 of 7)", title);
+            Assert.Contains("RAGGREGATE 0", File.ReadAllText(Path.Combine(work, "doors.dxex")));
+            // The two identical doors of a.dwg now stand in two rows of the table.
+            Assert.Contains("CELL 102 1 1 DOOR\nCELL 102 1 2 900\nCELL 102 1 3 Acme\nCELL 102 2 0 1\nCELL 102 2 1 DOOR\nCELL 102 2 2 900\n", run.drawing);
+        }
     }
 }
