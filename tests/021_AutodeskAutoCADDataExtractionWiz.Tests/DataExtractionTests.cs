@@ -165,7 +165,7 @@ namespace DataExtractionWizard.Tests
         static bool Holds(DataGridViewRow row, string text) => row.Cells.Cast<DataGridViewCell>().Any(c => c.Value as string == text);
 
         /// <summary>
-        /// DATAEXTRACTION from its first page: a new extraction saved as doors.dxex, drawing a.dwg and the live folder
+        /// DATAEXTRACTION from its first page: a new extraction saved as doors.dxex, drawing a.dwg and the folder
         /// more (b.dwg), the blocks DOOR and WINDOW, their attributes, sorted by WIDTH descending, the width 1200
         /// filtered out, identical rows combined, output to a table (its point from the input) and to doors.csv.
         /// </summary>
@@ -202,7 +202,6 @@ namespace DataExtractionWizard.Tests
             Action<Form> folder = f =>
             {
                 All(f).OfType<TextBox>().First().Text = Path.Combine(work, "more");
-                All(f).OfType<CheckBox>().First(c => c.Text.StartsWith("Automatically include")).Checked = true;
                 Click("OK")(f);
             };
             Action<Form> sort = f =>

@@ -178,15 +178,15 @@ namespace Autodesk.AutoCAD.DataExtraction
         {
             DxExtractorSettings s = DrawingDataExtractor.Settings;
             var lines = new List<string> { "; CadHost data extraction template", "EXTRACTFLAGS " + s.ExtractFlags, "DISPLAYOPTIONS " + WizardSettings.DisplayOptions };
-            lines.AddRange(s.DrawingList.Files.Select(f => "FILE " + Rebase(f, root)));
+            lines.AddRange(s.DrawingList.Files.Select(f => "FILE " + Rebase(f, root).Held));
             foreach (IDxFolder folder in s.DrawingList.Folders)
             {
                 lines.Add("FOLDER " + (folder.LiveFolder ? 1 : 0) + " " + (folder.IncludeSubFolders ? 1 : 0) + " " + (folder.UsingWildcard ? 1 : 0) + " "
-                    + (string.IsNullOrEmpty(folder.WildcardPattern) ? "*.dwg" : folder.WildcardPattern) + " " + Rebase(folder.Folder, root));
-                lines.AddRange(folder.SelectedFiles.Select(f => "FOLDERFILE " + new DxFileReference(folder.Folder.Resolve(root), f.Resolve(folder.Folder.Resolve(root)))));
+                    + (string.IsNullOrEmpty(folder.WildcardPattern) ? "*.dwg" : folder.WildcardPattern) + " " + Rebase(folder.Folder, root).Held);
+                lines.AddRange(folder.SelectedFiles.Select(f => "FOLDERFILE " + new DxFileReference(folder.Folder.Resolve(root), f.Resolve(folder.Folder.Resolve(root))).Held));
             }
-            if ((s.DrawingList as DxFileList)?.CurrentFile.ToString().Length > 0)
-                lines.Add("CURRENTFILE " + Rebase(((DxFileList)s.DrawingList).CurrentFile, root));
+            if ((s.DrawingList as DxFileList)?.CurrentFile.Held.Length > 0)
+                lines.Add("CURRENTFILE " + Rebase(((DxFileList)s.DrawingList).CurrentFile, root).Held);
             lines.AddRange(s.SelectedObjects.Select(h => "SELECTED " + h));
             lines.AddRange(WizardSettings.SelectedTypeNames.Select(n => "TYPE " + n));
             lines.AddRange(WizardSettings.SelectedPropertyNames.Select(n => "PROPERTY " + n));

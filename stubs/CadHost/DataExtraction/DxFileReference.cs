@@ -1,5 +1,5 @@
-// Stand-in for the CAD system: a drawing named in a template: relative to the template's folder when
-// it lies there or below, else by its full path.
+// Stand-in for the CAD system: a drawing named in a template: held relative to the template's folder when
+// it lies there or below, else by its full path; as a string, its full path.
 using System;
 using System.IO;
 
@@ -48,10 +48,14 @@ namespace Autodesk.AutoCAD.DataExtraction
             return path.Length == 0 ? "" : Path.GetFullPath(Path.Combine(rootPath ?? "", path));
         }
 
-        /// <summary>The reference as the template holds it.</summary>
+        /// <summary>The reference as the template holds it (relative to the root that it was made from when the
+        /// file lies there or below).</summary>
+        internal string Held => path;
+
+        /// <summary>The full path of the file that the reference names (the wizard compares it with the files it finds).</summary>
         public override string ToString()
         {
-            return path;
+            return FullPath(RootPath);
         }
     }
 }
