@@ -8,9 +8,12 @@ namespace Autodesk.AutoCAD.DataExtraction
     {
         private readonly Database database;
 
+        /// <summary>A drawing read for data extraction has its table style Standard, as every drawing of the host
+        /// has (Database.Tablestyle makes it when the drawing has none yet).</summary>
         public ReadOnlyTransaction(Database database)
         {
             this.database = database;
+            _ = database?.Tablestyle;
         }
 
         public DBObject GetObject(ObjectId id)

@@ -624,15 +624,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ObjectId MLeaderStyleDictionaryId => mleaderStyles.ObjectId;
 
-        /// <summary>The table styles, Standard among them as in every drawing (Tablestyle makes it when first asked for).</summary>
-        public ObjectId TableStyleDictionaryId
-        {
-            get
-            {
-                _ = Tablestyle;
-                return tableStyles.ObjectId;
-            }
-        }
+        public ObjectId TableStyleDictionaryId => tableStyles.ObjectId;
 
         public DataLinkManager DataLinkManager => new DataLinkManager(this);
 
