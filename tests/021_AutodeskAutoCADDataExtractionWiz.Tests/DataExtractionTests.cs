@@ -51,7 +51,7 @@ namespace DataExtractionWizard.Tests
         static Control[] All(Control parent) => parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c))).ToArray();
 
         /// <summary>Clicks the button of the form whose text (without its mnemonic) is the text.</summary>
-        static Action<Form> Click(string text) => f => All(f).OfType<Button>().First(b => b.Text.Replace("&", "") == text).PerformClick();
+        static Action<Form> Click(string text) => f => Button(f, text).PerformClick();
 
         /// <summary>Types the file name into the file dialog and saves.</summary>
         static Action<Form> SaveAs(string file) => f =>
@@ -149,7 +149,7 @@ namespace DataExtractionWizard.Tests
             Assert.Contains("Overwrite it?", output);
             Assert.Equal("old", Csv);
         }
-    
+
         static Button Button(Form f, string text) => All(f).OfType<Button>().First(b => b.Text.Replace("&", "") == text);
 
         static T Named<T>(Form f, string name) where T : Control => All(f).OfType<T>().First(c => c.Name == name);
@@ -251,7 +251,7 @@ namespace DataExtractionWizard.Tests
             {
                 Named<RadioButton>(f, "editButton").Checked = true;
                 Named<Button>(f, "editBrowseButton").PerformClick();
-                while (!Button(f, "Finish").Visible)
+                for (int page = 0; page < 8 && !Button(f, "Finish").Visible; page++)
                     Button(f, "Next >").PerformClick();
                 Button(f, "Finish").PerformClick();
             };
@@ -296,7 +296,7 @@ namespace DataExtractionWizard.Tests
             Action<Form> wizard = f =>
             {
                 title = f.Text;
-                while (!Button(f, "Finish").Visible)
+                for (int page = 0; page < 8 && !Button(f, "Finish").Visible; page++)
                 {
                     if (f.Text.Contains("Refine"))
                         Named<CheckBox>(f, "groupCheckBox").Checked = false;
