@@ -267,22 +267,33 @@ namespace DataExtractionWizard.Tests
         [Fact]
         public void NoDrawingChosenIsRefused()
         {
-            string title = null;
+            string template = Path.Combine(work, "missing.dxex");
+            File.WriteAllText(template, "TYPE DOOR\nPROPERTY WIDTH\nFILE dwgs/missing.dwg\n");
+            string message = null, title = null;
             bool next = true;
             Action<Form> wizard = f =>
             {
+                Named<RadioButton>(f, "editButton").Checked = true;
+                Named<Button>(f, "editBrowseButton").PerformClick();
                 Button(f, "Next >").PerformClick();
-                Named<CheckBox>(f, "includeCurrentDrawingCheckBox").Checked = false;
                 next = Button(f, "Next >").Enabled;
                 Button(f, "Next >").PerformClick();
                 title = f.Text;
                 Button(f, "Cancel").PerformClick();
             };
+            Action<Form> notFound = f =>
+            {
+                message = string.Join("\n", All(f).OfType<Label>().Select(l => l.Text));
+                Click("Yes")(f);
+            };
 
             var run = HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "", false,
-                wizard, SaveAs(Path.Combine(work, "none.dxex")), Click("Yes"));
+                wizard, Open(template), notFound, Click("Yes"));
 
+            // The template's drawing is not found: the wizard says so and drops it; with no drawing left, Next stays off.
             Assert.Equal(0, run.unused);
+            Assert.Contains("AcDxWizardDataExtractionFilesNotFound", message);
+            Assert.Contains(Path.Combine(work, "dwgs", "missing.dwg"), message);
             Assert.False(next);
             Assert.Equal("Data Extraction - Define Data Source (Page 2 of 8)", title);
         }
