@@ -12,8 +12,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public sealed class Table : Entity
     {
-        private List<Row> rows = new List<Row>();
-        private List<Column> columns = new List<Column>();
+        // A new table has one cell, as the host's has.
+        private List<Row> rows = new List<Row> { new Row() };
+        private List<Column> columns = new List<Column> { new Column() };
         private Dictionary<(int, int), string> texts = new Dictionary<(int, int), string>();
         private Dictionary<(int, int), ObjectId> links = new Dictionary<(int, int), ObjectId>();
         private List<CellRange> merges = new List<CellRange>();
@@ -34,10 +35,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public CellCollection Cells => new CellCollection(this);
 
-        /// <summary>The cells picked in the table (the stand-in picks its first cell with the table).</summary>
+        /// <summary>The cells picked in the table (the stand-in picks, with the table, its first cell that a data link
+        /// fills, else its first cell).</summary>
         public bool HasSubSelection => rows.Count > 0 && columns.Count > 0;
 
-        public CellRange SubSelection => CellRange.Create(this, 0, 0, 0, 0);
+        public CellRange SubSelection
+        {
+            get
+            {
+                var linked = links.Where(l => !l.Value.IsNull).Select(l => l.Key).OrderBy(k => k).ToList();
+                return linked.Count > 0 ? CellRange.Create(this, linked[0].Item1, linked[0].Item2, linked[0].Item1, linked[0].Item2) : CellRange.Create(this, 0, 0, 0, 0);
+            }
+        }
 
         public double Height
         {
