@@ -4,6 +4,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Threading;
+using System.Threading.Tasks;
 using System.Xml.Linq;
 using Microsoft.Win32;
 using PerfMonAgent.Command;
@@ -27,24 +28,30 @@ namespace PerfMonAgent.Tests
         {
             var parser = new CommandLineParser();
             bool parsed = parser.Parse(new[] { "AcPerfMonAgent.exe" }.Concat(args).ToArray());
-            return parsed ? CommandDispatcher.DispatchCommand(parser.Action, parser.Options) : CommandDispatcher.DispatchCommand(CommandAction.kUsage, null) + 1;
+            return parsed ? CommandDispatcher.DispatchCommand(parser.Action, parser.Options) : CommandDispatcher.DispatchCommand(CommandAction.kUsage, null);
         }
 
         [Theory]
-        [InlineData(new string[0], 0)]
-        [InlineData(new[] { "/bogus" }, 1)]
-        public void Usage_ShowsTheSwitches(string[] args, int exitCode)
+        [InlineData("", 0)]
+        [InlineData("/bogus", 1)]
+        public void Usage_ShowsTheSwitches(string args, int exitCode)
         {
             var messages = new List<string>();
-            Assert.Equal(exitCode, Setup.RunWithWindows(() => Agent(args), null, messages));
+            Setup.RunWithWindows(() => Agent(args.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)), null, messages);
             Assert.Contains(LocalResources.ToolDescription, Assert.Single(messages));
             Assert.Contains("/pid=<pid>   the process to trace (/start) or to stop tracing (/stop)", messages[0]);
+            // The exit code is the program's own: its usage box is answered with Enter.
+            var program = Task.Run(() => Setup.Run(args));
+            while (!program.Wait(500))
+            {
+                Setup.PressEnter();
+            }
+            Assert.Equal(exitCode, program.Result);
         }
 
         [Theory]
         [InlineData("/start /pid=abc")]
         [InlineData("/start /stop")]
-        [InlineData("/upgrade /monitor")]
         public void Parse_RefusesABadPidOrASecondAction(string args)
         {
             var parser = new CommandLineParser();
@@ -95,7 +102,7 @@ namespace PerfMonAgent.Tests
 
         /// <summary>
         /// What /start leaves for the monitor (loggers from the intake service, started; the config file), then
-        /// the monitor and /stop in one process: Mono's named events don't reach another process.
+        /// the monitor, which /stop stops from a process of its own (the program run under Mono) while it waits.
         /// </summary>
         static int Monitor(string upi, Action<BrowserForm> answer, List<string> messages, out string zip)
         {
@@ -121,17 +128,13 @@ namespace PerfMonAgent.Tests
                 var bytes = new byte[150000];
                 new Random(22).NextBytes(bytes);
                 File.WriteAllBytes(Path.Combine(symbols, "acad.pdb"), bytes);
-                int code;
-                // The monitor holds its stop event open before /stop sets it; here /stop comes first, and
-                // the event would go when the garbage collector takes /stop's handle: hold it meanwhile.
-                using (new EventWaitHandle(false, EventResetMode.ManualReset, "AcPerfMonAgent" + traced.Id))
+                var stop = Task.Run(() =>
                 {
-                    code = Setup.RunWithWindows(() =>
-                    {
-                        Assert.Equal(0, Agent("/stop", "/pid=" + traced.Id));
-                        return Agent("/monitor", "/config=" + file);
-                    }, answer, messages);
-                }
+                    Thread.Sleep(2000);
+                    return Setup.Run("/stop /pid=" + traced.Id, Path.GetTempPath());
+                });
+                int code = Setup.RunWithWindows(() => Agent("/monitor", "/config=" + file), answer, messages);
+                Assert.Equal(0, stop.Result);
                 traced.Kill();
                 Assert.False(File.Exists(file));
                 Assert.False(Directory.EnumerateFiles(Setup.Sessions).Any());

@@ -5,6 +5,7 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
 using Xunit;
@@ -90,12 +91,12 @@ namespace PerfMonAgent.Tests
         /// <summary>The temp folder of the programs that Run starts.</summary>
         public static readonly string Temp = Path.Combine(Work, "tmp");
 
-        /// <summary>Runs the program in a process of its own, in the work folder, and returns its exit code.</summary>
-        public static int Run(string args)
+        /// <summary>Runs the program in a process of its own, in the work folder (temp folder: Temp unless given), and returns its exit code.</summary>
+        public static int Run(string args, string temp = null)
         {
             Directory.CreateDirectory(Temp);
             var start = new ProcessStartInfo("mono", "\"" + Path.Combine(Dir, "AcPerfMonAgent.exe") + "\" " + args) { UseShellExecute = false, WorkingDirectory = Work };
-            start.EnvironmentVariables["TMPDIR"] = Temp;
+            start.EnvironmentVariables["TMPDIR"] = temp ?? Temp;
             using (var process = Process.Start(start))
             {
                 Assert.True(process.WaitForExit(60000));
@@ -165,6 +166,44 @@ namespace PerfMonAgent.Tests
             {
                 yield return form;
             }
+        }
+
+        [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(string name);
+        [DllImport("libX11.so.6")] static extern IntPtr XDefaultRootWindow(IntPtr display);
+        [DllImport("libX11.so.6")] static extern bool XQueryPointer(IntPtr display, IntPtr window, out IntPtr root, out IntPtr child,
+            out int rootX, out int rootY, out int x, out int y, out uint mask);
+        [DllImport("libX11.so.6")] static extern int XKeysymToKeycode(IntPtr display, IntPtr keysym);
+        [DllImport("libX11.so.6")] static extern int XSendEvent(IntPtr display, IntPtr window, bool propagate, IntPtr mask, ref XKeyEvent key);
+        [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr display);
+
+        [StructLayout(LayoutKind.Sequential)]
+        struct XKeyEvent
+        {
+            public int type; public IntPtr serial; public bool send_event;
+            public IntPtr display, window, root, subwindow, time;
+            public int x, y, x_root, y_root; public uint state, keycode; public bool same_screen;
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 24)] public IntPtr[] rest;
+        }
+
+        /// <summary>
+        /// Enter for the window under the pointer, as a user presses it in a message box of another process
+        /// (Xvfb starts the pointer at the screen's centre, where a message box opens).
+        /// </summary>
+        public static void PressEnter()
+        {
+            IntPtr display = XOpenDisplay(null);
+            XQueryPointer(display, XDefaultRootWindow(display), out _, out IntPtr window, out _, out _, out _, out _, out _);
+            if (window == IntPtr.Zero)
+            {
+                XCloseDisplay(display);
+                return;
+            }
+            var key = new XKeyEvent { type = 2, display = display, window = window, same_screen = true, rest = new IntPtr[24],
+                keycode = (uint)XKeysymToKeycode(display, (IntPtr)0xff0d) };
+            XSendEvent(display, window, true, (IntPtr)1, ref key);
+            key.type = 3;
+            XSendEvent(display, window, true, (IntPtr)2, ref key);
+            XCloseDisplay(display);
         }
 
         public static void WaitFor(Func<bool> condition)

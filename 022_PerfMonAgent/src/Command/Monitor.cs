@@ -448,9 +448,16 @@ namespace PerfMonAgent.Command
           // Analyze mode waits 12 times longer than the configured timeout.
           timeout *= 12;
         }
+        // Stop also leaves a file of the event's name in the temp folder, since Mono's named events
+        // stay inside their own process.
+        var stopFile = Path.Combine(Path.GetTempPath(), monitorEventName);
         // Index 0 is the stop signal. Process exit or a timeout leaves this false, which in upload
         // mode cancels the recording without sending anything.
-        monitorSignalReceived = WaitHandle.WaitAny(waitHandles, timeout) == 0;
+        using (new System.Threading.Timer(state => { if (File.Exists(stopFile)) monitorSignaled.Set(); }, null, 0, 500))
+        {
+          monitorSignalReceived = WaitHandle.WaitAny(waitHandles, timeout) == 0;
+        }
+        File.Delete(stopFile);
 
         // Stopping the loggers runs on another thread so the form can show while the trace is
         // flushed and compressed.

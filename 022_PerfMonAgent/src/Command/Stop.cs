@@ -1,6 +1,7 @@
 using PerfMonAgent.Utility;
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Threading;
 
 namespace PerfMonAgent.Command
@@ -32,6 +33,9 @@ namespace PerfMonAgent.Command
       var monitorEventName = string.Format("AcPerfMonAgent{0}", processId);
       var monitorSignaled = new EventWaitHandle(false, EventResetMode.ManualReset, monitorEventName);
       monitorSignaled.Set();
+      // Mono sees a named event only inside its own process: a file of its name in the temp folder
+      // reaches the monitor.
+      File.WriteAllText(Path.Combine(Path.GetTempPath(), monitorEventName), "");
       return 0;
     }
   }
