@@ -100,6 +100,25 @@ namespace PerfMonAgent.Tests
             Assert.False(Directory.Exists(sessions) && Directory.EnumerateFiles(sessions).Any());
         }
 
+        [Fact]
+        public void Stop_FromAnotherProcess_EndsTheMonitorThatStartStarted()
+        {
+            string kept = Path.Combine(Setup.Work, "kept.etl");
+            using (var traced = Setup.StartTraced())
+            {
+                Setup.Run("/start /userid=jane /donotsend /pid=" + traced.Id + " /file=" + kept);
+                Assert.Equal(0, Setup.Run("/stop /pid=" + traced.Id));
+                // The monitor stops the loggers, zips the merged trace beside the given name and deletes it.
+                Setup.WaitFor(() => File.Exists(kept + ".zip") && !File.Exists(kept));
+                traced.Kill();
+            }
+            Assert.False(Directory.EnumerateFiles(Path.Combine(Setup.Temp, "xperf-sessions")).Any());
+            using (var archive = ZipFile.OpenRead(kept + ".zip"))
+            {
+                Assert.NotNull(archive.GetEntry("Report.etl"));
+            }
+        }
+
         /// <summary>
         /// What /start leaves for the monitor (loggers from the intake service, started; the config file), then
         /// the monitor, which /stop stops from a process of its own (the program run under Mono) while it waits.
