@@ -1,7 +1,8 @@
 // Stand-in for the image compression engine (Galtarix.Evrs, not in the project). Plain: the page
 // image (a bitmap file in bytes, read by System.Drawing) becomes the only content of a one-page PDF of the image's size,
-// written by PDFsharp (which stores it Flate-compressed); no MRC, JBIG2 or JPEG 2000 coding. The
-// key handed to Init is kept and not checked.
+// written by PDFsharp (which stores it Flate-compressed); no MRC, JBIG2 or JPEG 2000 coding. With
+// PdfA set, PDFsharp writes the PDF/A identification (part 1, conformance A) into the page's XMP
+// metadata. The key handed to Init is kept and not checked.
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
@@ -20,10 +21,6 @@ namespace Galtarix.Evrs
             m_strKey = strLicenseKey;
         }
 
-        /// <summary>
-        /// PDF/A output is made for portrait pages only: a landscape page with PdfA set fails with
-        /// a plain exception, which the caller answers with a retry without PDF/A.
-        /// </summary>
         public byte[] ConvertImageStreamToCompressedPdfStream(byte[] imageBytes, CompressionSettings settings)
         {
             using (var input = new MemoryStream(imageBytes))
@@ -37,10 +34,6 @@ namespace Galtarix.Evrs
                 // reads it.
                 double width = bitmap.Width * 72.0 / (bitmap.HorizontalResolution > 0 ? bitmap.HorizontalResolution : 96);
                 double height = bitmap.Height * 72.0 / (bitmap.VerticalResolution > 0 ? bitmap.VerticalResolution : 96);
-                if (settings.PdfA && width > height)
-                {
-                    throw new Exception("PDF/A output of a landscape page is not supported.");
-                }
                 using (XImage image = XImage.FromStream(png))
                 using (var document = new PdfDocument())
                 {
@@ -50,6 +43,11 @@ namespace Galtarix.Evrs
                     using (XGraphics graphics = XGraphics.FromPdfPage(page))
                     {
                         graphics.DrawImage(image, 0, 0, width, height);
+                    }
+                    // Set once the page is drawn: PDFsharp's PDF/A mode wants tagged drawing.
+                    if (settings.PdfA)
+                    {
+                        document.SetPdfA();
                     }
                     using (var output = new MemoryStream())
                     {

@@ -8,7 +8,8 @@
    and deleted by copying their objects; Save writes a whole new PDF of the pages held (to a stream,
    after what the stream already holds, as an update that readers take as the file). The optimizer
    Flate-compresses the streams that have no filter; it recompresses no image. PDF/A conversion is a
-   copy. Linearization is reported from the file but not written. Objects are never freed. */
+   copy whose XMP metadata names the part and conformance asked for. Linearization is reported
+   from the file but not written. Objects are never freed. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -1278,20 +1279,62 @@ void Document_MinorVersion_set(doc *d, short v) { d->minor = v; }
 unsigned char Document_PermRequest__SWIG_0(doc *d, wchar_t *password, int perms) { (void)d; (void)password; (void)perms; return 1; }
 void Document_Unsecure(doc *d) { d->encrypted = 0; }
 
-static int last_clone_flags = 1;
+/* The PDF/A identification of each conversion type, in the wrapper's numbering: two types in a
+   row a part and conformance (the callers name the first of each pair). */
+static const struct { int part; const char *conformance; } pdfa_types[] = {
+    {1, "A"}, {1, "B"}, {2, "A"}, {2, "B"}, {2, "U"}, {3, "A"}, {3, "B"}, {3, "U"}, {4, ""}, {4, "E"}, {4, "F"} };
+
+/* Drops the pdfaid properties of an XMP packet, in attribute (pdfaid:x="v") and element form. */
+static void drop_pdfaid(char *s)
+{
+    char *p = s, *e;
+    while ((p = strstr(p, "pdfaid:")) != NULL) {
+        if (p > s && p[-1] == '<' && (e = strstr(p, "</pdfaid:")) != NULL && (e = strchr(e, '>')) != NULL)
+            memmove(p - 1, e + 1, strlen(e + 1) + 1), p--;
+        else if (p - s >= 6 && !strncmp(p - 6, "xmlns:", 6)) p += 7;
+        else if ((e = strchr(p, '"')) != NULL && (e = strchr(e + 1, '"')) != NULL) memmove(p, e + 1, strlen(e + 1) + 1);
+        else break;
+    }
+}
+
+/* The clone is a copy whose XMP names the PDF/A part and conformance of the type asked for, in
+   place of any the document named. */
 void Document_CloneAsPDFADocumentInternal(doc *d, int type, void *params)
 {
-    doc *c = calloc(1, sizeof(doc));
-    int *map = calloc(d->nobjs + 1, sizeof(int));
-    (void)type; (void)params;
-    c->nobjs = 1; c->objs = calloc(1, sizeof(pobj *)); c->minor = d->minor;
+    doc *c;
+    int *map, len, part;
+    char *xmp, *rdf, *out, desc[300];
+    const char *conf;
+    wchar_t *w;
+    (void)params;
+    if (type < 0 || type / 2 >= (int)(sizeof pdfa_types / sizeof pdfa_types[0])) { fail(ERR_RANGE, "Unknown PDF/A conversion type."); return; }
+    part = pdfa_types[type / 2].part; conf = pdfa_types[type / 2].conformance;
+    c = calloc(1, sizeof(doc));
+    map = calloc(d->nobjs + 1, sizeof(int));
+    c->nobjs = 1; c->objs = calloc(1, sizeof(pobj *)); c->minor = d->minor; c->linearized = d->linearized;
     c->root = resolve(copy_obj(ref_to(d->root), c, map, d));
     if (d->info) c->info = resolve(copy_obj(ref_to(d->info), c, map, d));
     insert_pages(c, -1, d, 0, d->npages);
-    last_clone_flags = 1;
+    snprintf(desc, sizeof desc, "<rdf:Description rdf:about=\"\" xmlns:pdfaid=\"http://www.aiim.org/pdfa/ns/id/\" pdfaid:part=\"%d\"%s%s%s%s/>",
+             part, part == 4 ? " pdfaid:rev=\"2020\"" : "", *conf ? " pdfaid:conformance=\"" : "", conf, *conf ? "\"" : "");
+    xmp = xmp_of(c, &len);
+    rdf = xmp ? strstr(xmp, "<rdf:RDF") : NULL;
+    if (rdf && (rdf = strchr(rdf, '>')) != NULL) {
+        drop_pdfaid(rdf);
+        out = malloc(strlen(xmp) + strlen(desc) + 1);
+        sprintf(out, "%.*s%s%s", (int)(rdf + 1 - xmp), xmp, desc, rdf + 1);
+    } else {
+        out = malloc(strlen(desc) + 300);
+        sprintf(out, "<?xpacket begin=\"\" id=\"W5M0MpCehiHzreSzNTczkc9d\"?><x:xmpmeta xmlns:x=\"adobe:ns:meta/\">"
+                "<rdf:RDF xmlns:rdf=\"http://www.w3.org/1999/02/22-rdf-syntax-ns#\">%s</rdf:RDF></x:xmpmeta><?xpacket end=\"w\"?>", desc);
+    }
+    w = from_utf8(out, (int)strlen(out));
+    Document_XMPMetadata_set(c, w);
     MAKE(Document, c);
 }
-int Document_RetrieveCloneAsPDFADocumentSaveFlags(doc *d) { (void)d; return last_clone_flags; }
+/* A clone has no file of its own to add to: it is saved in full (1), linearized (4) when the
+   document it was made from was. */
+int Document_RetrieveCloneAsPDFADocumentSaveFlags(doc *d) { return (d->path ? 0 : 1) | (d->linearized ? 4 : 0); }
 
 unsigned char Document_EnumIndirectPDFObjects(doc *d, enumproc *proc)
 {

@@ -49,23 +49,31 @@ namespace Galtarix.PDFCompression.Tests
             Assert.Equal(2, TestPdfs.PageCount(dest.ToArray()));
         }
 
-        // A landscape page of a PDF/A-1b document fails in the image engine with PDF/A on; the
-        // compressor tries again without PDF/A and saves the PDF/A conversion, or with the
-        // conversion off the document as it is.
+        // A PDF/A-1b document's pages, landscape and portrait, are compressed as PDF/A: each
+        // compressed page kept in the intermediate folder says so in its metadata; with the
+        // conversion off the document is saved as it is.
         [Fact]
-        public void CompressPdfRetriesWithoutPdfAAfterAFailure()
+        public void CompressPdfOfAPdfADocumentCompressesEachPageAsPdfA()
         {
             string dir = TestPdfs.Dir();
             string src = TestPdfs.Make(Path.Combine(dir, "in.pdf"), "Li", TestPdfs.Xmp("pdfaid:part=\"1\" pdfaid:conformance=\"B\""));
             string dest = Path.Combine(dir, "out.pdf");
+            string pagesDir = Directory.CreateDirectory(Path.Combine(dir, "pages")).FullName;
             IPDFCompressor compressor = NewCompressor(dir);
+            IPDFCompressionSettings settings = compressor.CreatePDFCompressionSettings();
+            settings.SaveCompressedPages = true;
+            settings.IntermediateDataFolderPath = pagesDir;
 
-            int pages = compressor.CompressPDF(src, dest, compressor.CreatePDFCompressionSettings());
+            Assert.Equal(2, compressor.CompressPDF(src, dest, settings));
 
-            Assert.Equal(2, pages);
             Assert.Equal(2, TestPdfs.PageCount(dest));
+            string[] pages = Directory.GetFiles(pagesDir, "*_compressed.pdf");
+            Assert.Equal(2, pages.Length);
+            foreach (string page in pages)
+            {
+                Assert.Contains("pdfaid:part", File.ReadAllText(page));
+            }
 
-            // Without the PDF/A conversion the document is saved as it is.
             IPDFSaveSettings saveSettings = compressor.CreatePDFSaveSettings();
             saveSettings.PDFAConversion = false;
             Assert.Equal(2, compressor.CompressPDF(src, dest, compressor.CreatePDFCompressionSettings(), saveSettings));
