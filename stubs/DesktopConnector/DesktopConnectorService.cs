@@ -6,6 +6,7 @@
 //   locks   one line per locked item: <relative path>\t<owner>\t<lock time, ISO 8601 UTC>
 //   local   one line per item that is only local (not yet on the server)
 //   sync    the connector's log of syncs and closes: <UTC time>\t<what>\t<relative path>
+// An item locked by another user, or read-only, can't be deleted, renamed or moved (its permissions).
 // The user is DESKTOP_CONNECTOR_USER, else the account's own name. Relative paths use '\' between names;
 // the drive's folder is named as the host names its drawings, a Windows path (opened under MONO_IOMAP).
 using System;
@@ -85,7 +86,7 @@ namespace Autodesk.DesktopConnector.API
             bool folder = Directory.Exists(full);
             if (!folder && !File.Exists(full))
                 return null;
-            return new Item
+            var item = new Item
             {
                 Id = new ItemId(DriveId(Workspace()), relativePath),
                 Name = relativePath.Length == 0 ? "Autodesk Docs" : Path.GetFileName(full),
@@ -96,6 +97,8 @@ namespace Autodesk.DesktopConnector.API
                 IsInWorkspace = true,
                 LastModifiedDate = folder ? Directory.GetLastWriteTimeUtc(full) : File.GetLastWriteTimeUtc(full),
             };
+            item.Changeable = (File.GetAttributes(full) & FileAttributes.ReadOnly) == 0 && StatusOf(item).State != LockState.LockedBySomeoneElse;
+            return item;
         }
 
         private static Item Existing(ItemId id) => ItemAt(id?.RelativePath) ?? throw new ApiException("No item " + id);

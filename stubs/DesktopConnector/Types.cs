@@ -54,22 +54,21 @@ namespace Autodesk.DesktopConnector.API
         public bool IsInWorkspace { get; internal set; }
         public DateTime LastModifiedDate { get; internal set; }
         public bool CanCreate => IsFolder;
-        public bool CanDelete => true;
-        public bool CanRename => true;
-        public bool CanMove => true;
+        public bool CanDelete => Changeable;
+        public bool CanRename => Changeable;
+        public bool CanMove => Changeable;
+        /// <summary>Neither read-only nor locked by another user.</summary>
+        internal bool Changeable { get; set; }
     }
 
     public sealed class ForgeId
     {
+        /// <summary>The item id names the item; the hub and project ids are not needed to find it.</summary>
         public ForgeId(string hubId, string projectId, string itemId)
         {
-            HubId = hubId;
-            ProjectId = projectId;
             ItemId = itemId;
         }
 
-        public string HubId { get; }
-        public string ProjectId { get; }
         public string ItemId { get; }
     }
 

@@ -117,7 +117,9 @@ namespace CollaborationInterop.Tests
                 "js:waypointReached {\"name\":\"HomePageShown\",\"attributes\":{\"tab\":\"Recent\"}}",
                 "js:listProjectsByAccount {\"id\":\"" + Id("Acme\\Tower") + "\"}",
                 "js:listFolderContents {\"id\":",
-                "js:waypointReached {\"attributes\":{}}").Skip(1).ToList();
+                "js:waypointReached {\"attributes\":{}}",
+                "js:getItemThumbnail {\"workspacePath\":\"" + plan + "\"}",
+                "js:getItemThumbnail {\"workspacePath\":\"" + plan + ".bak\"}").Skip(1).ToList();
 
             Assert.Equal(new[] { "Acme" }, Value(answers[0]).Select(i => (string)i["Name"]));
             Assert.Equal(new[] { "Bridge", "Tower" }, Value(answers[1]).Select(i => (string)i["Name"]));
@@ -134,6 +136,8 @@ namespace CollaborationInterop.Tests
             Assert.Equal(2002, (int)answers[10]["retCode"]);
             Assert.Equal(2001, (int)answers[11]["retCode"]);
             Assert.Equal("Waypoint name is missing", (string)answers[11]["retErrorString"]);
+            Assert.StartsWith("data:image/png;base64,iVBORw0KGgo", (string)Value(answers[12]));
+            Assert.Equal("", (string)Value(answers[13]));
         }
 
         [Fact]
