@@ -1,14 +1,8 @@
 // Stands in for WPF's System.Windows.Media.ExceptionEventArgs (PresentationCore), which Mono lacks:
-// a failed decode's exception.
+// the arguments of a failed decode's event, which no decode here raises.
 namespace System.Windows.Media
 {
     public sealed class ExceptionEventArgs : EventArgs
     {
-        internal ExceptionEventArgs(Exception errorException)
-        {
-            ErrorException = errorException;
-        }
-
-        public Exception ErrorException { get; }
     }
 }
