@@ -1284,7 +1284,7 @@ void Document_Unsecure(doc *d) { d->encrypted = 0; }
 static const struct { int part; const char *conformance; } pdfa_types[] = {
     {1, "A"}, {1, "B"}, {2, "A"}, {2, "B"}, {2, "U"}, {3, "A"}, {3, "B"}, {3, "U"}, {4, ""}, {4, "E"}, {4, "F"} };
 
-/* Drops the pdfaid properties of an XMP packet, in attribute (pdfaid:x="v") and element form. */
+/* Drops the pdfaid properties of an XMP packet, in attribute (pdfaid:x="v" or 'v') and element form. */
 static void drop_pdfaid(char *s)
 {
     char *p = s, *e;
@@ -1292,7 +1292,8 @@ static void drop_pdfaid(char *s)
         if (p > s && p[-1] == '<' && (e = strstr(p, "</pdfaid:")) != NULL && (e = strchr(e, '>')) != NULL)
             memmove(p - 1, e + 1, strlen(e + 1) + 1), p--;
         else if (p - s >= 6 && !strncmp(p - 6, "xmlns:", 6)) p += 7;
-        else if ((e = strchr(p, '"')) != NULL && (e = strchr(e + 1, '"')) != NULL) memmove(p, e + 1, strlen(e + 1) + 1);
+        else if ((e = strchr(p, '=')) != NULL && (e[1] == '"' || e[1] == '\'') && (e = strchr(e + 2, e[1])) != NULL)
+            memmove(p, e + 1, strlen(e + 1) + 1);
         else break;
     }
 }
