@@ -95,8 +95,32 @@ namespace ExportLayout.Tests
             }
         }
 
+        [Fact]
+        public void TwoBlockReferencesAndADimensionCutByTheFrameAreExportedAtTheViewportsScale()
+        {
+            // cut.dwg.txt: viewport 200 at scale 2; two references of one block and a 10-unit dimension cross its frame.
+            string target = Path.Combine(Path.GetTempPath(), "p026-" + Guid.NewGuid() + ".dwg");
+            var (code, output) = Run(Path.Combine(Dir, "cut.dwg.txt"), target + "\n", new[] { "EXPORTLAYOUT" });
+            try
+            {
+                Assert.Equal(0, code);
+                Assert.DoesNotContain("could not be exported", output);
+                // Each cut reference becomes an anonymous block of its own.
+                string[] inserts = Records(target, "INSERT");
+                Assert.Equal(2, inserts.Length);
+                Assert.NotEqual(inserts[0].Split(' ')[0], inserts[1].Split(' ')[0]);
+                Assert.All(inserts, i => Assert.StartsWith("*E", i));
+                // The dimension measures 10 model units; its text is 2.5 model units high, 5 on the sheet.
+                Assert.Contains("Model Notes 14,11.5,0 5 0 10", Records(target, "TEXT"));
+            }
+            finally
+            {
+                File.Delete(target);
+            }
+        }
+
         [Theory]
-        [InlineData("TILEMODE 1", "the model space is active")]
+        [InlineData("TILEMODE 1", "EXPORTLAYOUT is not allowed in model space")]
         [InlineData("BLOCKEDITOR 1", "not available in the block editor")]
         [InlineData("VPMAXIMIZEDSTATE 1", "not available while a viewport is maximized")]
         public void ExportIsRefusedBeforeTheFilePrompt(string setting, string message)

@@ -197,6 +197,15 @@ namespace LayerTools.Tests
         }
 
         [Fact]
+        public void ChspaceIsRefusedInModelSpaceBeforeItAsksForObjects()
+        {
+            var run = Run("20 21\n", "CHSPACE");
+            Assert.Contains("** CHSPACE is not allowed in model space (TILEMODE 1) **", run.output);
+            Assert.DoesNotContain("Select objects", run.output);
+            Assert.Equal("Model Walls 0,0,0 10,0,0", Line(run.drawing, "20"));
+        }
+
+        [Fact]
         public void SetbylayerSetsTheChosenPropertiesByLayer()
         {
             var run = Run("22 23 24\nY\nN\n", "-SETBYLAYER");

@@ -45,6 +45,9 @@ namespace Interfere.Tests
             Assert.Contains("4 found", run.output);
             Assert.Contains("Interfering pairs: 2", run.output);
             Assert.Contains("[highlighted 21]\n[highlighted 25]", run.output.Replace("\r", ""));
+            // The zoom to each pair reads the pair from the pickfirst set that the command sets.
+            Assert.Contains("[zoom to the selected objects: 21 20]", run.output);
+            Assert.Contains("[zoom to the selected objects: 21 25]", run.output);
             Assert.Equal(new[] { "5,5,5 10,10,10", "12,12,12 15,15,15" }, Interferences(run.drawing));
         }
 

@@ -36,13 +36,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override void TransformBy(Matrix3d transform)
         {
             Vector3d along = Along.TransformBy(transform);
-            double s = transform.GetScale();
             XLine1Point = XLine1Point.TransformBy(transform);
             XLine2Point = XLine2Point.TransformBy(transform);
             DimLinePoint = DimLinePoint.TransformBy(transform);
             Rotation = Math.Atan2(along.Y, along.X);
-            Dimscale *= s;
-            Dimlfac /= s;
         }
 
         /// <summary>Two extension lines from the points to the dimension line, the dimension line, and the measurement above its middle.</summary>

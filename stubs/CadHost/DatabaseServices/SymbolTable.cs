@@ -26,11 +26,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return records.ContainsKey(key);
         }
 
-        /// <summary>Adds the record to the drawing under its name; a name that is taken is refused.</summary>
+        /// <summary>Adds the record to the drawing under its name; a name that is taken is refused. An anonymous
+        /// name (<c>*</c> and a letter, such as <c>*U</c>) is made unique with a number.</summary>
         public ObjectId Add(SymbolTableRecord value)
         {
-            if (value.Name == "*U")
-                value.Name += order.Count;
+            if (value.Name != null && value.Name.Length == 2 && value.Name[0] == '*' && char.IsLetter(value.Name[1]))
+            {
+                int number = order.Count;
+                while (Has(value.Name + number))
+                    number++;
+                value.Name += number;
+            }
             if (string.IsNullOrEmpty(value.Name) || Has(value.Name))
                 throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.DuplicateRecordName);
             ObjectId id = Database.AddObject(value, 0);

@@ -62,7 +62,7 @@ namespace Autodesk.AutoCAD.EditorInput
             }
         }
 
-        /// <summary>The objects selected before the command (the pickfirst set); set by the host's context menu.</summary>
+        /// <summary>The objects selected before the command (the pickfirst set); set by the host's context menu and SetImpliedSelection.</summary>
         internal ObjectId[] Implied { get; set; } = new ObjectId[0];
 
         public PromptSelectionResult SelectImplied()
@@ -326,9 +326,10 @@ namespace Autodesk.AutoCAD.EditorInput
         /// <summary>Raised with the picks of a selection before they are added; a handler may take some out.</summary>
         public event SelectionAddedEventHandler SelectionAdded;
 
-        /// <summary>The objects selected before a command: there is no pick-first selection here.</summary>
+        /// <summary>Sets the pickfirst set to the objects; null or none clears it.</summary>
         public void SetImpliedSelection(ObjectId[] selectedObjects)
         {
+            Implied = selectedObjects ?? new ObjectId[0];
         }
 
         public ViewTableRecord GetCurrentView()

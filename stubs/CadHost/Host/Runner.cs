@@ -368,10 +368,16 @@ namespace CadHost
             return runCommand(name.TrimStart('_'));
         }
 
-        /// <summary>Runs a command, telling the document's listeners when it starts and when it has ended.</summary>
+        /// <summary>Runs a command, telling the document's listeners when it starts and when it has ended. A command
+        /// flagged NoTileMode is refused, with a message, in model space (TILEMODE 1).</summary>
         private static bool RunCommand(string name, CommandFlags flags, Action command, TextWriter output)
         {
             Document document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
+            if ((flags & CommandFlags.NoTileMode) != 0 && document != null && document.Database.TileMode)
+            {
+                output.WriteLine("** " + name.ToUpperInvariant() + " is not allowed in model space (TILEMODE 1) **");
+                return true;
+            }
             running.Add((name.ToUpperInvariant(), flags));
             try
             {

@@ -83,9 +83,11 @@ namespace Autodesk.AutoCAD.Internal
             Tell("zoom");
         }
 
+        /// <summary>Zooms to the pickfirst set: told on the command line with the objects' handles.</summary>
         public static void ZoomObjects(bool perspective)
         {
-            Tell("zoom to the selected objects");
+            PromptSelectionResult implied = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Editor.SelectImplied();
+            Tell("zoom to the selected objects" + (implied?.Status == PromptStatus.OK ? ": " + string.Join(" ", implied.Value.GetObjectIds().Select(id => id.Handle.ToString())) : ""));
         }
 
         public static void Pan()
