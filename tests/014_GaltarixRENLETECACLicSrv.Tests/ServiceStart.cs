@@ -78,7 +78,7 @@ namespace Galtarix.RENLETEC.ACLicSrv.Tests
     sealed class ServiceStart : IDisposable
     {
         readonly Process m_oProcess;
-        readonly StringBuilder m_oOutput = new StringBuilder();
+        readonly StringBuilder m_oOutput = new StringBuilder(), m_oErrors = new StringBuilder();
 
         public ServiceStart()
         {
@@ -89,7 +89,10 @@ namespace Galtarix.RENLETEC.ACLicSrv.Tests
                 UseShellExecute = false,
                 RedirectStandardInput = true,
                 RedirectStandardOutput = true,
+                RedirectStandardError = true,
             });
+            m_oProcess.ErrorDataReceived += (s, e) => { lock (m_oErrors) m_oErrors.AppendLine(e.Data); };
+            m_oProcess.BeginErrorReadLine();
             // Waits for the line that the start writes once the service runs (or for its end).
             Task<bool> oStarted = Task.Run(() =>
             {
@@ -110,9 +113,16 @@ namespace Galtarix.RENLETEC.ACLicSrv.Tests
         {
             m_oProcess.StandardInput.WriteLine();
             Assert.True(m_oProcess.WaitForExit(30000));
+            m_oProcess.WaitForExit();
             m_oOutput.Append(m_oProcess.StandardOutput.ReadToEnd());
             strOutput = m_oOutput.ToString();
             return m_oProcess.ExitCode;
+        }
+
+        /// <summary>What the start wrote to standard error.</summary>
+        public string Errors
+        {
+            get { lock (m_oErrors) return m_oErrors.ToString(); }
         }
 
         public void Dispose()

@@ -1,8 +1,6 @@
 using System;
-using System.Collections;
 using System.IO;
 using System.Reflection;
-using System.Threading;
 using Galtarix.SAL.Server;
 using Xunit;
 
@@ -10,31 +8,33 @@ namespace Galtarix.RENLETEC.ACLicSrv.Tests
 {
     public class VolumeReportTests
     {
+        /// <summary>
+        /// The licence engine's stand-in has no volume licence, so a report holds no rows: the last report (event
+        /// "Stop") is seen by its write to the configured database, which has gone away here. It is tried four times
+        /// and its failure ends the stop.
+        /// </summary>
         [Fact]
-        public void ServiceWithTheVolumeReportOnWritesTheLastReportAndStops()
+        public void ServiceStopWritesTheLastVolumeReportToItsDatabase()
         {
             SqlServer.Server oSql = SqlServer.Program.Start(0, Path.Combine(Install.Root, "ReportData"));
             // The report is on with a connection string in KSALConnection.config beside FenleZa.dll, under the
-            // name that part 018 reads (taken through the part's own decoder).
+            // name that part 018 reads (taken through the part's own decoder). A short connect timeout keeps the
+            // four tries of the last report within the stop's wait.
             string strName = (string)typeof(SALicSvr).Assembly.GetType("Galtarix.Licensing.StringDecoder")
                 .GetMethod("Decode", BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, new object[] { "ᒻᓎᓙᓘᓛᓝᒭᓊᓝᓊᓋᓊᓜᓎ" });
             string strConfig = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "KSALConnection.config");
             File.WriteAllText(strConfig, "<configuration><connectionStrings><add name=\"" + strName + "\" connectionString=\"Data Source=127.0.0.1,"
-                + oSql.Port + ";Initial Catalog=master;User ID=sa;Password=StandIn#1\" /></connectionStrings></configuration>");
+                + oSql.Port + ";Initial Catalog=master;User ID=sa;Password=StandIn#1;Connect Timeout=1\" /></connectionStrings></configuration>");
             try
             {
                 string strOutput;
                 using (ServiceStart oService = new ServiceStart())
                 {
-                    // The report's first cycle logs on to the database server (its connection stays in the pool).
-                    IList oSessions = (IList)typeof(SqlServer.Server).GetField("Sessions", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(oSql);
-                    for (int i = 0; i < 100 && oSessions.Count == 0; i++)
-                        Thread.Sleep(100);
-                    Assert.NotEmpty(oSessions);
-
-                    Assert.Equal(0, oService.Stop(out strOutput));
+                    oSql.Stop();
+                    Assert.Equal(1, oService.Stop(out strOutput));
+                    Assert.Contains("System.Data.SqlClient.SqlException", oService.Errors);
                 }
-                Assert.Contains("Licensing Service stopped", strOutput);
+                Assert.DoesNotContain("Licensing Service stopped", strOutput);
             }
             finally
             {
