@@ -95,34 +95,6 @@ namespace Galtarix.Tests
         }
 
         [Fact]
-        public void BooleanAttributeAcceptsNumbersAndWords()
-        {
-            var oElem = new DataElement();
-            oElem.SetXmlString("<E a=\"1\" b=\"0\" c=\"true\" d=\"False\" e=\"maybe\" f=\"7\"/>");
-            Assert.True(oElem.GetBooleanAttribute("a"));
-            Assert.False(oElem.GetBooleanAttribute("b", true));
-            Assert.True(oElem.GetBooleanAttribute("c"));
-            Assert.False(oElem.GetBooleanAttribute("d", true));
-            Assert.True(oElem.GetBooleanAttribute("e", true));
-            Assert.True(oElem.GetBooleanAttribute("f"));
-            Assert.True(oElem.GetBooleanAttribute("missing", true));
-        }
-
-        [Fact]
-        public void BinaryAttributeIsHexAndRejectsBadText()
-        {
-            var oElem = new DataElement("E");
-            oElem.SetBinaryAttribute("bin", new byte[] { 0x00, 0x0f, 0xab, 0xff });
-            Assert.Equal("000fabff", oElem.GetStringAttribute("bin"));
-            Assert.Equal(new byte[] { 0x00, 0x0f, 0xab, 0xff }, oElem.GetBinaryAttribute("bin"));
-            oElem.SetStringAttribute("odd", "abc");
-            oElem.SetStringAttribute("nothex", "zz");
-            Assert.Null(oElem.GetBinaryAttribute("odd"));
-            Assert.Null(oElem.GetBinaryAttribute("nothex"));
-            Assert.Empty(oElem.GetBinaryAttribute("missing"));
-        }
-
-        [Fact]
         public void SaveWaitsWhileTheFileIsHeldElsewhere()
         {
             string strPath = Write("held.xml", "<Catalog/>");

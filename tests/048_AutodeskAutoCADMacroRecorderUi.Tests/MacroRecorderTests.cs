@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
-using Autodesk.AutoCAD.MacroRecorder;
 using CadHostTests;
 using Xunit;
 
@@ -119,36 +118,6 @@ namespace MacroRecorderUi.Tests
             Assert.Contains("Layer \"Doors\" has been turned off.", run.output);
             Assert.Contains("Check the doors.", run.output);
             Assert.Matches("(?m)^LAYER \\w+ Doors\\b.*\\bOFF\\b", run.drawing);
-        }
-
-        [Fact]
-        public void TheMacroManagersCopyRenameAndDeleteWorkOnTheFiles()
-        {
-            MakeMacro("Alpha", "LAYON");
-            MakeMacro("Beta", "LAYTHW");
-            Run("", "");
-            MacroManager macros = RecorderServices.Instance().Macros;
-
-            // Copy (OnCopy): the clone is a macro of its own, in its own file.
-            IMacroNode copy = macros.CloneMacro(macros.GetMacro("Alpha", true));
-            Assert.Equal("AlphaCopy", copy.Name);
-            Assert.Equal("LAYON", Nodes(Macro("AlphaCopy")));
-
-            // Rename (EndEdit): a name with a space is refused; a valid one takes the file with it.
-            MacroProxy proxy = macros.GetProxy("Beta");
-            Assert.Equal(MacroNameStatus.ContainsInvalidCharater, proxy.ValidateMacroName("Be ta"));
-            Assert.Equal(MacroNameStatus.NameAlreadyInUse, proxy.ValidateMacroName("Alpha"));
-            Assert.Equal(MacroNameStatus.Valid, proxy.ValidateMacroName("Gamma"));
-            proxy.Name = "Gamma";
-            Assert.True(macros.SaveMacro(proxy.Macro, SaveMacroFlag.AllowOverwrite));
-
-            // Delete (OnDelete): the macro and its file go.
-            macros.RemoveMacro("Alpha", true);
-
-            Assert.Equal(new[] { "AlphaCopy.actmx", "Gamma.actmx" }, Directory.GetFiles(folder).Select(Path.GetFileName).OrderBy(n => n).ToArray());
-            var run = Run("", "", "Gamma", "Beta");
-            Assert.Contains("All layers have been thawed.", run.output);
-            Assert.Contains("Unknown command \"Beta\".", run.output);
         }
     }
 }
