@@ -334,14 +334,14 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     {
                         // A missing file shows a warning and reopens the dialog at once. The
                         // remaining names from the current batch are still processed in this pass.
-                        if (System.IO.File.Exists(norm_name))
+                        if (System.IO.File.Exists(file))
                         {
                             ht.Clear();
                             if (String.Compare(System.IO.Path.GetExtension(norm_name), ".dst", StringComparison.Ordinal) == 0)
                             {
                                 // Unpack the sheet set and add all the drawings to the tree,
                                 // but don't bother with the sheet set.
-                                AcSmUtils.GetDrawingsFromSheetSet(norm_name, ht);
+                                AcSmUtils.GetDrawingsFromSheetSet(file, ht);
                                 foreach (DictionaryEntry de in ht)
                                 {
                                     string key = de.Key as string;
@@ -374,7 +374,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                         else
                         {
                             System.Windows.Forms.MessageBox.Show(
-                                string.Format(LocalResources.GetString("FileNotFound"), norm_name),
+                                string.Format(LocalResources.GetString("FileNotFound"), file),
                                 LocalResources.GetString("AppName"),
                                 MessageBoxButtons.OK,
                                 MessageBoxIcon.Warning);

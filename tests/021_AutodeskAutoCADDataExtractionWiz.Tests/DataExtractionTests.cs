@@ -165,14 +165,15 @@ namespace DataExtractionWizard.Tests
         static bool Holds(DataGridViewRow row, string text) => row.Cells.Cast<DataGridViewCell>().Any(c => c.Value as string == text);
 
         /// <summary>
-        /// DATAEXTRACTION from its first page: a new extraction saved as doors.dxex, drawing a.dwg and the folder
-        /// more (b.dwg), the blocks DOOR and WINDOW, their attributes, sorted by WIDTH descending, the width 1200
+        /// DATAEXTRACTION from its first page: a new extraction saved as doors.dxex, drawing A.dwg and the folder
+        /// More (B.dwg), names with capitals as the user chose them, the blocks DOOR and WINDOW, their attributes, sorted by WIDTH descending, the width 1200
         /// filtered out, identical rows combined, output to a table (its point from the input) and to doors.csv.
         /// </summary>
         (int code, string output, string drawing, int unused) RunNewExtraction()
         {
-            Directory.CreateDirectory(Path.Combine(work, "more"));
-            File.Move(Path.Combine(work, "dwgs", "b.dwg"), Path.Combine(work, "more", "b.dwg"));
+            Directory.CreateDirectory(Path.Combine(work, "More"));
+            File.Move(Path.Combine(work, "dwgs", "b.dwg"), Path.Combine(work, "More", "B.dwg"));
+            File.Move(Path.Combine(work, "dwgs", "a.dwg"), Path.Combine(work, "dwgs", "A.dwg"));
             Action<Form> wizard = f =>
             {
                 Button(f, "Next >").PerformClick();
@@ -201,7 +202,7 @@ namespace DataExtractionWizard.Tests
             };
             Action<Form> folder = f =>
             {
-                All(f).OfType<TextBox>().First().Text = Path.Combine(work, "more");
+                All(f).OfType<TextBox>().First().Text = Path.Combine(work, "More");
                 Click("OK")(f);
             };
             Action<Form> sort = f =>
@@ -211,11 +212,16 @@ namespace DataExtractionWizard.Tests
             };
             Action<Form> filter = f =>
             {
+                // The dialog's controls each have their own place.
+                var controls = All(f);
+                Assert.DoesNotContain(controls, c => controls.Any(o => o != c && o.Parent == c.Parent && o.Bounds.IntersectsWith(c.Bounds)));
+                Named<ComboBox>(f, "conditionComboBox").SelectedItem = "not equal to";
+                Named<ComboBox>(f, "firstValueComboBox").SelectedItem = "1200";
                 All(f).OfType<ListView>().First().Items.Cast<ListViewItem>().First(i => i.Text == "1200").Checked = false;
                 Click("OK")(f);
             };
             return HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "10,20\n", true,
-                wizard, SaveAs(Path.Combine(work, "doors.dxex")), Open(Path.Combine(work, "dwgs", "a.dwg")), folder, sort, filter);
+                wizard, SaveAs(Path.Combine(work, "doors.dxex")), Open(Path.Combine(work, "dwgs", "A.dwg")), folder, sort, filter);
         }
 
         /// <summary>Types the file name into the file dialog and opens it.</summary>
@@ -237,6 +243,7 @@ namespace DataExtractionWizard.Tests
             Assert.True(run.code == 0 && run.unused == 0, run.output);
             Assert.Equal(Doors, DoorsCsv);
             Assert.Contains("RSORT [WIDTH] DESC", File.ReadAllText(Path.Combine(work, "doors.dxex")));
+            Assert.Contains("([WIDTH] <> '1200' AND ([WIDTH]<>'1200'))", File.ReadAllText(Path.Combine(work, "doors.dxex")));
             Assert.Matches("TABLE ([0-9A-F]+) 10,20,0 4 4 Standard", run.drawing);
             Assert.Contains(" 2 1 DOOR\n", run.drawing);
             Assert.Contains(" 3 3 Bolt\n", run.drawing);
