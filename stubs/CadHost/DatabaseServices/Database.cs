@@ -276,6 +276,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
             { "LASTPOINT", Point3d.Origin },
             { "ACTRECPATH", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Actions") },
             { "ACTUI", (short)6 },
+            // The block editor's settings (BESETTINGS), with the values that its window falls back to: the parameter
+            // and grip colours (colour indexes as text), text alignment, font, sizes and the display modes.
+            { "BPARAMETERCOLOR", "170" },
+            { "BGRIPOBJCOLOR", "141" },
+            { "BPTEXTHORIZONTAL", (short)0 },
+            { "BPARAMETERFONT", "" },
+            { "BPARAMETERSIZE", (short)12 },
+            { "BGRIPOBJSIZE", (short)8 },
+            { "BDEPENDENCYHIGHLIGHT", (short)1 },
+            { "BTMARKDISPLAY", (short)1 },
+            { "BACTIONBARMODE", (short)1 },
         };
 
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
