@@ -51,6 +51,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
         private int mCellEditingColumnIndex = INVALID_INDEX;
         private int mCellEditingRowIndex = INVALID_INDEX;
         private object mSavedCellContext = null;
+        private bool mbAddRowAtEndEdit;
         private bool isCanellingEditing;
 
         #region Properties
@@ -336,6 +337,11 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             mCellEditingColumnIndex = INVALID_INDEX;
             mCellEditingRowIndex = INVALID_INDEX;
             mSavedCellContext = null;
+            if (mbAddRowAtEndEdit)
+            {
+                mbAddRowAtEndEdit = false;
+                OnCellValueChanged(e.RowIndex);
+            }
         }
 
         private void LookupGrid_CellValueChanged(object sender, DataGridViewCellEventArgs e)
@@ -364,7 +370,11 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 // Typing into the default-new row makes the table add a fresh one, so an empty
                 // entry row is always left at the end. Typing into a new row turns it into a data
                 // row.
-                if (LookupTable.IsDefaultNewRow(dr))
+                // While the cell's edit is still ending, the row is added when it has ended (unbinding
+                // ends the edit again, which Mono's grid does without end).
+                if (LookupTable.IsDefaultNewRow(dr) && IsCurrentCellInEditMode)
+                    mbAddRowAtEndEdit = true;
+                else if (LookupTable.IsDefaultNewRow(dr))
                 {
                     // Adding a row while the grid is bound would change the list it is editing. It
                     // is unbound for the call to AddNewRow and then rebound.

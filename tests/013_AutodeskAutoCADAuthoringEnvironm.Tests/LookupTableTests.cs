@@ -39,6 +39,38 @@ namespace AuthoringEnvironment.Tests
             return (run.output, run.unused);
         }
 
+        /// <summary>Types a value into a cell as a user does: an edit in the cell's text box, ended by the grid.</summary>
+        static void Type(DataGridView grid, int column, int row, string value)
+        {
+            grid.CurrentCell = grid.Rows[row].Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).ElementAt(column);
+            grid.BeginEdit(true);
+            grid.EditingControl.Text = value;
+            grid.EndEdit();
+        }
+
+        [Fact]
+        public void TypingIntoTheNewRowAddsARow()
+        {
+            string after = null, second = null;
+            var run = Run(new[] { Block, "BLOOKUPTABLE", "BLOOKUPTABLE" }, "60\n60\n", f =>
+            {
+                DataGridView input = Find<DataGridView>(f, "InputGrid"), output = Find<DataGridView>(f, "OutputGrid");
+                Type(input, 0, 2, "1000");
+                Type(output, 0, 2, "Wide");
+                Type(input, 0, 3, "1100");
+                Type(output, 0, 3, "Widest");
+                after = Dump(input) + " => " + Dump(output);
+                Find<Button>(f, "OkBtn").PerformClick();
+            }, f =>
+            {
+                second = Dump(Find<DataGridView>(f, "InputGrid")) + " => " + Dump(Find<DataGridView>(f, "OutputGrid"));
+                Find<Button>(f, "CancelBtn").PerformClick();
+            });
+            Assert.Equal(0, run.unused);
+            Assert.Equal("800 / 900 / 1000 / 1100 /  / Unmatched /  => Narrow / Standard / Wide / Widest /  / Custom / Allow reverse lookup", after);
+            Assert.Equal(after, second);
+        }
+
         [Fact]
         public void RefusedOutsideTheBlockEditor()
         {
