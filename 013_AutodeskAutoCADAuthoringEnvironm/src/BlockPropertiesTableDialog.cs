@@ -120,6 +120,8 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 mMainGrid.KeyDown += new KeyEventHandler(mMainGrid_KeyDown);
                 mMainGrid.CellValidating += new DataGridViewCellValidatingEventHandler(mMainGrid_CellValidating);
                 mMainGrid.CellParsing += new DataGridViewCellParsingEventHandler(mMainGrid_CellParsing);
+                // Mono's grid raises no CellParsing: the edited value goes to the table when its edit has ended.
+                mMainGrid.CellEndEdit += (s, e) => { if (e.RowIndex < mTable.Rows.Count) mMainGrid_CellParsing(s, new DataGridViewCellParsingEventArgs(e.RowIndex, e.ColumnIndex, mMainGrid[e.ColumnIndex, e.RowIndex].Value ?? "", typeof(string), null)); };
                 mMainGrid.ColumnAdded += new DataGridViewColumnEventHandler(mMainGrid_ColumnAdded);
                 mMainGrid.ColumnRemoved += new DataGridViewColumnEventHandler(mMainGrid_ColumnRemoved);
                 mMainGrid.ColumnHeaderMouseClick += new DataGridViewCellMouseEventHandler(mMainGrid_ColumnHeaderMouseClick);
@@ -377,7 +379,8 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 mMainGrid.CancelEdit();
                 return;
             }
-            if (!mMainGrid.IsCurrentCellDirty) 
+            // Mono's grid marks no cell dirty: an edited text that differs from the cell's is checked too.
+            if (!mMainGrid.IsCurrentCellDirty && Convert.ToString(e.FormattedValue) == Convert.ToString(mMainGrid[e.ColumnIndex, e.RowIndex].FormattedValue))
                 return ;
             BlockPropertiesTableColumn column = (BlockPropertiesTableColumn)mMainGrid.Columns[e.ColumnIndex].Tag;
             using (IParameter parameter=column.Parameter)

@@ -179,8 +179,9 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 int rowIndex, object initialFormattedValue,
                 DataGridViewCellStyle dataGridViewCellStyle)
         {
-            base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+            // Taken before the base call: Mono's text box cell puts its own text box in the grid instead.
             IncrementValueSetEditingControl control = (IncrementValueSetEditingControl)DataGridView.EditingControl;
+            base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
             // The cast assumes the owning column is an IncrementValueSetColumn; if this cell sits
             // in any other column it throws.
             control.Increment = ((IncrementValueSetColumn)OwningColumn).Increment;

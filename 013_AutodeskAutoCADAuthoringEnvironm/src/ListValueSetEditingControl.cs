@@ -128,8 +128,9 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 int rowIndex, object initialFormattedValue,
                 DataGridViewCellStyle dataGridViewCellStyle)
         {
-            base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+            // Taken before the base call: Mono's text box cell puts its own text box in the grid instead.
             ComboBox control = (ComboBox)DataGridView.EditingControl;
+            base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
             // One editing control is shared by every cell in the grid, so the list is cleared and
             // refilled each time a cell starts editing.
             control.Items.Clear();

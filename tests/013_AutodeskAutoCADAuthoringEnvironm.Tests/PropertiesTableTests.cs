@@ -79,6 +79,47 @@ namespace AuthoringEnvironment.Tests
         }
 
         [Fact]
+        public void EditsTheCellsOfValueSetColumns()
+        {
+            string edited = null, warning = null, second = null;
+            var run = HostRun.Run(new[] { Plugin, Block, "(btable)", "(btable)" }, "", false, f =>
+            {
+                var grid = Find<DataGridView>(f, "mMainGrid");
+                Find<ToolStrip>(f, "toolStrip1").Items["mAddPropBtn"].PerformClick();
+                // The leaf's column steps by 10 from 20 to 80: 74 is not in it, and is warned of and set to 70.
+                // A width from its list too.
+                foreach (var (row, column, value) in new[] { (0, 2, "60"), (1, 2, "74"), (1, 0, "1000") })
+                {
+                    Select(grid, row, column);
+                    grid.BeginEdit(true);
+                    grid.EditingControl.Text = value;
+                    grid.EndEdit();
+                }
+                edited = Headers(grid) + " " + Dump(grid);
+                Select(grid, 0, 0);
+                Find<Button>(f, "mOkBtn").PerformClick();
+            }, f =>
+            {
+                var list = Find<ListView>(f, "ParameterList");
+                foreach (ListViewItem item in list.Items)
+                    item.Selected = item.Text == "Leaf";
+                Find<Button>(f, "OkBtn").PerformClick();
+            }, f =>
+            {
+                warning = Find<Label>(f, "contentLabel").Text.Trim();
+                f.Close();
+            }, f =>
+            {
+                second = Dump(Find<DataGridView>(f, "mMainGrid"));
+                f.Close();
+            });
+            Assert.Equal(0, run.unused);
+            Assert.Equal("Width:ListValueSetColumn|Swing:ListValueSetColumn|Leaf:IncrementValueSetColumn 800|Not Flipped|60 / 1000|Flipped|70 / ||", edited);
+            Assert.StartsWith("The value is not in the value set", warning);
+            Assert.Equal("800|Not Flipped|60 / 1000|Flipped|70 / ||", second);
+        }
+
+        [Fact]
         public void NewParameterRefusesABadNameAndAddsItsColumn()
         {
             string headers = null;
