@@ -51,7 +51,6 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
         private int mCellEditingColumnIndex = INVALID_INDEX;
         private int mCellEditingRowIndex = INVALID_INDEX;
         private object mSavedCellContext = null;
-        private bool mbAddRowAtEndEdit;
         private bool isCanellingEditing;
 
         #region Properties
@@ -337,11 +336,6 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             mCellEditingColumnIndex = INVALID_INDEX;
             mCellEditingRowIndex = INVALID_INDEX;
             mSavedCellContext = null;
-            if (mbAddRowAtEndEdit)
-            {
-                mbAddRowAtEndEdit = false;
-                OnCellValueChanged(e.RowIndex);
-            }
         }
 
         private void LookupGrid_CellValueChanged(object sender, DataGridViewCellEventArgs e)
@@ -370,17 +364,17 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 // Typing into the default-new row makes the table add a fresh one, so an empty
                 // entry row is always left at the end. Typing into a new row turns it into a data
                 // row.
-                // While the cell's edit is still ending, the row is added when it has ended (unbinding
-                // ends the edit again, which Mono's grid does without end).
-                if (LookupTable.IsDefaultNewRow(dr) && IsCurrentCellInEditMode)
-                    mbAddRowAtEndEdit = true;
-                else if (LookupTable.IsDefaultNewRow(dr))
+                if (LookupTable.IsDefaultNewRow(dr))
                 {
                     // Adding a row while the grid is bound would change the list it is editing. It
-                    // is unbound for the call to AddNewRow and then rebound.
-                    this.DataSource = null;
-                    lookupTable.AddNewRow();
-                    this.DataSource = lookupTable;
+                    // is unbound for the call to AddNewRow and then rebound; while a cell's edit is
+                    // still ending, once it has ended (unbinding ends the edit again, which Mono's
+                    // grid does without end).
+                    Action addRow = () => { this.DataSource = null; lookupTable.AddNewRow(); this.DataSource = lookupTable; };
+                    if (IsCurrentCellInEditMode)
+                        BeginInvoke(addRow);
+                    else
+                        addRow();
                 }
                 else if (LookupTable.IsNewRow(dr))
                 {

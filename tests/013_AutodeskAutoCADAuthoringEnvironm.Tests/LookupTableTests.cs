@@ -39,13 +39,14 @@ namespace AuthoringEnvironment.Tests
             return (run.output, run.unused);
         }
 
-        /// <summary>Types a value into a cell as a user does: an edit in the cell's text box, ended by the grid.</summary>
+        /// <summary>Types a value into a cell as a user does: an edit in the cell's text box, ended by moving to the cell below.</summary>
         static void Type(DataGridView grid, int column, int row, string value)
         {
             grid.CurrentCell = grid.Rows[row].Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible).ElementAt(column);
             grid.BeginEdit(true);
             grid.EditingControl.Text = value;
-            grid.EndEdit();
+            grid.CurrentCell = grid[grid.CurrentCell.ColumnIndex, row + 1];
+            Application.DoEvents();
         }
 
         [Fact]
