@@ -367,10 +367,14 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                 if (LookupTable.IsDefaultNewRow(dr))
                 {
                     // Adding a row while the grid is bound would change the list it is editing. It
-                    // is unbound for the call to AddNewRow and then rebound.
-                    this.DataSource = null;
-                    lookupTable.AddNewRow();
-                    this.DataSource = lookupTable;
+                    // is unbound for the call to AddNewRow and then rebound; while a cell's edit is
+                    // still ending, once it has ended (unbinding ends the edit again, which Mono's
+                    // grid does without end).
+                    Action addRow = () => { this.DataSource = null; lookupTable.AddNewRow(); this.DataSource = lookupTable; };
+                    if (IsCurrentCellInEditMode)
+                        BeginInvoke(addRow);
+                    else
+                        addRow();
                 }
                 else if (LookupTable.IsNewRow(dr))
                 {
