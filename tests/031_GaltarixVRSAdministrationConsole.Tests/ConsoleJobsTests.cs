@@ -229,10 +229,11 @@ namespace AdministrationConsole.Tests
         [Fact]
         public void ScannerWhileTheWorkerRunsWarnsAndEnds()
         {
-            // A process under the worker program's name stands for it.
-            string worker = Path.Combine(AppData, "VrsServer");
-            File.Copy("/bin/sleep", worker, true);
-            using (Process vrs = Process.Start(worker, "60"))
+            // The worker (part 060) as its client starts it, on a queue that is not there: it tries for ten seconds, then ends.
+            string worker = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../060_VrsServer/src/bin/Debug/net48/VrsServer.exe"));
+            // Its log goes beside the console's settings folder, not into it (where the console's log is read).
+            string log = Directory.CreateDirectory(AppData + ".Worker").FullName;
+            using (Process vrs = Process.Start(new ProcessStartInfo("mono", $"\"{worker}\" 0 /log{log} ipc://none/none") { UseShellExecute = false }))
             {
                 try
                 {
@@ -247,7 +248,8 @@ namespace AdministrationConsole.Tests
                 }
                 finally
                 {
-                    vrs.Kill();
+                    if (!vrs.HasExited)
+                        vrs.Kill();
                     vrs.WaitForExit();
                 }
             }
