@@ -105,8 +105,11 @@ Public Class InstallJobTests
             Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\NET Framework Setup", False)
         End Try
         Dim astrCalls As String() = File.ReadAllLines(strCalls)
-        Assert.Equal(10, astrCalls.Length)
-        Assert.Contains(ExePath & "\Galtarix.FenveLor.dll /codebase /tlb /silent", astrCalls)
+        ' Every assembly of the build whose ComVisible classes have a ProgId, registered and unregistered.
+        Assert.Equal(16, astrCalls.Length)
+        For Each strAssembly As String In {"ACUI", "Galtarix.ObroVia", "Galtarix.IKdoLib", "Galtarix.FenveLor", "Galtarix.DorvolinVariables", "Galtarix.Capture.ReportingCom", "Galtarix.PDFCompression", "NetScript"}
+            Assert.Contains(ExePath & "\" & strAssembly & ".dll /codebase /tlb /silent", astrCalls)
+        Next
         Assert.Contains(ExePath & "\Galtarix.ObroVia.dll /tlb:" & ExePath & "\Galtarix.ObroVia.tlb /unregister /silent", astrCalls)
     End Sub
 
