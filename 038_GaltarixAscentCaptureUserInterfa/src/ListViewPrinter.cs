@@ -213,12 +213,20 @@ namespace Galtarix.AscentCapture.UserInterface
 			Font font = m_oBodyFormat.Font;
 			bool bDone = false;
 			Graphics oGraphics = e.Graphics;
+			// The page is drawn in hundredths of an inch, a printer's and a preview's own unit. Mono's
+			// printer graphics (whose visible area is empty) places text in points: there the page is
+			// drawn in points scaled by 0.72.
+			if (oGraphics.VisibleClipBounds.IsEmpty)
+			{
+				oGraphics.PageUnit = GraphicsUnit.Point;
+				oGraphics.Transform = new System.Drawing.Drawing2D.Matrix(0.72f, 0, 0, 0.72f, 0, 0);
+			}
 						
 			// MarginBounds is measured from the paper edge, but drawing starts at the printable
-			// area's corner. Subtracting half the unprintable border on each axis moves the margin
-			// box into drawing space, assuming that border is equal on both sides.
-			rc = new RectangleF(e.MarginBounds.Left - (e.PageBounds.Width - e.Graphics.VisibleClipBounds.Width) / 2, 
-				e.MarginBounds.Top - (e.PageBounds.Height - e.Graphics.VisibleClipBounds.Height) / 2, 
+			// area's corner. Subtracting the unprintable border on each axis moves the margin
+			// box into drawing space.
+			rc = new RectangleF(e.MarginBounds.Left - e.PageSettings.HardMarginX, 
+				e.MarginBounds.Top - e.PageSettings.HardMarginY, 
 				e.MarginBounds.Width, e.MarginBounds.Height);
 		
 			rcTable = rc;   
@@ -264,9 +272,6 @@ namespace Galtarix.AscentCapture.UserInterface
 			}
 					
 
-			// convert to 1/100"
-			oGraphics.PageUnit = GraphicsUnit.Inch;
-			oGraphics.PageScale = 1.0f / 100.0f;			
 
 			// start the loop start from m_nStartCol
 			nLastStartCol = 0;

@@ -88,11 +88,14 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 					Assert.Equal(4, aoPages.Length);
 					Assert.True(aoPages.All(Printing.Drawn));
 
-					// Fitted to the page width, both columns go on each page; a second run starts
-					// again from the first page.
+					// Fitted to the page width, both columns go on each page.
 					oPrinter.FitToPage = true;
 					Assert.Equal(2, Printing.Pages(oPrinter, oPage, oMargins).Length);
-					Assert.Equal(2, Printing.Pages(oPrinter, oPage, oMargins).Length);
+
+					// Printed to the PDF printer, the pages hold the listed rows.
+					string strPrinted = Printing.Print(oPrinter);
+					Assert.Contains("Item 0", strPrinted);
+					Assert.Contains("Item 39", strPrinted);
 				}
 			}
 		}

@@ -1,5 +1,7 @@
 using System;
+using System.Diagnostics;
 using System.Drawing;
+using System.IO;
 using System.Drawing.Printing;
 using System.Linq;
 using System.Reflection;
@@ -72,14 +74,35 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 		}
 
 		/// <summary>
-		/// Whether anything was drawn on the page. Mono's drawing draws nothing once a page scale is
-		/// set, so only the title and the footer, drawn before the code sets one, can be seen.
+		/// Prints the document to the default printer (CUPS's PDF printer) and returns the text of the
+		/// PDF file that the printer writes into ~/PDF, or an empty text when none comes within 90 seconds.
 		/// </summary>
+		public static string Print(ListViewPrinter oPrinter)
+		{
+			// The printer writes into the home folder that the system gives the user, whatever HOME the tests set.
+			string strHome = File.ReadAllLines("/etc/passwd").Select(o => o.Split(':')).First(o => o[0] == Environment.UserName)[5];
+			string strFolder = Path.Combine(strHome, "PDF");
+			DateTime dtmStart = DateTime.Now.AddSeconds(-1);
+			((PrintDocument)Field(oPrinter, "m_oPrintDoc")).Print();
+			for (DateTime dtmGiveUp = DateTime.Now.AddSeconds(90); DateTime.Now < dtmGiveUp; System.Threading.Thread.Sleep(500))
+			{
+				string strFile = Directory.Exists(strFolder) ? new DirectoryInfo(strFolder).GetFiles("*.pdf")
+					.Where(o => o.LastWriteTime > dtmStart).Select(o => o.FullName).FirstOrDefault() : null;
+				if (strFile == null)
+					continue;
+				System.Threading.Thread.Sleep(1000);
+				using (Process oText = Process.Start(new ProcessStartInfo("pdftotext", "\"" + strFile + "\" -") { UseShellExecute = false, RedirectStandardOutput = true }))
+					return oText.StandardOutput.ReadToEnd();
+			}
+			return string.Empty;
+		}
+
+		/// <summary>Whether the page holds the list's table: the grey of its header row.</summary>
 		public static bool Drawn(Bitmap oPage)
 		{
 			for (int x = 0; x < oPage.Width; x += 2)
 				for (int y = 0; y < oPage.Height; y += 2)
-					if (oPage.GetPixel(x, y).ToArgb() != Color.White.ToArgb())
+					if (oPage.GetPixel(x, y).ToArgb() == Color.LightGray.ToArgb())
 						return true;
 			return false;
 		}
