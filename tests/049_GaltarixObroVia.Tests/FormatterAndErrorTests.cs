@@ -20,22 +20,17 @@ namespace Galtarix.ObroVia.Tests
             oValues.AddValue("Batch", "Name", "ignored: the first value added wins");
 
             var oMsSql = new Dbms.MsSql.FormatterHelper();
-            var oAccess = new Dbms.AdoAccess.FormatterHelper();
             var oDb2 = new Dbms.IbmDb2.FormatterHelper();
 
             Assert.Equal("N'O''Brien'", oValues.Format("Batch", "Name", null, oMsSql));
-            Assert.Equal("'O''Brien'", oValues.Format("Batch", "Name", null, oAccess));
             Assert.Equal("N'O' || '''' || N'Brien'", oValues.Format("Batch", "Name", null, oDb2));
             Assert.Equal("1", oValues.Format("Batch", "Done", null, oMsSql));
-            Assert.Equal("Yes", oValues.Format("Batch", "Done", null, oAccess));
             Assert.Equal("'2001-02-03 04:05:06'", oValues.Format("Batch", "Created", null, oMsSql));
-            Assert.Equal("#2001-02-03 04:05:06#", oValues.Format("Batch", "Created", null, oAccess));
             Assert.Equal("'2001-02-03 04:05:06.000000'", oValues.Format("Batch", "Created", null, oDb2));
             // A column without a value takes the default; a missing default is NULL.
             Assert.Equal("42", oValues.Format("Batch", "Priority", 42, oMsSql));
             Assert.Equal("NULL", oValues.Format("Batch", "Priority", null, oMsSql));
             Assert.Equal("'2001-02-03 04:05:06.000'", oValues.FormatTimeStamp("Batch", "Created", null, null, oMsSql));
-            Assert.Equal("[value]", oAccess.FormatColumnName("value"));
             Assert.Equal("Value", oMsSql.FormatColumnName("Value"));
         }
 

@@ -1,5 +1,8 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
 using Galtarix.IObroVia;
+using Microsoft.Win32;
 using Xunit;
 
 namespace Galtarix.ObroVia.Tests
@@ -47,6 +50,47 @@ namespace Galtarix.ObroVia.Tests
             TestEnvironment.WriteConfig("Database/DBMS", "Oracle", "Oracle/ServiceName", "NOSERVICE", "Oracle/UserID", "capture", "Oracle/Password", "secret");
             var oUnknown = Assert.Throws<Dbms.Oracle.OracleException>(() => new DorvolinWorkspace().GetACSystemConnection().Open());
             Assert.Equal(ObroViaErrorEnum.OBROVIA_NOT_AVAILABLE, oUnknown.ObroViaError);
+        }
+
+        [Fact]
+        public void Oracle_TakesTheClientOfTheNewestOdpNetInstallation_WithItsDependencies()
+        {
+            // A program folder without the client; the client and what it needs in the ODP.NET installation
+            // whose DllPath names its Oracle home's bin folder.
+            string strProgram = Path.Combine(TestEnvironment.ServerPath, "Program");
+            string strHome = Path.Combine(TestEnvironment.ServerPath, "oracle");
+            string strClient = Path.Combine(strHome, "odp.net", "bin", "4");
+            Directory.CreateDirectory(strProgram);
+            Directory.CreateDirectory(strClient);
+            foreach (string strFile in Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
+            {
+                string strName = Path.GetFileName(strFile);
+                File.Copy(strFile, Path.Combine(strName == "Oracle.DataAccess.dll" || strName == "SqliteClient.dll" ? strClient : strProgram, strName), true);
+            }
+            TestEnvironment.WriteConfig("Database/DBMS", "Oracle", "Oracle/ServiceName", SqlServerConnectionTests.CreateDatabase(), "Oracle/UserID", "capture", "Oracle/Password", "secret");
+            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Oracle\ODP.NET\4.112.3.0"))
+            {
+                oKey.SetValue("DllPath", Path.Combine(strHome, "bin"));
+            }
+            AppDomain oProgram = AppDomain.CreateDomain("Program", null, new AppDomainSetup { ApplicationBase = strProgram });
+            try
+            {
+                oProgram.DoCallBack(ReadBatchNames);
+                Assert.Equal(new[] { "Invoices" }, (string[])oProgram.GetData("Names"));
+            }
+            finally
+            {
+                AppDomain.Unload(oProgram);
+                Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\Oracle", false);
+            }
+        }
+
+        private static void ReadBatchNames()
+        {
+            IDorvolinConnection oConnection = new DorvolinWorkspace().GetACSystemConnection();
+            oConnection.Open();
+            AppDomain.CurrentDomain.SetData("Names", Names(oConnection).ToArray());
+            oConnection.Close();
         }
 
         [Fact]

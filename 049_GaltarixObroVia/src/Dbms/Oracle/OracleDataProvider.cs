@@ -38,8 +38,8 @@ namespace Galtarix.ObroVia.Dbms.Oracle
 				{
 					throw;
 				}
-				string strDll = Path.Combine(strOdpNetPath, @"bin\4\Oracle.DataAccess.dll");
-				return Assembly.LoadFrom(File.Exists(strDll) ? strDll : Path.Combine(strOdpNetPath, @"bin\2.x\Oracle.DataAccess.dll"));
+				string strDll = Path.Combine(strOdpNetPath, "bin", "4", "Oracle.DataAccess.dll");
+				return Assembly.LoadFrom(File.Exists(strDll) ? strDll : Path.Combine(strOdpNetPath, "bin", "2.x", "Oracle.DataAccess.dll"));
 			}
 		}
 
