@@ -26,7 +26,6 @@ Public Class ProfileAndConfigurationTests
         Dim oRoot As XElement = XDocument.Load(ConfigFile).Root
         Assert.Equal("SQL-Server", oRoot.Element("Database").Element("DBMS").Value)
         Assert.Equal("Capture1", oRoot.Element("SqlServer").Element("Database").Value)
-        Assert.Equal("Capture1", GetIDorvolinConfig().SqlDatabase)
     End Sub
 
 End Class

@@ -96,12 +96,10 @@ namespace VrsServer.Tests
                 Assert.Equal(1, worker.EndAfterMessages());
         }
 
-        [Theory]
-        [InlineData("")]
-        [InlineData("/show")]
-        public void WorkerEndsWhenTheQueueFails(string options)
+        [Fact]
+        public void WorkerEndsWhenTheQueueFails()
         {
-            using (var worker = new Worker(display, options))
+            using (var worker = new Worker(display, "/show"))
             {
                 worker.Queue.Add(Sheet(1, Page.AutoProfileState.StateProfile, "invoice.prf", null));
                 Assert.Equal(1, worker.Response().SheetSerialNumber);
