@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
-using System.Net.Sockets;
 using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Threading;
@@ -53,7 +52,8 @@ namespace PerfMonAgent.Tests
                 + " && cp -r IntakeData \"" + Data + "\"");
             Environment.SetEnvironmentVariable("PATH", Dir + ":" + Environment.GetEnvironmentVariable("PATH"));
             Directory.SetCurrentDirectory(Work);
-            Port = FreePort();
+            // The port of the program's configuration (App.config), which the programs that Run starts read.
+            Port = 8095;
             intake = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Dir, "PerfMonIntake.exe") + "\" -port " + Port + " -data \"" + Data + "\"")
                 { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true });
             intake.StandardOutput.ReadLine();
@@ -71,15 +71,6 @@ namespace PerfMonAgent.Tests
                 process.WaitForExit();
                 Assert.Equal(0, process.ExitCode);
             }
-        }
-
-        static int FreePort()
-        {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
         }
 
         /// <summary>The program that is traced: a copy of sleep named like the CAD program, beside its registration script.</summary>
