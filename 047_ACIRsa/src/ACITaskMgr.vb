@@ -8,6 +8,11 @@ Partial Public Class ACITaskMgr
   ''' this process.
   ''' </summary>
   Private Shared g_oProcessMutex As Mutex = Nothing
+  ''' <summary>
+  ''' Mono's named mutexes are seen only in their own process: the process also locks a file of the
+  ''' mutex's name in the temp folder, which the other processes see.
+  ''' </summary>
+  Private Shared g_oProcessLock As IO.FileStream = Nothing
   Private m_oACICheckingTimer As System.Timers.Timer
   Private m_oACITaskList As Dictionary(Of ACITaskType, ACIProcess)
   Const m_nACIStateTimer = 5000
@@ -36,6 +41,8 @@ Partial Public Class ACITaskMgr
       Dim mutexName = GetMutexName(Id(TaskType))
       If ACITaskMgr.g_oProcessMutex Is Nothing Then
         ACITaskMgr.g_oProcessMutex = New Mutex(True, mutexName, createdNew)
+        ACITaskMgr.g_oProcessLock = New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), mutexName), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+        ACITaskMgr.g_oProcessLock.Lock(0, 1)
       End If
     Catch ex As Exception
 
@@ -135,6 +142,17 @@ Partial Public Class ACITaskMgr
       Using procMutex As New Mutex(True, sMutexName, bCreatedNew)
         bRet = Not bCreatedNew
       End Using
+      Dim strLock = IO.Path.Combine(IO.Path.GetTempPath(), sMutexName)
+      If Not bRet AndAlso IO.File.Exists(strLock) Then
+        Using oLock As New IO.FileStream(strLock, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+          Try
+            oLock.Lock(0, 1)
+          Catch ex As IO.IOException
+            bRet = True
+          End Try
+        End Using
+        If Not bRet Then IO.File.Delete(strLock)
+      End If
     Catch ex As Exception
       bRet = False
     End Try

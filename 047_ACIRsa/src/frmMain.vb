@@ -277,7 +277,7 @@ Friend Class frmMain
         End If
         Dim currentProcess As Process
         currentProcess = Process.GetCurrentProcess
-        m_sAciFileName = currentProcess.MainModule.FileName
+        m_sAciFileName = GetType(frmMain).Assembly.Location
 
         Utilities.BoostSecurity()
 

@@ -11,12 +11,26 @@ Public Class JobTests
         File.WriteAllText(Path.Combine(Outbox, "7.xml"), "<Batch Id=""7"" />")
         File.WriteAllText(Path.Combine(Outbox, "8.xml"), "<Batch Id=""8"" />")
 
-        Assert.Equal(0, RunAgent("/b:7 /w:0 /m:0"))
+        Using oCaller As New CallerWindow()
+            Dim nMessage = RegisterWindowMessage("Batch sent")
+            Assert.Equal(0, RunAgent(String.Format("/b:7 /w:{0} /m:{1}", oCaller.Handle, nMessage)))
+            WaitFor(Function() oCaller.Messages.Contains(nMessage), 10)
+        End Using
 
         Assert.Equal("<Batch Id=""7"" />", File.ReadAllText(Path.Combine(CentralData, "Batches", "7.xml")))
         Assert.False(File.Exists(Path.Combine(Outbox, "7.xml")))
         Assert.True(File.Exists(Path.Combine(Outbox, "8.xml")))
     End Sub
+
+    ''' <summary>The window of the program that starts the agent with /b and waits for its message.</summary>
+    Private Class CallerWindow
+        Inherits System.Windows.Forms.Form
+        Friend ReadOnly Messages As New List(Of Integer)
+        Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+            Messages.Add(m.Msg)
+            MyBase.WndProc(m)
+        End Sub
+    End Class
 
     <Fact>
     Public Sub RefusesToRunAtTheCentralSite()

@@ -78,6 +78,16 @@ Friend Module TestSite
         End Using
     End Sub
 
+    ''' <summary>Lets the windows of the test's thread work until the condition holds.</summary>
+    Friend Sub WaitFor(oCondition As Func(Of Boolean), nSeconds As Integer)
+        Dim oWatch = Stopwatch.StartNew()
+        While Not oCondition()
+            If oWatch.Elapsed.TotalSeconds > nSeconds Then Throw New TimeoutException()
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
     ''' <summary>
     ''' Runs the agent as a user would (mono ACIRsa.exe ...) and returns its exit code. Mono now and then
     ''' aborts (exit 134) at the end of a single-instance run: the instance pipe, closed at the exit, wakes

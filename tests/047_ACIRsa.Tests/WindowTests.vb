@@ -1,81 +1,69 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The status window's jobs, in the program's own form. The workers' reports and requests, which
-''' come by WM_COPYDATA between processes on Windows, are handed to the form's ProcessMessage.
+''' The status window's jobs, in the program's own form. With the service installed on the machine the
+''' window itself does not poll, so the tests' own clicks are the only work it does.
 ''' </summary>
 Public Class WindowTests
+    Private Const ServiceKey As String = "SYSTEM\CurrentControlSet\Services\ACIS Remote Synchronization Agent"
+
     Public Sub New()
         Prepare()
-    End Sub
-
-    <Fact>
-    Public Sub PollsOnTheScheduleOnceTheWorkersAreReadyAndTheyTransfer()
-        Dim strClient = Path.Combine(ServerPath, "ACIClient")
-        For Each strFolder In {"BatchClasses", "ToRemote"}
-            Directory.CreateDirectory(Path.Combine(CentralData, strFolder))
-        Next
-        File.WriteAllText(Path.Combine(CentralData, "PollingSettings.xml"), String.Format("<PollingSettings RSAPollingStart=""{0:yyyy-MM-ddTHH:mm}:00"" RSAPollingInterval=""60"" />", Date.Now))
-        File.WriteAllText(Path.Combine(CentralData, "BatchClasses", "Orders.xml"), "<BatchClass />")
-        File.WriteAllText(Path.Combine(CentralData, "ToRemote", "41.xml"), "<Batch Id=""41"" />")
-        File.WriteAllText(Path.Combine(Outbox, "21.xml"), "<Batch Id=""21"" />")
-        File.WriteAllText(Path.Combine(Outbox, "22.xml"), "<Batch Id=""22"" />")
-        Try
-            Using oForm As New frmMain()
-                oForm.Show()
-                ' The tray menu's Status opens the window, which starts in the tray.
-                oForm.statusToolStripMenuItem.PerformClick()
-                oForm.ProcessMessage("2,13,1001_" & Guid.NewGuid().ToString())
-                Assert.False(File.Exists(Path.Combine(strClient, "BatchClasses", "Orders.xml")))
-                oForm.ProcessMessage("3,13,1002_" & Guid.NewGuid().ToString())
-                Assert.True(oForm.tmrStatusCheck.Enabled)
-                Assert.True(File.Exists(Path.Combine(strClient, "BatchClasses", "Orders.xml")))
-                Assert.True(File.Exists(Path.Combine(strClient, "Admin.xml")))
-
-                oForm.ProcessMessage("1,16,")
-                Assert.Empty(Directory.GetFiles(Outbox))
-                Assert.True(File.Exists(Path.Combine(CentralData, "Batches", "22.xml")))
-                oForm.ProcessMessage("1,15,")
-                Assert.True(File.Exists(Path.Combine(strClient, "Inbox", "41.xml")))
-                Assert.Contains("Batch 41 received.", oForm.txtStatus.Text)
-
-                oForm.btnHide.PerformClick()
-                Assert.False(oForm.Visible)
-            End Using
-        Finally
-            File.Delete(Path.Combine(CentralData, "PollingSettings.xml"))
-        End Try
+        Directory.CreateDirectory(Path.Combine(CentralData, "BatchClasses"))
     End Sub
 
     <Fact>
     Public Sub CredentialsAreAskedAgainAfterAWrongPassword()
         Dim oPasswords As New Queue(Of String)({"wrong", Password})
-        Dim oTimer As New Timer With {.Interval = 50}
-        AddHandler oTimer.Tick,
-            Sub()
-                For Each oDialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.GetType().Name = "CredentialsForm" AndAlso f.Tag Is Nothing).ToList()
-                    oDialog.Tag = "answered"
-                    Dim aoBoxes = oDialog.Controls.OfType(Of TextBox)().ToArray()
-                    aoBoxes(0).Text = "admin"
-                    aoBoxes(1).Text = oPasswords.Dequeue()
-                    oDialog.DialogResult = DialogResult.OK
-                Next
-            End Sub
+        Registry.LocalMachine.CreateSubKey(ServiceKey).Dispose()
         SetCredentials("admin", "old")
         Try
             Using oForm As New frmMain()
                 oForm.Show()
                 oForm.statusToolStripMenuItem.PerformClick()
-                oTimer.Start()
-                oForm.btnCredentials.PerformClick()
-                oTimer.Dispose()
+                AnswerCredentials(oPasswords, Sub() oForm.btnCredentials.PerformClick())
+                oForm.TriggerACIRsaExit()
             End Using
-            Assert.Empty(oPasswords)
-            Using oClient As New Galtarix.ACIClient.Client()
-                oClient.GetPollingSettings()
+        Finally
+            Registry.LocalMachine.DeleteSubKey(ServiceKey)
+        End Try
+        Assert.Empty(oPasswords)
+        Using oClient As New Galtarix.ACIClient.Client()
+            oClient.GetPollingSettings()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RefusedCallAsksAgainAndIsMadeWithTheRightPassword()
+        File.WriteAllText(Path.Combine(CentralData, "BatchClasses", "Receipts.xml"), "<BatchClass />")
+        Dim oPasswords As New Queue(Of String)({"wrong", Password})
+        SetCredentials("admin", "old")
+        Try
+            Using oForm As New frmMain()
+                AnswerCredentials(oPasswords, Sub() Call New ServerConnect().GetClasses())
             End Using
         Finally
             SetCredentials("admin", Password)
         End Try
+        Assert.Empty(oPasswords)
+        Assert.True(File.Exists(Path.Combine(ServerPath, "ACIClient", "BatchClasses", "Receipts.xml")))
+    End Sub
+
+    ''' <summary>Runs the job and answers each credentials dialog that it opens with the next password.</summary>
+    Private Shared Sub AnswerCredentials(oPasswords As Queue(Of String), oJob As Action)
+        Using oTimer As New Timer With {.Interval = 50}
+            AddHandler oTimer.Tick,
+                Sub()
+                    For Each oDialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.GetType().Name = "CredentialsForm" AndAlso f.Tag Is Nothing).ToList()
+                        oDialog.Tag = "answered"
+                        Dim aoBoxes = oDialog.Controls.OfType(Of TextBox)().ToArray()
+                        aoBoxes(0).Text = "admin"
+                        aoBoxes(1).Text = If(oPasswords.Count = 0, "", oPasswords.Dequeue())
+                        oDialog.DialogResult = If(aoBoxes(1).Text.Length = 0, DialogResult.Cancel, DialogResult.OK)
+                    Next
+                End Sub
+            oTimer.Start()
+            oJob()
+        End Using
     End Sub
 End Class

@@ -164,9 +164,10 @@ Namespace Galtarix.ACIClient
         End Function
 
         ''' <summary>
-        ''' Asks for the user and password and tries them on the server: AuthDialogOK when it takes
-        ''' them, authDialogRetry when it refuses them, AuthDialogNewCredentialsNeeded for an empty
-        ''' user, AuthDialogError when the server can't be asked, AuthDialogCanceledByUser on Cancel.
+        ''' Asks for the user and password and tries them on the server: AuthDialogNewCredentialsNeeded
+        ''' (the callers ask again) when it refuses them or the user is empty, AuthDialogCanceledByUser
+        ''' when the user ends the dialog, on Cancel or with credentials that the server takes (the
+        ''' refused call is then made again), AuthDialogError when the server can't be asked.
         ''' </summary>
         Public Function ShowCredentialsDialog(nHwndParent As Integer, strUser As String) As AuthDialogResult
             Dim strPassword As String = Nothing
@@ -180,9 +181,9 @@ Namespace Galtarix.ACIClient
             End Using
             Try
                 GetPollingSettings()
-                Return AuthDialogResult.AuthDialogOK
+                Return AuthDialogResult.AuthDialogCanceledByUser
             Catch ex As InvalidOperationException When m_bLastUnauthorized
-                Return AuthDialogResult.authDialogRetry
+                Return AuthDialogResult.AuthDialogNewCredentialsNeeded
             Catch ex As Exception
                 LogMessage(0, ex.Message)
                 Return AuthDialogResult.AuthDialogError
