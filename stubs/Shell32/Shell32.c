@@ -13,6 +13,7 @@
 #include <pthread.h>
 #include <stdint.h>
 #include <string.h>
+#include <time.h>
 
 #define NIM_ADD 0
 #define NIM_MODIFY 1
@@ -55,7 +56,8 @@ static void set_tip(icon *ic, const notify_icon_data *data)
 static void *watch_clicks(void *unused)
 {
     struct pollfd p = { ConnectionNumber(display), POLLIN, 0 };
-    Time last_press = 0;
+    long long last_press = 0, ms;
+    struct timespec now;
     XEvent event;
     icon *ic, clicked;
     int i, mouse;
@@ -71,8 +73,10 @@ static void *watch_clicks(void *unused)
                         ic = &icons[i];
                 if (ic != NULL && (event.type == ButtonPress || event.type == ButtonRelease) && event.xbutton.button != 2) {
                     if (event.xbutton.button == 1 && event.type == ButtonPress) {
-                        mouse = last_press != 0 && event.xbutton.time - last_press < 500 ? 0x203 : 0x201;
-                        last_press = mouse == 0x203 ? 0 : event.xbutton.time;
+                        clock_gettime(CLOCK_MONOTONIC, &now); /* a sent click (xdotool's) carries no time */
+                        ms = now.tv_sec * 1000LL + now.tv_nsec / 1000000;
+                        mouse = last_press != 0 && ms - last_press < 500 ? 0x203 : 0x201;
+                        last_press = mouse == 0x203 ? 0 : ms;
                     } else
                         mouse = event.xbutton.button == 1 ? 0x202 : event.type == ButtonPress ? 0x204 : 0x205;
                     clicked = *ic;

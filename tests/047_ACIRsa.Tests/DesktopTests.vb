@@ -36,7 +36,7 @@ Public Class DesktopTests
                                               WaitFor(Function() Xdotool("search --class TrayIcon").Length > 0, 30)
                                               Threading.Thread.Sleep(5000)
                                               For Each strIcon In Xdotool("search --class TrayIcon")
-                                                  Xdotool("click --window " & strIcon & " --repeat 2 --delay 100 1")
+                                                  Xdotool("click --repeat 2 --delay 100 --window " & strIcon & " 1")
                                               Next
                                               WaitFor(Function() Xdotool("search --onlyvisible --name ^&Send$").Length > 0, 10)
                                               File.WriteAllText(Path.Combine(Outbox, "23.xml"), "<Batch Id=""23"" />")

@@ -22,7 +22,6 @@ Public Class WindowTests
                 oForm.Show()
                 oForm.statusToolStripMenuItem.PerformClick()
                 AnswerCredentials(oPasswords, Sub() oForm.btnCredentials.PerformClick())
-                oForm.TriggerACIRsaExit()
             End Using
         Finally
             Registry.LocalMachine.DeleteSubKey(ServiceKey)
