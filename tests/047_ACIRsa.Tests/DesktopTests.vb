@@ -32,23 +32,29 @@ Public Class DesktopTests
 
     <Fact>
     Public Sub TrayIconShowsTheWindowWhoseSendAndDownloadReachTheWorkers()
-        Assert.Equal(0, RunAgent("", 120, Sub()
-                                              WaitFor(Function() Xdotool("search --class TrayIcon").Length > 0, 30)
-                                              Threading.Thread.Sleep(5000)
-                                              For Each strIcon In Xdotool("search --class TrayIcon")
-                                                  Xdotool("click --repeat 2 --delay 100 --window " & strIcon & " 1")
-                                              Next
-                                              WaitFor(Function() Xdotool("search --onlyvisible --name ^&Send$").Length > 0, 10)
-                                              File.WriteAllText(Path.Combine(Outbox, "23.xml"), "<Batch Id=""23"" />")
-                                              File.WriteAllText(Path.Combine(CentralData, "ToRemote", "42.xml"), "<Batch Id=""42"" />")
-                                              File.WriteAllText(Path.Combine(CentralData, "ToRemote", "43.xml"), "<Batch Id=""43"" />")
-                                              Click("^&Send$")
-                                              WaitFor(Function() File.Exists(Path.Combine(CentralData, "Batches", "23.xml")), 30)
-                                              Threading.Thread.Sleep(2000)
-                                              Click("^&Download batches$")
-                                              WaitFor(Function() File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "43.xml")), 30)
-                                              Shutdown()
-                                          End Sub))
+        ' Each check disables the buttons until the server's status wait period has passed (300 s unless set).
+        File.WriteAllText(Path.Combine(CentralData, "PollingSettings.xml"), "<PollingSettings RSAStatusPollingInterval=""60"" />")
+        Try
+            Assert.Equal(0, RunAgent("", 120, Sub()
+                                                  WaitFor(Function() Xdotool("search --class TrayIcon").Length > 0, 30)
+                                                  Threading.Thread.Sleep(5000)
+                                                  For Each strIcon In Xdotool("search --class TrayIcon")
+                                                      Xdotool("click --repeat 2 --delay 100 --window " & strIcon & " 1")
+                                                  Next
+                                                  WaitFor(Function() Xdotool("search --onlyvisible --name ^&Send$").Length > 0, 10)
+                                                  File.WriteAllText(Path.Combine(Outbox, "23.xml"), "<Batch Id=""23"" />")
+                                                  File.WriteAllText(Path.Combine(CentralData, "ToRemote", "42.xml"), "<Batch Id=""42"" />")
+                                                  File.WriteAllText(Path.Combine(CentralData, "ToRemote", "43.xml"), "<Batch Id=""43"" />")
+                                                  Click("^&Send$")
+                                                  WaitFor(Function() File.Exists(Path.Combine(CentralData, "Batches", "23.xml")), 30)
+                                                  Threading.Thread.Sleep(2000)
+                                                  Click("^&Download batches$")
+                                                  WaitFor(Function() File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "43.xml")), 30)
+                                                  Shutdown()
+                                              End Sub))
+        Finally
+            File.Delete(Path.Combine(CentralData, "PollingSettings.xml"))
+        End Try
         Assert.True(File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "42.xml")))
         Assert.Empty(Directory.GetFiles(Path.Combine(CentralData, "ToRemote")))
     End Sub
@@ -59,7 +65,7 @@ Public Class DesktopTests
 
     ''' <summary>Clicks the window's button of that name as a user does: the pointer on it, then the left button.</summary>
     Private Shared Sub Click(strName As String)
-        Xdotool("mousemove --window " & Xdotool("search --onlyvisible --name " & strName)(0) & " 5 5 click 1")
+        Xdotool("mousemove --window " & Xdotool("search --onlyvisible --name """ & strName & """")(0) & " 5 5 click 1")
     End Sub
 
     Private Shared Function Xdotool(strArgs As String) As String()
