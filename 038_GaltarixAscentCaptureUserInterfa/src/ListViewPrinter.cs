@@ -156,6 +156,9 @@ namespace Galtarix.AscentCapture.UserInterface
 			m_oPrintDoc.DocumentName = "document";		
 			m_nPageNumber = 1;
 			m_bPrintSel = false;
+			// Mono's preview keeps a status-dialog controller that it finds on the document, such as
+			// a print's, and sends to the printer through it; from a preview controller it draws pages.
+			m_oPrintDoc.PrintController = new PreviewPrintController();
 
 			m_oPrintPreviewDlg.ShowDialog(m_oListViewCtrl);
 		}
@@ -174,6 +177,9 @@ namespace Galtarix.AscentCapture.UserInterface
 				// This switches GetItemsCount and GetItem to SelectedItems for this job.
 				m_bPrintSel = m_oPrintDlg.PrinterSettings.PrintRange == System.Drawing.Printing.PrintRange.Selection;
 				m_nPageNumber = 1;
+				// Mono's preview leaves its own preview controller on the document: each print gets the
+				// printer's controller.
+				m_oPrintDoc.PrintController = new PrintControllerWithStatusDialog(new StandardPrintController());
 
 				m_oPrintDoc.Print();
 			}					

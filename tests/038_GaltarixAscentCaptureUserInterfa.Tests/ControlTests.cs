@@ -1,3 +1,4 @@
+using System;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
@@ -92,10 +93,16 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 					oPrinter.FitToPage = true;
 					Assert.Equal(2, Printing.Pages(oPrinter, oPage, oMargins).Length);
 
-					// Printed to the PDF printer, the pages hold the listed rows.
-					string strPrinted = Printing.Print(oPrinter);
+					// Printed through the print dialog to the PDF printer, the pages hold the listed rows,
+					// and a print preview after the print draws the pages.
+					DateTime dtmStart = DateTime.Now.AddSeconds(-1);
+					Printing.Confirm(oPrinter.Print);
+					string strPrinted = Printing.Printed(dtmStart);
 					Assert.Contains("Item 0", strPrinted);
 					Assert.Contains("Item 39", strPrinted);
+					Bitmap[] aoPreview = Printing.Preview(oPrinter.PrintPreview);
+					Assert.NotEmpty(aoPreview);
+					Assert.True(aoPreview.All(Printing.Drawn));
 				}
 			}
 		}

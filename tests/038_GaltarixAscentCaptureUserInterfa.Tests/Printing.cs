@@ -65,7 +65,7 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 				if (aoPages.Length == 0 && DateTime.Now < dtmGiveUp)
 					return;
 				oTimer.Stop();
-				foreach (Form oForm in Application.OpenForms.Cast<Form>().Except(aoBefore).Reverse().ToArray())
+				foreach (Form oForm in Application.OpenForms.Cast<Form>().Except(aoBefore).Where(o => o.Visible).Reverse().ToArray())
 					oForm.Close();
 			};
 			oTimer.Start();
@@ -74,16 +74,35 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 		}
 
 		/// <summary>
-		/// Prints the document to the default printer (CUPS's PDF printer) and returns the text of the
-		/// PDF file that the printer writes into ~/PDF, or an empty text when none comes within 90 seconds.
+		/// Runs the action that opens a dialog and presses the dialog's OK button once it shows.
 		/// </summary>
-		public static string Print(ListViewPrinter oPrinter)
+		public static void Confirm(Action oOpen)
+		{
+			Form[] aoBefore = Application.OpenForms.Cast<Form>().ToArray();
+			using (Timer oTimer = new Timer { Interval = 100 })
+			{
+				oTimer.Tick += (s, e) =>
+				{
+					Form oDialog = Application.OpenForms.Cast<Form>().Except(aoBefore).FirstOrDefault(o => o.AcceptButton != null);
+					if (oDialog == null)
+						return;
+					oTimer.Stop();
+					oDialog.AcceptButton.PerformClick();
+				};
+				oTimer.Start();
+				oOpen();
+			}
+		}
+
+		/// <summary>
+		/// The text of the PDF file that the default printer has written into ~/PDF since the given
+		/// time, or an empty text when none comes within 90 seconds.
+		/// </summary>
+		public static string Printed(DateTime dtmStart)
 		{
 			// The printer writes into the home folder that the system gives the user, whatever HOME the tests set.
 			string strHome = File.ReadAllLines("/etc/passwd").Select(o => o.Split(':')).First(o => o[0] == Environment.UserName)[5];
 			string strFolder = Path.Combine(strHome, "PDF");
-			DateTime dtmStart = DateTime.Now.AddSeconds(-1);
-			((PrintDocument)Field(oPrinter, "m_oPrintDoc")).Print();
 			for (DateTime dtmGiveUp = DateTime.Now.AddSeconds(90); DateTime.Now < dtmGiveUp; System.Threading.Thread.Sleep(500))
 			{
 				string strFile = Directory.Exists(strFolder) ? new DirectoryInfo(strFolder).GetFiles("*.pdf")

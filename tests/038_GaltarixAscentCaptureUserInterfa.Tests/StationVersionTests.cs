@@ -35,6 +35,7 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 			string[] astrLoaded = null, astrUp = null, astrDown = null, astrReopened = null;
 			string strCopied = null;
 			Bitmap[] aoPages = null;
+			DateTime dtmPrinted = DateTime.MaxValue;
 			using (StationVersionDlg oDialog = new StationVersionDlg())
 			{
 				ListView oList = Install.Find<ListView>(oDialog, "lstViewVersions");
@@ -53,6 +54,9 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 					strCopied = Clipboard.GetText();
 
 					aoPages = Printing.Preview(() => Item(oList, "printPreviewToolStripMenuItem").PerformClick());
+					// Print after the preview, OK in the print dialog, sends the list to the printer.
+					dtmPrinted = DateTime.Now.AddSeconds(-1);
+					Printing.Confirm(() => Item(oList, "printToolStripMenuItem").PerformClick());
 					// Help asks the help finder, which finds no help file beside the test host.
 					Install.Find<Button>(oDialog, "cmdHelp").PerformClick();
 					Install.Find<Button>(oDialog, "cmdClose").PerformClick();
@@ -67,6 +71,10 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 			Assert.Equal("Site\tMachine\tVersion\tDate\r\nLab\tSCAN03\t9.0\t2/1/2026,note\r\nBranch\tSCAN01\t10.5.0.3\t12/1/2025\r\n", strCopied);
 			Assert.Single(aoPages);
 			Assert.True(Printing.Drawn(aoPages[0]));
+			string strPrinted = Printing.Printed(dtmPrinted);
+			Assert.Contains("SCAN01", strPrinted);
+			Assert.Contains("SCAN02", strPrinted);
+			Assert.Contains("SCAN03", strPrinted);
 
 			// The sort is saved, and the next opening lists the rows in it.
 			Assert.Equal(1, AscentInfo.GetSubKeyValue("Station Versions", "SortKey", true));
