@@ -508,6 +508,9 @@ Friend Class ServerConnect
     Catch invalOpex As InvalidOperationException
       If GetAuthenticationAfterError() Then
         Return m_oACIClient.SendBatches(False)
+      Else
+        'Synch next time
+        Return True
       End If
     End Try
   End Function

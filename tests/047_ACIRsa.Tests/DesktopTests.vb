@@ -59,6 +59,94 @@ Public Class DesktopTests
         Assert.Empty(Directory.GetFiles(Path.Combine(CentralData, "ToRemote")))
     End Sub
 
+    <Fact>
+    Public Sub TimerDownloadsTheServersBatchesWhenNoClassIsNew()
+        File.WriteAllText(Path.Combine(CentralData, "PollingSettings.xml"), EveryMinute())
+        For Each strFile In Directory.GetFiles(Path.Combine(CentralData, "BatchClasses"))
+            File.Delete(strFile)
+        Next
+        For Each strFolder In {Path.Combine(CentralData, "BatchClasses"), Path.Combine(ServerPath, "ACIClient", "BatchClasses")}
+            Directory.CreateDirectory(strFolder)
+            File.WriteAllText(Path.Combine(strFolder, "Invoices.xml"), "<BatchClass Name=""Invoices"" />")
+            File.WriteAllText(Path.Combine(strFolder, "Orders.xml"), "<BatchClass Name=""Orders"" />")
+        Next
+        File.WriteAllText(Path.Combine(Outbox, "11.xml"), "<Batch Id=""11"" />")
+        File.WriteAllText(Path.Combine(Outbox, "12.xml"), "<Batch Id=""12"" />")
+        File.WriteAllText(Path.Combine(CentralData, "ToRemote", "31.xml"), "<Batch Id=""31"" />")
+        File.WriteAllText(Path.Combine(CentralData, "ToRemote", "32.xml"), "<Batch Id=""32"" />")
+        If Directory.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox")) Then Directory.Delete(Path.Combine(ServerPath, "ACIClient", "Inbox"), True)
+        Try
+            ' The first check sends the outbox and, with no class new, downloads the server's batches.
+            Assert.Equal(0, RunAgent("", 150, Sub()
+                                                  Try
+                                                      WaitFor(Function() File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "32.xml")), 90)
+                                                  Finally
+                                                      Shutdown()
+                                                  End Try
+                                              End Sub))
+        Finally
+            File.Delete(Path.Combine(CentralData, "PollingSettings.xml"))
+        End Try
+        Assert.True(File.Exists(Path.Combine(CentralData, "Batches", "12.xml")))
+        Assert.Empty(Directory.GetFiles(Path.Combine(CentralData, "ToRemote")))
+    End Sub
+
+    <Fact>
+    Public Sub StaysInTheTrayWhileTheServerIsDown()
+        ' The settings last read from the server: a check every minute, each of which fails.
+        File.WriteAllText(Path.Combine(ServerPath, "ACIClient", "PollingSettings.xml"), EveryMinute())
+        WriteACConfig("", FreePort())
+        Dim bStayed As Boolean
+        Try
+            Assert.Equal(0, RunAgent("", 120, Sub()
+                                                  Try
+                                                      WaitFor(Function() Xdotool("search --class TrayIcon").Length > 0, 30)
+                                                      Threading.Thread.Sleep(15000)
+                                                      bStayed = Xdotool("search --class TrayIcon").Length > 0
+                                                  Finally
+                                                      Shutdown()
+                                                  End Try
+                                              End Sub))
+        Finally
+            WriteACConfig("")
+        End Try
+        Assert.True(bStayed)
+    End Sub
+
+    <Fact>
+    Public Sub WrongStoredPasswordIsAskedForUntilTheRightOneSendsTheBatch()
+        File.WriteAllText(Path.Combine(ServerPath, "ACIClient", "PollingSettings.xml"), EveryMinute())
+        File.WriteAllText(Path.Combine(Outbox, "13.xml"), "<Batch Id=""13"" />")
+        SetCredentials("admin", "old")
+        Dim astrDialogs As New List(Of String)
+        Try
+            Assert.Equal(0, RunAgent("", 150, Sub()
+                                                  Try
+                                                      For Each strPassword In {"wrong", Password}
+                                                          WaitFor(Function() Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Except(astrDialogs).Any(), 60)
+                                                          astrDialogs.Add(Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Except(astrDialogs).First())
+                                                          ' The user (its box has the focus), Tab, the password and Enter (OK).
+                                                          For Each strKeys In {"type --delay 50 admin", "key Tab", "type --delay 50 " & strPassword, "key Return"}
+                                                              Xdotool(strKeys)
+                                                          Next
+                                                      Next
+                                                      WaitFor(Function() File.Exists(Path.Combine(CentralData, "Batches", "13.xml")), 60)
+                                                  Finally
+                                                      Shutdown()
+                                                  End Try
+                                              End Sub))
+        Finally
+            SetCredentials("admin", Password)
+        End Try
+        Assert.Equal(2, astrDialogs.Count)
+        Assert.False(File.Exists(Path.Combine(Outbox, "13.xml")))
+    End Sub
+
+    ''' <summary>Polling settings with a check every minute from now.</summary>
+    Private Shared Function EveryMinute() As String
+        Return String.Format("<PollingSettings RSAPollingStart=""{0:yyyy-MM-ddTHH:mm}:00"" RSAPollingInterval=""60"" RSARetryInterval=""60"" RSARetryMax=""60"" />", Date.Now)
+    End Function
+
     Private Shared Sub Shutdown()
         File.WriteAllText(Path.Combine(LocalPath, "RSAShutD.txt"), "")
     End Sub

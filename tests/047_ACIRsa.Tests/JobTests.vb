@@ -109,8 +109,13 @@ Public Class ClientTests
             Assert.False(oClient.GetBatches())
             Assert.True(oClient.GetBatches())
             Assert.True(oClient.GetBatches())
-            Assert.Equal(Directory.GetFiles(Path.Combine(CentralData, "BatchClasses")).Length, oClient.GetClasses())
+            oClient.GetClasses()
+            ' Only the classes that are new or changed at the site are taken and counted.
+            Assert.Equal(0, oClient.GetClasses())
+            File.WriteAllText(Path.Combine(CentralData, "BatchClasses", "Invoices.xml"), "<BatchClass Version=""2"" />")
+            Assert.Equal(1, oClient.GetClasses())
         End Using
+        Assert.Equal("<BatchClass Version=""2"" />", File.ReadAllText(Path.Combine(ServerPath, "ACIClient", "BatchClasses", "Invoices.xml")))
         Assert.True(File.Exists(Path.Combine(ServerPath, "ACIClient", "Inbox", "32.xml")))
         Assert.Empty(Directory.GetFiles(Path.Combine(CentralData, "ToRemote")))
     End Sub
@@ -126,6 +131,29 @@ Public Class ClientTests
             Assert.Equal(oConnect.GetTimeMinute(Date.Now), oConnect.GetNextConnectTime(Date.Now))
         Finally
             File.Delete(Path.Combine(CentralData, "PollingSettings.xml"))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UploadEndsWhenTheServerRefusesOrCantBeReached()
+        File.WriteAllText(Path.Combine(Outbox, "16.xml"), "<Batch Id=""16"" />")
+        Try
+            ' Refused (the worker asks for no credentials): the upload ends until the next check.
+            SetCredentials("admin", "wrong")
+            Assert.True(Threading.Tasks.Task.Run(AddressOf New ServerConnect().UploadBatch).Wait(20000))
+            SetCredentials("admin", Password)
+            ' Not reached: the upload ends as a failed attempt, after which the retries apply.
+            WriteACConfig("", FreePort())
+            Dim oConnect As New ServerConnect()
+            Assert.True(Threading.Tasks.Task.Run(AddressOf oConnect.UploadBatch).Wait(20000))
+            Dim dtLast As Date, nStatus As dorvolinLastConnectStatus
+            oConnect.GetLastAttemptStatus(dtLast, nStatus)
+            Assert.Equal(dorvolinLastConnectStatus.dorvolinLastConnectFail, nStatus)
+            Assert.True(File.Exists(Path.Combine(Outbox, "16.xml")))
+        Finally
+            SetCredentials("admin", Password)
+            WriteACConfig("")
+            File.Delete(Path.Combine(Outbox, "16.xml"))
         End Try
     End Sub
 End Class

@@ -34,10 +34,7 @@ Friend Module TestSite
             oKey.SetValue("LocalPath", LocalPath)
         End Using
         SetCredentials("admin", Password)
-        Dim oListener As New TcpListener(IPAddress.Loopback, 0)
-        oListener.Start()
-        m_nPort = CType(oListener.LocalEndpoint, IPEndPoint).Port
-        oListener.Stop()
+        m_nPort = FreePort()
         WriteACConfig("")
         m_oCentral = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" -port {1} -data ""{2}""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CaptureServer.exe"), m_nPort, CentralData)) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
         m_oCentral.StandardOutput.ReadLine()
@@ -66,9 +63,17 @@ Friend Module TestSite
     End Sub
 
     ''' <summary>ACConfig.xml: the capture server's address, and what else ACIServer holds (Cache marks a central site).</summary>
-    Friend Sub WriteACConfig(strInside As String)
-        File.WriteAllText(Path.Combine(ServerPath, "Config", "ACConfig.xml"), String.Format("<ACConfig><ACIServer RemoteSite=""1"" URL=""http://127.0.0.1:{0}/"">{1}</ACIServer></ACConfig>", m_nPort, strInside))
+    Friend Sub WriteACConfig(strInside As String, Optional nPort As Integer = 0)
+        File.WriteAllText(Path.Combine(ServerPath, "Config", "ACConfig.xml"), String.Format("<ACConfig><ACIServer RemoteSite=""1"" URL=""http://127.0.0.1:{0}/"">{1}</ACIServer></ACConfig>", If(nPort = 0, m_nPort, nPort), strInside))
     End Sub
+
+    ''' <summary>A port of this machine on which nothing listens (a capture server that is down).</summary>
+    Friend Function FreePort() As Integer
+        Dim oListener As New TcpListener(IPAddress.Loopback, 0)
+        oListener.Start()
+        FreePort = CType(oListener.LocalEndpoint, IPEndPoint).Port
+        oListener.Stop()
+    End Function
 
     ''' <summary>The user and password of the capture server, kept as the client keeps them.</summary>
     Friend Sub SetCredentials(strUser As String, strPassword As String)

@@ -28,7 +28,7 @@ Public Class WindowTests
         End Try
         Assert.Empty(oPasswords)
         Using oClient As New Galtarix.ACIClient.Client()
-            oClient.GetPollingSettings()
+            oClient.SynchronizeAdminIfNeeded(False)
         End Using
     End Sub
 

@@ -16,7 +16,8 @@ Namespace Galtarix.ACIClient
     ''' user). The site's own batches and batch classes are files below &lt;ServerPath&gt;\ACIClient:
     ''' Outbox holds the batches waiting to be sent (&lt;batch id&gt;.xml), Sent those sent whose
     ''' status is not yet confirmed, Inbox the batches downloaded and BatchClasses the classes.
-    ''' The server refuses wrong credentials with 401, which is thrown as InvalidOperationException.
+    ''' The server refuses wrong credentials with 401, which is thrown as InvalidOperationException; a
+    ''' server that can't be reached (or that fails a request) as COMException.
     ''' </summary>
     Public Class Client
         Implements IDisposable
@@ -99,12 +100,15 @@ Namespace Galtarix.ACIClient
             Return nOpen
         End Function
 
-        ''' <summary>Downloads the batch classes of the central site; returns their number.</summary>
+        ''' <summary>Takes the batch classes of the central site that are new or changed at this site; returns their number.</summary>
         Public Function GetClasses() As Integer
             Notify("Getting batch classes")
             Dim nCount = 0
             For Each strName In Lines(Request("GET", "classes", Nothing))
-                File.WriteAllBytes(Path.Combine(Store("BatchClasses"), strName), Request("GET", "classes/" & Uri.EscapeDataString(strName), Nothing))
+                Dim strFile = Path.Combine(Store("BatchClasses"), strName)
+                Dim abClass = Request("GET", "classes/" & Uri.EscapeDataString(strName), Nothing)
+                If File.Exists(strFile) AndAlso File.ReadAllBytes(strFile).SequenceEqual(abClass) Then Continue For
+                File.WriteAllBytes(strFile, abClass)
                 nCount += 1
             Next
             LogMessage(0, String.Format("{0} batch classes received.", nCount))
@@ -145,9 +149,14 @@ Namespace Galtarix.ACIClient
             If bLog Then LogMessage(0, "Administration data synchronized.")
         End Sub
 
-        ''' <summary>Points the client at the primary site that the server names, when it names another.</summary>
+        ''' <summary>Points the client at the primary site that the server names, when it names another (none while the server can't be reached).</summary>
         Public Sub ChangeToNewPrimarySite()
-            Dim strPrimary = Encoding.UTF8.GetString(Request("GET", "primary", Nothing)).Trim()
+            Dim strPrimary As String
+            Try
+                strPrimary = Encoding.UTF8.GetString(Request("GET", "primary", Nothing)).Trim()
+            Catch ex As COMException
+                Return
+            End Try
             If strPrimary.Length = 0 OrElse String.Equals(strPrimary, ServerUrl(), StringComparison.OrdinalIgnoreCase) Then Return
             Dim oConfig As New Galtarix.ACConfiguration.ACConfig()
             Dim oXml As New XmlDocument()
@@ -157,9 +166,21 @@ Namespace Galtarix.ACIClient
             LogMessage(0, "The primary site changed to " & strPrimary)
         End Sub
 
+        ''' <summary>
+        ''' The central site's polling settings, kept in PollingSettings.xml; while the server can't be
+        ''' reached or refuses the credentials, the last ones kept (else the defaults).
+        ''' </summary>
         Public Function GetPollingSettings() As clsPollingSettings
+            Dim strFile = Path.Combine(Store(""), "PollingSettings.xml")
+            Dim abSettings As Byte()
+            Try
+                abSettings = Request("GET", "polling", Nothing)
+                If Not File.Exists(strFile) OrElse Not File.ReadAllBytes(strFile).SequenceEqual(abSettings) Then File.WriteAllBytes(strFile, abSettings)
+            Catch ex As Exception When TypeOf ex Is COMException OrElse TypeOf ex Is InvalidOperationException
+                abSettings = If(File.Exists(strFile), File.ReadAllBytes(strFile), Encoding.UTF8.GetBytes("<PollingSettings />"))
+            End Try
             Dim oXml As New XmlDocument()
-            oXml.LoadXml(Encoding.UTF8.GetString(Request("GET", "polling", Nothing)))
+            oXml.LoadXml(Encoding.UTF8.GetString(abSettings))
             Return New clsPollingSettings(oXml.DocumentElement)
         End Function
 
@@ -180,7 +201,7 @@ Namespace Galtarix.ACIClient
                 End Using
             End Using
             Try
-                GetPollingSettings()
+                Request("GET", "polling", Nothing)
                 Return AuthDialogResult.AuthDialogCanceledByUser
             Catch ex As InvalidOperationException When m_bLastUnauthorized
                 Return AuthDialogResult.AuthDialogNewCredentialsNeeded
@@ -259,6 +280,8 @@ Namespace Galtarix.ACIClient
                 m_bLastUnauthorized = True
                 LogMessage(401, "The capture server refused the user's credentials.")
                 Throw New InvalidOperationException("The capture server refused the user's credentials.", ex)
+            Catch ex As WebException
+                Throw New COMException(ex.Message, ex)
             End Try
         End Function
 
