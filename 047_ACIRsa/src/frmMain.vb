@@ -848,7 +848,13 @@ Friend Class frmMain
         Select Case args.EventType
             Case EventTypeEnum.ACIRsaExit
                 m_bACIRsaExit = True
+                ' Under Mono, Exit posts the loop's quit to the main form that it closes, where it is lost, and
+                ' inside a dialog (the credentials') the dialog's loop takes it: without a main form, an Exit
+                ' from the program's own loop ends it.
+                My.Application.ApplicationContext.MainForm = Nothing
                 System.Windows.Forms.Application.Exit()
+                Dim oQuit As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+                AddHandler oQuit.Tick, Sub() System.Windows.Forms.Application.Exit()
             Case EventTypeEnum.ACIRsaStartDownload
                 m_serverConnect.DownloadBatch()
             Case EventTypeEnum.ACIRsaStartUpload

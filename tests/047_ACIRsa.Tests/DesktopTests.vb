@@ -142,6 +142,23 @@ Public Class DesktopTests
         Assert.False(File.Exists(Path.Combine(Outbox, "13.xml")))
     End Sub
 
+    <Fact>
+    Public Sub ShutdownFileEndsTheAgentWhileTheCredentialsDialogIsOpen()
+        File.WriteAllText(Path.Combine(ServerPath, "ACIClient", "PollingSettings.xml"), EveryMinute())
+        SetCredentials("admin", "old")
+        Try
+            Assert.Equal(0, RunAgent("", 60, Sub()
+                                                 Try
+                                                     WaitFor(Function() Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Any(), 60)
+                                                 Finally
+                                                     Shutdown()
+                                                 End Try
+                                             End Sub))
+        Finally
+            SetCredentials("admin", Password)
+        End Try
+    End Sub
+
     ''' <summary>Polling settings with a check every minute from now.</summary>
     Private Shared Function EveryMinute() As String
         Return String.Format("<PollingSettings RSAPollingStart=""{0:yyyy-MM-ddTHH:mm}:00"" RSAPollingInterval=""60"" RSARetryInterval=""60"" RSARetryMax=""60"" />", Date.Now)
