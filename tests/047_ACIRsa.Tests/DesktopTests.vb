@@ -115,49 +115,44 @@ Public Class DesktopTests
 
     <Fact>
     Public Sub WrongStoredPasswordIsAskedForUntilTheRightOneSendsTheBatch()
-        File.WriteAllText(Path.Combine(ServerPath, "ACIClient", "PollingSettings.xml"), EveryMinute())
         File.WriteAllText(Path.Combine(Outbox, "13.xml"), "<Batch Id=""13"" />")
-        SetCredentials("admin", "old")
         Dim astrDialogs As New List(Of String)
-        Try
-            Assert.Equal(0, RunAgent("", 150, Sub()
-                                                  Try
-                                                      For Each strPassword In {"wrong", Password}
-                                                          WaitFor(Function() Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Except(astrDialogs).Any(), 60)
-                                                          astrDialogs.Add(Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Except(astrDialogs).First())
-                                                          ' The user (its box has the focus), Tab, the password and Enter (OK).
-                                                          For Each strKeys In {"type --delay 50 admin", "key Tab", "type --delay 50 " & strPassword, "key Return"}
-                                                              Xdotool(strKeys)
-                                                          Next
-                                                      Next
-                                                      WaitFor(Function() File.Exists(Path.Combine(CentralData, "Batches", "13.xml")), 60)
-                                                  Finally
-                                                      Shutdown()
-                                                  End Try
-                                              End Sub))
-        Finally
-            SetCredentials("admin", Password)
-        End Try
+        Assert.Equal(0, RunWithWrongStoredPassword(150, Sub()
+                                                            For Each strPassword In {"wrong", Password}
+                                                                WaitFor(Function() Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Except(astrDialogs).Any(), 60)
+                                                                astrDialogs.Add(Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Except(astrDialogs).First())
+                                                                ' The user (its box has the focus), Tab, the password and Enter (OK).
+                                                                For Each strKeys In {"type --delay 50 admin", "key Tab", "type --delay 50 " & strPassword, "key Return"}
+                                                                    Xdotool(strKeys)
+                                                                Next
+                                                            Next
+                                                            WaitFor(Function() File.Exists(Path.Combine(CentralData, "Batches", "13.xml")), 60)
+                                                        End Sub))
         Assert.Equal(2, astrDialogs.Count)
         Assert.False(File.Exists(Path.Combine(Outbox, "13.xml")))
     End Sub
 
     <Fact>
     Public Sub ShutdownFileEndsTheAgentWhileTheCredentialsDialogIsOpen()
+        Assert.Equal(0, RunWithWrongStoredPassword(60, Sub() WaitFor(Function() Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Any(), 60)))
+    End Sub
+
+    ''' <summary>Runs the agent (a check every minute) with a wrong stored password, then the shutdown file.</summary>
+    Private Shared Function RunWithWrongStoredPassword(nSeconds As Integer, oWhileRunning As Action) As Integer
         File.WriteAllText(Path.Combine(ServerPath, "ACIClient", "PollingSettings.xml"), EveryMinute())
         SetCredentials("admin", "old")
         Try
-            Assert.Equal(0, RunAgent("", 60, Sub()
-                                                 Try
-                                                     WaitFor(Function() Xdotool("search --onlyvisible --name ^Capture.Server.Credentials$").Any(), 60)
-                                                 Finally
-                                                     Shutdown()
-                                                 End Try
-                                             End Sub))
+            Return RunAgent("", nSeconds, Sub()
+                                              Try
+                                                  oWhileRunning()
+                                              Finally
+                                                  Shutdown()
+                                              End Try
+                                          End Sub)
         Finally
             SetCredentials("admin", Password)
         End Try
-    End Sub
+    End Function
 
     ''' <summary>Polling settings with a check every minute from now.</summary>
     Private Shared Function EveryMinute() As String
