@@ -25,8 +25,8 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
                     {
                         props.AddRange(pe.ExtractIndexData(layerRec, layerRec.Handle.ToString()));
                     }
-                    // A view with a non-empty thumbnail gets the category added here and again
-                    // after the try block, so it ends up with two category entries.
+                    // A view with a non-empty thumbnail gets the category added here; the add
+                    // after the try block is then skipped, so it has one category entry.
                     if (layerRec.Thumbnail != null)
                     {
                         if (!layerRec.Thumbnail.Size.IsEmpty)
@@ -39,7 +39,10 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
                 {
                     return new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty[] { };
                 }
-                props.Add(new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty(propertyId, null, Resources.PropertyDisplayName_Category, Autodesk.AutoCAD.DwgIndx.IndexObjectPropertyType.LOCATION, layerRec.CategoryName));
+                if (layerRec.Thumbnail == null || layerRec.Thumbnail.Size.IsEmpty)
+                {
+                    props.Add(new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty(propertyId, null, Resources.PropertyDisplayName_Category, Autodesk.AutoCAD.DwgIndx.IndexObjectPropertyType.LOCATION, layerRec.CategoryName));
+                }
                 return props.ToArray();
             }
 
