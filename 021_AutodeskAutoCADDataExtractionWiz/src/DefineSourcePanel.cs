@@ -199,7 +199,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
         private void settingsButton_Click(object sender, EventArgs e)
         {
             AdditionalSettingsDialog _settingsDialog = new AdditionalSettingsDialog(wizardManager.DataExtractionManager.WizardData);
-            Application.ShowModalDialog((IWin32Window)ParentForm, _settingsDialog, false);
+            Application.ShowModalDialog(ParentForm, _settingsDialog, false);
         }
 
         private void SelectRadioButton_CheckedChanged(object sender, System.EventArgs e)
@@ -238,7 +238,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 folderMonitoringDlg = new FolderMonitoringDialog();
             }
 
-            DialogResult res = Application.ShowModalDialog((IWin32Window)ParentForm, folderMonitoringDlg, false);
+            DialogResult res = Application.ShowModalDialog(ParentForm, folderMonitoringDlg, false);
             if (res == DialogResult.OK)
             {
                 DxFolder dxfolder = CreateDxFolderFromFolderDialog(folderMonitoringDlg);
@@ -721,7 +721,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     dxfolder.UsingWildcard,
                     dxfolder.WildcardPattern);
 
-                DialogResult res = Application.ShowModalDialog((IWin32Window)ParentForm, folderMonitoringDlg, false);
+                DialogResult res = Application.ShowModalDialog(ParentForm, folderMonitoringDlg, false);
                 if (res == DialogResult.OK)
                 {
                     // Rebuilding from the dialog resets SelectedFiles to every drawing found, so

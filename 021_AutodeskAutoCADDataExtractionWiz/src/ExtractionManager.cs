@@ -746,7 +746,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     {
                         foreach (KeyValuePair<string, DataExtraction.IDxPropertyDescriptor> kvp in td.PropertyMap)
                         {
-                            DataExtraction.IDxPropertyDescriptor pd = (DataExtraction.IDxPropertyDescriptor)kvp.Value;
+                            DataExtraction.IDxPropertyDescriptor pd = kvp.Value;
 
                             // The two built-in type name properties are kept out of the user's
                             // list. PopulateReportTable always adds them itself.
@@ -794,7 +794,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 {
                     foreach (KeyValuePair<string, DataExtraction.IDxPropertyDescriptor> kvp in td.PropertyMap)
                     {
-                        DataExtraction.IDxPropertyDescriptor pd = (DataExtraction.IDxPropertyDescriptor)kvp.Value;
+                        DataExtraction.IDxPropertyDescriptor pd = kvp.Value;
 
                         if (!globalNames.Contains(pd.GlobalName))
                         {
@@ -858,7 +858,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     allTypes.Add(td.GlobalName);
                     foreach (KeyValuePair<string, DataExtraction.IDxPropertyDescriptor> kvp in td.PropertyMap)
                     {
-                        DataExtraction.IDxPropertyDescriptor pd = (DataExtraction.IDxPropertyDescriptor)kvp.Value;
+                        DataExtraction.IDxPropertyDescriptor pd = kvp.Value;
                         if (!allProps.Contains(pd.GlobalName))
                         {
                             allProps.Add(pd.GlobalName);

@@ -99,9 +99,9 @@ public class FilterOptionsDialog : Form
         foreach (object obj in m_objList)
         {
             // Every value starts ticked; each unticked value becomes an exclusion clause on OK.
-            valueListView.Items.Add(((object)obj).ToString()).Checked = true;
-            firstValueComboBox.Items.Add((object)((object)obj).ToString());
-            secondValueComboBox.Items.Add((object)((object)obj).ToString());
+            valueListView.Items.Add(obj.ToString()).Checked = true;
+            firstValueComboBox.Items.Add(obj.ToString());
+            secondValueComboBox.Items.Add(obj.ToString());
         }
         valueListView.EndUpdate();
         firstValueComboBox.EndUpdate();
@@ -121,15 +121,15 @@ public class FilterOptionsDialog : Form
         {
             for (int j = 0; j < 9; j++)
             {
-                conditionComboBox.Items.Add((object)m_conditions[j]);
+                conditionComboBox.Items.Add(m_conditions[j]);
             }
         }
         else
         {
-            conditionComboBox.Items.Add((object)m_conditions[0]);
+            conditionComboBox.Items.Add(m_conditions[0]);
             for (int k = 10; k < 14; k++)
             {
-                conditionComboBox.Items.Add((object)m_conditions[k]);
+                conditionComboBox.Items.Add(m_conditions[k]);
             }
         }
         conditionComboBox.SelectedIndex = 0;
@@ -219,7 +219,7 @@ public class FilterOptionsDialog : Form
     protected override void ScaleControl(SizeF factor, BoundsSpecified specified)
     {
         base.ScaleControl(factor, specified);
-        ((ContainerControl)this).OnScaleControl(factor);
+        this.OnScaleControl(factor);
     }
 
     public string Filter
@@ -237,15 +237,15 @@ public class FilterOptionsDialog : Form
     private void conditionComboBox_SelectedIndexChanged(object sender, EventArgs e)
     {
         // Only the two range conditions use the second value.
-        if (((ComboBox)conditionComboBox).SelectedItem.ToString() == m_conditions[7] || ((ComboBox)conditionComboBox).SelectedItem.ToString() == m_conditions[8])
+        if (conditionComboBox.SelectedItem.ToString() == m_conditions[7] || conditionComboBox.SelectedItem.ToString() == m_conditions[8])
         {
-            ((Control)andLabel).Enabled = true;
-            ((Control)secondValueComboBox).Enabled = true;
+            andLabel.Enabled = true;
+            secondValueComboBox.Enabled = true;
         }
         else
         {
-            ((Control)andLabel).Enabled = false;
-            ((Control)secondValueComboBox).Enabled = false;
+            andLabel.Enabled = false;
+            secondValueComboBox.Enabled = false;
         }
     }
 
@@ -256,80 +256,80 @@ public class FilterOptionsDialog : Form
     private void OkButton_Click(object sender, EventArgs e)
     {
         string text;
-        if (((ComboBox)conditionComboBox).SelectedItem == null)
+        if (conditionComboBox.SelectedItem == null)
         {
-            text = ((Control)conditionComboBox).Text;
+            text = conditionComboBox.Text;
         }
         else
         {
-            text = ((ComboBox)conditionComboBox).SelectedItem.ToString();
+            text = conditionComboBox.SelectedItem.ToString();
         }
         // Items[0] is m_conditions[0] in both the numeric and the text list and means no
         // condition.
-        if (text == ((ComboBox)conditionComboBox).Items[0].ToString())
+        if (text == conditionComboBox.Items[0].ToString())
         {
             m_filter = "";
         }
         else if (text == m_conditions[1])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, ">", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, ">", firstValueComboBox.Text);
         }
         else if (text == m_conditions[2])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, ">=", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, ">=", firstValueComboBox.Text);
         }
         else if (text == m_conditions[3])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<", firstValueComboBox.Text);
         }
         else if (text == m_conditions[4])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<=", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<=", firstValueComboBox.Text);
         }
         else if (text == m_conditions[5])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "=", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "=", firstValueComboBox.Text);
         }
         else if (text == m_conditions[6])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<>", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<>", firstValueComboBox.Text);
         }
         else if (text == m_conditions[7])
         {
-            m_filter = string.Format("[{0}] {1} '{2}' AND [{3}] {4} '{5}'", m_tblColName, ">", ((Control)firstValueComboBox).Text, m_tblColName, "<", ((Control)secondValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}' AND [{3}] {4} '{5}'", m_tblColName, ">", firstValueComboBox.Text, m_tblColName, "<", secondValueComboBox.Text);
         }
         else if (text == m_conditions[8])
         {
-            m_filter = string.Format("[{0}] {1} '{2}' OR [{3}] {4} '{5}'", m_tblColName, "<", ((Control)firstValueComboBox).Text, m_tblColName, ">", ((Control)secondValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}' OR [{3}] {4} '{5}'", m_tblColName, "<", firstValueComboBox.Text, m_tblColName, ">", secondValueComboBox.Text);
         }
         else if (text == m_conditions[10])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "=", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "=", firstValueComboBox.Text);
         }
         else if (text == m_conditions[11])
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<>", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, "<>", firstValueComboBox.Text);
         }
         else if (text == m_conditions[12])
         {
             // ParseFilter tells "contains" from "starts with" by the leading %, so these two
             // patterns must stay distinct.
-            m_filter = string.Format("[{0}] {1} '%{2}%'", m_tblColName, " LIKE ", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '%{2}%'", m_tblColName, " LIKE ", firstValueComboBox.Text);
         }
         else if (text == m_conditions[13])
         {
-            m_filter = string.Format("[{0}] {1} '{2}%'", m_tblColName, " LIKE ", ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}%'", m_tblColName, " LIKE ", firstValueComboBox.Text);
         }
         else
         {
-            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, text, ((Control)firstValueComboBox).Text);
+            m_filter = string.Format("[{0}] {1} '{2}'", m_tblColName, text, firstValueComboBox.Text);
         }
         // This pass only decides whether a single " AND " must join the condition to the
         // exclusions.
         bool flag = false;
         foreach (ListViewItem item in valueListView.Items)
         {
-            if (!((ListViewItem)item).Checked)
+            if (!item.Checked)
             {
                 if (m_filter != null && m_filter != "")
                 {
@@ -342,7 +342,7 @@ public class FilterOptionsDialog : Form
         StringBuilder stringBuilder = new StringBuilder();
         foreach (ListViewItem item2 in valueListView.Items)
         {
-            if (!((ListViewItem)item2).Checked)
+            if (!item2.Checked)
             {
                 if (stringBuilder.ToString() != string.Empty)
                 {
@@ -351,7 +351,7 @@ public class FilterOptionsDialog : Form
                 stringBuilder.Append("{0}");
                 stringBuilder.Append("<>");
                 stringBuilder.Append("'");
-                stringBuilder.Append(((ListViewItem)item2).Text);
+                stringBuilder.Append(item2.Text);
                 stringBuilder.Append("'");
             }
         }
@@ -410,25 +410,25 @@ public class FilterOptionsDialog : Form
             Group group4 = match.Groups["value2"];
             Group group5 = match.Groups["conj"];
             Group group6 = match.Groups["part2"];
-            if (group2 != null && ((Capture)group2).ToString() != string.Empty)
+            if (group2 != null && group2.ToString() != string.Empty)
             {
-                operands.Add(((Capture)group).ToString());
-                operators.Add(((Capture)group2).ToString());
+                operands.Add(group.ToString());
+                operators.Add(group2.ToString());
             }
-            if (group5 != null && ((Capture)group5).ToString() != string.Empty)
+            if (group5 != null && group5.ToString() != string.Empty)
             {
-                operators.Add(((Capture)group3).ToString());
-                operands.Add(((Capture)group4).ToString());
-                strConj = ((Capture)group5).ToString();
+                operators.Add(group3.ToString());
+                operands.Add(group4.ToString());
+                strConj = group5.ToString();
             }
             // part2 is everything inside the inner parentheses. Each "[col] op 'value'" in it
             // contributes one excluded value.
-            if (group6 != null && ((Capture)group6).ToString() != string.Empty)
+            if (group6 != null && group6.ToString() != string.Empty)
             {
-                for (Match match2 = new Regex($"(?<all>\\[{strCol}\\](?<op>[^']+)'(?<value>[^']*)')").Match(((Capture)group6).ToString()); match2.Success; match2 = match2.NextMatch())
+                for (Match match2 = new Regex($"(?<all>\\[{strCol}\\](?<op>[^']+)'(?<value>[^']*)')").Match(group6.ToString()); match2.Success; match2 = match2.NextMatch())
                 {
                     Group group7 = match2.Groups["value"];
-                    values.Add(((Capture)group7).ToString());
+                    values.Add(group7.ToString());
                 }
             }
         }

@@ -353,7 +353,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 				List<string> strColumns = new List<string>();
 				foreach (ListViewItem lvItem in columnsListView.Items)
 				{
-					string strColumnName = (lvItem as ListViewItem).Text;
+					string strColumnName = lvItem.Text;
 					strColumns.Add(strColumnName);
 				}
 

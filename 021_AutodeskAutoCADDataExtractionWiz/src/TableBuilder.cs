@@ -50,7 +50,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                   strContents = "X";
                 string style = table.Cells[iRow, iCol].Style;
                 if (style == null || style.Length == 0)
-                  style = (string)ts.CellStyles[0];
+                  style = ts.CellStyles[0];
                 Point2d ext = Utils.GetTextExtents(ts.TextStyle(style),
                   strContents,
                   (double)table.Cells[iRow, iCol].TextHeight);
@@ -72,7 +72,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
               strContents = "X";
             string style = table.Cells[nIndex, 0].Style;
             if (style == null || style.Length == 0)
-              style = (string)ts.CellStyles[0];
+              style = ts.CellStyles[0];
             Point2d ext = Utils.GetTextExtents(ts.TextStyle(style),
               strContents,
               (double)table.Cells[nIndex, 0].TextHeight);
@@ -137,7 +137,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 strContents = "X";
               string style = table.GetCellStyle(iRow, iCol);
               if (style == null || style.Length == 0)
-                style = (string)ts.CellStyles[0];
+                style = ts.CellStyles[0];
               Point2d ext = Utils.GetTextExtents(ts.TextStyle(style), strContents, table.GetTextHeight(iRow, iCol));
               double dWidth = ext.X + ts.HorizontalCellMargin * 5;
               if (widths[iCol] < dWidth)
@@ -153,7 +153,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
               strContents = "X";
             string style = table.GetCellStyle(nIndex, 0);
             if (style == null || style.Length == 0)
-              style = (string)ts.CellStyles[0];
+              style = ts.CellStyles[0];
             Point2d ext = Utils.GetTextExtents(ts.TextStyle(style), strContents, table.GetTextHeight(nIndex, 0));
             double dToCompare = ext.X + ts.HorizontalCellMargin * 5;
             double dFull = 0;

@@ -19,8 +19,8 @@ public class TableStylePanel : WizardPanelWithNavigation
 		stylePreview = new Autodesk.AutoCAD.Internal.TableStylePreview();
 		Controls.Add(stylePreview);
 		System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(Commands));
-		stylePreview.AccessibleDescription = (string)resources.GetString("stylePreview.AccessibleDescription");
-		stylePreview.AccessibleName = (string)resources.GetString("stylePreview.AccessibleName");
+		stylePreview.AccessibleDescription = resources.GetString("stylePreview.AccessibleDescription");
+		stylePreview.AccessibleName = resources.GetString("stylePreview.AccessibleName");
 		stylePreview.Anchor = (System.Windows.Forms.AnchorStyles)resources.GetObject("stylePreview.Anchor");
 		stylePreview.BackgroundImage = (System.Drawing.Image)resources.GetObject("stylePreview.BackgroundImage");
 		// The preview covers the picture box, whose location and size only serve for layout.
@@ -366,7 +366,7 @@ public class TableStylePanel : WizardPanelWithNavigation
 
 				foreach (var iStyle in TStProperData.CellStyles)
 				{
-					string cellStyle = Autodesk.AutoCAD.Runtime.Utilities.TranslateReservedString((string)iStyle);
+					string cellStyle = Autodesk.AutoCAD.Runtime.Utilities.TranslateReservedString(iStyle);
 					// Reserved style names are shown translated, and names that translate to empty
 					// are left out. The saved cell styles are therefore the displayed names, not
 					// the stored ones.

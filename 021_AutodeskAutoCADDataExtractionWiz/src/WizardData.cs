@@ -334,7 +334,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             es.WizardSettings.SelectedPropertyNames = PropertyPanelData.SelectedProperties;
             es.WizardSettings.PropertyNameAlias = PropertyPanelData.PropertyDisplayPair;
 
-            es.Report = RefinePanelData.TableLook as IDxReport;
+            es.Report = RefinePanelData.TableLook;
             // The output settings object is replaced before the flags and file name below are
             // applied. Moving this line after them would overwrite those values with the style
             // panel's copy.

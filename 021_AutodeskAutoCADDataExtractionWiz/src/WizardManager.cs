@@ -120,7 +120,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
 		public void SetDialog(WizardBase dialog)
 		{
-			IWizardDialog wizardDialog = dialog as IWizardDialog;
+			IWizardDialog wizardDialog = dialog;
 
 			if ( wizardDialog != null )
 			{
