@@ -233,14 +233,14 @@ namespace Autodesk.AutoCAD.AltaTix
                     {
                         elemXLeft[i] = xLeft;
                         elemXRight[i] = xRight;
-                        elemY[i] = (float)(ClientSize.Height / 2.0f);
+                        elemY[i] = ClientSize.Height / 2.0f;
                     }
 
                     // A line is skipped when steep end angles push its ends past each other.
                     if (elemXRight[i] > elemXLeft[i])
                     {
                         System.Drawing.Color color = ColorForElem(style_, i);
-                        gfx.DrawLine(new Pen(color), (float)elemXLeft[i], (float)elemY[i], (float)elemXRight[i], (float)elemY[i]);
+                        gfx.DrawLine(new Pen(color), elemXLeft[i], elemY[i], elemXRight[i], elemY[i]);
                     }
                 }
 
