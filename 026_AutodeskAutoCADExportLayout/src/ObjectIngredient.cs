@@ -344,7 +344,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
                 // The database takes a Color, not an EntityColor, so the stored value is converted
                 // first.
-                Color hostCAecolor = Autodesk.AutoCAD.Colors.Color.FromEntityColor((EntityColor)Color);
+                Color hostCAecolor = Autodesk.AutoCAD.Colors.Color.FromEntityColor(Color);
                 db.Cecolor = hostCAecolor;
             }
             else if (IsLineWeight == true)
