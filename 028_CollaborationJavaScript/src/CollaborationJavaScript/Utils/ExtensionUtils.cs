@@ -130,7 +130,7 @@ namespace CollaborationJavaScript.Utils
             if (propertyValue.Value is DateTime)
             {
                 DateTime value = (DateTime)propertyValue.Value;
-                jsObject.Value = value == DateTime.MinValue ? (long)0 : value.ToUnixTimestampInMilliseconds();
+                jsObject.Value = value == DateTime.MinValue ? 0 : value.ToUnixTimestampInMilliseconds();
                 jsObject.DisplayValue = ConverterUtils.DateTimeString(value);
             }
             else
