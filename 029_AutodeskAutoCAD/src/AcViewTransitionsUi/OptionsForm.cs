@@ -534,7 +534,7 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
             // stays on the box until the text is in range.
             if (!flag && e != null)
             {
-                MessageBox.Show(ResourceUtil.FormatInvariant(ResourceUtil.GetString(typeof(Commands), "invalidfps"), (object)min, (object)max), HostApplicationServices.Current.Product, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                MessageBox.Show(ResourceUtil.FormatInvariant(ResourceUtil.GetString(typeof(Commands), "invalidfps"), min, max), HostApplicationServices.Current.Product, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 e.Cancel = true;
                 tb.Focus();
                 tb.Select(0, tb.Text.Length);
@@ -544,17 +544,17 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
 
         private void UpdateSpeedLabel()
         {
-            this.timeLabel_.Text = ResourceUtil.FormatByLocale(typeof(OptionsForm), "timeLabel_.Text", (object)this.timeMs_);
+            this.timeLabel_.Text = ResourceUtil.FormatByLocale(typeof(OptionsForm), "timeLabel_.Text", this.timeMs_);
         }
 
         private void UpdateUi()
         {
             // Clamp to the slider's 1..30 range first, because TrackBar.Value throws when set
             // outside Minimum..Maximum.
-            if (this.fps_ < (double)this.performanceTrackBar_.Minimum)
-                this.fps_ = (double)this.performanceTrackBar_.Minimum;
-            if (this.fps_ > (double)this.performanceTrackBar_.Maximum)
-                this.fps_ = (double)this.performanceTrackBar_.Maximum;
+            if (this.fps_ < this.performanceTrackBar_.Minimum)
+                this.fps_ = this.performanceTrackBar_.Minimum;
+            if (this.fps_ > this.performanceTrackBar_.Maximum)
+                this.fps_ = this.performanceTrackBar_.Maximum;
             this.enable2dCheckBox_.Checked = this.enable2d_;
             this.enable3dCheckBox_.Checked = this.enable3d_;
             this.enableDuringScriptsCheckBox_.Checked = this.enableDuringScripts_;
@@ -563,11 +563,11 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
             this.performanceTrackBar_.Value = (int)this.fps_;
             // Setting the text raises TextChanged, which rounds the slider instead, so 12.7
             // finally shows as 13.
-            this.fpsTextBox_.Text = ResourceUtil.FormatInvariant("{0:0.0}", (object)this.fps_);
+            this.fpsTextBox_.Text = ResourceUtil.FormatInvariant("{0:0.0}", this.fps_);
             // The speed slider counts 10 ms steps, so 1230 ms shows as step 123 and any remainder
             // under 10 ms is dropped; Maximum 500 stands for 5000 ms, and timeMs_ above that would
             // put Value out of range.
-            this.speedTrackBar_.Value = (int)((long)this.timeMs_ / 10L);
+            this.speedTrackBar_.Value = (int)(this.timeMs_ / 10L);
             this.UpdateSpeedLabel();
         }
 
@@ -611,7 +611,7 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
 
         private void performanceTrackBar__Scroll(object sender, System.EventArgs e)
         {
-            this.fps_ = (double)this.performanceTrackBar_.Value;
+            this.fps_ = this.performanceTrackBar_.Value;
             this.UpdateUi();
         }
 
@@ -650,7 +650,7 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
 
         private void fpsTextBox__Validating(object sender, System.ComponentModel.CancelEventArgs e)
         {
-            this.ValidateTextRange(this.fpsTextBox_, (double)this.performanceTrackBar_.Minimum, (double)this.performanceTrackBar_.Maximum, e);
+            this.ValidateTextRange(this.fpsTextBox_, this.performanceTrackBar_.Minimum, this.performanceTrackBar_.Maximum, e);
         }
 
         private void fpsTextBox__Validated(object sender, System.EventArgs e)
@@ -663,7 +663,7 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
         private void fpsTextBox__TextChanged(object sender, System.EventArgs e)
         {
             // A null CancelEventArgs keeps this check silent while the user types.
-            if (!this.ValidateTextRange(this.fpsTextBox_, (double)this.performanceTrackBar_.Minimum, (double)this.performanceTrackBar_.Maximum, null))
+            if (!this.ValidateTextRange(this.fpsTextBox_, this.performanceTrackBar_.Minimum, this.performanceTrackBar_.Maximum, null))
                 return;
             double num = ResourceUtil.StringToDouble(this.fpsTextBox_.Text);
             // Rounds half up, so 12.5 gives 13; the range check above keeps the result within
