@@ -484,8 +484,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
         /// <returns></returns>
         static public Document CurDoc()
         {
-            Document doc = AcApplication.DocumentManager.MdiActiveDocument;
-            return doc;
+            return AcApplication.DocumentManager.MdiActiveDocument;
         }
 
         static public Database CurDb()
@@ -494,8 +493,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             if ( doc == null )
                 return null;
 
-            Database db = doc.Database;
-            return db;
+            return doc.Database;
         }
         #endregion
 
