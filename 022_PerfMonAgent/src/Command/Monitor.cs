@@ -197,8 +197,7 @@ namespace PerfMonAgent.Command
         newStream.Close();
 
         // Get the response.
-        var response = request.GetResponse() as HttpWebResponse;
-        return response;
+        return request.GetResponse() as HttpWebResponse;
       }
       catch (Exception exp)
       {
