@@ -86,8 +86,7 @@ namespace CollaborationInterop
         internal static Microsoft.Win32.RegistryKey GetProductVersionKey()
         {
             string userKeyName = HostApplicationServices.Current.UserRegistryProductRootKey;
-            Microsoft.Win32.RegistryKey rootKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(userKeyName)!;
-            return rootKey;
+            return Microsoft.Win32.Registry.LocalMachine.OpenSubKey(userKeyName)!;
         }
 
         /// <summary>
