@@ -18,8 +18,7 @@ namespace Autodesk.AutoCAD.JsonSerializable
         public override Bitmap Read(ref Utf8JsonReader reader, Type typeToConvert, JsonSerializerOptions options)
         {
             MemoryStream ms = new MemoryStream(Convert.FromBase64String(reader.GetString()));
-            Bitmap bmp = new Bitmap(Bitmap.FromStream(ms));
-            return bmp;
+            return new Bitmap(Bitmap.FromStream(ms));
         }
 
         public override void Write(Utf8JsonWriter writer, Bitmap obj, JsonSerializerOptions options)
