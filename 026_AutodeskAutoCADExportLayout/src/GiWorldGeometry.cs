@@ -939,39 +939,34 @@ namespace Autodesk.AutoCAD.ExportLayout
             Point2d offset)
         {
             // These overrides push nothing onto the transform stack. Each returns a new Matrix3d.
-            Matrix3d dummy = new Matrix3d();
-            return dummy;
+            return new Matrix3d();
         }
 
         public override Matrix3d PushPositionTransform(
             PositionBehavior behavior,
             Point3d offset)
         {
-            Matrix3d dummy = new Matrix3d();
-            return dummy;
+            return new Matrix3d();
         }
 
         public override Matrix3d PushScaleTransform(
             ScaleBehavior behavior,
             Point2d scale)
         {
-            Matrix3d dummy = new Matrix3d();
-            return dummy;
+            return new Matrix3d();
         }
 
         public override Matrix3d PushScaleTransform(
             ScaleBehavior behavior,
             Point3d scale)
         {
-            Matrix3d dummy = new Matrix3d();
-            return dummy;
+            return new Matrix3d();
         }
 
         public override Matrix3d PushOrientationTransform(
             OrientationBehavior behavior)
         {
-            Matrix3d dummy = new Matrix3d();
-            return dummy;
+            return new Matrix3d();
         }
 
         public override bool Image(Autodesk.AutoCAD.GraphicsInterface.ImageBGRA32 imageSource, Autodesk.AutoCAD.Geometry.Point3d position, Autodesk.AutoCAD.Geometry.Vector3d u, Autodesk.AutoCAD.Geometry.Vector3d v)
