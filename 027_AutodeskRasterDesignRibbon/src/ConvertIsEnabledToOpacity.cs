@@ -21,8 +21,7 @@ namespace Autodesk.RasterDesign.Ribbon
         public object Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
             // Throws when the value is null or not a bool.
-            var opacity = (bool)value ? 1.0 : 0.5;
-            return opacity;
+            return (bool)value ? 1.0 : 0.5;
         }
 
         /// <summary>
