@@ -58,8 +58,7 @@ namespace DesktopConnectorInterop
         {
             this.getDesktopConnectorWrapper = () =>
             {
-                DesktopConnectorApiWrapper wrapper = new DesktopConnectorApiWrapper();
-                return wrapper;
+                return new DesktopConnectorApiWrapper();
             };
         }
 
@@ -72,8 +71,7 @@ namespace DesktopConnectorInterop
         {
             this.getDesktopConnectorWrapper = () =>
             {
-                DesktopConnectorApiWrapper wrapper = new DesktopConnectorApiWrapper();
-                return wrapper;
+                return new DesktopConnectorApiWrapper();
             };
             this.DriveType = drive.DriveType.Desc2DriveType();
             this.Drive = drive;
@@ -1441,8 +1439,7 @@ namespace DesktopConnectorInterop
             var plainTextBytes = System.Text.Encoding.UTF8.GetBytes(plainText);
             // Base64 with the trailing '=' padding removed. For example "ab" becomes "YWI". Only
             // '=' is removed; '+' and '/' stay as they are.
-            var base64 = System.Convert.ToBase64String(plainTextBytes).TrimEnd('=');
-            return base64;
+            return System.Convert.ToBase64String(plainTextBytes).TrimEnd('=');
         }
 
         /// <summary>
