@@ -135,7 +135,7 @@ public class FilterOptionsDialog : Form
         conditionComboBox.SelectedIndex = 0;
         // Gives the filter operator for each condition index. Entries 7 and 8 are placeholders
         // because the two range conditions take the two-operator lists built below.
-        string[] array = new string[14] { "", ">", ">=", "<", "<=", "=", "<>", m_conditions[7], m_conditions[8], "-----", "=", "<>", " LIKE ", " LIKE " };
+        string[] conditionOperators = new string[14] { "", ">", ">=", "<", "<=", "=", "<>", m_conditions[7], m_conditions[8], "-----", "=", "<>", " LIKE ", " LIKE " };
         foreach (string c in m_conditions)
         {
             List<string> list = new List<string>();
@@ -154,12 +154,12 @@ public class FilterOptionsDialog : Form
                 // IndexOf returns the first match, so duplicate condition texts would share the
                 // first entry's operator.
                 int i = m_conditions.IndexOf(c);
-                list.Add(array[i]);
+                list.Add(conditionOperators[i]);
             }
             m_oplist.Add(list);
         }
-        int num = m_report.IndexOf(m_tblColName);
-        string filter = m_report[num].Filter;
+        int columnIndex = m_report.IndexOf(m_tblColName);
+        string filter = m_report[columnIndex].Filter;
         if (filter != null && filter != string.Empty)
         {
             ParseFilter(m_tblColName, filter, out var operators, out var operands, out var strConj, out var values);
@@ -326,7 +326,7 @@ public class FilterOptionsDialog : Form
         }
         // This pass only decides whether a single " AND " must join the condition to the
         // exclusions.
-        bool flag = false;
+        bool hasExclusions = false;
         foreach (ListViewItem item in valueListView.Items)
         {
             if (!item.Checked)
@@ -335,14 +335,14 @@ public class FilterOptionsDialog : Form
                 {
                     m_filter += " AND ";
                 }
-                flag = true;
+                hasExclusions = true;
                 break;
             }
         }
         StringBuilder stringBuilder = new StringBuilder();
-        foreach (ListViewItem item2 in valueListView.Items)
+        foreach (ListViewItem item in valueListView.Items)
         {
-            if (!item2.Checked)
+            if (!item.Checked)
             {
                 if (stringBuilder.ToString() != string.Empty)
                 {
@@ -351,11 +351,11 @@ public class FilterOptionsDialog : Form
                 stringBuilder.Append("{0}");
                 stringBuilder.Append("<>");
                 stringBuilder.Append("'");
-                stringBuilder.Append(item2.Text);
+                stringBuilder.Append(item.Text);
                 stringBuilder.Append("'");
             }
         }
-        if (flag)
+        if (hasExclusions)
         {
             m_filter += string.Format("(" + stringBuilder.ToString() + ")", "[" + m_tblColName + "]");
         }
@@ -404,31 +404,31 @@ public class FilterOptionsDialog : Form
         Match match = regex.Match(strFilter);
         if (match.Success)
         {
-            Group group = match.Groups["value1"];
-            Group group2 = match.Groups["op1"];
-            Group group3 = match.Groups["op2"];
-            Group group4 = match.Groups["value2"];
-            Group group5 = match.Groups["conj"];
-            Group group6 = match.Groups["part2"];
-            if (group2 != null && group2.ToString() != string.Empty)
+            Group value1Group = match.Groups["value1"];
+            Group op1Group = match.Groups["op1"];
+            Group op2Group = match.Groups["op2"];
+            Group value2Group = match.Groups["value2"];
+            Group conjGroup = match.Groups["conj"];
+            Group part2Group = match.Groups["part2"];
+            if (op1Group != null && op1Group.ToString() != string.Empty)
             {
-                operands.Add(group.ToString());
-                operators.Add(group2.ToString());
+                operands.Add(value1Group.ToString());
+                operators.Add(op1Group.ToString());
             }
-            if (group5 != null && group5.ToString() != string.Empty)
+            if (conjGroup != null && conjGroup.ToString() != string.Empty)
             {
-                operators.Add(group3.ToString());
-                operands.Add(group4.ToString());
-                strConj = group5.ToString();
+                operators.Add(op2Group.ToString());
+                operands.Add(value2Group.ToString());
+                strConj = conjGroup.ToString();
             }
             // part2 is everything inside the inner parentheses. Each "[col] op 'value'" in it
             // contributes one excluded value.
-            if (group6 != null && group6.ToString() != string.Empty)
+            if (part2Group != null && part2Group.ToString() != string.Empty)
             {
-                for (Match match2 = new Regex($"(?<all>\\[{strCol}\\](?<op>[^']+)'(?<value>[^']*)')").Match(group6.ToString()); match2.Success; match2 = match2.NextMatch())
+                for (Match valueMatch = new Regex($"(?<all>\\[{strCol}\\](?<op>[^']+)'(?<value>[^']*)')").Match(part2Group.ToString()); valueMatch.Success; valueMatch = valueMatch.NextMatch())
                 {
-                    Group group7 = match2.Groups["value"];
-                    values.Add(group7.ToString());
+                    Group valueGroup = valueMatch.Groups["value"];
+                    values.Add(valueGroup.ToString());
                 }
             }
         }
