@@ -517,12 +517,12 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
           System.ComponentModel.CancelEventArgs? e)
         {
             // Unparsable text and out-of-range values both leave this false.
-            bool flag = false;
+            bool inRange = false;
             try
             {
-                double num = ResourceUtil.StringToDouble(tb.Text);
-                if (num >= min && num <= max)
-                    flag = true;
+                double value = ResourceUtil.StringToDouble(tb.Text);
+                if (value >= min && value <= max)
+                    inRange = true;
             }
             catch (FormatException)
             {
@@ -532,14 +532,14 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
             }
             // The message, the cancel and the reselection happen only during Validating, so focus
             // stays on the box until the text is in range.
-            if (!flag && e != null)
+            if (!inRange && e != null)
             {
                 MessageBox.Show(ResourceUtil.FormatInvariant(ResourceUtil.GetString(typeof(Commands), "invalidfps"), min, max), HostApplicationServices.Current.Product, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 e.Cancel = true;
                 tb.Focus();
                 tb.Select(0, tb.Text.Length);
             }
-            return flag;
+            return inRange;
         }
 
         private void UpdateSpeedLabel()
@@ -665,10 +665,10 @@ namespace Autodesk.AutoCAD.AcViewTransitionsUi
             // A null CancelEventArgs keeps this check silent while the user types.
             if (!this.ValidateTextRange(this.fpsTextBox_, this.performanceTrackBar_.Minimum, this.performanceTrackBar_.Maximum, null))
                 return;
-            double num = ResourceUtil.StringToDouble(this.fpsTextBox_.Text);
+            double fps = ResourceUtil.StringToDouble(this.fpsTextBox_.Text);
             // Rounds half up, so 12.5 gives 13; the range check above keeps the result within
             // 1..30.
-            this.performanceTrackBar_.Value = (int)(num + 0.5);
+            this.performanceTrackBar_.Value = (int)(fps + 0.5);
         }
     }
 }
