@@ -286,25 +286,25 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
         private void externalColumnListBox_ItemCheck(object sender, ItemCheckEventArgs e)
         {
-            bool b = false;
+            bool columnStaysChecked = false;
             // ItemCheck fires before the checked state changes, so this count is still the old
             // one. Unchecking keeps a column only if more than one was checked: with 2 checked,
             // unchecking one leaves 1 and OK stays enabled; with 1 checked, it leaves 0 and OK is
             // disabled.
-            int num = externalColumnListBox.CheckedItems.Count;
+            int checkedCount = externalColumnListBox.CheckedItems.Count;
 
             if (e.NewValue == CheckState.Checked)
             {
-                b = true;
+                columnStaysChecked = true;
             }
             else
             {
-                if (num > 1)
+                if (checkedCount > 1)
                 {
-                    b = true;
+                    columnStaysChecked = true;
                 }
             }
-            if (checkKeyButton.Enabled & b)
+            if (checkKeyButton.Enabled & columnStaysChecked)
             {
                 okButton.Enabled = true;
             }
