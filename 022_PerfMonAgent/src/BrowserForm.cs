@@ -111,27 +111,27 @@ namespace PerfMonAgent
                 // Frequency unset.
                 HtmlElementCollection collection = document.All.GetElementsByName("Frequency");
 
-                foreach (HtmlElement element2 in collection)
+                foreach (HtmlElement frequencyRadio in collection)
                 {
-                    if (element2.GetAttribute("checked").ToLower() == "true")
+                    if (frequencyRadio.GetAttribute("checked").ToLower() == "true")
                     {
-                        string str2 = element2.GetAttribute("value");
-                        if (str2 == "0")
+                        string frequencyValue = frequencyRadio.GetAttribute("value");
+                        if (frequencyValue == "0")
                         {
                             formData.Frequency = "This is my first time";
                             break;
                         }
-                        if (str2 == "1")
+                        if (frequencyValue == "1")
                         {
                             formData.Frequency = "Occasionally";
                             break;
                         }
-                        if (str2 == "2")
+                        if (frequencyValue == "2")
                         {
                             formData.Frequency = "Most of the time";
                             break;
                         }
-                        if (str2 == "3")
+                        if (frequencyValue == "3")
                         {
                             formData.Frequency = "Every time I use the product";
                             break;
@@ -144,23 +144,23 @@ namespace PerfMonAgent
                 // "0" gives "...worse since release Unknown". If that element is absent, the text
                 // ends in "release ".
                 collection = document.All.GetElementsByName("Regression");
-                foreach (HtmlElement element3 in collection)
+                foreach (HtmlElement regressionRadio in collection)
                 {
-                    string str;
-                    if (element3.GetAttribute("checked").ToLower() == "true")
+                    string regressionValue;
+                    if (regressionRadio.GetAttribute("checked").ToLower() == "true")
                     {
-                        str = element3.GetAttribute("value");
-                        if (str == "0")
+                        regressionValue = regressionRadio.GetAttribute("value");
+                        if (regressionValue == "0")
                         {
                             formData.Regression = "I don't know";
                             break;
                         }
-                        if (str == "1")
+                        if (regressionValue == "1")
                         {
                             formData.Regression = "It is new to this release";
                             break;
                         }
-                        if (str == "2")
+                        if (regressionValue == "2")
                         {
                             formData.Regression = "It existed before but is better since release ";
                             if (document.All["ReleaseBetter"] != null)
@@ -170,7 +170,7 @@ namespace PerfMonAgent
                             }
                             break;
                         }
-                        if (str == "3")
+                        if (regressionValue == "3")
                         {
                             formData.Regression = "It existed before but is worse since release ";
                             if (document.All["ReleaseWorse"] != null)
@@ -180,7 +180,7 @@ namespace PerfMonAgent
                             }
                             break;
                         }
-                        if (str == "4")
+                        if (regressionValue == "4")
                         {
                             formData.Regression = "I've never used a previous release";
                             break;
