@@ -368,7 +368,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 // depends only on whether any row is visible.
                 foreach (DataRow dr in _objectData.ObjectTable.Rows)
                 {
-                    dr[0] = true;
+                    dr[checkboxId] = true;
                 }
                 dataGridView.DataSource = bindingSource;
                 // Next follows whether any row is visible, since every row is now checked.
@@ -396,7 +396,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                 foreach (DataRow dr in _objectData.ObjectTable.Rows)
                 {
-                    dr[0] = false;
+                    dr[checkboxId] = false;
                 }
                 dataGridView.DataSource = bindingSource;
                 // Every row in the table is now unchecked, so Next is always disabled.
@@ -550,7 +550,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             // Next is enabled only when at least one visible row is checked.
             foreach (DataGridViewRow row in this.dataGridView.Rows)
             {
-                DataGridViewCheckBoxCell cell = row.Cells[0] as DataGridViewCheckBoxCell;
+                DataGridViewCheckBoxCell cell = row.Cells[checkboxId] as DataGridViewCheckBoxCell;
                 if (DebugUtil.Verify(cell != null))
                 {
                     if ((bool)cell.Value)
@@ -629,7 +629,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             {
 
                 // Update "Next" button
-                if ((bool)row.Cells[0].Value == true)
+                if ((bool)row.Cells[checkboxId].Value == true)
                 {
                     wizardManager.WizardBase.NavigateNext.Enabled = true;
                     return;
@@ -715,10 +715,10 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             foreach (DataGridViewRow row in this.dataGridView.Rows)
             {
                 // Update Selected List Data
-                if ((bool)(row.Cells[0].Value) == true)
+                if ((bool)(row.Cells[checkboxId].Value) == true)
                 {
                     // Column 1 is GlobalName; a non-string value becomes null.
-                    modifiedSelectedList.Add(row.Cells[1].Value as string);
+                    modifiedSelectedList.Add(row.Cells[globalnameId].Value as string);
                 }
             }
             return modifiedSelectedList;

@@ -473,7 +473,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                 foreach (System.Data.DataRow i in _propertyData.PropertyTable.Rows)
                 {
-                    i[0] = true;
+                    i[checkboxId] = true;
                 }
 
                 // re-bind control to data source
@@ -507,7 +507,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                 foreach (System.Data.DataRow i in _propertyData.PropertyTable.Rows)
                 {
-                    i[0] = false;
+                    i[checkboxId] = false;
                 }
 
                 // re-bind control to data source
@@ -536,7 +536,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
         /// <param name="RowIndex"></param>
         private void CheckBoxCellContentChanged(int ColumnIndex, int RowIndex)
         {
-            System.Windows.Forms.DataGridViewCheckBoxColumn columnCheckBox = dataGridView.Columns[0] as System.Windows.Forms.DataGridViewCheckBoxColumn;
+            System.Windows.Forms.DataGridViewCheckBoxColumn columnCheckBox = dataGridView.Columns[checkboxId] as System.Windows.Forms.DataGridViewCheckBoxColumn;
 
             if (ColumnIndex != columnCheckBox.Index)
             {
@@ -670,7 +670,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             // Check duplicate name
             foreach (System.Windows.Forms.DataGridViewRow row in dataGridView.Rows)
             {
-                if (row.Index != e.RowIndex && string.Compare((row.Cells[3]).Value as string, newDisplayName, System.StringComparison.Ordinal) == 0)
+                if (row.Index != e.RowIndex && string.Compare((row.Cells[displayId]).Value as string, newDisplayName, System.StringComparison.Ordinal) == 0)
                 {
                     Autodesk.AutoCAD.Internal.AcadTaskDialogs.ShowDuplicateNameErrorTD(LocalResources.GetString("InvalidDisplayTDName"), newDisplayName, Autodesk.AutoCAD.ApplicationServices.Core.Application.MainWindow.Handle);
                     e.Cancel = true;
@@ -693,9 +693,9 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                 foreach (System.Windows.Forms.DataGridViewRow row in dataGridView.Rows)
                 {
-                    if ((bool)(row.Cells[0]).Value)
+                    if ((bool)(row.Cells[checkboxId]).Value)
                     {
-                        _propertyData.SelectedProperties.Add((row.Cells[1]).Value as string);
+                        _propertyData.SelectedProperties.Add((row.Cells[globalnameId]).Value as string);
                     }
                 }
 
@@ -740,11 +740,11 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
         /// </summary>
         private void AdjustLastColumnWidth()
         {
-            dataGridView.Columns[4].AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells;
-            dataGridView.Columns[4].MinimumWidth = dataGridView.Columns[4].Width;
+            dataGridView.Columns[categoryId].AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells;
+            dataGridView.Columns[categoryId].MinimumWidth = dataGridView.Columns[categoryId].Width;
 
-            dataGridView.Columns[4].AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.Fill;
-            dataGridView.Columns[4].Resizable = System.Windows.Forms.DataGridViewTriState.True;
+            dataGridView.Columns[categoryId].AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.Fill;
+            dataGridView.Columns[categoryId].Resizable = System.Windows.Forms.DataGridViewTriState.True;
         }
 
         /// <summary>
@@ -759,7 +759,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             // Go over all rows to see if one of it has been checked.
             foreach (System.Windows.Forms.DataGridViewRow row in dataGridView.Rows)
             {
-                if ((bool)row.Cells[0].Value)
+                if ((bool)row.Cells[checkboxId].Value)
                 {
                     // Enable the next button.
                     wizardManager.WizardBase.NavigateNext.Enabled = true;
@@ -822,7 +822,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             System.Collections.Generic.List<string> categoryList = new System.Collections.Generic.List<string>();
             foreach (System.Data.DataRow row in _propertyData.PropertyTable.Rows)
             {
-                string category = row[4] as string;
+                string category = row[categoryId] as string;
                 if (!categoryList.Contains(category))
                     categoryList.Add(category);
             }
@@ -921,7 +921,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                 foreach (System.Data.DataRow i in _propertyData.PropertyTable.Rows)
                 {
-                    i[0] = !(bool)i[0];
+                    i[checkboxId] = !(bool)i[checkboxId];
                 }
                 
                 // re-bind control to data source
@@ -1093,7 +1093,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
         private void dataGridView_KeyDown(object sender, System.Windows.Forms.KeyEventArgs e)
         {
-            if ((GetKeyState(0x10) < 0) && e.KeyCode == System.Windows.Forms.Keys.Home)
+            if ((GetKeyState(VK_SHIFT) < 0) && e.KeyCode == System.Windows.Forms.Keys.Home)
             {
                 int nSelRowMinIdx = 0;
                 foreach (System.Windows.Forms.DataGridViewRow row in dataGridView.SelectedRows)
@@ -1110,7 +1110,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 return;
             }
 
-            if ((GetKeyState(0x10) < 0) && e.KeyCode == System.Windows.Forms.Keys.End)
+            if ((GetKeyState(VK_SHIFT) < 0) && e.KeyCode == System.Windows.Forms.Keys.End)
             {
                 int nMinIdx = dataGridView.Rows.Count - 1;
                 foreach (System.Windows.Forms.DataGridViewRow row in dataGridView.SelectedRows)
