@@ -781,7 +781,6 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     {
                         if (dwgTreeNode == node.Parent)
                         {
-                            //fixing TQE SD000144:  Compare file paths like file shares are not considred.
                             if (CoreUtils.AreFilesSame(currentDwgName, node.Name))
                             {
                                 this.includeCurrentDrawingCheckBox.Checked = false;
@@ -793,7 +792,6 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                         {
                             for (TreeNode child = node.FirstNode; child != null; child = child.NextNode)
                             {
-                                //fixing TQE SD000144:  Compare file paths like file shares are not considered.
                                 if (CoreUtils.AreFilesSame(currentDwgName, child.Name))
                                 {
                                     this.includeCurrentDrawingCheckBox.Checked = false;
@@ -1078,8 +1076,6 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             }
 
             string normfilename = fileToAdd.ToLower();
-            // fixing TQE issue :  Compare file and append string accordingly, this will
-            // fix TQ SD000153.
             string currentDwgName = WizardManager.CurrentDwgFileName.ToLower();
             // Plain lower-case equality decides the current-drawing suffix, unlike the
             // CoreUtils.AreFilesSame check used when removing nodes.
