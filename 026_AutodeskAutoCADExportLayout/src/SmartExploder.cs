@@ -66,7 +66,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 					}
 					catch (Autodesk.AutoCAD.Runtime.Exception e)
 					{
-						if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidBlockName)//block reference obj in Xref, #511
+						if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidBlockName)//block reference obj in Xref
 						{
 							continueExplode = false;
 						}
@@ -163,7 +163,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 					catch (Autodesk.AutoCAD.Runtime.Exception e)
 					{
 						//Bug: When Leader is the only object in block, the AutoCAD explode will return error info.
-						if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidBlockName || e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable)//block reference obj in Xref, #511
+						if (e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidBlockName || e.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.NotApplicable)//block reference obj in Xref
 						{
 							continueExplode = false;
 						}
