@@ -11,8 +11,8 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
     {
         protected override Autodesk.AutoCAD.DwgIndx.IndexObjectProperty[] GetCustomProperties(SymbolTableRecord rec, string propertyId, Transaction transaction)
         {
-            ViewTableRecord layerRec = rec as ViewTableRecord;
-            if (layerRec != null)
+            ViewTableRecord viewRec = rec as ViewTableRecord;
+            if (viewRec != null)
             {
                 System.Collections.Generic.List<Autodesk.AutoCAD.DwgIndx.IndexObjectProperty> props = new System.Collections.Generic.List<Autodesk.AutoCAD.DwgIndx.IndexObjectProperty>();
                 try
@@ -20,18 +20,18 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
                     // Extra view data comes from the protocol extension when one is registered;
                     // its properties are keyed by the view handle string, not by the label the
                     // base reader uses.
-                    Autodesk.AutoCAD.DwgIndx.IndexExtractPE pe = Autodesk.AutoCAD.DwgIndx.IndexExtractPE.GetExtractPE(layerRec);
+                    Autodesk.AutoCAD.DwgIndx.IndexExtractPE pe = Autodesk.AutoCAD.DwgIndx.IndexExtractPE.GetExtractPE(viewRec);
                     if (pe != null)
                     {
-                        props.AddRange(pe.ExtractIndexData(layerRec, layerRec.Handle.ToString()));
+                        props.AddRange(pe.ExtractIndexData(viewRec, viewRec.Handle.ToString()));
                     }
                     // A view with a non-empty thumbnail gets the category added here; the add
                     // after the try block is then skipped, so it has one category entry.
-                    if (layerRec.Thumbnail != null)
+                    if (viewRec.Thumbnail != null)
                     {
-                        if (!layerRec.Thumbnail.Size.IsEmpty)
+                        if (!viewRec.Thumbnail.Size.IsEmpty)
                         {
-                            props.Add(new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty(propertyId, null, Resources.PropertyDisplayName_Category, Autodesk.AutoCAD.DwgIndx.IndexObjectPropertyType.LOCATION, layerRec.CategoryName));
+                            props.Add(new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty(propertyId, null, Resources.PropertyDisplayName_Category, Autodesk.AutoCAD.DwgIndx.IndexObjectPropertyType.LOCATION, viewRec.CategoryName));
                         }
                     }
                 }
@@ -39,9 +39,9 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
                 {
                     return new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty[] { };
                 }
-                if (layerRec.Thumbnail == null || layerRec.Thumbnail.Size.IsEmpty)
+                if (viewRec.Thumbnail == null || viewRec.Thumbnail.Size.IsEmpty)
                 {
-                    props.Add(new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty(propertyId, null, Resources.PropertyDisplayName_Category, Autodesk.AutoCAD.DwgIndx.IndexObjectPropertyType.LOCATION, layerRec.CategoryName));
+                    props.Add(new Autodesk.AutoCAD.DwgIndx.IndexObjectProperty(propertyId, null, Resources.PropertyDisplayName_Category, Autodesk.AutoCAD.DwgIndx.IndexObjectPropertyType.LOCATION, viewRec.CategoryName));
                 }
                 return props.ToArray();
             }
