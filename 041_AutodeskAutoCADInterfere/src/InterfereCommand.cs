@@ -105,7 +105,7 @@ namespace Autodesk.AutoCAD.Interfere
             
             // None stops the conversion with NotApplicable instead of UserBreak, so callers can
             // tell it apart from a cancel.
-            if ((int)MeshConversionType.None == (int)decision)
+            if (MeshConversionType.None == decision)
             {
                 throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.NotApplicable);
             }
@@ -118,11 +118,11 @@ namespace Autodesk.AutoCAD.Interfere
             // sets the first argument in both calls: true when the user chose EnclosedSolid.
             if (meshBefore.Watertight)
             {
-                newEnt = meshBefore.ConvertToSolid((int)MeshConversionType.EnclosedSolid == (int)decision, true);
+                newEnt = meshBefore.ConvertToSolid(MeshConversionType.EnclosedSolid == decision, true);
             }
             else
             {
-                newEnt = meshBefore.ConvertToSurface((int)MeshConversionType.EnclosedSolid == (int)decision, true);                
+                newEnt = meshBefore.ConvertToSurface(MeshConversionType.EnclosedSolid == decision, true);                
             }
             // The new entity is added to the database before the source mesh is erased. Both
             // changes go through the same transaction and are kept or rolled back together.
