@@ -34,8 +34,7 @@ public class AdminConfigUtility : IDisposable
     /// <returns>XmlFile instance for the current configuration</returns>
     public AdminConfig Load()
     {
-        AdminConfig oAdminConfig = m_oAdminConfigCache.ReadConfig();
-        return oAdminConfig;
+        return m_oAdminConfigCache.ReadConfig();
     }
 
     /// <summary>

@@ -34,8 +34,7 @@ public class ScannerConfigUtility : IDisposable
     /// <returns>XmlFile instance for the current configuration</returns>
     public ScannerConfig Load()
     {
-        ScannerConfig oScannerConfig = m_oScannerConfigCache.ReadConfig();
-        return oScannerConfig;
+        return m_oScannerConfigCache.ReadConfig();
     }
 
     /// <summary>

@@ -259,8 +259,7 @@ namespace Galtarix.VRS.Administration.Console.Tools
             uri.Scheme = "file";
 
             //Append the topic ID and return the Uri
-            string help = String.Format("{0}?cs={1}", uri.Uri.ToString(), topicID);
-            return help;
+            return String.Format("{0}?cs={1}", uri.Uri.ToString(), topicID);
         }
 
         /// <summary>

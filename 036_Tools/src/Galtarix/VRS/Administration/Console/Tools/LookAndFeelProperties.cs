@@ -610,8 +610,7 @@ namespace Galtarix.VRS.Administration.Console.Tools
             }
             // The key must be the same as the one Save passes to TextSerializer, or a saved file
             // will not read back.
-            LookAndFeelProperties lookAndFeel = TextDeserializer.ReadFile<LookAndFeelProperties>(fileName, "LookAndFeelProperties");
-            return lookAndFeel;
+            return TextDeserializer.ReadFile<LookAndFeelProperties>(fileName, "LookAndFeelProperties");
         }
 
         /// <summary>
@@ -666,8 +665,7 @@ namespace Galtarix.VRS.Administration.Console.Tools
             // Shallow copy: the EclipseColor and Font fields are shared with the source, so
             // changes made through either object can be seen in both. Replacing a property on the
             // clone does not change the source.
-            LookAndFeelProperties properties = (LookAndFeelProperties)this.MemberwiseClone();
-            return properties;
+            return (LookAndFeelProperties)this.MemberwiseClone();
         }
 
         #endregion
