@@ -665,7 +665,7 @@ namespace Galtarix.VRS.Administration.Console.Tools
             // Shallow copy: the EclipseColor and Font fields are shared with the source, so
             // changes made through either object can be seen in both. Replacing a property on the
             // clone does not change the source.
-            return (LookAndFeelProperties)this.MemberwiseClone();
+            return this.MemberwiseClone();
         }
 
         #endregion
