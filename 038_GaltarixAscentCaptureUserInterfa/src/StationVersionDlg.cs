@@ -126,8 +126,7 @@ namespace Galtarix.AscentCapture.UserInterface
         /// </summary>
         public int ShowStationVersions()
         {
-            DialogResult l_iDlgRes = ShowDialog();
-            return (int)l_iDlgRes;
+            return (int)ShowDialog();
         }
 
         protected override void Dispose(bool disposing)
