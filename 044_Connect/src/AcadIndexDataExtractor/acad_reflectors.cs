@@ -312,8 +312,7 @@ namespace AcadIndexDataExtractor
                 // that variable is unset.
                 if (IsBuildEnvironment())
                 {
-                    string fullInstallerExe = System.Environment.GetEnvironmentVariable("exedir");
-                    return fullInstallerExe;
+                    return System.Environment.GetEnvironmentVariable("exedir");
                 }
                 else
                 {
@@ -328,8 +327,7 @@ namespace AcadIndexDataExtractor
             {
                 if (IsBuildEnvironment())
                 {
-                    string fullInstallerExe = System.Environment.GetEnvironmentVariable("exedir");
-                    return fullInstallerExe;
+                    return System.Environment.GetEnvironmentVariable("exedir");
                 }
                 else
                 {

@@ -165,13 +165,12 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
         convertedProps.Add(newProp);
       }
 
-      FileData fileInfo = new FileData()
+      return new FileData()
       {
         Path = filePath,
         Thumbnail = thumbnail,
         Properties = convertedProps.ToArray()
       };
-      return fileInfo;
     }
 
     /// <summary>
@@ -402,7 +401,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
 
       // Fields with no matching property keep their defaults: empty strings, a null thumbnail and
       // IntPtr.Zero.
-      DeepIndexObjectData deepProps = new DeepIndexObjectData()
+      return new DeepIndexObjectData()
       {
         Id = id,
         ParentId = parentId,
@@ -416,8 +415,6 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
         ObjectTypeSystemDisplayName = objectTypeSystemDisplayName,
         DbOldIdPtr = dbOldIdPtrRaw
       };
-
-      return deepProps;
     }
 
     private Bitmap GetBitmapFromPropertyValue(byte[] propertyValueAsByteArray)
