@@ -101,9 +101,8 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       IndexStatus status = null;
       List<IndexObjectProperty> indexProps = m_Indexer.IndexFile(filePath, ACADIndexer.ACADIndexerOptions.FileProperties, out status);
 
-      // Both enum values are compared as ints. Only the FAIL state throws, and a null status
-      // counts as success.
-      if (status != null && (int)status.Status == (int)IndexStatus.IndexStatusCode.Failed)
+      // Only the FAIL state throws, and a null status counts as success.
+      if (status != null && status.Status == IndexStatus.IndexStatusCode.Failed)
       {
         // The indexer's first exception, when present, becomes the inner exception. Without one a
         // plain Exception carrying the path is thrown.
@@ -261,7 +260,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       IndexStatus status = null;
       List<IndexObjectProperty> indexProps = m_Indexer.IndexFile(filePath, ACADIndexer.ACADIndexerOptions.DeepIndex, out status);
 
-      if (status != null && (int)status.Status == (int)IndexStatus.IndexStatusCode.Failed)
+      if (status != null && status.Status == IndexStatus.IndexStatusCode.Failed)
       {
         if (status.Exceptions.Count > 0 && status.Exceptions[0] != null)
         {
@@ -436,7 +435,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       IndexStatus status = null;
       List<IndexObjectProperty> indexProps = m_Indexer.IndexFile(filePath, ACADIndexer.ACADIndexerOptions.FullContents, out status);
 
-      if (status != null && (int)status.Status == (int)IndexStatus.IndexStatusCode.Failed)
+      if (status != null && status.Status == IndexStatus.IndexStatusCode.Failed)
       {
         if (status.Exceptions.Count > 0 && status.Exceptions[0] != null)
         {
