@@ -26,7 +26,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
     /// Identifies the file thumbnail property, an image-typed entry in the summary-info property
     /// set.
     /// </summary>
-    private string FILE_THUMBNAIL_MONKER = Util.BuildMonikerString(PropertyDefConstants.SUMMARYINFO_PROPERTYSETID, PropertyDefConstants.SUMMARYINFO_THUMBNAIL_PROPID, PropertyDefConstants.PROPERTYDATATYPE_IMAGE);
+    private string FILE_THUMBNAIL_MONIKER = Util.BuildMonikerString(PropertyDefConstants.SUMMARYINFO_PROPERTYSETID, PropertyDefConstants.SUMMARYINFO_THUMBNAIL_PROPID, PropertyDefConstants.PROPERTYDATATYPE_IMAGE);
     /// <summary>
     /// Provider properties (name, create date, size, last write) that the first pass leaves out.
     /// </summary>
@@ -133,7 +133,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       {
         // The thumbnail is pulled out as bytes and kept apart from the property list. The cast
         // requires the value to be a Bitmap.
-        if (objectProp.Moniker == FILE_THUMBNAIL_MONKER)
+        if (objectProp.Moniker == FILE_THUMBNAIL_MONIKER)
         {
           thumbnail = Utility.ExtractBitmap((Bitmap)objectProp.Value);
         }
