@@ -391,10 +391,10 @@ namespace Autodesk.AutoCAD.LayerTools
         {
             while (enumKwColl.MoveNext())
             {
-                Keyword keywod = (Keyword)enumKwColl.Current;
-                if (string.Compare(keywod.GlobalName, prompt, StringComparison.Ordinal) == 0)
+                Keyword keyword = (Keyword)enumKwColl.Current;
+                if (string.Compare(keyword.GlobalName, prompt, StringComparison.Ordinal) == 0)
                 {
-                    keywod.Visible = false;
+                    keyword.Visible = false;
                     break;
                 }
             }

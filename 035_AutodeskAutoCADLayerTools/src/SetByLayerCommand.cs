@@ -45,7 +45,7 @@ namespace Autodesk.AutoCAD.LayerTools
         internal const string ColorKW           = "Color";
         internal const string LTypeKW           = "LType";
         internal const string LWeightKW         = "LWeight";
-        internal const string TransprencyKW     = "Transparency";
+        internal const string TransparencyKW    = "Transparency";
         internal const string MaterialKW        = "Material";
         internal const string PStyleKW          = "PStyle";
 
@@ -258,7 +258,7 @@ namespace Autodesk.AutoCAD.LayerTools
                 case LWeightKW :
                     m_Flags[ChangeLineWeight] = !m_Flags[ChangeLineWeight];
                     break;
-                case TransprencyKW:
+                case TransparencyKW:
                     m_Flags[ChangeTransparency] = !m_Flags[ChangeTransparency];
                     break;
                 case MaterialKW :
