@@ -272,9 +272,9 @@ namespace Galtarix.VRS.Administration.Console.Tools
 
             // The help is opened with the program registered for .html files, passing the file URI
             // as its argument; this throws when no association exists.
-            string associtedApplication = GetAssocQueryString(AssocStr.Executable, ".html");
+            string associatedApplication = GetAssocQueryString(AssocStr.Executable, ".html");
 
-            ProcessStartInfo helpStartInfo = new ProcessStartInfo(associtedApplication);
+            ProcessStartInfo helpStartInfo = new ProcessStartInfo(associatedApplication);
             helpStartInfo.WindowStyle = ProcessWindowStyle.Normal;
             helpStartInfo.Arguments = help;
             Process.Start(helpStartInfo);
