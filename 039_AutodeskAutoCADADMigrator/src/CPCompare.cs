@@ -61,50 +61,50 @@ namespace Autodesk.AutoCAD.ADMigrator
     {
       CompareType baseType = CPCompare.GetInputType(m_baselocation);
 
-      ICompareResult actrualResult = null;
+      ICompareResult actualResult = null;
       switch (baseType)
       {
         case CompareType.Zip:
           {
             CPZipCompare actualCompare = new CPZipCompare(m_baselocation, m_reflocation);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         case CompareType.NormalFile:
           {
             CPCommonFileCompare actualCompare = new CPCommonFileCompare(m_baselocation, m_reflocation);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         case CompareType.Folder:
           {
             CPFolderCompare actualCompare = new CPFolderCompare(m_baselocation, m_reflocation);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         case CompareType.PGP:
           {
             CPPgpCompare actualCompare = new CPPgpCompare(m_baselocation, m_reflocation);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         case CompareType.AWS:
           {
             CPXmlCompare actualCompare = new CPXmlCompare(m_baselocation, m_reflocation, CPXmlCompare.XmlType.AWS);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         case CompareType.ATC:
           {
             CPXmlCompare actualCompare = new CPXmlCompare(m_baselocation, m_reflocation, CPXmlCompare.XmlType.ATC);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         case CompareType.CUI:
         case CompareType.CUIX:
           {
             CPCuiFileCompare actualCompare = new CPCuiFileCompare(m_baselocation, m_reflocation);
-            actrualResult = ((ICompare)actualCompare).Compare();
+            actualResult = ((ICompare)actualCompare).Compare();
             break;
           }
         default:
@@ -115,7 +115,7 @@ namespace Autodesk.AutoCAD.ADMigrator
       }
 
       // The same wrapper instance is reused, so a later call replaces the previous inner result.
-      m_result.m_actureResult = actrualResult;
+      m_result.m_actualResult = actualResult;
       return m_result;
     }
     /// <summary>

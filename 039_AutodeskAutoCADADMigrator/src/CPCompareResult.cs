@@ -3,7 +3,7 @@ using System.Xml;
 namespace Autodesk.AutoCAD.ADMigrator
 {
   /// <summary>
-  /// Wrapper that forwards to whichever concrete result CPCompare chose. m_actureResult must be set
+  /// Wrapper that forwards to whichever concrete result CPCompare chose. m_actualResult must be set
   /// before IsSame or DumpXmlNodes is called.
   /// </summary>
   public class CPCompareResult : ICompareResult
@@ -11,15 +11,15 @@ namespace Autodesk.AutoCAD.ADMigrator
 
     #region ICompareResult Members
 
-    internal ICompareResult m_actureResult;
+    internal ICompareResult m_actualResult;
     public bool IsSame()
     {
-      return m_actureResult.IsSame();
+      return m_actualResult.IsSame();
     }
 
     public XmlNode[] DumpXmlNodes(XmlDocument document)
     {
-      return m_actureResult.DumpXmlNodes(document);
+      return m_actualResult.DumpXmlNodes(document);
 
     }
 

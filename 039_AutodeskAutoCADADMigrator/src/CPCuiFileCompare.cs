@@ -38,12 +38,12 @@ namespace Autodesk.AutoCAD.ADMigrator
       // its place.
       if (result.IsSame())
       {
-        m_compareResult.m_actureResult = result;
+        m_compareResult.m_actualResult = result;
         return m_compareResult;
       }
-      CustomizationCompare actural = new CustomizationCompare(new CustomizationProperty(m_baseCuiFile), new CustomizationProperty(m_refCuiFile));
+      CustomizationCompare actualCompare = new CustomizationCompare(new CustomizationProperty(m_baseCuiFile), new CustomizationProperty(m_refCuiFile));
 
-      m_compareResult.m_actureResult = actural.Compare();
+      m_compareResult.m_actualResult = actualCompare.Compare();
       return m_compareResult;
     }
   }

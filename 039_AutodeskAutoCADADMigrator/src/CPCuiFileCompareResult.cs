@@ -6,13 +6,13 @@ using System.Xml;
 namespace Autodesk.AutoCAD.ADMigrator
 {
   /// <summary>
-  /// Root result for a menu customization file comparison. m_actureResult holds either a checksum
+  /// Root result for a menu customization file comparison. m_actualResult holds either a checksum
   /// result or a property-level result.
   /// </summary>
   public class CPCuiFileCompareResult : ICompareResult
   {
     internal bool m_same = true;
-    internal ICompareResult m_actureResult;
+    internal ICompareResult m_actualResult;
 
     private string m_baseCuiFile;
     private string m_refCuiFile;
@@ -26,8 +26,8 @@ namespace Autodesk.AutoCAD.ADMigrator
 
     public bool IsSame()
     {
-      // m_actureResult must have been set by CPCuiFileCompare.Compare before this is called.
-      return m_actureResult.IsSame();
+      // m_actualResult must have been set by CPCuiFileCompare.Compare before this is called.
+      return m_actualResult.IsSame();
     }
 
 
@@ -37,13 +37,13 @@ namespace Autodesk.AutoCAD.ADMigrator
       element.Attributes.Append(XmlUtility.CreateXmlAttribute(document, "BaseFile", m_baseCuiFile.ToLower()));
       element.Attributes.Append(XmlUtility.CreateXmlAttribute(document, "ReferenceFile", m_refCuiFile.ToLower()));
       // When the files match, only a "Same!" marker is written instead of any detail.
-      if (m_actureResult.IsSame())
+      if (m_actualResult.IsSame())
       {
         element.AppendChild(XmlUtility.CreateXmlNode(document, "Result", "Same!"));
       }
       else
       {
-        foreach (XmlNode node in m_actureResult.DumpXmlNodes(document))
+        foreach (XmlNode node in m_actualResult.DumpXmlNodes(document))
         {
           element.AppendChild(node);
         }
