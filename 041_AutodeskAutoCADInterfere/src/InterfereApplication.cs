@@ -38,7 +38,7 @@ namespace Autodesk.AutoCAD.Interfere
         private ObjectIdCollection secondSetIds;
         private ObjectIdCollection firstSetIds;
 
-        private bool eraseIntereferenceObjects = true;
+        private bool eraseInterferenceObjects = true;
         internal bool HighlightPairs { get { return highlightPairs; } set { highlightPairs = value; } }
         internal bool GuiZoom { get { return zoom && allowZoom; } set { zoom = value; } }
         internal Dictionary<int, InterferingSet> InterferenceSets
@@ -58,8 +58,8 @@ namespace Autodesk.AutoCAD.Interfere
         private bool allowZoom = true;
         internal bool EraseInterferenceObjects
         {
-            get { return eraseIntereferenceObjects; }
-            set { eraseIntereferenceObjects = value; }
+            get { return eraseInterferenceObjects; }
+            set { eraseInterferenceObjects = value; }
         }
 
         internal InterfereApplication()

@@ -149,11 +149,11 @@ namespace Autodesk.AutoCAD.Interfere
 		{
 			if(rb != null)
 			{
-				ResultBufferEnumerator enumrator = rb.GetEnumerator();
+				ResultBufferEnumerator enumerator = rb.GetEnumerator();
 
-				while(enumrator.MoveNext())
+				while(enumerator.MoveNext())
 				{
-					TypedValue tvIter = enumrator.Current;
+					TypedValue tvIter = enumerator.Current;
 					if(tvIter.TypeCode == (short)code)
 					{
 						tv = tvIter;
