@@ -451,36 +451,36 @@ namespace Galtarix.AscentCapture.UserInterface
         /// Always starts with a header row, even when nothing is selected. Text is appended
         /// verbatim with no quoting. With "," a row [A, B, C, D] becomes "A,B,C,D" plus rowSep.
         /// </summary>
-        private string GetSelectContent(string columSep, string rowSep = "\r\n")
+        private string GetSelectContent(string columnSep, string rowSep = "\r\n")
         {
-            StringBuilder anews = new StringBuilder();
+            StringBuilder content = new StringBuilder();
 
             foreach (ColumnHeader col in lstViewVersions.Columns)
             {
-                anews.Append(col.Text);
+                content.Append(col.Text);
                 if (col.Index < lstViewVersions.Columns.Count - 1)
                 {
-                    anews.Append(columSep);
+                    content.Append(columnSep);
                 }
             }
 
-            anews.Append(rowSep);
+            content.Append(rowSep);
 
-            foreach (ListViewItem bak in lstViewVersions.SelectedItems)
+            foreach (ListViewItem item in lstViewVersions.SelectedItems)
             {
-                for (int i = 0; i < bak.SubItems.Count; i++)
+                for (int i = 0; i < item.SubItems.Count; i++)
                 {
-                    string str = i == 0 ? bak.Text : bak.SubItems[i].Text;
-                    anews.Append(str);
-                    if (i < bak.SubItems.Count - 1)
+                    string str = i == 0 ? item.Text : item.SubItems[i].Text;
+                    content.Append(str);
+                    if (i < item.SubItems.Count - 1)
                     {
-                        anews.Append(columSep);
+                        content.Append(columnSep);
                     }
                 }
-                anews.Append(rowSep);
+                content.Append(rowSep);
             }
 
-            return anews.ToString();
+            return content.ToString();
         }
 
         /// <summary>
