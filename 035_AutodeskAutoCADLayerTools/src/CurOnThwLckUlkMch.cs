@@ -134,11 +134,11 @@ public class CurOnThwLckUlkMch
         {
             try
             {
-                LayerTable layerTableId;
-                layerTableId = (LayerTable)tr.GetObject(dbAOn.LayerTableId, OpenMode.ForRead, false);
+                LayerTable layerTable;
+                layerTable = (LayerTable)tr.GetObject(dbAOn.LayerTableId, OpenMode.ForRead, false);
                 if (m_command == LayerCommand.LAYON)
                 {
-                    foreach (ObjectId layRecId in layerTableId)
+                    foreach (ObjectId layRecId in layerTable)
                     {
                         var layerRec = (LayerTableRecord)tr.GetObject(layRecId, OpenMode.ForWrite, false);
                         // Only layers that were actually off are recorded, so the regen covers
@@ -159,7 +159,7 @@ public class CurOnThwLckUlkMch
                 }
                 else if (m_command == LayerCommand.LAYTHW)
                 {
-                    foreach (ObjectId layRecId in layerTableId)
+                    foreach (ObjectId layRecId in layerTable)
                     {
                         var layerRec = (LayerTableRecord)tr.GetObject(layRecId, OpenMode.ForWrite, false);
                         // The current layer is skipped when thawing, and CLAYER is read again for
@@ -234,8 +234,8 @@ public class CurOnThwLckUlkMch
                 using (Transaction tr = Txm.StartTransaction())
                 {
                     Entity layerEnt = (Entity)Txm.GetObject(m_ObjId, OpenMode.ForRead, true);
-                    LayerTable layerTableId = (LayerTable)tr.GetObject(Db.LayerTableId, OpenMode.ForRead, false);
-                    foreach (ObjectId layRecId in layerTableId)
+                    LayerTable layerTable = (LayerTable)tr.GetObject(Db.LayerTableId, OpenMode.ForRead, false);
+                    foreach (ObjectId layRecId in layerTable)
                     {
                         var layerRec = (LayerTableRecord)tr.GetObject(layRecId, OpenMode.ForWrite, false);
                         // The layer is found by matching the object's layer name ordinally against
@@ -351,11 +351,11 @@ public class CurOnThwLckUlkMch
                         {
                             Entity entFirst;
                             entFirst = (Entity)tr.GetObject(firstId, OpenMode.ForRead);
-                            LayerTableRecord layerEntId;
-                            layerEntId = (LayerTableRecord)tr.GetObject(entFirst.LayerId, OpenMode.ForRead);
+                            LayerTableRecord layerRec;
+                            layerRec = (LayerTableRecord)tr.GetObject(entFirst.LayerId, OpenMode.ForRead);
                             // Objects cannot be matched to a hidden layer; the user is told and
                             // asked to pick again.
-                            if (layerEntId.IsHidden == true)
+                            if (layerRec.IsHidden == true)
                             {
                                 m_ed.WriteMessage("\n" + LocalResources.GetString("IDS_LAYERTOOLS_HIDDEN_SELECTED"));
                                 bHidden = true;
@@ -507,10 +507,10 @@ public class CurOnThwLckUlkMch
         try
         {
             PromptResult pr;
-            LayerTableRecord layerRecId;
+            LayerTableRecord layerRec;
             // This record is only added to the layer table if the user agrees to create a missing
             // layer; otherwise it only serves the name check above and is never added.
-            layerRecId = new LayerTableRecord();
+            layerRec = new LayerTableRecord();
             while (true)
             {
                 pr = m_ed.GetString(pso);
@@ -525,7 +525,7 @@ public class CurOnThwLckUlkMch
                     // Assigning the name to a throwaway record runs the database's symbol-name
                     // check; an invalid name throws, so the loop re-prompts until the name is
                     // accepted or empty.
-                    layerRecId.Name = pr.StringResult;
+                    layerRec.Name = pr.StringResult;
                     break;
                 }
                 catch (Exception)
@@ -536,10 +536,10 @@ public class CurOnThwLckUlkMch
             Database Db = ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database;
             using (Transaction tr = Db.TransactionManager.StartTransaction())
             {
-                LayerTable layerTableId = (LayerTable)tr.GetObject(Db.LayerTableId, OpenMode.ForWrite, false);
+                LayerTable layerTable = (LayerTable)tr.GetObject(Db.LayerTableId, OpenMode.ForWrite, false);
                 // An existing layer is returned as typed, so later assignment by name resolves to
                 // it directly.
-                if (layerTableId.Has(pr.StringResult) == true)
+                if (layerTable.Has(pr.StringResult) == true)
                 {
                     tr.Commit();
                     return pr.StringResult;
@@ -549,10 +549,10 @@ public class CurOnThwLckUlkMch
                     string messageCur = "\n" + string.Format(LocalResources.GetString("IDS_MCH_LAYER_DNEXISTS"));
                     if (util.getUserResponse(messageCur, 1))
                     {
-                        ((tr.GetObject(Db.LayerTableId, OpenMode.ForWrite)) as LayerTable).Add(layerRecId);
+                        ((tr.GetObject(Db.LayerTableId, OpenMode.ForWrite)) as LayerTable).Add(layerRec);
                         // A record added to a table must also be registered with the transaction,
                         // or it is not committed with the rest of the changes.
-                        tr.AddNewlyCreatedDBObject(layerRecId, true);
+                        tr.AddNewlyCreatedDBObject(layerRec, true);
                         tr.Commit();
                         return pr.StringResult;
                     }
