@@ -22,7 +22,7 @@ namespace DwgIndxCoreMgd {
         public List<string> CustomFiles { get; set; }
         // Number of files processed
         public int Count { get; private set; }
-        private Dictionary<string, object> Manifast { get; set; }
+        private Dictionary<string, object> Manifest { get; set; }
         public bool Build() {
             var doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
             var bubblePath = System.IO.Path.Combine(SourceFolder, BUBBLE);
@@ -51,7 +51,7 @@ namespace DwgIndxCoreMgd {
             TranslatedFiles = lstTranslatedFiles;
             string bubbleJson = System.IO.File.ReadAllText(bubblePath);
             // Values are read as the types that ProcessDictionary walks (see ManifestValueConverter).
-            Manifast = System.Text.Json.JsonSerializer.Deserialize<Dictionary<string, object>>(bubbleJson,
+            Manifest = System.Text.Json.JsonSerializer.Deserialize<Dictionary<string, object>>(bubbleJson,
                 new System.Text.Json.JsonSerializerOptions { Converters = { new ManifestValueConverter() } });
             ProcessBubleDescribedFiles();
             ProcessCustomFiles();
@@ -60,7 +60,7 @@ namespace DwgIndxCoreMgd {
 
             string bubbleTargetPath = System.IO.Path.Combine(TargetFolder, BUBBLE);
 
-            string jsonString = System.Text.Json.JsonSerializer.Serialize(Manifast);
+            string jsonString = System.Text.Json.JsonSerializer.Serialize(Manifest);
             System.IO.File.WriteAllText(bubbleTargetPath, jsonString, System.Text.Encoding.UTF8);
             // Counts bubble.json itself alongside the data files copied.
             Count++;
@@ -102,7 +102,7 @@ namespace DwgIndxCoreMgd {
             return true;
         }
         bool ProcessBubleDescribedFiles() {
-            return ProcessDictionary(Manifast);
+            return ProcessDictionary(Manifest);
         }
         bool ProcessDictionary(Dictionary<string, object> dict) {
             bool rc = false;
