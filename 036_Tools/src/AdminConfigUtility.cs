@@ -44,12 +44,8 @@ public class AdminConfigUtility : IDisposable
     /// <returns>true if the configuration was successfully written, false otherwise</returns>
     public bool Save(AdminConfig oAdminConfig)
     {
-        bool bRet = false;
-
         // False also when the content matches the cached copy and nothing was written.
-        bRet = m_oAdminConfigCache.WriteConfig(oAdminConfig);
-
-        return bRet;
+        return m_oAdminConfigCache.WriteConfig(oAdminConfig);
     }
 
     #region IDisposable Members

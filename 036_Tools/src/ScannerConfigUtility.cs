@@ -44,12 +44,8 @@ public class ScannerConfigUtility : IDisposable
     /// <returns>true if the configuration was successfully written, false otherwise</returns>
     public bool Save(ScannerConfig oScannerConfig)
     {
-        bool bRet = false;
-
         // False also when the content matches the cached copy and nothing was written.
-        bRet = m_oScannerConfigCache.WriteConfig(oScannerConfig);
-
-        return bRet;
+        return m_oScannerConfigCache.WriteConfig(oScannerConfig);
     }
 
     #region IDisposable Members
