@@ -61,7 +61,7 @@ namespace Autodesk.AutoCAD.ExportLayoutUI
 				bTryAgain = false;
 				// Re-read on every pass, because the active document can change while the file
 				// prompt is open.
-				var Editor2 = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor;
+				var activeEditor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor;
 				try
 				{
 					PromptStatus status = FileUtilities.PromptForFilename(doc.Name, currentLayoutName, ref exportFullPath);
@@ -130,11 +130,11 @@ namespace Autodesk.AutoCAD.ExportLayoutUI
 							{
 								if (engine.EngineStatus == Autodesk.AutoCAD.ExportLayout.ErrorStatus.ProxiesInXrefPresent)
 								{
-									Editor2.WriteMessage(LocalResources.ExportLayoutAborted_ProxiesInXref);
+									activeEditor.WriteMessage(LocalResources.ExportLayoutAborted_ProxiesInXref);
 								}
 								else if (engine.EngineStatus == Autodesk.AutoCAD.ExportLayout.ErrorStatus.XrefBindVetoed)
 								{
-									Editor2.WriteMessage(LocalResources.ExportLayoutAborted_XrefBindVetoed);
+									activeEditor.WriteMessage(LocalResources.ExportLayoutAborted_XrefBindVetoed);
 								}
 							}
 						}
@@ -151,12 +151,12 @@ namespace Autodesk.AutoCAD.ExportLayoutUI
 					}
 					else if (ex.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.UnsupportedContents)
 					{
-						Editor2.WriteMessage(LocalResources.ExceptionUnsupportedObjects);
+						activeEditor.WriteMessage(LocalResources.ExceptionUnsupportedObjects);
 						return;
 					}
 					else
 					{
-						Editor2.WriteMessage(LocalResources.ExceptionErrorMessage);
+						activeEditor.WriteMessage(LocalResources.ExceptionErrorMessage);
 						return;
 					}
 				}
