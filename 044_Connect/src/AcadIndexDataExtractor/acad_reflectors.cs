@@ -772,16 +772,16 @@ namespace AcadIndexDataExtractor
                     JSONSerializer Serializer = new JSONSerializer();
                     // UTF-8 is written without a BOM. Invalid characters are replaced rather than
                     // raising an exception.
-                    UTF8Encoding encoding1 = new UTF8Encoding(encoderShouldEmitUTF8Identifier: false, throwOnInvalidBytes: false);
+                    UTF8Encoding encoding = new UTF8Encoding(encoderShouldEmitUTF8Identifier: false, throwOnInvalidBytes: false);
 
-                    StreamWriter VisualFingerPrintData = new StreamWriter(File.Open(this.Options.DocumentDataIndexFileName, System.IO.FileMode.Create), encoding1);
-                    Serializer.SerializeFileData(VisualFingerPrintData, indexProperties);
-                    VisualFingerPrintData.Close();
+                    StreamWriter writer = new StreamWriter(File.Open(this.Options.DocumentDataIndexFileName, System.IO.FileMode.Create), encoding);
+                    Serializer.SerializeFileData(writer, indexProperties);
+                    writer.Close();
 
-                    VisualFingerPrintData = new StreamWriter(File.Open(this.Options.IndexFileName, System.IO.FileMode.Create), encoding1);
+                    writer = new StreamWriter(File.Open(this.Options.IndexFileName, System.IO.FileMode.Create), encoding);
                     JSONSerializer Serializer2 = new JSONSerializer();
-                    Serializer2.SerializeDeepIndex(VisualFingerPrintData, deepIndexObjectData);
-                    VisualFingerPrintData.Close();
+                    Serializer2.SerializeDeepIndex(writer, deepIndexObjectData);
+                    writer.Close();
                 }
 
                 // This runs before CloseDwgFile. If it throws, the catch runs and the close is
