@@ -760,8 +760,6 @@ namespace AcadIndexDataExtractor
                     return (int)IndexErrorCodes.OPEN_DWG_FILE_FAIL;
                 }
 
-                new JSONObject();
-
                 var indexProperties = Extractor.GetFileData(dwgFileName);
                 var deepIndexObjectData = Extractor.GetDeepIndexObjectData(dwgFileName, null);
 
