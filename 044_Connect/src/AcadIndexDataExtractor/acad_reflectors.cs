@@ -239,7 +239,7 @@ namespace AcadIndexDataExtractor
             // nonzero, and the code still treats that as found.
             StringBuilder buffer = new StringBuilder(260, 260);
 
-            IntPtr pfad;
+            IntPtr filePart;
 
             string locRootFolder = null;
 
@@ -257,7 +257,7 @@ namespace AcadIndexDataExtractor
             }
 
             // Search in the specific locations ...
-            bool found = SearchPath(locRootFolder, fileName, searchExtension, 260, buffer, out pfad) != 0;
+            bool found = SearchPath(locRootFolder, fileName, searchExtension, 260, buffer, out filePart) != 0;
             if (!found)
             {
                 // 1. the filename may contain more subfolders beyound
@@ -279,19 +279,19 @@ namespace AcadIndexDataExtractor
                         fileNameSearch = Path.Combine(folderName, fileName);
                     }
 
-                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out pfad) != 0;
+                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out filePart) != 0;
                 }
                 if (!found)
                 {
                     folderName = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out pfad) != 0;
+                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out filePart) != 0;
                 }
 
                 // 2. try to find it in the application's root folder
                 if (!found)
                 {
                     folderName = LocalRootFolder;
-                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out pfad) != 0;
+                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out filePart) != 0;
                 }
 
                 if (!found)
