@@ -165,7 +165,7 @@ namespace Galtarix.RENLETEC.Xml {
 
                 // Allow for system contention for the file.
                 DorvolinRobustFilesystem robustFilesystem = new DorvolinRobustFilesystemClass();
-                ((IDorvolinRobustFilesystem)robustFilesystem).OperationStart(strXmlFile, "");
+                robustFilesystem.OperationStart(strXmlFile, "");
                 // Perform the operation until we are done or a fatal error has occurred.
                 do
                 {
@@ -202,7 +202,7 @@ namespace Galtarix.RENLETEC.Xml {
                         }
                     }
                 }
-                while (((IDorvolinRobustFilesystem)robustFilesystem).OperationNeedsRetry(true));
+                while (robustFilesystem.OperationNeedsRetry(true));
             }
 
             m_oXmlElement = m_oXmlDoc.DocumentElement;
@@ -225,7 +225,7 @@ namespace Galtarix.RENLETEC.Xml {
 
             // Allow for system contention for the file.
             DorvolinRobustFilesystem robustFilesystem = new DorvolinRobustFilesystemClass();
-            ((IDorvolinRobustFilesystem)robustFilesystem).OperationStart("", strXmlFile);
+            robustFilesystem.OperationStart("", strXmlFile);
             // Perform the operation until we are done or a fatal error has occurred.
             do
             {
@@ -236,7 +236,7 @@ namespace Galtarix.RENLETEC.Xml {
                 }
                 catch
                 {
-                    bNeedsRetry = ((IDorvolinRobustFilesystem)robustFilesystem).OperationNeedsRetry(true);
+                    bNeedsRetry = robustFilesystem.OperationNeedsRetry(true);
                     if (!bNeedsRetry)
                     {
                         throw; // To maintain the stack trace
@@ -488,7 +488,7 @@ namespace Galtarix.RENLETEC.Xml {
         /// <returns>The long value desired or 0 if the name is not found.</returns>
         public virtual long GetLongAttribute(string strName)
         {
-            return GetLongAttribute(strName, (long)0);
+            return GetLongAttribute(strName, 0);
         }
 
         /// <summary>
@@ -526,7 +526,7 @@ namespace Galtarix.RENLETEC.Xml {
         /// <returns>The double value desired or 0 if the name is not found.</returns>
         public virtual double GetDoubleAttribute(string strName)
         {
-            return GetDoubleAttribute(strName, (double)0);
+            return GetDoubleAttribute(strName, 0);
         }
 
         /// <summary>
