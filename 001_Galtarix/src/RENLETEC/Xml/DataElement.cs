@@ -881,8 +881,7 @@ namespace Galtarix.RENLETEC.Xml {
                 XmlNode oNode = oNodeList.Item(0);
 
                 // Return it inside a DataElement
-                DataElement oDataElement = new DataElement(m_oXmlDoc, (XmlElement)oNode, m_strDtdPath);
-                return oDataElement;
+                return new DataElement(m_oXmlDoc, (XmlElement)oNode, m_strDtdPath);
             }
             else if (bChildRequired)
             {
@@ -1123,10 +1122,7 @@ namespace Galtarix.RENLETEC.Xml {
 
             m_oXmlElement.AppendChild(oChild);
 
-            DataElement oNewdata;
-
-            oNewdata = new DataElement(m_oXmlDoc, oChild, m_strDtdPath);
-            return oNewdata;
+            return new DataElement(m_oXmlDoc, oChild, m_strDtdPath);
         }
 
         /// <summary>
