@@ -148,7 +148,7 @@ namespace ConDataGrid {
       if (bReplace && cell.ReadOnly) return -1;
 
       if (!cell.EditType.Equals(typeof(DataGridViewTextBoxEditingControl))
-        && !(cell.EditType as Type).IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
+        && !cell.EditType.IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
         ) return -1;
 
       int formatFoundStartPosition = -1;
@@ -406,7 +406,7 @@ namespace ConDataGrid {
       if (this.CurrentCell == null) return;
 
       if (!this.CurrentCell.EditType.Equals(typeof(DataGridViewTextBoxEditingControl))
-        && !(this.CurrentCell.EditType as Type).IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
+        && !this.CurrentCell.EditType.IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
         ) return;
 
       if (this.GetCellCount(DataGridViewElementStates.Selected) > 0) {
@@ -434,7 +434,7 @@ namespace ConDataGrid {
       if (this.CurrentCell == null) return;
 
       if (!this.CurrentCell.EditType.Equals(typeof(DataGridViewTextBoxEditingControl))
-        && !(this.CurrentCell.EditType as Type).IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
+        && !this.CurrentCell.EditType.IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
         ) return;
 
       // Pastes only when a single cell is selected; row, column or multi-cell selections are
@@ -475,7 +475,7 @@ namespace ConDataGrid {
       if (this.CurrentCell == null) return;
 
       if (!this.CurrentCell.EditType.Equals(typeof(DataGridViewTextBoxEditingControl))
-        && !(this.CurrentCell.EditType as Type).IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
+        && !this.CurrentCell.EditType.IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
         ) return;
 
       this.BeginEdit(false);
@@ -494,7 +494,7 @@ namespace ConDataGrid {
       if (this.CurrentCell == null) return;
 
       if (!this.CurrentCell.EditType.Equals(typeof(DataGridViewTextBoxEditingControl))
-        && !(this.CurrentCell.EditType as Type).IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
+        && !this.CurrentCell.EditType.IsSubclassOf(typeof(DataGridViewTextBoxEditingControl))
         ) return;
 
       this.BeginEdit(true);
