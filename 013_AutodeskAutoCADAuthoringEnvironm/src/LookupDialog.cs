@@ -918,14 +918,14 @@ internal class LookupDialog : System.Windows.Forms.Form
 			{
 				InputGrid.EndEdit();
 				if( InputGrid.Parent is Control)
-					((Control)InputGrid.Parent).Focus();
+					InputGrid.Parent.Focus();
 				return true;
 			}
 			if (OutputGrid.IsCurrentCellInEditMode)
 			{
 				OutputGrid.EndEdit();
 				if( OutputGrid.Parent is Control)
-					((Control)OutputGrid.Parent).Focus();
+					OutputGrid.Parent.Focus();
 				return true;
 			}
 		}

@@ -846,7 +846,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             {
                 // Returns the view position of the first row of the given type, or -1 if there is
                 // none.
-                if ((RowType)((DataRowView)drView).Row[ColumnName.RowType] == rowType)
+                if ((RowType)drView.Row[ColumnName.RowType] == rowType)
                     return nIndex;
                 nIndex++;
             }
@@ -859,7 +859,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             int nIndex = 0;
             foreach (DataRowView drView in dv)
             {
-                if (((DataRowView)drView).Row == dr)
+                if (drView.Row == dr)
                     return nIndex;
                 nIndex++;
             }
@@ -1688,7 +1688,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
         {
             for (int nIndex = 0; nIndex < rows.Count; nIndex++)
             {
-                DataRow dr = (DataRow)rows[nIndex];
+                DataRow dr = rows[nIndex];
                 if (!IsDataRow(dr) && !IsNewRow(dr))
                     rows.RemoveAt(nIndex--);
             }

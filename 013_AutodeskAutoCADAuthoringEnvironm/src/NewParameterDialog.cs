@@ -78,7 +78,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             //This code lets type selector in the add parameter dialog to be localized
             try
             {
-                e.Value = (object)LocalResources.GetString("UserParameterType." + e.Value.ToString());
+                e.Value = LocalResources.GetString("UserParameterType." + e.Value.ToString());
             }
             catch { };
         }
