@@ -168,7 +168,7 @@ Friend Class frmDataArchitecture
 		Dim legacySharedBaseInstance As String = _
 			String.Format("\{0}", "GaltarixCapture".ToUpper())
 
-		Dim sqlServerVersion22 As String = _
+		Dim sharedBaseInstance2012 As String = _
 			String.Format("\{0}", "GaltarixCap2012".ToUpper())
 
 		strServerName = UCase(strServerName)
@@ -179,7 +179,7 @@ Friend Class frmDataArchitecture
 			UCase(Strings.Right(strServerName, Len(tungstenSharedBaseInstance))) <> tungstenSharedBaseInstance And _
 			UCase(Strings.Right(strServerName, Len(sharedBaseInstance))) <> sharedBaseInstance And _
 			UCase(Strings.Right(strServerName, Len(legacySharedBaseInstance))) <> legacySharedBaseInstance And _
-			UCase(Strings.Right(strServerName, Len(sqlServerVersion22))) <> sqlServerVersion22
+			UCase(Strings.Right(strServerName, Len(sharedBaseInstance2012))) <> sharedBaseInstance2012
 	End Function
 
 	''' <summary>
