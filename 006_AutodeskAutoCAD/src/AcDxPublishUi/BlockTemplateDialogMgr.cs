@@ -63,11 +63,11 @@ namespace Autodesk.AutoCAD.AcDxPublishUi
  
                         // File references in the template are resolved relative to the template's
                         // own folder.
-                        string str1 = GetRootDirectory( blkFile );
+                        string rootDirectory = GetRootDirectory( blkFile );
                         string pathName;
                         foreach(IDxFileReference fileReference in drawingList.Files)
                         {
-                            pathName = fileReference.Resolve( str1 );
+                            pathName = fileReference.Resolve( rootDirectory );
                             if( !isDwgName(pathName) )
                             {
                                 // Templates and .sv$ files are not valid drawings, so the active
