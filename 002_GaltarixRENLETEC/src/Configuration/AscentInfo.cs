@@ -1302,9 +1302,7 @@ namespace Galtarix.RENLETEC.Configuration
         /// </summary>
         string[] IAscentInfo.AvailableLanguages()
         {
-            List<String> oLanguages = GetAvailableLanguages();
-            string[] oLanguageArr = oLanguages.ToArray();
-            return oLanguageArr;
+            return GetAvailableLanguages().ToArray();
         }
 
         /// <summary>
