@@ -172,7 +172,7 @@ partial class AttributeEditor
     private bool _isFromXRef;
     private System.Windows.Forms.Button buttonCancel;
     private System.Windows.Forms.Button buttonOK;
-    private string _uint;
+    private string _unit;
     private ComboBox _cb;
     private const string PIPE_SIZE = "Pipe Size";
     private const string PIPE_UNIT = "Pipe Units";
@@ -188,7 +188,7 @@ partial class AttributeEditor
     private Label RegAppNameLable;
     private Label label4;
     private Label label3;
-    private int _pipeUintRowIndex = -1;
+    private int _pipeUnitRowIndex = -1;
     private int _pipeSizeRowIndex = -1;
     private TableLayoutPanel LayerOut;
     private Panel panel1;

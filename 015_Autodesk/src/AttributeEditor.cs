@@ -39,7 +39,7 @@ public partial class  AttributeEditor : Form
             case PIPE_SIZE:
                 // Only the imperial resource string picks inch sizes. Any other unit, or no Pipe
                 // Units property, falls back to millimetre sizes.
-                return ConnectorUtils.LoadNominalSizes(_uint == LocalResources.IDS_ABC_IMPERIAL
+                return ConnectorUtils.LoadNominalSizes(_unit == LocalResources.IDS_ABC_IMPERIAL
                     ? DatabaseService.Unit.English
                     : DatabaseService.Unit.Metric);
             case PIPE_UNIT:
@@ -85,7 +85,7 @@ public partial class  AttributeEditor : Form
         {
             // Set the unit before the loop: the pipe size list built in GetBindingSource depends
             // on it, and Pipe Size may come before Pipe Units in the dictionary.
-            _uint = dic[PIPE_UNIT];
+            _unit = dic[PIPE_UNIT];
         }
 
         var hiddenProperties = ConnectorUtils.GetHiddenProperties();
@@ -123,7 +123,7 @@ public partial class  AttributeEditor : Form
                 var rowIndex = _myDataGridView.Rows.Add(row);
                 if (kvp.Key == PIPE_UNIT)
                 {
-                    _pipeUintRowIndex = rowIndex;
+                    _pipeUnitRowIndex = rowIndex;
                 }
                 else if (kvp.Key == PIPE_SIZE)
                 {
@@ -231,7 +231,7 @@ public partial class  AttributeEditor : Form
         // The grid reuses one editing ComboBox for all combo cells. Removing the handler before
         // adding it keeps it attached only once, and only while the Pipe Units row is being
         // edited.
-        if (_cb != null && _pipeUintRowIndex == _myDataGridView.CurrentCell.RowIndex)
+        if (_cb != null && _pipeUnitRowIndex == _myDataGridView.CurrentCell.RowIndex)
         {
             _cb.SelectedIndexChanged -= new EventHandler(cb_SelectedIndexChanged);
             _cb.SelectedIndexChanged += new EventHandler(cb_SelectedIndexChanged);
@@ -252,7 +252,7 @@ public partial class  AttributeEditor : Form
     {
         ComboBox cb = sender as ComboBox;
         // rebind pipe size
-        _uint = ((BindingObject)cb.SelectedItem).ValueMember.ToString();
+        _unit = ((BindingObject)cb.SelectedItem).ValueMember.ToString();
         var dataSource = GetBindingSource(PIPE_SIZE);
         DataGridViewComboBoxCell dtC2 = _myDataGridView.Rows[_pipeSizeRowIndex].Cells[1] as DataGridViewComboBoxCell;
         if (dtC2 != null && dataSource != null)
