@@ -98,25 +98,25 @@ public partial class  AttributeEditor : Form
 
             if (kvp.Key == PIPE_SIZE || kvp.Key == PIPE_UNIT || kvp.Key == END_TYPE)
             {
-                DataGridViewTextBoxCell dcTxt1 = new DataGridViewTextBoxCell();
-                dcTxt1.Value = ConnectorUtils.GetPropertyNameDisplayName(kvp.Key);
+                DataGridViewTextBoxCell nameCell = new DataGridViewTextBoxCell();
+                nameCell.Value = ConnectorUtils.GetPropertyNameDisplayName(kvp.Key);
 
-                DataGridViewComboBoxCell dtC1 = new DataGridViewComboBoxCell();
-                dtC1.DataSource = GetBindingSource(kvp.Key);
-                dtC1.ValueMember = "ValueMember";
-                dtC1.DisplayMember = "DisplayMember";
-                dtC1.Style.Tag = kvp.Key;
+                DataGridViewComboBoxCell valueCell = new DataGridViewComboBoxCell();
+                valueCell.DataSource = GetBindingSource(kvp.Key);
+                valueCell.ValueMember = "ValueMember";
+                valueCell.DisplayMember = "DisplayMember";
+                valueCell.Style.Tag = kvp.Key;
 
                 // GetBindingSource returns null for unknown keys, so a value is only assigned when
                 // there is a list to match it against.
-                if (dtC1.DataSource != null)
+                if (valueCell.DataSource != null)
                 {
-                    dtC1.Value = kvp.Value;
+                    valueCell.Value = kvp.Value;
                 }
 
                 DataGridViewRow row = new DataGridViewRow();
-                row.Cells.Add(dcTxt1);
-                row.Cells.Add(dtC1);
+                row.Cells.Add(nameCell);
+                row.Cells.Add(valueCell);
 
                 // The unit and size row indexes are kept so that changing the unit can find and
                 // rebind the size cell later. They stay -1 if a property is absent.
@@ -254,15 +254,15 @@ public partial class  AttributeEditor : Form
         // rebind pipe size
         _unit = ((BindingObject)cb.SelectedItem).ValueMember.ToString();
         var dataSource = GetBindingSource(PIPE_SIZE);
-        DataGridViewComboBoxCell dtC2 = _myDataGridView.Rows[_pipeSizeRowIndex].Cells[1] as DataGridViewComboBoxCell;
-        if (dtC2 != null && dataSource != null)
+        DataGridViewComboBoxCell sizeCell = _myDataGridView.Rows[_pipeSizeRowIndex].Cells[1] as DataGridViewComboBoxCell;
+        if (sizeCell != null && dataSource != null)
         {
-            dtC2.DataSource = dataSource;
-            dtC2.ValueMember = "ValueMember";
-            dtC2.DisplayMember = "DisplayMember";
+            sizeCell.DataSource = dataSource;
+            sizeCell.ValueMember = "ValueMember";
+            sizeCell.DisplayMember = "DisplayMember";
             // The old size may not exist in the new unit's list, so the first entry is selected
             // instead.
-            dtC2.Value = dataSource.First().ValueMember;
+            sizeCell.Value = dataSource.First().ValueMember;
         }
     }
 
