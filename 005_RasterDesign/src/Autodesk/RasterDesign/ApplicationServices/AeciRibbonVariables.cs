@@ -3,7 +3,7 @@ using System;
 namespace Autodesk.RasterDesign.ApplicationServices
 {
 	/// <summary>
-	/// The setting values behind the providers of Wrappers2.cs, kept for the session. Every setter
+	/// The setting values behind the providers of AeciVariableWrappers.cs, kept for the session. Every setter
 	/// tells the listeners of the name through AeciRibbonEventManager. Numbers and choices are taken
 	/// as any convertible value, since the ribbon writes them as int, double or enum.
 	/// </summary>
