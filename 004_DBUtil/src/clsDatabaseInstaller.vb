@@ -15,7 +15,7 @@ Friend Class clsDatabaseInstaller
     Public Sub New()
         m_oDatabase = New KdoDatabaseRtc
 
-        ' #3739, initialize the activate password
+        ' Initialize the activate password
         m_oDatabase.ActivatePassword = "<ACTIVATE_PASSWORD>"
     End Sub
 
