@@ -157,7 +157,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
                             }
                             else
                             {
-                                //PSQ1733720: migrating into an exsitig profile: If the profile only contains the 
+                                //migrating into an exsitig profile: If the profile only contains the 
                                 // new user profile settings, then if nothing gets migrated, then don't create registry 
                                 //entry for this migrated value.
                                 string defaultValue = (string)profileMigrator.GetDefaultEntry(this, profileMigrator.DestProdInfo.m_regRootKey);
@@ -302,7 +302,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
 
                             regEntryAction = RegWalker.RegEntryAction.Ignore;
                         }
-                        //PSR Bug 106: The Ucs Icon is really small when migrating from INVENTOR/mudflap
+                        //The Ucs Icon is really small when migrating from INVENTOR/mudflap
                         //to new product. UcsIcon value is less than specified ( e.g. in INVENTOR least value is 5)
                         else if (RegKeyMatch(@"Editor Configuration\UcsIconSize"))
                         {
@@ -502,7 +502,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
 
                         if (bFail)
                         {
-                            //PSQ1884362: Make sure we don't add each invalid file paths in a multi-path
+                            //Make sure we don't add each invalid file paths in a multi-path
                             //ex: c:\temp\for plot;c:/temp/messages
                             //Bad values for every file type such as c:\temp\for plot\* will be changed once.
                             if (!string.IsNullOrEmpty(defPath) &&
@@ -694,7 +694,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
 
                         string copyString = pathNames[p];
                         //For this key, we want to check for %RoamableRootFolder% and
-                        //set it to All Users regardless of the case:PSR 35mm map files not migrating in 2009 upgrades.
+                        //set it to All Users regardless of the case: 35mm map files not migrating in 2009 upgrades.
                         string originalSrcVal =  profileMigrator.SrcProdInfo.EnvVars.Encode(pathNames[p]);
                         // A source value of exactly %RoamableRootFolder%Textures is redirected to
                         // %AllUsersRootFolder% before translation, so texture maps go to the
@@ -1215,7 +1215,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
 
                 if (IOE is UnauthorizedAccessException)
                 {
-                    //PSQ450398: Errors are getting displayed while migrating user settings from AutoCAD 2005 to AutoCAD 2007
+                    //Errors are getting displayed while migrating user settings from AutoCAD 2005 to AutoCAD 2007
                     //Suppress error messages gracefully when UnauthorizedAccession Exception occurs while copying some support files over to %InstallFolder%
                     if (RegKeyMatch(@"General\ACAD") || RegKeyMatch(@"General\ColorBookLocation"))
                     {
