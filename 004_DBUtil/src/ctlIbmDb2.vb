@@ -55,7 +55,7 @@ Partial Friend Class ctlIbmDb2
             Dim oDbMove As New KdoMoveTransaction()
             ' The COM move object is released when this block ends, after the architecture form is
             ' disposed.
-            Using New ComDisposer(CObj(oDbMove))
+            Using New ComDisposer(oDbMove)
 
                 oDbMove.InitializeIbmDb2(m_strServerName, m_strDatabaseName, txtUserID.Text, txtPassword.Text)
                 Using oDataArchitecture As New frmDataArchitecture
@@ -172,7 +172,7 @@ Partial Friend Class ctlIbmDb2
         If CheckIfOkToMoveStats() Then
             ' Move the database to the instance specified by the user.
             Dim oDbMove As New KdoStatsMoveTransaction()
-            Using New ComDisposer(CObj(oDbMove))
+            Using New ComDisposer(oDbMove)
 
                 ' The trimmed login is passed here, while the password is passed as typed.
                 oDbMove.InitializeIbmDb2(m_strServerName, m_strDatabaseName, Me.m_strUserID, Me.txtPassword.Text)
