@@ -104,14 +104,12 @@ namespace Autodesk.AutoCAD.CustomMigrator
                     }
                     catch (Exception e)
                     {
-                        strLine = "";
                         strLine = lookAheadStrLine;
                         strValue = "";
                         this.LastErrorMessage = e.Message;
                         continue;
                     }
 
-                    strLine = "";
                     strLine = lookAheadStrLine;
                     strValue = "";
                 }
