@@ -516,7 +516,7 @@ protected virtual void SetColumnSortImage (int columnIndex, SortOrder order) {
 	// Add some bitmap margins between the sort image and text
 	IntPtr wParam = new IntPtr (2);
 	// The wParam of 2 sets the margin, in pixels, between the header bitmap and its text.
-	SendMessage (hdr, (int) HDM_SETBITMAPMARGIN, wParam, IntPtr.Zero);
+	SendMessage (hdr, HDM_SETBITMAPMARGIN, wParam, IntPtr.Zero);
 
 	// Set the image list of header - this will give us images
 	// for the column headers
@@ -691,7 +691,7 @@ protected virtual void OnColumnRightClick (ColumnClickEventArgs ea) {
 		// Bring up the column header context menu, if applicable
 		if ( m_headerContextMenu != null ) {
 			Point p = PointToClient (GetMessagePos ());
-			m_headerContextMenu.Show ((Control)this, p);
+			m_headerContextMenu.Show (this, p);
 		}
 	} catch (Exception e) {
 		throw e;						// :-/
@@ -843,7 +843,7 @@ protected override void WndProc (ref Message m) {
 			// Column-header divider double-clicked (to auto-width the column)
 			} else if (h.hdr.code == HDN_DIVIDERDBLCLICKW) {
 
-				ColumnHeader hdr = (ColumnHeader) m_columns [h.iItem];
+				ColumnHeader hdr = m_columns [h.iItem];
 				// Hidden columns are not auto-sized
 				if ( hdr.Width <= ExListView.MIN_VISIBLE_WIDTH )
 					return;
