@@ -474,8 +474,7 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 				using (OleDbCommand oCommand = GetDbCommand(strSQL, CommandType.Text))
 				{
 					oDataReader = oCommand.ExecuteReader();
-					IDorvolinDataReader oReader = new DorvolinDataReader(oDataReader);
-					return oReader;
+					return new DorvolinDataReader(oDataReader);
 				}
 			}
 			catch (Exception Ex)
@@ -733,8 +732,7 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 			}
 
 			// bWantReturn is ignored; the affected-row count is always returned.
-			int nAffected = ExecuteNonQuery(strSQL);
-			return nAffected;
+			return ExecuteNonQuery(strSQL);
 		} // ConnectionExecute() [1]
 
 		public int ConnectionExecuteStoredProcedure(string strStatement, IDorvolinParameterList oParameterList, bool bWantReturn)
@@ -804,8 +802,7 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 				using (OleDbCommand oCommand = GetDbCommand(strSQL, CommandType.Text))
 				{
 					oDataReader = oCommand.ExecuteReader();
-					IDorvolinDataReader oReader = new DorvolinDataReader(oDataReader);
-					return oReader;
+					return new DorvolinDataReader(oDataReader);
 				}
 			}
 			catch (Exception Ex)

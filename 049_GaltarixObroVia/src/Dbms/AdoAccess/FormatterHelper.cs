@@ -39,8 +39,7 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 			// Single quotes are doubled, so O'Brien becomes 'O''Brien'. A null value formats as
 			// ''.
 			string strEscaped = (strValue == null) ? strValue : strValue.Replace("'", "''");
-			string strTemp = String.Format("'{0}'", strEscaped);
-			return strTemp;
+			return String.Format("'{0}'", strEscaped);
 		}
 
 		public override string FormatColumnName(string strColumnName)

@@ -59,8 +59,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 		IDorvolinConfig iDorvolinConfig = new DorvolinConfig("<config-key>");
 		int commandTimeout = iDorvolinConfig.CommandTimeout;
 		ConnectionStringGenerator connectionStringGenerator = new ConnectionStringGenerator(iDorvolinConfig);
-		IDorvolinConnection result = CreateNewConnection(connectionStringGenerator.ConnectionString, connectionStringGenerator.UserID, connectionStringGenerator.Password, commandTimeout);
-		return result;
+		return CreateNewConnection(connectionStringGenerator.ConnectionString, connectionStringGenerator.UserID, connectionStringGenerator.Password, commandTimeout);
 	}
 
 	public IDorvolinConnection CreateStatsConnection()
@@ -70,8 +69,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 		{
 			int commandTimeout = iDorvolinConfig.CommandTimeout;
 			ConnectionStringGenerator connectionStringGenerator = new ConnectionStringGenerator(iDorvolinConfig);
-			IDorvolinConnection result = CreateNewConnection(connectionStringGenerator.StatsConnectionString, connectionStringGenerator.StatsUserID, connectionStringGenerator.StatsPassword, commandTimeout);
-			return result;
+			return CreateNewConnection(connectionStringGenerator.StatsConnectionString, connectionStringGenerator.StatsUserID, connectionStringGenerator.StatsPassword, commandTimeout);
 		}
 		return CreateConnection();
 	}
@@ -98,8 +96,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 	public IDorvolinConnection ConnectWithConfig(IDorvolinConfig oConfig)
 	{
 		ConnectionStringGenerator connectionStringGenerator = new ConnectionStringGenerator(oConfig);
-		IDorvolinConnection result = CreateNewConnection(connectionStringGenerator.ConnectionString, connectionStringGenerator.UserID, connectionStringGenerator.Password, oConfig.CommandTimeout);
-		return result;
+		return CreateNewConnection(connectionStringGenerator.ConnectionString, connectionStringGenerator.UserID, connectionStringGenerator.Password, oConfig.CommandTimeout);
 	}
 
 	public IDorvolinConnection OpenOldDatabase(IDorvolinConfig oConfig, string strACSystem)

@@ -23,8 +23,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
         {
             get
             {
-                string strConnectionString = GetConnectionString(m_oConfig.SqlDatabase);
-                return strConnectionString;
+                return GetConnectionString(m_oConfig.SqlDatabase);
             }
         }
 
@@ -40,8 +39,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
         {
             get
             {
-                string strStatsConnectionString = GetStatsConnectionString(m_oConfig.StatsSqlDatabase);
-                return strStatsConnectionString;
+                return GetStatsConnectionString(m_oConfig.StatsSqlDatabase);
             }
         }
 
@@ -129,15 +127,13 @@ namespace Galtarix.ObroVia.Dbms.MsSql
         {
             get
             {
-                string strConnectionString = GetAlternateDbSqlConnectionString("master");
-                return strConnectionString;
+                return GetAlternateDbSqlConnectionString("master");
             }
         }
 
         internal string GetAlternateDbSqlConnectionString(string strDatabase)
         {
-            string strConnectionString = GetConnectionString(strDatabase);
-            return strConnectionString;
+            return GetConnectionString(strDatabase);
         }
 
         private string GetConnectionString(string strDatabase)

@@ -47,8 +47,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
             string strFormat = @"SELECT 1 FROM {0} WITH ({1}, NOWAIT);";
             // Example: with mode XLOCK this gives "SELECT 1 FROM <lock table> WITH (XLOCK,
             // NOWAIT);", and it fails at once instead of waiting when the table is already locked.
-            string strCommand = string.Format(strFormat, DatabaseLockTableName, strMode);
-            return strCommand;
+            return string.Format(strFormat, DatabaseLockTableName, strMode);
         }
 
         /// <summary>
@@ -62,8 +61,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
         {
             // 2714 is the SQL Server error for an object that already exists. It is raised when
             // two processes race to create the lock table.
-            bool bResult = (oException is SqlException && (oException as SqlException).Number == 2714);
-            return bResult;
+            return (oException is SqlException && (oException as SqlException).Number == 2714);
         }
 
         /// <summary>
@@ -77,8 +75,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
         {
             // 1222 is the SQL Server lock-request-timeout error, which NOWAIT raises when another
             // session already holds the lock.
-            bool bResult = (oException is SqlException && (oException as SqlException).Number == 1222);
-            return bResult;
+            return (oException is SqlException && (oException as SqlException).Number == 1222);
         }
 
         /// <summary>

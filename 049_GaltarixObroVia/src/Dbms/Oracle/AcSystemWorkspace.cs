@@ -33,15 +33,13 @@ namespace Galtarix.ObroVia.Dbms.Oracle
 		public IDorvolinConnection	CreateConnection()
 		{
 			IDorvolinConfig oConfig = new DorvolinConfig("#dDF*W4oP[");
-			IDorvolinConnection NewConnection = this.CreateConnection(oConfig);
-			return NewConnection;
+			return this.CreateConnection(oConfig);
 		}
 
         public IDorvolinConnection CreateStatsConnection()
         {
             IDorvolinConfig oConfig = new DorvolinConfig("#dDF*W4oP[");
-            IDorvolinConnection NewConnection = this.CreateStatsConnection(oConfig);
-            return NewConnection;
+            return this.CreateStatsConnection(oConfig);
         }
 
 		public IDorvolinConnection	CreateConnection(IDorvolinConfig oDorvolinConfig)
@@ -89,8 +87,7 @@ namespace Galtarix.ObroVia.Dbms.Oracle
 
         public IDorvolinConnection	ConnectWithConfig(IDorvolinConfig oConfig)
 		{
-			IDorvolinConnection oConnection = this.CreateConnection(oConfig);
-			return oConnection;
+			return this.CreateConnection(oConfig);
 		}
 
 		/// <summary>
