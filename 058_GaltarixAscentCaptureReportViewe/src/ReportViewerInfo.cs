@@ -181,7 +181,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 		private void SetDate(string strReportFile, string strValueName, DateTime dtmValue)
 		{
-			// Format the date/time with the yyyy-MM-dd HH:mm:ss.Fraction format. PR#355863
+			// Format the date/time with the yyyy-MM-dd HH:mm:ss.Fraction format.
 			// SubKeyValue.set() will try to write the DATE value by using the built in formatting. 
 			// This is ok for the US English locale, but makes the registry value change based on
 			// the locale which we don't want.
@@ -229,7 +229,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 		private string GetReportSubKeyPath(string strReportFile)
 		{
-			// Get the current locale info from AscentInfo which follows the user selection. PR#355879
+			// Get the current locale info from AscentInfo which follows the user selection.
 			string strCultureName = AscentInfo.GetCultureInfoName();
 			// If no culture name is configured, "en" is used. Example: with an empty name and
 			// report "Batch.rpt", the path is "<title>\en\Batch.rpt".

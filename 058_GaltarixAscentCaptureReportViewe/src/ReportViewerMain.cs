@@ -59,7 +59,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			}
 
 			// Apply the culture per the configuration setting here so that
-			// recursive calls to AscentInfo.GetCultureInfoName() work. PR#355879
+			// recursive calls to AscentInfo.GetCultureInfoName() work.
 			AscentInfo.SetThreadUILanguage(Thread.CurrentThread);
 
 			// The splash screen is always suppressed in command-line mode, even without -nologo.
@@ -231,7 +231,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			string strReportsPath = GetReportsPath();
 
 			// Read the language map file which contains the English names for all localized report names.
-			// This will be used to override the file names on disk. PR#371198
+			// This will be used to override the file names on disk.
 
 			DataElement oLanguageMapFile = new DataElement();
 			List<DataElement> oReportElements = new List<DataElement>();

@@ -140,7 +140,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 		public static bool IsDatabaseNotInstalledError(COMException oComException)
 		{
-			// Strip the severity from the error code mask. PR#373855
+			// Strip the severity from the error code mask.
 			int nErrorCode = oComException.ErrorCode & 0x7FFF;
 
 			return nErrorCode == 4140;
