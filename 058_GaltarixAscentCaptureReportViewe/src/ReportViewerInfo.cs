@@ -21,8 +21,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			get
 			{
-				bool bValue = GetBool("ShowTiming", false);
-				return bValue;
+				return GetBool("ShowTiming", false);
 			}
 			set
 			{
@@ -34,8 +33,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			get
 			{
-				bool bValue = GetBool("ShowSelectFormAtAppStart", true);
-				return bValue;
+				return GetBool("ShowSelectFormAtAppStart", true);
 			}
 			set
 			{
@@ -49,8 +47,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			{
 				// The stored int is cast straight to FormWindowState. A stored value outside the
 				// enum range is not rejected here.
-				FormWindowState eState = (FormWindowState)GetInt("WindowState", (int)FormWindowState.Maximized);
-				return eState;
+				return (FormWindowState)GetInt("WindowState", (int)FormWindowState.Maximized);
 			}
 			set
 			{
@@ -62,8 +59,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			get
 			{
-				Point ptLocation = new Point(GetInt("WindowLeft", 10), GetInt("WindowTop", 10));
-				return ptLocation;
+				return new Point(GetInt("WindowLeft", 10), GetInt("WindowTop", 10));
 			}
 			set
 			{
@@ -76,8 +72,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			get
 			{
-				Size szSize = new Size(GetInt("WindowWidth", 620), GetInt("WindowHeight", 460));
-				return szSize;
+				return new Size(GetInt("WindowWidth", 620), GetInt("WindowHeight", 460));
 			}
 			set
 			{
@@ -90,8 +85,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			get
 			{
-				bool bValue = GetBool("ShowGroup", false);
-				return bValue;
+				return GetBool("ShowGroup", false);
 			}
 			set
 			{
@@ -103,8 +97,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			get
 			{
-				int nValue = GetInt("Zoom", 1);
-				return nValue;
+				return GetInt("Zoom", 1);
 			}
 			set
 			{
@@ -118,8 +111,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 		public string GetReportTitle(string strReportFile)
 		{
-			string strValue = GetString(strReportFile, "Title", string.Empty);
-			return strValue;
+			return GetString(strReportFile, "Title", string.Empty);
 		}
 
 		public void SetReportTitle(string strReportFile, string strReportTitle)
@@ -129,8 +121,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 		public string GetReportDescription(string strReportFile)
 		{
-			string strValue = GetString(strReportFile, "Description", string.Empty);
-			return strValue;
+			return GetString(strReportFile, "Description", string.Empty);
 		}
 
 		public void SetReportDescription(string strReportFile, string strDescription)
@@ -140,8 +131,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 		public string GetReportDateRangeTitle(string strReportFile)
 		{
-			string strValue = GetString(strReportFile, "DateRangeTitle", string.Empty);
-			return strValue;
+			return GetString(strReportFile, "DateRangeTitle", string.Empty);
 		}
 
 		public void SetReportDateRangeTitle(string strReportFile, string strDateRangeTitle)
@@ -153,8 +143,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			// The default "1/1/1980" and the stored text are both parsed with the current culture.
 			// SetDate writes a yyyy-MM-dd form, which DateTime.Parse accepts under any culture.
-			DateTime dtmValue = DateTime.Parse(GetString(strReportFile, "LastUpdate", "1/1/1980"));
-			return dtmValue;
+			return DateTime.Parse(GetString(strReportFile, "LastUpdate", "1/1/1980"));
 		}
 
 		public void SetLastReportCacheUpdate(string strReportFile, DateTime dtmFileUpdate)
@@ -199,22 +188,19 @@ namespace Galtarix.AscentCapture.ReportViewer
 		private bool GetBool(string strValueName, bool bDefaultValue)
 		{
 			// Example: a stored value of 2 reads back as true, because only 0 means false.
-			bool bValue = (GetInt(strValueName, (bDefaultValue? 1 : 0)) != 0);
-			return bValue;
+			return (GetInt(strValueName, (bDefaultValue? 1 : 0)) != 0);
 		}
 
 		private int GetInt(string strValueName, int nDefaultValue)
 		{
 			// The value is parsed from its string form. A stored value that is not an integer
 			// makes int.Parse throw, and nothing here catches that.
-			int nValue = int.Parse(GetValue(string.Empty, strValueName, nDefaultValue).ToString());
-			return nValue;
+			return int.Parse(GetValue(string.Empty, strValueName, nDefaultValue).ToString());
 		}
 
 		private string GetString(string strReportFile, string strValueName, string strDefaultValue)
 		{
-			string strValue = GetValue(strReportFile, strValueName, strDefaultValue).ToString();
-			return strValue;
+			return GetValue(strReportFile, strValueName, strDefaultValue).ToString();
 		}
 
 		private object GetValue(string strReportFile, string strValueName, object oDefaultValue)
@@ -223,8 +209,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 
 			// Return the report profile information from the application's report sub key.
 			// If the report profile or the value do not already exist then it will return the default value.
-			object oValue = AscentInfo.GetSubKeyValue(strSubKeyPath, strValueName, oDefaultValue, true);
-			return oValue;
+			return AscentInfo.GetSubKeyValue(strSubKeyPath, strValueName, oDefaultValue, true);
 		}
 
 		private string GetReportSubKeyPath(string strReportFile)
@@ -237,8 +222,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			
 			// Settings are kept per culture, so a report's title and window settings saved under
 			// one language are not seen under another.
-			string strSubKeyPath = string.Format(@"{0}\{1}\{2}", sm_strApplication, strCultureName, strReportFile);
-			return strSubKeyPath;
+			return string.Format(@"{0}\{1}\{2}", sm_strApplication, strCultureName, strReportFile);
 		}
 
 		#endregion
