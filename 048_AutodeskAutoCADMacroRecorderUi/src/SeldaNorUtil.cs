@@ -219,8 +219,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                 return null;
             }
 
-            RibbonPanel panel = control.FindPanel("ID_PanelActionRecorder", false);
-            return panel;
+            return control.FindPanel("ID_PanelActionRecorder", false);
         }
 
         internal static void LockActionRecorderUi()

@@ -104,8 +104,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
         /// </summary>
         public UIDisplayState Clone(UiMacroNode uiMacro)
         {
-            UIDisplayState clone = new UIDisplayState(uiMacro);
-            return clone;
+            return new UIDisplayState(uiMacro);
         }
 
         public UiMacroNode UiMacroNode
