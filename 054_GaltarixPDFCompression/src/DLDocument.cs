@@ -1543,8 +1543,7 @@ namespace Galtarix.PDFCompression
             // Linearized output is kept when the opened document was linearized or when any
             // document inserted later was; InsertPages overwrites the inserted flag, so only the
             // most recent insert counts.
-            SaveFlags saveFlags = (m_bIsLinearized || m_bInsertedLinearizedDocument) ? SaveFlags.Full | SaveFlags.Linearized : SaveFlags.Full;
-            return saveFlags;
+            return (m_bIsLinearized || m_bInsertedLinearizedDocument) ? SaveFlags.Full | SaveFlags.Linearized : SaveFlags.Full;
         }
         #endregion
 
