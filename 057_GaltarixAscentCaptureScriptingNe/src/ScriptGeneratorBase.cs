@@ -63,8 +63,7 @@ namespace Galtarix.AscentCapture.Scripting.NetScript
         internal static string ReplaceNonAlphanumericCharacters(string strSource)
         {
             var oRegEx = new System.Text.RegularExpressions.Regex(@"\W");
-            var strResult = oRegEx.Replace(strSource, "_");
-            return strResult;
+            return oRegEx.Replace(strSource, "_");
         }
 
         internal bool StartWithNumber(string strSource)
