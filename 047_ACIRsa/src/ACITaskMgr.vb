@@ -178,8 +178,7 @@ Partial Public Class ACITaskMgr
     Dim copyDataS = CType(lParam, COPYDATASTRUCT)
     Dim strBytes = New Byte(copyDataS.cbData) {}
     Marshal.Copy(copyDataS.lpData, strBytes, 0, copyDataS.cbData)
-    Dim strMsg = encoding.GetString(strBytes)
-    Return strMsg
+    Return encoding.GetString(strBytes)
   End Function
 
   Private Function SendToServer(hWnd As IntPtr, strMsg As String, Optional ByVal nRetry As Integer = 1) As Integer
