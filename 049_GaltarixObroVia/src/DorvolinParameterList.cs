@@ -101,7 +101,7 @@ namespace Galtarix.ObroVia {
 				// parameter name throws.
 				if (strName.ToLower().CompareTo(this[i].Name.ToLower()) == 0)
 				{
-					return (IDorvolinParameter) this[i];
+					return this[i];
 				}
 			}
 			// Null is returned rather than throwing when no name matches, including on an empty

@@ -196,7 +196,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 				{
 					return;
 				}
-				string strDataFile = ((object)dataReader.GetFieldValue(0)).ToString();
+				string strDataFile = dataReader.GetFieldValue(0).ToString();
 				dataReader.CloseReader();
 				string directoryName = new FileInfo(strDataFile).DirectoryName;
 				strBackupFile = Path.Combine(directoryName, dorvolinConfig.DatabaseName + ".dat");
@@ -273,7 +273,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 			{
 				strRestorePath = Path.GetDirectoryName(fileInfo.FullName);
 			}
-			result += string.Format(" MOVE '{0}' TO '{1}{2}{3}',", EscapeLiteral(((object)dataReader.GetFieldValue(0)).ToString()), EscapeLiteral(Path.Combine(strRestorePath, Path.GetFileNameWithoutExtension(fileInfo.FullName))), EscapeLiteral(strSuffix), EscapeLiteral(fileInfo.Extension));
+			result += string.Format(" MOVE '{0}' TO '{1}{2}{3}',", EscapeLiteral(dataReader.GetFieldValue(0).ToString()), EscapeLiteral(Path.Combine(strRestorePath, Path.GetFileNameWithoutExtension(fileInfo.FullName))), EscapeLiteral(strSuffix), EscapeLiteral(fileInfo.Extension));
 			dataReader.MoveNextRow();
 		}
 		dataReader.CloseReader();
@@ -287,7 +287,7 @@ internal class AcSystemWorkspace : IAcSystemWorkspace
 		string strFilePath = string.Empty;
 		if (!dataReader.IsEOF())
 		{
-			strFilePath = Path.GetDirectoryName(((object)dataReader.GetFieldValue(0)).ToString());
+			strFilePath = Path.GetDirectoryName(dataReader.GetFieldValue(0).ToString());
 		}
 		dataReader.CloseReader();
 		return strFilePath;

@@ -2177,7 +2177,7 @@ namespace Galtarix.ObroVia.Dbms.Xml
                     // Only values that start with a quote are unquoted. Numeric and TRUE/FALSE
                     // lexemes pass through unchanged, and DataRow assignment converts the string
                     // to the column type.
-                    string strValueTemp = (string)strValue;
+                    string strValueTemp = strValue;
                     if (strValueTemp.StartsWith("'"))
                         strValueTemp = ElideSingleQuotes(strValueTemp);
                     string strTypeName = oType.Name.ToLowerInvariant();
@@ -2329,7 +2329,7 @@ namespace Galtarix.ObroVia.Dbms.Xml
                             string s = (string)m_oSymbolTable.UpdateStmtAttributes.PrimaryKeyColumnValues[i];
                             // Quoted key values are unquoted. The rest are passed to Find as
                             // strings, which must convert to the key column types.
-                            if (((string)s).StartsWith("'"))
+                            if (s.StartsWith("'"))
                                 primaryKeyValues[i] = ElideSingleQuotes(s);
                             else
                                 primaryKeyValues[i] = s;
@@ -2428,7 +2428,7 @@ namespace Galtarix.ObroVia.Dbms.Xml
                         for (int i = 0; i < nPriCount; i++)
                         {
                             string s = (string)m_oSymbolTable.DeleteStmtAttributes.PrimaryKeyColumnValues[i];
-                            if (((string)s).StartsWith("'"))
+                            if (s.StartsWith("'"))
                                 primaryKeyValues[i] = ElideSingleQuotes(s);
                             else
                                 primaryKeyValues[i] = s;
