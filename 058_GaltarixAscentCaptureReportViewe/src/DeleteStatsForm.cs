@@ -36,7 +36,7 @@ namespace Galtarix.AscentCapture.ReportViewer
             // Default is the last day of the previous month. For example, on 15 March the first of
             // the month is 1 March, and one day earlier is 28 or 29 February.
             DateTime dtMax = new DateTime(System.DateTime.Today.Year, System.DateTime.Today.Month, 1);
-            dtMax = (DateTime)dtMax.AddDays(-1);
+            dtMax = dtMax.AddDays(-1);
 
             ctlDeleteThru.Value = dtMax;
         }

@@ -667,7 +667,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			// first and the Select Report item. The key is the item's index at insertion time, so
 			// it only stays valid while later insertions never shift earlier report items.
 			menuReports.MenuItems.Add( menuReports.MenuItems.Count-2, oMenuItem );
-			m_oReportMenuItems.Add (((int)oMenuItem.Index).ToString(), strFilePath);
+			m_oReportMenuItems.Add (oMenuItem.Index.ToString(), strFilePath);
 
 			// And to the select dialog
 			m_frmSelect.AddReport( strFilePath, strTitle, strDescription );
@@ -1209,7 +1209,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 				int nZoom = GetAdjustedZoomFromCombo();
 				// Rounds half up, and the result is clamped at 25. For example, 75 becomes 38 and
 				// 25 stays 25.
-				nZoom = (int)System.Math.Round((double)nZoom/2.0);
+				nZoom = (int)System.Math.Round(nZoom/2.0);
 				if( nZoom < (int)CrystalZoomValues.Minimum )
 				{
 					nZoom = (int)CrystalZoomValues.Minimum;

@@ -154,7 +154,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			DorvolinException oDorvolinException = new DorvolinException(cm_strModuleID, oComException);
 			// The COM message is logged in both modes. A message box is shown only when
 			// interactive, and otherwise OK is returned so callers can carry on.
-			LogMessage(oComException.Message, (int) nError, (int)oDorvolinException.Error);
+			LogMessage(oComException.Message, nError, oDorvolinException.Error);
 			
 			if (bInteractive)
 			{
@@ -175,7 +175,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			DorvolinException oDorvolinException = new DorvolinException(cm_strModuleID, oException);
 			// The full exception text, including the stack trace, goes to the log. The user sees
 			// only the message.
-			LogMessage(strMessage + oException.ToString(), (int) nError, (int) oDorvolinException.Error);
+			LogMessage(strMessage + oException.ToString(), nError, oDorvolinException.Error);
 			
 			if (bInteractive)
 			{
@@ -203,7 +203,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			string strMessage = string.Format(LoadString(nError), strReportName) +  Environment.NewLine + Environment.NewLine;
 
 			DorvolinException oDorvolinException = new DorvolinException(cm_strModuleID, oException);
-			LogMessage(strMessage + oException.ToString(), (int) nError, (int) oDorvolinException.Error);
+			LogMessage(strMessage + oException.ToString(), nError, oDorvolinException.Error);
 			
 			return ShowMessage(strMessage + oException.Message, eButtons, MessageBoxIcon.Error);
 		}
@@ -214,7 +214,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			string strMessage = string.Format(LoadString(nError), strReportName) + Environment.NewLine + Environment.NewLine;
 
 			DorvolinException oDorvolinException = new DorvolinException(cm_strModuleID, oException);
-			LogMessage(strMessage + oException.ToString(), (int)nError, (int)oDorvolinException.Error);
+			LogMessage(strMessage + oException.ToString(), nError, oDorvolinException.Error);
 
 			// This always shows a message box, even in command-line mode. It is reached only from
 			// LoadReportList, which runs only interactively.
@@ -249,7 +249,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 			int nError = (int)ErrorMessageIDs.StatsDeletedThru;
 			StringBuilder oMessage = new StringBuilder();
 			oMessage.AppendFormat(LoadString(nError), dtmThrough.ToShortDateString());
-			LogMessage(oMessage.ToString(), (int) nError, 0);
+			LogMessage(oMessage.ToString(), nError, 0);
 		}
 
 		#endregion
