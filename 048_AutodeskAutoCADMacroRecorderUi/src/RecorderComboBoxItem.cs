@@ -37,9 +37,9 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             string strMacroName = SeldaNorUtil.FindLatestActionInMRU();
             if (strMacroName != null)
             {
-                if (!m_macrolist.Contains(strMacroName as Object))
+                if (!m_macrolist.Contains(strMacroName))
                 {
-                    m_macrolist.Add(strMacroName as Object);
+                    m_macrolist.Add(strMacroName);
                 }
                 SelectedMacro = strMacroName;
             }
@@ -137,7 +137,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             m_macrolist.Clear();
             foreach (string str in UiServices.Instance().RecorderServices.Macros.MRUList)
             {
-                m_macrolist.Add(str as Object);
+                m_macrolist.Add(str);
             }
 
             if (UiServices.Instance().RecorderServices.Macros.MRUList.Count > 0)
@@ -147,7 +147,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 
             foreach (string str in UiServices.Instance().RecorderServices.Macros.MacroNames)
             {
-                m_macrolist.Add(str as Object);
+                m_macrolist.Add(str);
             }
 
             if (UiServices.Instance().RecorderServices.Macros.MacroNames.Count > 0)
@@ -182,7 +182,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             {
                 if (m_macrolist[i] is Separator)
                 {
-                    m_macrolist.Insert(i, strMacroName as Object);
+                    m_macrolist.Insert(i, strMacroName);
                     break;
                 }
                 string strCurrent = m_macrolist[i] as string;
@@ -190,7 +190,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                 int n = string.Compare(strMacroName, strCurrent, StringComparison.OrdinalIgnoreCase);
                 if (n < 0)
                 {
-                    m_macrolist.Insert(i, strMacroName as Object);
+                    m_macrolist.Insert(i, strMacroName);
                     break;
                 }
                 else if (n == 0)
@@ -202,7 +202,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             // name. The name then goes just before the manage entry.
             if (i >= iMgrIndex)
             {
-                m_macrolist.Insert(iMgrIndex, strMacroName as Object);
+                m_macrolist.Insert(iMgrIndex, strMacroName);
             }
         }
 
@@ -292,7 +292,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                         return;
                     }
 
-                    m_macrolist.Insert(index, ea.MacroName as Object);
+                    m_macrolist.Insert(index, ea.MacroName);
                     // The first MRU name gets the separator that divides MRU names from saved
                     // names.
                     if (UiServices.Instance().RecorderServices.Macros.MRUList.Count == 1)
@@ -318,7 +318,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 
                 // re-execute
                 case MacroMRUListEventArgs.EventId.ActionActivated:
-                    if (!DebugUtil.Verify(m_macrolist.Contains(ea.MacroName as Object), "Item not found!"))
+                    if (!DebugUtil.Verify(m_macrolist.Contains(ea.MacroName), "Item not found!"))
                     {
                         return;
                     }
@@ -330,7 +330,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     {
                         // The entry at the MRU position isn't this name, so the entry is moved to
                         // the top and selected there.
-                        int nCurrentIndex = m_macrolist.IndexOf(ea.MacroName as Object);
+                        int nCurrentIndex = m_macrolist.IndexOf(ea.MacroName);
                         m_macrolist.Move(nCurrentIndex, 0);
                         index = 0;
                     }

@@ -193,7 +193,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     // Items are matched by Tag reference, not by the MenuItem itself, so an item
                     // in another menu with the same Tag object is found. Two null Tags also match.
                     // Only the first match is returned.
-                    if (item.Tag as Object == menuItemToFind.Tag as Object)
+                    if (item.Tag == menuItemToFind.Tag)
                     {
                         return item;
                     }
@@ -226,7 +226,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
         {
             // Both the ribbon panel and the tree panel are switched, and either is skipped when it
             // doesn't exist.
-            RibbonPanel panel = GetActionRecorderPanel() as RibbonPanel;
+            RibbonPanel panel = GetActionRecorderPanel();
             if (panel != null)
             {
                 panel.IsEnabled = false;
