@@ -48,7 +48,7 @@ namespace Galtarix.Capture.Reporting
                 // already existed. Each run opens a fresh stats database and hands it to the
                 // client.
                 Galtarix.IKdoLib.KdoDatabase oKdoDatabase;
-                oKdoDatabase = new Galtarix.IKdoLib.KdoDatabase() as Galtarix.IKdoLib.KdoDatabase;
+                oKdoDatabase = new Galtarix.IKdoLib.KdoDatabase();
                 // The activation password is assigned before OpenStatsDB, which comes after it in
                 // this sequence.
                 oKdoDatabase.ActivatePassword = Galtarix.Capture.Reporting.Global.ACTIVATE_PWD;
@@ -183,7 +183,7 @@ namespace Galtarix.Capture.Reporting
                     oItem.Param2 = sParam2;
                     oItem.Param3 = sParam3;
                     oItem.Param4 = sParam4;
-                    m_oBCDbClient.InsertActionAudit((BCDBCom.IActionAuditRecord)oItem);
+                    m_oBCDbClient.InsertActionAudit(oItem);
                 }
                 catch (System.Runtime.InteropServices.COMException)
                 {
