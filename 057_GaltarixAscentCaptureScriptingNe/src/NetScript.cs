@@ -1510,12 +1510,12 @@ typeof(Galtarix.AscentCapture.NetScripting.FolderValidationScript),
                         // This binds to the solution that is already open in a running development
                         // environment, then reads the debugger state through late-bound property
                         // calls.
-                        object dteObject = (object)Interaction.GetObject(strScriptSolution, null);
+                        object dteObject = Interaction.GetObject(strScriptSolution, null);
                         if (dteObject != null)
                         {
-                            object dte = ((object)dteObject).GetType().InvokeMember("DTE", BindingFlags.GetProperty, null, dteObject, null);
-                            object debugger = ((object)dte).GetType().InvokeMember("Debugger", BindingFlags.GetProperty, null, dte, null);
-                            int nDebugMode = (int)((object)debugger).GetType().InvokeMember("CurrentMode", BindingFlags.GetProperty, null, debugger, null);
+                            object dte = dteObject.GetType().InvokeMember("DTE", BindingFlags.GetProperty, null, dteObject, null);
+                            object debugger = dte.GetType().InvokeMember("Debugger", BindingFlags.GetProperty, null, dte, null);
+                            int nDebugMode = (int)debugger.GetType().InvokeMember("CurrentMode", BindingFlags.GetProperty, null, debugger, null);
                             if (nDebugMode == 3) // 3: Running 
                             {
                                 bDebugMode = true;
