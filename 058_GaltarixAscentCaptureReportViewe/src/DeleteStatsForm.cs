@@ -26,7 +26,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		/// </summary>
 		private System.ComponentModel.Container components = null;
 
-		public DeleteStatsForm() : base(56262)
+		public DeleteStatsForm() : base((int)ReportViewerRes.HelpIDs.DeleteStatsForm)
 		{
 			//
 			// Required for Windows Form Designer support

@@ -21,7 +21,7 @@ namespace Galtarix.AscentCapture.ReportViewer
         #endregion
 
         #region Constructor and Destructor
-        public FindForm() : base(56260)
+        public FindForm() : base((int)ReportViewerRes.HelpIDs.FindForm)
         {
             InitializeComponent();
         }

@@ -31,7 +31,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		private System.ComponentModel.Container components = null;
 
 		#region Initiation/Cleanup
-		public ReportParametersForm(string strReportTitle, string strDateRangeTitle, DateRangeItem oSelected) : base(56259)
+		public ReportParametersForm(string strReportTitle, string strDateRangeTitle, DateRangeItem oSelected) : base((int)ReportViewerRes.HelpIDs.ParametersForm)
 		{
 			//
 			// Required for Windows Form Designer support

@@ -108,7 +108,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		/// Declares the main window.
 		/// </summary>
 		public ReportViewerForm()
-			: base( 135302 )
+			: base( (int)ReportViewerRes.HelpIDs.ReportViewerForm )
 		{
 			InitializeComponent();
 
@@ -1344,7 +1344,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		{
 			try
 			{
-				using (AboutBoxForm oAbout = new AboutBoxForm(135302))
+				using (AboutBoxForm oAbout = new AboutBoxForm((int)ReportViewerRes.HelpIDs.AboutBoxForm))
 				{
 					oAbout.ShowDialog();
 				}
