@@ -199,13 +199,13 @@ namespace VrsServer
 					} 
 					catch (ToolkitException t)
 					{
-						string ex = "<>";
+						string firstMessageArg = "<>";
 						if (t.MessageArgs.GetLength(0) > 0)
 						{
-							ex = t.MessageArgs[0].ToString();
+							firstMessageArg = t.MessageArgs[0].ToString();
 						}
 						m_log.WriteLine(String.Format("{3} : {4} : Classifier failed, pid={0}, exception message={1}, args={2}", 
-							serverPid, t.Message, ex, DateTime.Now.ToShortDateString(), DateTime.Now.ToShortTimeString()));
+							serverPid, t.Message, firstMessageArg, DateTime.Now.ToShortDateString(), DateTime.Now.ToShortTimeString()));
 						throw t;
 					}
 				}
