@@ -268,7 +268,7 @@ Public Class Memory
     Public Function ToInt32() As Integer
         ' In a 64-bit process, IntPtr.ToInt32 throws OverflowException for an address above the
         ' 32-bit range.
-        Return CType(hLocal, IntPtr).ToInt32
+        Return hLocal.ToInt32
     End Function
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
