@@ -82,11 +82,11 @@ namespace VRSInstallUtil
                     nExitCode = m_oProcess.ExitCode;
                 }
             }
-            catch (Exception eception)
+            catch (Exception oException)
             {
                 // The message and stack trace are joined with CRLF so the text can be shown as a
                 // multi-line block in a Windows dialog or log.
-                strError = string.Format("{0}\r\n{1}", eception.Message, eception.StackTrace);
+                strError = string.Format("{0}\r\n{1}", oException.Message, oException.StackTrace);
             }
 
             return nExitCode;
