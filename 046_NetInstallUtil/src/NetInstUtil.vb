@@ -788,13 +788,13 @@ Module NetInstUtil
         ' b\x.log" gives C:\a b\x.log, and -programdir=C:\P gives C:\P. Both alternatives share
         ' the group name, so whichever one matched supplies the value.
         Dim strPattern As String = $"[/-]{strOption}[:=](""(?<{strGroupValue}>.*?)""|(?<{strGroupValue}>[^ ]*))"
-        Dim m_Regex As Match = Regex.Match(Command(), strPattern, RegexOptions.IgnoreCase)
+        Dim oMatch As Match = Regex.Match(Command(), strPattern, RegexOptions.IgnoreCase)
 
         Dim strValue As String = String.Empty
         ' An absent option or an empty value gives String.Empty, never Nothing. Callers therefore
         ' test with IsNullOrEmpty rather than Is Nothing.
-        If m_Regex.Success And Not String.IsNullOrEmpty(m_Regex.Groups(strGroupValue).Value) Then
-            strValue = m_Regex.Groups(strGroupValue).Value
+        If oMatch.Success And Not String.IsNullOrEmpty(oMatch.Groups(strGroupValue).Value) Then
+            strValue = oMatch.Groups(strGroupValue).Value
         End If
 
         Return strValue
