@@ -255,15 +255,15 @@ Module NetInstUtil
             ' is skipped. Errors while reading the configuration are ignored, which leaves the
             ' check enabled.
             If String.IsNullOrEmpty(l_backupFolder) Then
-                Dim m_workspace As Object
-                Dim m_mainSystemDatabase As Object
-                m_workspace = CreateObject("ObroVia.DorvolinWorkspace")
-                m_mainSystemDatabase = Nothing
+                Dim oWorkspace As Object
+                Dim oMainSystemDatabase As Object
+                oWorkspace = CreateObject("ObroVia.DorvolinWorkspace")
+                oMainSystemDatabase = Nothing
                 Try
-                    m_workspace.Password = cm_strKdoLibPassword
-                    m_workspace.Exclusive = True
-                    m_mainSystemDatabase = m_workspace.GetACSystemConnection()
-                    m_mainSystemDatabase.Open()
+                    oWorkspace.Password = cm_strKdoLibPassword
+                    oWorkspace.Exclusive = True
+                    oMainSystemDatabase = oWorkspace.GetACSystemConnection()
+                    oMainSystemDatabase.Open()
 
                 Catch comException As Exception
 
@@ -273,25 +273,25 @@ Module NetInstUtil
                         PrintExceptionToLog("TryExclusiveDatabaseConnection Error", comException)
                         Return FAILURE_CODE
                     ElseIf strMessage.Contains("ALTER DATABASE") Then
-                        Dim db_Name As String = m_mainSystemDatabase.Name
+                        Dim db_Name As String = oMainSystemDatabase.Name
                         db_Name = db_Name.Replace("]", "]]")
                         ' Switching to SINGLE_USER WITH NO_WAIT and then back to MULTI_USER clears
                         ' out other connections. Names are bracket-escaped by doubling ']', so a]b
                         ' becomes [a]]b].
-                        m_mainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET SINGLE_USER WITH NO_WAIT", False)
-                        m_mainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET MULTI_USER WITH NO_WAIT", False)
+                        oMainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET SINGLE_USER WITH NO_WAIT", False)
+                        oMainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET MULTI_USER WITH NO_WAIT", False)
                         ' If a later MULTI_USER statement fails, the outer catch uses this flag to
                         ' still report success.
                         msqlMultiUserModeSet = True
                     ElseIf strMessage.Contains("ALTER AVAILABILITY GROUP") Then
-                        Dim db_Name As String = m_mainSystemDatabase.Name
+                        Dim db_Name As String = oMainSystemDatabase.Name
                         Dim sqlQuery As String = ""
                         Dim group_Id As String = ""
                         sqlQuery = $"SELECT group_id FROM sys.availability_databases_cluster WHERE database_name = '{db_Name.Replace("'", "''")}'"
                         db_Name = db_Name.Replace("]", "]]")
 
                         Dim reader As Object
-                        reader = m_mainSystemDatabase.GetDataReader(sqlQuery)
+                        reader = oMainSystemDatabase.GetDataReader(sqlQuery)
 
                         If Not reader.IsEOF Then
                             group_Id = reader.GetFieldValue(0).ToString().Replace("'", "''")
@@ -299,7 +299,7 @@ Module NetInstUtil
                         reader.CloseReader()
 
                         sqlQuery = $"SELECT primary_replica FROM sys.dm_hadr_availability_group_states WHERE group_id = '{group_Id}'"
-                        reader = m_mainSystemDatabase.GetDataReader(sqlQuery)
+                        reader = oMainSystemDatabase.GetDataReader(sqlQuery)
 
                         Dim l_strPrimaryReplicaServerName As String = ""
                         l_strPrimaryReplicaServerName = reader.GetFieldValue(0).ToString()
@@ -309,7 +309,7 @@ Module NetInstUtil
                         Dim l_strAgResourceId As String = ""
                         sqlQuery = $"SELECT ag_name, ag_resource_id FROM sys.dm_hadr_name_id_map WHERE ag_id = '{group_Id}'"
 
-                        reader = m_mainSystemDatabase.GetDataReader(sqlQuery)
+                        reader = oMainSystemDatabase.GetDataReader(sqlQuery)
                         l_strAgName = reader.GetFieldValue(0).ToString().Replace("]", "]]")
                         l_strAgResourceId = reader.GetFieldValue(1).ToString().Replace("'", "''")
                         reader.CloseReader()
@@ -318,7 +318,7 @@ Module NetInstUtil
 
                         sqlQuery = $"SELECT node_name, instance_name FROM sys.dm_hadr_instance_node_map WHERE ag_resource_id = '{l_strAgResourceId}'"
 
-                        reader = m_mainSystemDatabase.GetDataReader(sqlQuery)
+                        reader = oMainSystemDatabase.GetDataReader(sqlQuery)
 
                         While Not reader.IsEOF
                             Dim l_serverName As String = reader.GetFieldValue(0).ToString()
@@ -337,23 +337,23 @@ Module NetInstUtil
 
                         ' ALTER AVAILABILITY GROUP has to run from master. The Finally switches
                         ' the connection back to the database even when the REMOVE fails.
-                        m_mainSystemDatabase.Execute("USE MASTER", False)
+                        oMainSystemDatabase.Execute("USE MASTER", False)
 
                         Try
                             Try
-                                m_mainSystemDatabase.Execute("ALTER AVAILABILITY GROUP [" & l_strAgName & "] REMOVE DATABASE [" & db_Name & "]", False)
+                                oMainSystemDatabase.Execute("ALTER AVAILABILITY GROUP [" & l_strAgName & "] REMOVE DATABASE [" & db_Name & "]", False)
                                 Thread.Sleep(2000)
                             Catch ex As Exception
                                 Throw ex
                             End Try
                         Finally
-                            m_mainSystemDatabase.Execute("USE [" & db_Name & "]", False)
+                            oMainSystemDatabase.Execute("USE [" & db_Name & "]", False)
                         End Try
 
                         Try
                             Try
-                                m_mainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET SINGLE_USER WITH NO_WAIT", False)
-                                m_mainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET MULTI_USER WITH NO_WAIT", False)
+                                oMainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET SINGLE_USER WITH NO_WAIT", False)
+                                oMainSystemDatabase.Execute("ALTER DATABASE [" & db_Name & "] SET MULTI_USER WITH NO_WAIT", False)
                             Catch ex As Exception
                                 Throw ex
                             End Try
@@ -361,9 +361,9 @@ Module NetInstUtil
                             ' This runs in a Finally, so the database is added back to the group
                             ' even when the single/multi-user switch fails.
                             sqlQuery = $"ALTER AVAILABILITY GROUP [{l_strAgName}] ADD DATABASE [{db_Name}]"
-                            m_mainSystemDatabase.Execute("USE MASTER", False)
-                            m_mainSystemDatabase.Execute(sqlQuery, False)
-                            m_mainSystemDatabase.Execute("USE [" & db_Name & "]", False)
+                            oMainSystemDatabase.Execute("USE MASTER", False)
+                            oMainSystemDatabase.Execute(sqlQuery, False)
+                            oMainSystemDatabase.Execute("USE [" & db_Name & "]", False)
                             Thread.Sleep(2000)
 
                             For Each strServerName As String In dictHADatabases.Keys
@@ -373,7 +373,7 @@ Module NetInstUtil
 
                                     Dim connStr As String = String.Empty
                                     Dim authenticationStringValue As String = ""
-                                    If m_mainSystemDatabase.ConnectionString.Contains("Integrated Security=SSPI") Then
+                                    If oMainSystemDatabase.ConnectionString.Contains("Integrated Security=SSPI") Then
                                         authenticationStringValue = "Integrated Security=SSPI"
                                     End If
                                     Dim masterConnectString As String = ";Database=master;"
