@@ -1024,8 +1024,8 @@ Friend Class frmMain
             ' The buffer allocated when the WM_COPYDATA was re-posted is freed here, after
             ' ProcessMessage has read it.
             System.Runtime.InteropServices.Marshal.FreeHGlobal(msg.LParam)
-        ElseIf msg.Msg = 1045 Then
-            If (msg.LParam = New IntPtr(10)) Then
+        ElseIf msg.Msg = WM_CHECK_ACISTATUS Then
+            If (msg.LParam = New IntPtr(ACISTATUS_PROCESSERROR)) Then
                 TriggerACIRsaExit()
             Else
                 If IsChildProcess Then

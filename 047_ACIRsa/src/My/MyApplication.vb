@@ -368,7 +368,7 @@ Namespace My
             If oCachedFolderList IsNot Nothing Then
                 Dim logger As Galtarix.ACIClient.Logger = New Logger()
                 logger.LogFilePath = AscentInfo.ServerPath + "\\Logs"
-                logger.UserLogWriteString(20003, $"{My.Resources.WarningLogMessage} {My.Computer.Name}.")
+                logger.UserLogWriteString(absErrorRunRSAOnCentralSite, $"{My.Resources.WarningLogMessage} {My.Computer.Name}.")
 
                 ' /s or /silent hides only the dialog. The warning is still written to the server
                 ' log.
