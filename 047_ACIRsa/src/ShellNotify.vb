@@ -14,7 +14,7 @@ Public Class ShellNotify
     Public Sub New(ByVal hIcon As IntPtr, ByVal hWnd As IntPtr, ByVal toolTip As String)
         ' This is set before the structure is built, because the next line reads it through
         ' CallbackMessage.
-        m_callbackMessage = 512
+        m_callbackMessage = WM_MOUSEMOVE
         ' The pair of hWnd and uId 1 identifies this icon to every later modify and delete call.
         m_notifyIconData = New NotifyIconData(hWnd, 1, TrayConstants.NIF_MESSAGE Or TrayConstants.NIF_ICON Or TrayConstants.NIF_TIP, CallbackMessage, hIcon)
         m_toolTip = toolTip

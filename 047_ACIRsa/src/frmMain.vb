@@ -311,11 +311,11 @@ Friend Class frmMain
         MyBase.OnMouseMove(e)
 
         Select Case e.X
-            Case &H203 ' WM_LBUTTONDBLCLK
+            Case WM_LBUTTONDBLCLK
                 Me.Show()
                 SetStatus(m_serverConnect.GetLastAttemptStatus())
 
-            Case &H205 ' WM_RBUTTONUP
+            Case WM_RBUTTONUP
                 ' The form is brought to the foreground first so the context menu closes when the
                 ' user clicks elsewhere.
                 SetForegroundWindow(Me.Handle)
