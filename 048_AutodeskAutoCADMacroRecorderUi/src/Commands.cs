@@ -71,7 +71,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 		/// <summary>
 		/// Start an action recording
 		/// </summary>
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTRECORD", /*MSG0*/"ACTRECORD", CommandFlags.NoActionRecording, /*MSG0*/"ACTRECORD")]
+		[CommandMethod(kGroupName, /*MSG0*/"ACTRECORD", /*MSG0*/"ACTRECORD", CommandFlags.NoActionRecording, /*MSG0*/"ACTRECORD")]
 		public static void ACTRECORD()
 		{
 			// A disabled recorder refuses to start before any folder check or UI change happens.
@@ -136,7 +136,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 		/// <summary>
 		/// Stop an action recording
 		/// </summary>
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTSTOP", /*MSG0*/"ACTSTOP", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTSTOP")]
+		[CommandMethod(kGroupName, /*MSG0*/"ACTSTOP", /*MSG0*/"ACTSTOP", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTSTOP")]
 		public static void ACTSTOP()
 		{
 			IRecorderServices ars = RecorderServices.Instance();
@@ -184,7 +184,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 		/// <summary>
 		/// Stop an action recording
 		/// </summary>
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"-ACTSTOP", /*MSG0*/"-ACTSTOP", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"-ACTSTOP")]
+		[CommandMethod(kGroupName, /*MSG0*/"-ACTSTOP", /*MSG0*/"-ACTSTOP", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"-ACTSTOP")]
 		public static void DASHACTSTOP()
 		{
 			IRecorderServices ars = RecorderServices.Instance();
@@ -401,7 +401,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 			}
         }
 
-        [CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTUSERMESSAGE", /*MSG0*/"ACTUSERMESSAGE", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTUSERMESSAGE")]
+        [CommandMethod(kGroupName, /*MSG0*/"ACTUSERMESSAGE", /*MSG0*/"ACTUSERMESSAGE", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTUSERMESSAGE")]
 		public static void ACTUSERMESSAGE()
 		{
 			RecorderServices ars = RecorderServices.Instance();
@@ -430,7 +430,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 
 		}
 
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"-ACTUSERMESSAGE", /*MSG0*/"-ACTUSERMESSAGE", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"-ACTUSERMESSAGE")]
+		[CommandMethod(kGroupName, /*MSG0*/"-ACTUSERMESSAGE", /*MSG0*/"-ACTUSERMESSAGE", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"-ACTUSERMESSAGE")]
 		public static void DASHACTUSERMESSAGE()
 		{
 			RecorderServices ars = RecorderServices.Instance();
@@ -471,7 +471,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 		/// <summary>
 		/// Pause an action recording when next action is recorded, or pause an action playback on next node.
 		/// </summary>
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTUSERINPUT", /*MSG0*/"ACTUSERINPUT", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTUSERINPUT")]
+		[CommandMethod(kGroupName, /*MSG0*/"ACTUSERINPUT", /*MSG0*/"ACTUSERINPUT", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTUSERINPUT")]
 		public static void ACTUSERINPUT()
 		{
 			Document doc = Application.DocumentManager.MdiActiveDocument;
@@ -519,7 +519,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 		}
 
 
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTMANAGER", /*MSG0*/"ACTMANAGER", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTMANAGER")]
+		[CommandMethod(kGroupName, /*MSG0*/"ACTMANAGER", /*MSG0*/"ACTMANAGER", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTMANAGER")]
 		public static void ACTMANAGER()
 		{
 			MacroManagerDialog.ManageActionMacros();
@@ -528,7 +528,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 		/// <summary>
 		/// Record a location which repersents base point in current drawing view.
 		/// </summary>
-		[CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTBASEPOINT", /*MSG0*/"ACTBASEPOINT", CommandFlags.NoActionRecording, /*MSG0*/"ACTBASEPOINT")]
+		[CommandMethod(kGroupName, /*MSG0*/"ACTBASEPOINT", /*MSG0*/"ACTBASEPOINT", CommandFlags.NoActionRecording, /*MSG0*/"ACTBASEPOINT")]
 		public static void ACTBASEPOINT()
 		{
 			IRecorder recorder = RecorderServices.Instance().GetDocumentData().MacroRecorder;
@@ -812,7 +812,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
 			Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(message, items);
 		}
 
-        [CommandMethod(/*MSG0*/"ACMR", /*MSG0*/"ACTVIEWER", /*MSG0*/"ACTVIEWER", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTVIEWER")]
+        [CommandMethod(kGroupName, /*MSG0*/"ACTVIEWER", /*MSG0*/"ACTVIEWER", CommandFlags.Transparent | CommandFlags.NoActionRecording, /*MSG0*/"ACTVIEWER")]
         public static void ACTVIEWER()
         {
             RecorderModalessWindow.Instance().ToggleWindow();
