@@ -51,13 +51,13 @@ internal class BatchCatMth
 
 	private string m_strCatalogPath = "";
 
-	internal int Version => GetIntValue("Version");
+	internal int Version => GetIntValue(cm_strVersion);
 
-	internal string Server => GetStringValue("Server");
+	internal string Server => GetStringValue(cm_strServer);
 
-	internal string AscentCaptureServer => GetStringValue("AscentCaptureServer");
+	internal string AscentCaptureServer => GetStringValue(cm_strAscentCaptureServer);
 
-	internal string NetworkLibrary => GetStringValue("NetworkLibrary");
+	internal string NetworkLibrary => GetStringValue(cm_strNetworkLibrary);
 
 	internal string SystemAdminAccount
 	{
@@ -65,9 +65,9 @@ internal class BatchCatMth
 		{
 			if (IsAscentCaptureDatabaseType())
 			{
-				return "sa";
+				return cm_strDefaultSystemAdminAccount;
 			}
-			return GetStringValue("SystemAdminAccount", "sa");
+			return GetStringValue(cm_strSystemAdminAccount, cm_strDefaultSystemAdminAccount);
 		}
 	}
 
@@ -79,7 +79,7 @@ internal class BatchCatMth
 			if (!IsAscentCaptureDatabaseType())
 			{
 				string strDefault = "FakeDefaultPassword";
-				string stringValue = GetStringValue("SystemAdminPassword", strDefault);
+				string stringValue = GetStringValue(cm_strSystemAdminPassword, strDefault);
 				if (string.Compare(stringValue, strDefault, true) != 0)
 				{
 					result = EncodeString(stringValue);
@@ -89,32 +89,32 @@ internal class BatchCatMth
 		}
 	}
 
-	internal string LocalDataDirectory => GetStringValue("LocalDataDirectory");
+	internal string LocalDataDirectory => GetStringValue(cm_strLocalDataDirectory);
 
-	internal string AuthenticationType => GetStringValue("AuthenticationType", "SqlServer");
+	internal string AuthenticationType => GetStringValue(cm_strAuthenticationType, cm_strAuthenticationTypeSqlServer);
 
 	internal string FilePath => m_strFileName;
 
 	internal BatchCatMth(string strServerPath)
 	{
-		m_strCatalogPath = strServerPath + "\\BatchDB\\Catalog\\";
-		m_strFileName = Path.Combine(m_strCatalogPath, "BatchCat.mth");
+		m_strCatalogPath = strServerPath + cm_strCatalogSubPath;
+		m_strFileName = Path.Combine(m_strCatalogPath, cm_strMthFileName);
 		m_oINI = new INIFile(m_strFileName);
 	}
 
 	private bool IsAscentCaptureDatabaseType()
 	{
-		return string.Compare("SqlServer", GetStringValue("DatabaseType"), StringComparison.OrdinalIgnoreCase) != 0;
+		return string.Compare(cm_strDatabaseTypeSqlServer, GetStringValue(cm_strDatabaseType), StringComparison.OrdinalIgnoreCase) != 0;
 	}
 
 	private string GetStringValue(string strKey)
 	{
-		return m_oINI.GetSetting("BatchCat", strKey);
+		return m_oINI.GetSetting(cm_strSection, strKey);
 	}
 
 	private string GetStringValue(string strKey, string strDefault)
 	{
-		string strValue = m_oINI.GetSetting("BatchCat", strKey);
+		string strValue = m_oINI.GetSetting(cm_strSection, strKey);
 		if (strValue.Length == 0)
 		{
 			strValue = strDefault;
@@ -124,7 +124,7 @@ internal class BatchCatMth
 
 	private int GetIntValue(string strKey)
 	{
-		string strValue = m_oINI.GetSetting("BatchCat", strKey);
+		string strValue = m_oINI.GetSetting(cm_strSection, strKey);
 		if (strValue.Length > 0)
 		{
 			try
