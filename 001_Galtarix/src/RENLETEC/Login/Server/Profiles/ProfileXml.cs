@@ -41,6 +41,9 @@ namespace Galtarix.RENLETEC.Login.Server.Profiles
 				}
 				
 				m_oCatalog = oNewCatalog;
+				m_oModuleUniqueIdHash.Clear();
+				m_oBatchClassDataelementHash.Clear();
+				m_oRightIdHash.Clear();
 				
 				int batchClass = GetRightType("BatchDefID");
 				int process = GetRightType("Process");
