@@ -142,20 +142,23 @@ namespace Galtarix.RENLETEC.Login.Server.Profiles
 			/// </summary>
 			private void UpdateIfNeeded()
 			{
-				lock (this)
+				try
 				{
-					try
+					var updatedProfile = m_oUserTable.GetProfileInfoForUser(m_oUserProfileInfo.UserID);
+					if (updatedProfile != null)
 					{
-						var updatedProfile = m_oUserTable.GetProfileInfoForUser(m_oUserProfileInfo.UserID);
-						m_oUserProfileInfo =
-							(User) ((AutoSynchUserProfile) updatedProfile)
-								.GetUserProfileInfo();
+						lock (this)
+						{
+							m_oUserProfileInfo =
+								(User) ((AutoSynchUserProfile) updatedProfile)
+									.GetUserProfileInfo();
+						}
 					}
-					catch (DorvolinException)
-					{
-					}
-					// Oh well, keep going with this configuration on error.
 				}
+				catch (DorvolinException)
+				{
+				}
+				// Oh well, keep going with this configuration on error.
 			}
 
 			public virtual bool ValidateModule(string strModuleUniqueId)
