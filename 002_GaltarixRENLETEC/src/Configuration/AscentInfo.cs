@@ -807,6 +807,7 @@ namespace Galtarix.RENLETEC.Configuration
                             GetRegistrySetting(cm_strPreviousLanguageKey, string.Empty, !bUseHkeyCurrentUser));
                         if (!string.IsNullOrEmpty(strLanguage))
                         {
+                            RefreshLanguagesCache();
                             strLanguage = SelectBestLanguageFromPreviousLanguage(strLanguage);
                         }
                     }
@@ -814,7 +815,7 @@ namespace Galtarix.RENLETEC.Configuration
                     if (!string.IsNullOrEmpty(strLanguage))
                     {
                         // English needs no satellite folder or language file, so it is accepted
-                        // before the language cache is built.
+                        // without consulting the language cache.
                         if (("en".Equals(strLanguage, StringComparison.OrdinalIgnoreCase))
                             || ("en-US".Equals(strLanguage, StringComparison.OrdinalIgnoreCase)))
                         {
