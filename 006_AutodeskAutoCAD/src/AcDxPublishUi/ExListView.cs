@@ -167,7 +167,7 @@ public class ExListView : System.Windows.Forms.ListView {
 
 	protected struct NMHDR {
 		public IntPtr hwndFrom;
-		public int idFrom;
+		public IntPtr idFrom;
 		public int code;
 	}
 
@@ -871,9 +871,9 @@ protected override void WndProc (ref Message m) {
 			foreach ( int columnIndex in m_filteredColumns ) {
 					Rectangle rect;
 					GetColumnHeaderRect (columnIndex, out rect);
-					Graphics g = Graphics.FromHdc (m.WParam);
-					SolidBrush b = new SolidBrush (Color.Purple);
-					g.FillRectangle (b, rect);
+					using (Graphics g = Graphics.FromHdc (m.WParam))
+					using (SolidBrush b = new SolidBrush (Color.Purple))
+						g.FillRectangle (b, rect);
 			}
 		}
 		break;
