@@ -149,8 +149,7 @@ namespace Autodesk.AutoCAD.WebServices.Clients.RaaS {
         {
             get
             {
-                 string renderJpg = "jpeg";
-                 return RaaSEnumParser.ParseEnum(renderJpg, RaaSKernelType.Unknown);
+                 return RaaSEnumParser.ParseEnum(mRenderingKernel, RaaSKernelType.Unknown);
             }
             set
             {
