@@ -147,8 +147,23 @@ namespace Autodesk.AutoCAD.WebServices.CloudRender
             {
                 // The animation runs while any job is rendering or uploading, not just the job in
                 // this event.
-                UploadAnimationEnabled = mRenderJobManager.RenderJobs.FirstOrDefault(j =>
-                    j.Status == RenderJobStatus.Rendering || j.Status == RenderJobStatus.Uploading) != null;
+                Dispatcher buttonDispatcher = ComponentManager.InfoCenterToolBar.Dispatcher;
+                Action setAnimation = () =>
+                {
+                    if (mIsServiceActive)
+                    {
+                        UploadAnimationEnabled = mRenderJobManager.RenderJobs.FirstOrDefault(j =>
+                            j.Status == RenderJobStatus.Rendering || j.Status == RenderJobStatus.Uploading) != null;
+                    }
+                };
+                if (buttonDispatcher == null)
+                {
+                    setAnimation();
+                }
+                else
+                {
+                    buttonDispatcher.BeginInvoke(setAnimation);
+                }
             }
 
             PaletteMgr paletteManager = ComponentManager.InfoCenterPaletteManager;
