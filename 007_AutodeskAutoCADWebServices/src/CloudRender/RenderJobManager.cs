@@ -403,19 +403,28 @@ namespace Autodesk.AutoCAD.WebServices.CloudRender
 
             mPullingInProgress = true;
 
-            if (VerifyUserLoggedIn())
+            try
             {
-                // The list is copied first, because pulling can change statuses and so remove jobs
-                // from mRenderJobs.
-                var renderingJobs = mRenderJobs.Where(j => j.Status == RenderJobStatus.Rendering).ToList();
-
-                foreach (var job in renderingJobs)
+                if (VerifyUserLoggedIn())
                 {
-                    PullRenderJobStatus(job);
+                    // The list is copied first, because pulling can change statuses and so remove jobs
+                    // from mRenderJobs.
+                    List<RenderJob> renderingJobs;
+                    lock (mRenderJobs)
+                    {
+                        renderingJobs = mRenderJobs.Where(j => j.Status == RenderJobStatus.Rendering).ToList();
+                    }
+
+                    foreach (var job in renderingJobs)
+                    {
+                        PullRenderJobStatus(job);
+                    }
                 }
             }
-
-            mPullingInProgress = false;
+            finally
+            {
+                mPullingInProgress = false;
+            }
         }
 
         /// <summary>
