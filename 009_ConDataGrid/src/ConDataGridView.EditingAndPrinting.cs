@@ -177,8 +177,9 @@ namespace ConDataGrid {
             findBody, startPos, comparison);
         }
       } else {
-        if (cell.Value == null) return -1;
-        formatFoundStartPosition = cell.Value.ToString().IndexOf(
+        object formattedValue = cell.FormattedValue;
+        if (formattedValue == null) return -1;
+        formatFoundStartPosition = formattedValue.ToString().IndexOf(
           findBody, comparison);
       }
 

@@ -182,6 +182,23 @@ namespace ConDataGrid.Tests
         }
 
         [Fact]
+        public void FindSelectsTheMatchInTheTextThatTheColumnsFormatShows()
+        {
+            using (var host = new Host(6))
+            {
+                var view = host.View;
+                view.CellValueNeeded += (s, e) => { if (e.ColumnIndex == 1) e.Value = int.Parse(host.Rows[e.RowIndex, 1]); };
+                view.Columns[1].DefaultCellStyle.Format = "0000";
+                view.CurrentCell = view[1, 0];
+                Assert.Equal(Result.Find, view.FindNext("21", StringComparison.Ordinal, true));
+                Assert.Equal(3, view.CurrentCell.RowIndex);
+                var box = (DataGridViewTextBoxEditingControl)view.EditingControl;
+                Assert.Equal("0021", box.Text);
+                Assert.Equal("21", box.SelectedText);
+            }
+        }
+
+        [Fact]
         public void ReplaceIsRefusedOnAReadOnlyGridAndLeavesTheRows()
         {
             using (var host = new Host(3))
