@@ -57,6 +57,13 @@ namespace Autodesk.Windows.Interop
                     bitmap.CopyPixels(bitmap.PixelRect(), dstBmpData.Scan0, dstBmpData.Stride * dstBmpData.Height, dstBmpData.Stride);
 
                 dstBmp.SetResolution((Single)bitmap.DpiX, (Single)bitmap.DpiY);
+                if (bitmap.Palette != null)
+                {
+                    ColorPalette palette = dstBmp.Palette;
+                    for (int i = 0; i < bitmap.Palette.Colors.Count && i < palette.Entries.Length; i++)
+                        palette.Entries[i] = bitmap.Palette.Colors[i].ToSDColor();
+                    dstBmp.Palette = palette;
+                }
                 return dstBmp;
             }
             catch
