@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
@@ -64,13 +65,21 @@ internal static class AdaptiveBitmapDefault
     }
 
     /// <summary>
-    /// Bitmaps with alpha keep their format; any other format becomes Bgr32, which has no alpha.
+    /// Bitmaps with alpha become Bgra32; any other format becomes Bgr32, which has no alpha.
     /// </summary>
     public static BitmapSource? ConvertFormat(BitmapSource? source)
     {
         return source is null || source.Format == FormatA || source.Format == Format
             ? source
-            : new FormatConvertedBitmap(source, Format, null, 0);
+            : new FormatConvertedBitmap(source, HasAlpha(source) ? FormatA : Format, null, 0);
+    }
+
+    private static bool HasAlpha(BitmapSource source)
+    {
+        var format = source.Format;
+        return format == PixelFormats.Pbgra32 || format == PixelFormats.Rgba64 || format == PixelFormats.Prgba64
+            || format == PixelFormats.Rgba128Float || format == PixelFormats.Prgba128Float
+            || (source.Palette is { } palette && palette.Colors.Any(c => c.A < byte.MaxValue));
     }
 
     public static BitmapSource? ConvertFormatA(BitmapSource? source)
