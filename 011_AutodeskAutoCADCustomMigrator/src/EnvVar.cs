@@ -112,7 +112,8 @@ namespace Autodesk.AutoCAD.CustomMigrator
                 string sSubVal = Dict[sSubStr];
                 // An unknown name is left as it is, and the search restarts at its closing %,
                 // which may then open a new span.
-                if (sSubVal == null)
+                if (sSubVal == null ||
+                    sSubVal.IndexOf("%"+sSubStr+"%", StringComparison.OrdinalIgnoreCase) >= 0)
                 {
                     // Not found ... still continue
 					idx1 = sVal.IndexOf("%", idx1+1, StringComparison.Ordinal);

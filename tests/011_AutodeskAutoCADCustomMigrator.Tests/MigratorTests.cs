@@ -190,6 +190,16 @@ namespace CustomMigrator.Tests
         }
 
         [Fact]
+        public void ExpandingAVariableDefinedInTermsOfItselfEnds()
+        {
+            var vars = new EnvVar();
+            vars.Add("Lib", @"%Lib%\x", true);
+            var expand = System.Threading.Tasks.Task.Run(() => vars.Expand(@"%Lib%\y"));
+            Assert.True(expand.Wait(5000));
+            Assert.Equal(@"%Lib%\y", expand.Result);
+        }
+
+        [Fact]
         public void AMissingSourceFileIsReportedAndNothingMerged()
         {
             Write(m_root + "/new.lin", ";; new\n*DASHED,Dashed __ __\nA,.5,-.25\n");
