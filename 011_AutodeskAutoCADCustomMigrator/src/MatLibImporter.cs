@@ -240,12 +240,14 @@ namespace Autodesk.AutoCAD.CustomMigrator
                 }
             }
 
+            int removed = 0;
             for (int i = 0; i < sourceLib.DependencyFiles.Count; i++)
             {
-                string target = this.CopyFileToTargetLocation(sourceLib.DependencyFiles[i], result.ExtractedFiles[i], dependencyFileBackupFolder);
+                string target = this.CopyFileToTargetLocation(sourceLib.DependencyFiles[i], result.ExtractedFiles[i + removed], dependencyFileBackupFolder);
                 if (string.IsNullOrEmpty(target))
                 {
                     sourceLib.DependencyFiles.RemoveAt(i);
+                    removed++;
                     i--;
                     continue;
                 }
