@@ -32,7 +32,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
 			{
 				return false;
 			}
-			RegistryKey recurseKey = Registry.CurrentUser.CreateSubKey(NodeName);
+			RegistryKey recurseKey = Registry.CurrentUser.CreateSubKey(MigUtil.StripWOWFromCURegKey(NodeName));
 			if( recurseKey != null)
 			{
 				recurseKey.Close();
@@ -1062,7 +1062,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
                 if (string.IsNullOrEmpty(toPath))
                 {
                     // %FreeFolder%\\Plotters\\Plot Styles
-                    toPath = MigUtil.GetRoamableRootFolder(profileMigrator.SrcProdInfo.m_regRootKey) + "Plotters\\Plot Styles"; 
+                    toPath = MigUtil.GetRoamableRootFolder(profileMigrator.DestProdInfo.m_regRootKey) + "Plotters\\Plot Styles"; 
                 }
             }
             string defaultPath = "";
