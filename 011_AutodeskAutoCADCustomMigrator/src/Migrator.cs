@@ -222,6 +222,10 @@ namespace Autodesk.AutoCAD.CustomMigrator
         public static string GetDefaultProfile( string RootRegKey )
         {
             RegistryKey CU_ACADRegKey = Registry.CurrentUser.OpenSubKey(MigUtil.StripWOWFromCURegKey(RootRegKey) + "\\Profiles");
+            if (CU_ACADRegKey == null)
+            {
+                return string.Empty;
+            }
             // The default value of the Profiles key holds the current profile name. It is empty
             // when the value is unset.
             string profile = CU_ACADRegKey.GetValue("", string.Empty).ToString();
