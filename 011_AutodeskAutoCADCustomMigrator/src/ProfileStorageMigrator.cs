@@ -231,11 +231,11 @@ namespace Autodesk.AutoCAD.CustomMigrator
             XmlNode srcAcApDataNode = SrcParser.AcApDataSection;
             if (srcAcApDataNode != null)
             {
-                // A source without StartupInfo gives null, and the ImportNode call below then
-                // throws, which ends the whole migration in Migrate's catch.
+                // A source without StartupInfo gives null, and the step is then skipped,
+                // leaving the target's own StartupInfo as it is.
                 XmlNode srcStartUp = srcAcApDataNode.SelectSingleNode("StartupInfo");
                 XmlNode dstAcApDataNode = DstParser.GetAcApDataSection();
-                if (dstAcApDataNode == null)
+                if (srcStartUp == null || dstAcApDataNode == null)
                 {
                     // Without a target AcApData section the step is skipped, yet the completion
                     // message is still not logged.
@@ -267,11 +267,10 @@ namespace Autodesk.AutoCAD.CustomMigrator
             XmlNode srcAcApDataNode = SrcParser.AcApDataSection;
             if (srcAcApDataNode != null)
             {
-                // Same rule as StartupInfo: a missing source ToolsInfo node makes the import below
-                // throw.
+                // Same rule as StartupInfo: a missing source ToolsInfo node skips the step.
                 XmlNode srcToolsInfo = srcAcApDataNode.SelectSingleNode("ToolsInfo");
                 XmlNode dstAcApDataNode = DstParser.GetAcApDataSection();
-                if (dstAcApDataNode == null)
+                if (srcToolsInfo == null || dstAcApDataNode == null)
                 {
                     return;
                 }

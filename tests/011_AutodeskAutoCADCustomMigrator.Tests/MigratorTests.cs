@@ -231,5 +231,17 @@ namespace CustomMigrator.Tests
             Assert.Equal("old", migrated.AcApDataSection.SelectSingleNode("StartupInfo/@Start").Value);
             Assert.Equal("old", migrated.AcApDataSection.SelectSingleNode("ToolsInfo/@Tools").Value);
         }
+
+        [Fact]
+        public void AProfileStorageFileWithoutStartupAndToolsInfoIsMigrated()
+        {
+            Write(m_old + "Support/Profiles/Unnamed Profile/Profile.aws", "<Profile><Name>Unnamed Profile</Name><Description>mine</Description><StorageRoot>"
+                + "<ToolPaletteScheme Name=\"Mine\"/><AcApData><AdUiTools/></AcApData></StorageRoot></Profile>");
+            Assert.True(new ProfileStorageMigrator(m_log, SrcKey, DestKey, Unnamed).Migrate());
+            var migrated = new ProfileStorageFileParser(m_new + "Support/Profiles/Unnamed Profile/Profile.aws");
+            migrated.Parse();
+            Assert.Equal("mine", migrated.ProfileDescription);
+            Assert.Equal("new", migrated.AcApDataSection.SelectSingleNode("StartupInfo/@Start").Value);
+        }
     }
 }
