@@ -270,10 +270,10 @@ namespace Autodesk.AutoCAD.CustomMigrator
             string[] templateFileList = this.CreateFileList(path, "*");
             templateFileList = templateFileList == null ? new string[0] : templateFileList;
 
-            // Directory.GetDirectories throws if the expanded path does not exist, even though
-            // CreateFileList tolerated it. Only the immediate subfolders are searched for .dwt
-            // files.
-            foreach (string directory in Directory.GetDirectories(_prodInfo.EnvVars.Expand(path)))
+            // A missing expanded path has no subfolders to search, as CreateFileList tolerates it.
+            // Only the immediate subfolders are searched for .dwt files.
+            string expandedPath = _prodInfo.EnvVars.Expand(path);
+            foreach (string directory in Directory.Exists(expandedPath) ? Directory.GetDirectories(expandedPath) : new string[0])
             {
                 string[] resultList = this.CreateFileList(directory, "dwt");
                 resultList = resultList == null ? new string[0] : resultList;
