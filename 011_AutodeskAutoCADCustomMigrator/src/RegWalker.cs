@@ -31,6 +31,9 @@ namespace Autodesk.AutoCAD.CustomMigrator
             else
                 srcRegEntry = new MigrateRegEntry(_srcProd.m_regRootKey + node, _srcProd);
 
+            if (srcRegEntry == null)
+                return false;
+
             RegEntry destRegEntry;
 
             if (Caller.DestProdInfo.m_migrationType == ProductInfo.MigrationType.Machine)
