@@ -109,7 +109,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
     public class IdentityIniParser
     {
         [DllImport("kernel32.dll", EntryPoint = "GetPrivateProfileString", CharSet = CharSet.Auto)]
-        private static extern long GetPrivateProfileString(string section,
+        private static extern int GetPrivateProfileString(string section,
                                                         string key,
                                                         string defValue,
                                                         StringBuilder value,
@@ -551,6 +551,8 @@ namespace Autodesk.AutoCAD.CustomMigrator
         static public string GetAppInstallDir( string RootRegKey )
         {
             RegistryKey rKey = Registry.LocalMachine.OpenSubKey( RootRegKey );
+            if ( rKey == null )
+                return null;
 
             object setting = rKey.GetValue( "ACADLocation" );
             if ( setting == null )
