@@ -84,7 +84,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
                         // We need to get an instance, because any non-static
                         // analysis methods are calling base class methods 
                         // (from CustomItemAnalyzer)
-                        Activator.CreateInstance(type);
+                        object instance = Activator.CreateInstance(type);
                         
                         // Iterate through the return type, invoke the method we're searching
                         // for if it exists.
@@ -94,7 +94,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
                             // the argument count must match it.
                             if (method.Name == methodName)
                             {
-                                returnVal = method.Invoke(null, parameters);
+                                returnVal = method.Invoke(instance, parameters);
                                 methodCalled = true;
                                 break;
                             }
@@ -105,6 +105,18 @@ namespace Autodesk.AutoCAD.CustomMigrator
             catch (SystemException)
             {
                 // Once a call fails, the flag stays false for the rest of the run.
+                IsVerticalMigration = false;
+            }
+            catch (TargetInvocationException)
+            {
+                IsVerticalMigration = false;
+            }
+            catch (TargetParameterCountException)
+            {
+                IsVerticalMigration = false;
+            }
+            catch (TargetException)
+            {
                 IsVerticalMigration = false;
             }
 
