@@ -628,6 +628,8 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
         }
         private void mMainGrid_ColumnHeaderMouseClick(object sender, DataGridViewCellMouseEventArgs e)
         {
+            if (e.Button != MouseButtons.Left)
+                return;
             mFirstContextMenuSource = mLastContextMenuSource = mMainGrid.Columns[e.ColumnIndex].HeaderCell;
             sortColumnToolStripMenuItem_Click(null, null);
         }
