@@ -23,7 +23,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
         /// <summary>
         /// Colour index 7 is kept as one shared instance, returned by WhiteColor.
         /// </summary>
-        private static readonly Autodesk.AutoCAD.Colors.Color mWhiteColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByColor, (Int16)7);
+        private static readonly Autodesk.AutoCAD.Colors.Color mWhiteColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, (Int16)7);
 
         internal static System.Collections.ObjectModel.Collection<AcadColorWrapper> CommonColors 
         {
