@@ -65,6 +65,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             msColumnName = sColName;
             mnColumnType = ColumnType.Private;
             mbVisible = false;
+            mConstraint = new Constraint();
             mbInvertibleEnabled = true;
         }
 
