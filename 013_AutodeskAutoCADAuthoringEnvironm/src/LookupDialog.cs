@@ -900,6 +900,7 @@ internal class LookupDialog : System.Windows.Forms.Form
 			if ( !mLookupTable.Save(rowOrdering,inputs) )
 			{
 				// Couldn't save
+				e.Cancel = true;
 				return;
 			}
 
