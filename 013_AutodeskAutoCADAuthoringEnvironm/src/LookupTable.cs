@@ -347,7 +347,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                                     {
                                         // Only Int16 and Int32 are checked by parsing; values of
                                         // other types pass. An overflow throws OverflowException,
-                                        // which this catch does not handle.
+                                        // which is also reported as an invalid value.
                                         if (dt == DwgDataType.DwgInt16)
                                         {
                                             Convert.ToInt16(sVal);
@@ -358,6 +358,10 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                                         }
                                     }
                                     catch (FormatException)
+                                    {
+                                        status = ValidationError.InvalidValueInInput;
+                                    }
+                                    catch (OverflowException)
                                     {
                                         status = ValidationError.InvalidValueInInput;
                                     }

@@ -131,5 +131,33 @@ namespace AuthoringEnvironment.Tests
             Assert.Equal("0,3", selected);
             Assert.Equal("800|40 / 900|50 / 1000|60 / 1100|40 / | / Unmatched| / | => Narrow / Standard / Wide / Again /  / Custom / Allow reverse lookup", second);
         }
+
+        [Fact]
+        public void AuditReportsAnIntegerTooLargeForItsInputColumn()
+        {
+            string block = Path.GetTempFileName(), audit = null;
+            File.WriteAllText(block, "PARAM 1 USER Count\nPROP 1 Count Value INT32 0 3\nPARAM 3 LOOKUP Size\nPROP 3 Lookup Lookup TEXT 0 Few\n"
+                + "LOOKUP 4 60 Lookup1\nLOOKUPCOL 4 1 Value IN\nLOOKUPCOL 4 3 Lookup OUT Custom\nLOOKUPROW 4 3|Few\n");
+            var run = Run(new[] { "(bedit \"" + block + "\")", "BLOOKUPTABLE" }, "60\n", f =>
+            {
+                Set(Find<DataGridView>(f, "InputGrid"), 0, 0, "99999999999");
+                try
+                {
+                    Find<Button>(f, "AuditBtn").PerformClick();
+                }
+                finally
+                {
+                    // Closed in any case, so that an audit that throws leaves no dialog open for the next test.
+                    Find<Button>(f, "CancelBtn").PerformClick();
+                }
+            }, f =>
+            {
+                audit = MessageText(f);
+                f.Close();
+            });
+            File.Delete(block);
+            Assert.Equal(0, run.unused);
+            Assert.Equal("A value of the input properties is not valid.", audit);
+        }
     }
 }
