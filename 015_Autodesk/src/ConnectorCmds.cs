@@ -170,7 +170,8 @@ public class ConnectorCmds : IExtensionApplication
             //Calculate the angle between the Z axis and the center point, then rotate the Block.
             Vector3d vectorPT = dirPTRst.Value.GetVectorTo(refPTRst.Value);
             double angle = vectorPT.GetAngleTo(Vector3d.ZAxis);
-            blkRef.TransformBy(Matrix3d.Rotation(angle, vectorPT.GetPerpendicularVector(), Point3d.Origin));
+            Vector3d axis = vectorPT.X == 0 && vectorPT.Y == 0 ? vectorPT.GetPerpendicularVector() : Vector3d.ZAxis.CrossProduct(vectorPT);
+            blkRef.TransformBy(Matrix3d.Rotation(angle, axis, Point3d.Origin));
             blkRef.Position = pkPTRst.Value;
 
             //Attatched to the target block
@@ -321,7 +322,8 @@ public class ConnectorCmds : IExtensionApplication
 
             Vector3d vectorPT = dirPTRst.Value.GetVectorTo(refPTRst.Value);
             double angle = vectorPT.GetAngleTo(Vector3d.ZAxis);
-            blkRef.TransformBy(Matrix3d.Rotation(angle, vectorPT.GetPerpendicularVector(), Point3d.Origin));
+            Vector3d axis = vectorPT.X == 0 && vectorPT.Y == 0 ? vectorPT.GetPerpendicularVector() : Vector3d.ZAxis.CrossProduct(vectorPT);
+            blkRef.TransformBy(Matrix3d.Rotation(angle, axis, Point3d.Origin));
 
             blkRef.Position = pos;
 

@@ -171,6 +171,13 @@ namespace ConnectionPoint.Tests
         }
 
         [Fact]
+        public void ChangeTurnsTheConnectionPointToANearlyUprightDirection()
+        {
+            var (_, drawing) = Run(Plant, new[] { Cmd }, "Change\n50\n0,0,0\n1,0,100\n");
+            Assert.Equal("10,0,0 0.01,0,0.99995", Placement(drawing, "50"));
+        }
+
+        [Fact]
         public void ConnectGivesBothTheSameGuidAndDisconnectGivesANewOne()
         {
             var (output, drawing) = Run(Plant, new[] { Cmd, Cmd, Cmd }, "Connect\n51\n50\nList\n51\nDisconnect\n50\n");
