@@ -97,7 +97,7 @@ namespace Dalrifen.PDFL {
     }
 
     /// <summary>
-    /// The getter wraps what getitem returns in a wrapper created as owning. CopyTo reads through
+    /// The getter wraps what getitem returns in a wrapper that does not own it. CopyTo reads through
     /// getitemcopy instead.
     /// </summary>
     public ColorConvertActions this[int index] {
@@ -211,7 +211,7 @@ namespace Dalrifen.PDFL {
     }
 
     private ColorConvertActions getitem(int index) {
-      ColorConvertActions ret = new ColorConvertActions(PDFLPINVOKE.ColorConvertActionsVector_getitem(swigCPtr, index), true);
+      ColorConvertActions ret = new ColorConvertActions(PDFLPINVOKE.ColorConvertActionsVector_getitem(swigCPtr, index), false);
       if (PDFLPINVOKE.SWIGPendingException.Pending) throw PDFLPINVOKE.SWIGPendingException.Retrieve();
       return ret;
     }

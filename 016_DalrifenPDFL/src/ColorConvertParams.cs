@@ -143,11 +143,13 @@ public class ColorConvertParams : global::System.IDisposable {
       }
 
       // This wrapper owns the native vector and frees it when the using block ends. The items are
-      // therefore enumerated into a new List first, and the returned list is separate from this
-      // object.
+      // therefore copied (CopyTo gives owning copies) into a new List first, and the returned list
+      // is separate from this object.
       using (var sequence = new ColorConvertActionsVector(ptr, true)) {
         if (PDFLPINVOKE.SWIGPendingException.Pending) throw PDFLPINVOKE.SWIGPendingException.Retrieve();
-        return new List<Dalrifen.PDFL.ColorConvertActions>(sequence);
+        var items = new Dalrifen.PDFL.ColorConvertActions[sequence.Count];
+        sequence.CopyTo(items);
+        return new List<Dalrifen.PDFL.ColorConvertActions>(items);
       }
     } 
   }
