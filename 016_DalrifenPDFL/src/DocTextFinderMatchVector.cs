@@ -198,7 +198,7 @@ internal class DocTextFinderMatchVector : IDisposable, IEnumerable<DocTextFinder
   }
 
   private DocTextFinderMatch getitem(int index) {
-    DocTextFinderMatch ret = new DocTextFinderMatch(PDFLPINVOKE.DocTextFinderMatchVector_getitem(swigCPtr, index), true);
+    DocTextFinderMatch ret = new DocTextFinderMatch(PDFLPINVOKE.DocTextFinderMatchVector_getitem(swigCPtr, index), false);
     if (PDFLPINVOKE.SWIGPendingException.Pending) throw PDFLPINVOKE.SWIGPendingException.Retrieve();
     return ret;
   }
