@@ -200,7 +200,7 @@ public partial class Document : IDisposable {
       swigCMemOwn = false;
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }
