@@ -82,8 +82,8 @@ public partial class DrawParams : IDisposable {
       swigCMemOwn = false;
       return;
     }
-    // The copied HandleRef still names rhs as its wrapper object.
-    swigCPtr = rhs.swigCPtr;
+    // The new HandleRef names this wrapper, so this object stays alive during native calls.
+    swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }
