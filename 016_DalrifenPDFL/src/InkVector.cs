@@ -271,7 +271,7 @@ public InkVector(IEnumerable<Ink> c) : this() {
   }
 
   private Ink getitem(int index) {
-    Ink ret = new Ink(PDFLPINVOKE.InkVector_getitem(swigCPtr, index), true);
+    Ink ret = new Ink(PDFLPINVOKE.InkVector_getitem(swigCPtr, index), false);
     if (PDFLPINVOKE.SWIGPendingException.Pending) throw PDFLPINVOKE.SWIGPendingException.Retrieve();
     return ret;
   }
