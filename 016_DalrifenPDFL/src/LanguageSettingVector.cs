@@ -89,7 +89,7 @@ internal class LanguageSettingVector : IDisposable, IEnumerable<LanguageSetting>
   }
 
   /// <summary>
-  /// Each get wraps the native element in a new LanguageSetting created as owning. Set passes the
+  /// Each get wraps the native element in a new LanguageSetting created as non-owning. Set passes the
   /// element's pointer, or zero for null.
   /// </summary>
   public LanguageSetting this[int index]  {
@@ -286,7 +286,7 @@ internal class LanguageSettingVector : IDisposable, IEnumerable<LanguageSetting>
   }
 
   private LanguageSetting getitem(int index) {
-    LanguageSetting ret = new LanguageSetting(PDFLPINVOKE.LanguageSettingVector_getitem(swigCPtr, index), true);
+    LanguageSetting ret = new LanguageSetting(PDFLPINVOKE.LanguageSettingVector_getitem(swigCPtr, index), false);
     if (PDFLPINVOKE.SWIGPendingException.Pending) throw PDFLPINVOKE.SWIGPendingException.Retrieve();
     return ret;
   }
