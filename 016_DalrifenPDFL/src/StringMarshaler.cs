@@ -11,6 +11,7 @@ namespace Dalrifen.PDFL {
     [System.ThreadStatic]
     static StringMarshaler static_instance = null;
     private bool ManagedToNativeOwned = false;
+    private System.Collections.Generic.HashSet<System.IntPtr> ownedBuffers = new System.Collections.Generic.HashSet<System.IntPtr>();
 
     public System.IntPtr MarshalManagedToNative(object managedObj)
     {
@@ -56,6 +57,7 @@ namespace Dalrifen.PDFL {
 
       // Tells CleanUpNativeData that this buffer came from AllocHGlobal and must be freed.
       static_instance.ManagedToNativeOwned = true;
+      static_instance.ownedBuffers.Add(mem);
 
       return mem;
     }
@@ -105,10 +107,10 @@ namespace Dalrifen.PDFL {
     {
       // Frees only buffers that MarshalManagedToNative allocated. Native-to-managed buffers were
       // already freed above.
-      if (static_instance != null && static_instance.ManagedToNativeOwned)
+      if (static_instance != null && static_instance.ManagedToNativeOwned && static_instance.ownedBuffers.Remove(pNativeData))
       {
         System.Runtime.InteropServices.Marshal.FreeHGlobal(pNativeData);
-        static_instance.ManagedToNativeOwned = false;
+        static_instance.ManagedToNativeOwned = static_instance.ownedBuffers.Count > 0;
       }
     }
 

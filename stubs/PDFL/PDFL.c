@@ -27,9 +27,7 @@ FACTORY_TYPES
 typedef void (*exception_fn)(int code, wchar_t *message);
 static exception_fn raise_fn;
 void SWIGRegisterLibraryExceptionCallback_PDFL(exception_fn f) { raise_fn = f; }
-/* Strings handed back are not freed here: the wrapper's string marshaler frees a returned string
-   itself (FreeHGlobal, which is free under Mono) when the same call passed it a string argument,
-   and a second free would corrupt the heap. Otherwise the string is left. */
+/* Strings handed back are left, not freed: the stand-in lets them leak. */
 void SWIGFreeMallocdData_PDFL(void *p) { (void)p; }
 
 enum { ERR_OPEN = 1, ERR_FORMAT = 2, ERR_RANGE = 3, ERR_PASSWORD = 4, ERR_SAVE = 5 };
