@@ -19,6 +19,7 @@ public class DasClientContext: IDasClientContext, IDisposable
     /// </summary>
     private ConcurrentDictionary<string, DasWorkItem> WorkItemDict = new ConcurrentDictionary<string, DasWorkItem>();
     private ConcurrentQueue<DasResponse> MessageQueue = new ConcurrentQueue<DasResponse>();
+    private readonly object PollingLock = new object();
     public DasClientContext()
     {
         DasClientHost.Instance.RegisterNotifier(Push);
@@ -99,6 +100,12 @@ public class DasClientContext: IDasClientContext, IDisposable
         // The context must be a DasClientContext, or the cast throws.
         DasClientContext clientContext = (DasClientContext)(object)context;
 
+        // Only one Polling call drains the queue at a time; an overlapping call leaves it to the
+        // running one and later ticks.
+        if (!System.Threading.Monitor.TryEnter(clientContext.PollingLock))
+            return;
+        try
+        {
         while (!clientContext.MessageQueue.IsEmpty)
         {
             DasResponse? resp;
@@ -151,6 +158,11 @@ public class DasClientContext: IDasClientContext, IDisposable
                 }                
             }
 
+        }
+        }
+        finally
+        {
+            System.Threading.Monitor.Exit(clientContext.PollingLock);
         }
 
     }
