@@ -43,7 +43,7 @@ namespace DasClientLibrary.Tests
         {
             string dir = args[0];
             if (args.Length > 1)
-                return Native(dir);
+                return args[1] == "native" ? Native(dir) : Restart(dir);
             DasClientHost.Instance.RegisterNotifier((id, status, res) => Console.WriteLine($"{id} notified {status}"));
             var context = new DasClientContext { PollingStategy = new Poll() };
             var a = new Drawing("a", Path.Combine(dir, "a.dwg"), Path.Combine(dir, "a"));
@@ -55,6 +55,21 @@ namespace DasClientLibrary.Tests
             context.CancelWorkItem(c);
             bool done = a.Done.Wait(TimeSpan.FromSeconds(60)) & b.Done.Wait(TimeSpan.FromSeconds(60));
             Thread.Sleep(500);
+            Console.WriteLine(done ? "done" : "timed out");
+            Console.Out.Flush();
+            Environment.Exit(done ? 0 : 1);
+            return 0;
+        }
+
+        /// <summary>Caller DIR restart: the engine ends while a.dwg runs; a goes to a new engine and completes.</summary>
+        static int Restart(string dir)
+        {
+            var context = new DasClientContext { PollingStategy = new Poll() };
+            var a = new Drawing("a", Path.Combine(dir, "a.dwg"), Path.Combine(dir, "a"));
+            context.SubmitWorkItem(a);
+            a.Pending.Wait(TimeSpan.FromSeconds(60));
+            DasLocalLauncherLib.DasLocalLauncher.Instance.DasLocalProcess().Kill();
+            bool done = a.Done.Wait(TimeSpan.FromSeconds(60));
             Console.WriteLine(done ? "done" : "timed out");
             Console.Out.Flush();
             Environment.Exit(done ? 0 : 1);

@@ -105,6 +105,15 @@ namespace DasClientLibrary.Tests
             Assert.False(File.Exists(Path.Combine(dir, "n2.pdf")));
         }
 
+        [Fact]
+        public void AnItemWhoseEngineEndsIsSentAgainToANewEngine()
+        {
+            var (output, dir) = RunCaller("restart");
+            Assert.Equal(2, Regex.Matches(output, "^a OnPending", RegexOptions.Multiline).Count);
+            Assert.Contains("a OnComplete", output);
+            Assert.Equal("drawing a", File.ReadAllText(Path.Combine(dir, "a.pdf")));
+        }
+
         class Limited : DasLocalWorkItem
         {
             public override int Timeout() => 90;

@@ -23,6 +23,7 @@ namespace DasClientLibrary
     internal class DasLocalServiceProvider : DasServiceProvider
     {
         private readonly object WSClientLock = new();
+        private readonly object LaunchLock = new();
 
         private System.Timers.Timer ScheduleTimer = new System.Timers.Timer(200);
         /// <summary>
@@ -93,6 +94,7 @@ namespace DasClientLibrary
                 string engineRootPath = GetEngineRootPath();
                 // The engine is launched only when no process exists yet or the previous one has
                 // exited. Url and ApiKey are then replaced by the launch result.
+                lock (LaunchLock)
                 if (DasLocalProcess == null || DasLocalProcess.HasExited)
                 {
                     DasLocalConfiguration config = new DasLocalConfiguration();
@@ -147,7 +149,7 @@ namespace DasClientLibrary
                 });
 
                 // Returning true makes the receive loop close this connection.
-                await StartReceivingAsync(client, (string conversationId, WorkItemStatus status, string res) =>
+                Task receiving = StartReceivingAsync(client, (string conversationId, WorkItemStatus status, string res) =>
                 {
                     Logger.Log($"{DateTime.Now}: recieve res-{res}\n");
                     if (WorkItemQueue.TryGetValue(conversationId, out DasWorkItem dwi))
@@ -180,6 +182,17 @@ namespace DasClientLibrary
                     }
                     return completed;
                 });
+                try
+                {
+                    await receiving;
+                }
+                catch (WebSocketException)
+                {
+                    // Unfinished items of a lost connection go back to eNotSubmitted so the next
+                    // tick retries them, launching the engine again if it has exited.
+                    notSubmittedWorkItems.Where(i => !(i.Value.Status == WorkItemStatus.eSuccess || i.Value.Status == WorkItemStatus.eFailedInstructions || i.Value.Status == WorkItemStatus.eCancelled)).ToList().ForEach(i => i.Value.Status = WorkItemStatus.eNotSubmitted);
+                    throw;
+                }
             }
         }
 
@@ -259,7 +272,14 @@ namespace DasClientLibrary
                 lock (WSClientLock)
                 {
                     if (WSClient.State != WebSocketState.Open)
+                    {
+                        if (WSClient.State != WebSocketState.None)
+                        {
+                            WSClient.Dispose();
+                            WSClient = new();
+                        }
                         WSClient.ConnectAsync(new Uri(Url), CancellationToken.None).Wait();
+                    }
                 }
                 WSClient.SendAsync(buffer, WebSocketMessageType.Text, true, CancellationToken.None).Wait();
                 WorkItemQueue.TryRemove(wi.ConversationId, out _);
