@@ -117,7 +117,16 @@ namespace DasClientLibrary
                     config.MaxWorkingSetRate = hasMaxWorkingSet ? maxWorkingSet : config.MaxWorkingSetRate;
                     Logger.Log($"{DateTime.Now}: Das.Local startup config: {config.MaxParallelism},{config.JobTimeout},{config.IdleTimeout},{config.MaxCpuRate},{config.MaxWorkingSetRate}\n");
 
-                    (Url, ApiKey, DasLocalProcess) = DasLocalLauncher.Instance.Launch(engineRootPath, config, null);
+                    try
+                    {
+                        (Url, ApiKey, DasLocalProcess) = DasLocalLauncher.Instance.Launch(engineRootPath, config, null);
+                    }
+                    catch
+                    {
+                        // A failed launch leaves the items to the next tick, as a failed connect does.
+                        notSubmittedWorkItems.ForEach(i => i.Value.Status = WorkItemStatus.eNotSubmitted);
+                        throw;
+                    }
                 }
                 Uri uri = new Uri(Url);
                 Logger.Log($"{DateTime.Now}: connect url-{uri}\n");

@@ -398,13 +398,19 @@ public class DasLocalLauncher
                 // Each new service gets a fresh random key. It is passed on the command line and
                 // handed back to the caller.
                 mApiKey = $"{System.Guid.NewGuid()}";
+                mDasLocalProcess = null;
                 // Returns once something listens on mPort. If nothing does within about 20 s, it
                 // throws and the catch below takes over.
-                createDasLocalProcess(engineFolder, config, envVars);
+                if (!createDasLocalProcess(engineFolder, config, envVars))
+                {
+                    throw new Exception("Das.Local process cannot be started");
+                }
                 return (Url(), ApiKey(), DasLocalProcess());
             }
             catch (Exception)
             {
+                mDasLocalProcess?.Kill();
+                throw;
             }
             finally
             {
@@ -412,8 +418,8 @@ public class DasLocalLauncher
             }
         }
 
-        // Reached only after an exception in the locked block. The tuple reflects the fields as
-        // they were left.
+        // Not reached, since every path in the locked block returns or throws. The tuple reflects
+        // the fields as they were left.
         return (Url(), ApiKey(), DasLocalProcess());
     }
 
