@@ -93,9 +93,15 @@ namespace Galtarix.Licensing.DataReport
             {
                 // Writes a final report of usage since the last cycle before the worker is
                 // disposed. If no cycle has run yet, every Usage in it is 0.
-                _instance.LogUsages(StopEvent);
-                _instance.Dispose();
-                _instance = null;
+                try
+                {
+                    _instance.LogUsages(StopEvent);
+                }
+                finally
+                {
+                    _instance.Dispose();
+                    _instance = null;
+                }
             }
         }
 
