@@ -815,6 +815,7 @@ namespace Autodesk.AutoCAD.ScaleList
 						{
 							commonScales.Add(addStr, sd);
 						}
+						deleteScales.Remove(addStr);
 						if (!addScales.Contains(addStr))
 						{
 							addScales.Add(addStr);
@@ -917,7 +918,7 @@ namespace Autodesk.AutoCAD.ScaleList
 
 		private void OkButton_Click(object sender, System.EventArgs e)
 		{
-			// Additions run before deletions, so a scale both added and deleted in one session
+			// Additions run before deletions, so a scale added and then deleted in one session
 			// ends up removed wherever the object keeps at least one other scale. The OK button's
 			// DialogResult closes the form after this handler.
 			AddScalesToObjectsInSelectionSet();

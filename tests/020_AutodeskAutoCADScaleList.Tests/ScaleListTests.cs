@@ -166,6 +166,23 @@ namespace ScaleList.Tests
         }
 
         [Fact]
+        public void ObjectScaleKeepsAScaleThatIsDeletedAndAddedBack()
+        {
+            var (_, drawing) = Run("OBJECTSCALE", "2A\n", f =>
+            {
+                Select(f, "ObjectScalesListBox", "1:100");
+                Click(f, "DeleteScaleButton");
+                Click(f, "AddScaleButton");
+                Click(f, "OK");
+            }, add =>
+            {
+                Select(add, "AddObjectScalesListBox", "1:100");
+                Click(add, "OK");
+            });
+            Assert.Equal(new[] { "1:50", "1:100" }, ScalesOf(drawing, "2A"));
+        }
+
+        [Fact]
         public void ObjectScaleOnAnObjectThatIsNotAnnotativeSaysSo()
         {
             var (_, drawing) = Run("OBJECTSCALE", "2C\n", Answer("OK"));   // the message box, and no dialog
