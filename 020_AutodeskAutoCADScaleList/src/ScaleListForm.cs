@@ -1292,7 +1292,7 @@ public class ScaleListForm : Autodesk.Windows.Palettes.Highlight.HighlightableFo
     {
         editIndex = ScaleListBox.SelectedIndex;
         // With no selection, nothing is edited and the static editIndex is left at -1.
-        if (editIndex != -1)
+        if (editIndex != -1 && !IsXrefScale(mScaleStrList[editIndex]))
         {
             Rectangle rect = ScaleListBox.GetItemRectangle(editIndex);
             iptextBox.BeginEdit(rect, ScaleListBox.Items[editIndex].ToString());
