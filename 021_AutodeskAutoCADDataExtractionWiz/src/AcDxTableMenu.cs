@@ -233,6 +233,8 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
             // Lock the document
             DocumentLock lock_1 = doc.LockDocument();
 
+            try
+            {
             using (lock_1)
             {
                 try
@@ -410,10 +412,13 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     // do nothing
                 }
             }
-
-            // End undoable operation
-            Autodesk.AutoCAD.Internal.Utils.WriteUndoBoundary(
-                tableId.Database, Autodesk.AutoCAD.Internal.UndoBoundaryEnum.Mark, commandName);
+            }
+            finally
+            {
+                // End undoable operation
+                Autodesk.AutoCAD.Internal.Utils.WriteUndoBoundary(
+                    tableId.Database, Autodesk.AutoCAD.Internal.UndoBoundaryEnum.Mark, commandName);
+            }
         }
     #endregion
     }
