@@ -295,13 +295,9 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
         {
             try
             {
-                // These flags are reset on every Next. The create-without-template branch is the
+                // These flags are reset whenever the setup block runs. The create-without-template branch is the
                 // only one that sets the select-all flags back to true and clears IsUsingTemplate.
                 wizardManager.Dirty = true;
-                wizardManager.DataExtractionManager.WizardData.IsUsingTemplate = true;
-                wizardManager.DataExtractionManager.WizardData.IsCreateDxeFile = true;
-                wizardManager.DataExtractionManager.WizardData.ObjectPanelData.SelectAllType = false;
-                wizardManager.DataExtractionManager.WizardData.PropertyPanelData.SelectAllProperty = false;
 
                 // The whole setup block runs only when the choice on this page differs from what
                 // was last committed, or when no extraction file name is known yet. Otherwise the
@@ -309,6 +305,10 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 // again.
                 if (IsDirty() || "" == this.m_strDxFileName || null == this.m_strDxFileName)
                 {
+                    wizardManager.DataExtractionManager.WizardData.IsUsingTemplate = true;
+                    wizardManager.DataExtractionManager.WizardData.IsCreateDxeFile = true;
+                    wizardManager.DataExtractionManager.WizardData.ObjectPanelData.SelectAllType = false;
+                    wizardManager.DataExtractionManager.WizardData.PropertyPanelData.SelectAllProperty = false;
                     if (createButton.Checked)
                     {
                         if (templateCheckBox.Checked)
@@ -323,6 +323,8 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                             wizardManager.DataExtractionManager.WizardData.ObjectPanelData.SelectAllType = true;
                             wizardManager.DataExtractionManager.WizardData.PropertyPanelData.SelectAllProperty = true;
                         }
+                        if (!this._beginData.IsCreate)
+                            this.m_strDxFileName = "";
                         // The save dialog is shown only while no file name is held. After a
                         // successful open, the name is kept, so a later Next with a different
                         // template reuses the same target file without asking again.

@@ -306,6 +306,40 @@ namespace DataExtractionWizard.Tests
         }
 
         [Fact]
+        public void NewExtractionAfterGoingBackFromAnEditAsksForItsOwnFile()
+        {
+            string edited = Template("doors.dxex");
+            string before = File.ReadAllText(edited);
+            string dialog = null;
+            Action<Form> wizard = f =>
+            {
+                Named<RadioButton>(f, "editButton").Checked = true;
+                Named<Button>(f, "editBrowseButton").PerformClick();
+                Button(f, "Next >").PerformClick();
+                Button(f, "< Back").PerformClick();
+                Named<RadioButton>(f, "createButton").Checked = true;
+                Button(f, "Next >").PerformClick();
+                Button(f, "Cancel").PerformClick();
+            };
+            Action<Form> save = f =>
+            {
+                dialog = f.Text;
+                if (dialog == "Save Data Extraction As")
+                    SaveAs(Path.Combine(work, "new.dxex"))(f);
+                else
+                    Click("Yes")(f);
+            };
+
+            var run = HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "", false,
+                wizard, Open(edited), save, Click("Yes"));
+
+            // The new extraction is saved under a name of its own; the edited template stays as it was.
+            Assert.Equal(0, run.unused);
+            Assert.Equal("Save Data Extraction As", dialog);
+            Assert.Equal(before, File.ReadAllText(edited));
+        }
+
+        [Fact]
         public void EditOfAnExtractionTableUpdatesItThroughItsTemplate()
         {
             string drawing = Path.Combine(work, "placed.dwg");
