@@ -263,7 +263,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                 if (File.Exists(filename))
                 {
-                    // The overwrite prompt appears only for typed names. Browsed names skip it
+                    // The overwrite prompt appears only for typed or auto-filled names. Browsed names skip it
                     // because the save dialog already chose the target.
                     if (m_filenameWasTyped && MessageBox.Show(string.Format(LocalResources.GetString("FileAlreadyExistsWarning"), filename), LocalResources.GetString("Export"), 
                         MessageBoxButtons.YesNo, MessageBoxIcon.Warning) == DialogResult.No)
@@ -408,6 +408,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     filename = Path.ChangeExtension(filename, ExportExtension[(int)AdoOutput.OutputType.EXCEL]);
                     filename = AddDirectoryIfNeeded(filename);
                     fileNameTextBox.Text = filename;
+                    m_filenameWasTyped = true; // Auto-filled name was not chosen in a save dialog, so prompt if it exists
                 }
             }
 
