@@ -164,7 +164,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                     strFileName = pStringRes2.StringResult;
 
                     if (strFileName.Length == 0)
-                        continue;
+                        strFileName = defaultName;
 
                     // "~" opens the save dialog; cancelling it ends the command.
                     if (strFileName == "~")
