@@ -952,7 +952,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 	
 	                    // We can't export to some file types if the table name is not explicitly set.
 						mWizardData.AcDbTable.TableName = "Summary";
-	                    dataSet.Tables.Add(mWizardData.AcDbTable);
+	                    dataSet.Tables.Add(mWizardData.AcDbTable.Copy());
 	
 	                    string filename = mWizardData.OutputPanelData.OutputFileName;
                         bool bExport = true;
