@@ -332,8 +332,8 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
             foreach (DataRow row in this.m_objectTable.Rows)
             {
-                string strObject = row[objectId] as string;
-                // The lookup key here is the Object column. A row whose Object cell is not a
+                string strObject = row[globalnameId] as string;
+                // The lookup key here is the GlobalName column. A row whose GlobalName cell is not a
                 // string gives a null key, and Dictionary.ContainsKey throws an exception on that.
                 if (this.m_objectDisplayPair.ContainsKey(strObject))
                 {
@@ -542,9 +542,9 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
         {
             foreach (DataRow row in m_propertyTable.Rows)
             {
-                // The lookup key here is the Property column, and a null key throws an exception
+                // The lookup key here is the GlobalName column, and a null key throws an exception
                 // just as in the object panel.
-                string strPropertyId = row[propertyId] as string;
+                string strPropertyId = row[globalnameId] as string;
                 if (m_propertyDisplayPair.ContainsKey(strPropertyId))
                 {
                     row[displayId] = m_propertyDisplayPair[strPropertyId];
