@@ -1197,9 +1197,9 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 		/// </summary>
 		public enum DisplayImageEnum
 		{
-			Filter = 0,
-			Formula,
-			External,
+			Filter = 2,
+			Formula = 0,
+			External = 1,
 		}
 
 		private void SetAutoGenerateCols(bool bGer)
