@@ -54,7 +54,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 				if (this.imageValue != value)
 				{
 					this.imageValue = value;
-					this.imageSize = value.Size;
+					this.imageSize = value != null ? value.Size : Size.Empty;
 					// Left padding becomes the image width so the text starts right of the image.
 					// For example, a 16 px wide image gives a left padding of 16, while top, right
 					// and bottom keep their inherited values.
