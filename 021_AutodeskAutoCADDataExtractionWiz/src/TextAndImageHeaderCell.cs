@@ -55,7 +55,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 				if (this.imageValue != value)
 				{
 					this.imageValue = value;
-					this.imageSize = value.Size;
+					this.imageSize = value != null ? value.Size : Size.Empty;
 					// Padding is rebuilt from the inherited style, so only the left side changes.
 					// A 20 px image pushes the header text 20 px to the right.
 					Padding newPadding = this.InheritedStyle.Padding;
