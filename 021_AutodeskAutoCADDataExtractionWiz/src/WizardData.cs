@@ -292,6 +292,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
             // This is the reverse of the mode mapping in Load: All is written as both BlockOnly
             // and NonBlockOnly.
+            es.WizardSettings.DisplayOptions &= ~(DisplayOptions.BlockOnly | DisplayOptions.NonBlockOnly);
             if (ObjectPanelData.DisplayMode == Autodesk.AutoCAD.DataExtractionWizard.ObjectPanelData.DisplayModeEnum.BlockOnly)
             {
                 es.WizardSettings.DisplayOptions |= DisplayOptions.BlockOnly;
