@@ -138,12 +138,13 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 				throw new System.Exception("Wizard dialogs must support IWizardDialog");
 			}
 			
-			// NavigateCancel is not null-checked above, so a dialog without a Cancel button fails
-			// here.
+			// NavigateCancel is not null-checked above, so it is wired only when the dialog has
+			// one.
 			this.wizardDialog = wizardDialog;
 			this.wizardDialog.NavigatePrevious.Click += new System.EventHandler(Wizard_NavigatePrevious);
 			this.wizardDialog.NavigateNext.Click += new System.EventHandler(Wizard_NavigateNext);
-			this.wizardDialog.NavigateCancel.Click += new System.EventHandler(Wizard_NavigateCancel);
+			if ( this.wizardDialog.NavigateCancel != null )
+				this.wizardDialog.NavigateCancel.Click += new System.EventHandler(Wizard_NavigateCancel);
 			this.wizardDialog.NavigateFinish.Click += new System.EventHandler(Wizard_NavigateFinish);
 
 			// Closing fires for Finish, Cancel and the window close box alike. The complete flag
@@ -454,13 +455,13 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 			else if ( navType == WizardManager.NavigateType.back )
 				currentPanel.BackPanel();
 
-			// The page must implement IWizardNavigation, because its NavigateName is used in the
-			// title. The title position is 1-based, so the first of 5 pages shows 1 of 5.
+			// A page implementing IWizardNavigation has its NavigateName used in the title;
+			// other pages use their Text. The title position is 1-based, so the first of 5 pages shows 1 of 5.
 			IWizardNavigation wn = wizardPanel as IWizardNavigation;
 			int index = this.Panels.IndexOf(currentPanel);
 			wizardDialog.UIRoot.Parent.Text = string.Format(
 				   LocalResources.GetString("WizardTitle.FormatString"),
-				   wn.NavigateName,
+				   wn != null ? wn.NavigateName : wizardPanel.Text,
 				   index+1,
 				   Panels.Count);
 		}
