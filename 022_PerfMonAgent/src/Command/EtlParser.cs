@@ -217,14 +217,14 @@ namespace PerfMonAgent.Command
 
           double ts = data.TimeStampRelativeMSec;
           UInt64 ip = data.IrpPtr;
-          // Only the first file holding this request pointer is credited, and all of that file's
-          // pending requests are cleared, not only this one.
+          // Only the first file holding this request pointer is credited, and only this request
+          // is cleared from that file's pending requests.
           foreach(var item in eventData)
           {
             if(item.Value.dataItems.ContainsKey(ip))
             {
               Double e = ts - item.Value.dataItems[ip];
-              item.Value.dataItems.Clear();
+              item.Value.dataItems.Remove(ip);
               item.Value.cumulativeTime += e;
               break;
             }
