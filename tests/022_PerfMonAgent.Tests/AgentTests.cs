@@ -119,6 +119,26 @@ namespace PerfMonAgent.Tests
             }
         }
 
+        [Fact]
+        public void Monitor_TracedProcessAlreadyGoneEndsWithOne()
+        {
+            int pid;
+            using (var traced = Setup.StartTraced())
+            {
+                pid = traced.Id;
+                traced.Kill();
+                traced.WaitForExit();
+            }
+            string file = Path.Combine(Setup.Work, "gone.xml");
+            using (var stream = File.Create(file))
+            {
+                Config.WriteToStream(stream, new Config { UserId = "jane", ProcessId = pid, LoggerSettings = new XPerfSettings() });
+            }
+
+            Assert.Equal(1, Agent("/monitor", "/config=" + file));
+            Assert.False(File.Exists(file));
+        }
+
         /// <summary>
         /// What /start leaves for the monitor (loggers from the intake service, started; the config file), then
         /// the monitor, which /stop stops from a process of its own (the program run under Mono) while it waits.
@@ -191,6 +211,21 @@ namespace PerfMonAgent.Tests
                 }
             }
             Assert.True(File.Exists(zip));
+        }
+
+        [Fact]
+        public void Stop_CommentsKeepTheirNonAsciiLetters()
+        {
+            var before = Reports();
+            Assert.Equal(0, Monitor("ACAD;2027;M1;B42", form =>
+            {
+                var script = (ScriptInterface)form.Browser.ObjectForScripting;
+                form.formData.Description = "Die Tür klemmt beim Öffnen";
+                script.UrsaPlusClient("");
+                script.Close();
+            }, new List<string>(), out _));
+            string report = Assert.Single(Reports().Except(before));
+            Assert.Contains("Die Tür klemmt beim Öffnen", File.ReadAllText(Path.Combine(report, "report.json")));
         }
 
         [Fact]

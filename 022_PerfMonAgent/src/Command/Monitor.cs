@@ -189,8 +189,8 @@ namespace PerfMonAgent.Command
         request.ContentType = "application/json";
         request.Headers.Add(HttpRequestHeader.Authorization, "Bearer " + authorizationToken);
 
-        // ASCII encoding turns any non-ASCII character in the JSON body into '?'.
-        byte[] byte1 = new ASCIIEncoding().GetBytes(parameters);
+        // The JSON body is sent as UTF-8 so non-ASCII characters are preserved.
+        byte[] byte1 = new UTF8Encoding(false).GetBytes(parameters);
         request.ContentLength = byte1.Length;
         Stream newStream = request.GetRequestStream();
         newStream.Write(byte1, 0, byte1.Length);
@@ -414,7 +414,14 @@ namespace PerfMonAgent.Command
       // the temporary file.
       string compressedFileName = etlFileName + ".zip";
 
-      var mainProcess = System.Diagnostics.Process.GetProcessById(config.ProcessId);
+      System.Diagnostics.Process mainProcess = null;
+      try
+      {
+        mainProcess = System.Diagnostics.Process.GetProcessById(config.ProcessId);
+      }
+      catch (ArgumentException)
+      {
+      }
       if (mainProcess == null)
       {
         Logging.TraceMessage("Monitor, main process not found, exiting monitor");
