@@ -95,6 +95,12 @@ namespace PerfMonAgent.Command
       {
         Logging.ReportException(exp);
         rcode = (int)ReturnCode.kNoMonitor;
+        var stoppedFileName = XPerf.StopRegisteredLoggers(config, null, 60000);
+        if (stoppedFileName != null)
+        {
+          File.Delete(stoppedFileName);
+        }
+        File.Delete(uniqueFileName);
         return rcode;
       }
 
