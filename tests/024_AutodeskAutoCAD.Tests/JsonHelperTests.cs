@@ -41,6 +41,14 @@ namespace JsonSerializable.Tests
         }
 
         [Fact]
+        public void GenericTypeRoundTrips()
+        {
+            var node = JsonHelper.SerializeToJson(typeof(Box<int>));
+
+            Assert.Equal(typeof(Box<int>), JsonHelper.DeserializeFromJson<Type>(JsonNode.Parse(node.ToJsonString())));
+        }
+
+        [Fact]
         public void UnknownTypeNamesAreRefused()
         {
             Assert.Throws<JsonException>(() => JsonHelper.DeserializeFromJson<Holder>(JsonNode.Parse("{\"Item\":{\"$type\":\"No.Such.Type\"}}")));

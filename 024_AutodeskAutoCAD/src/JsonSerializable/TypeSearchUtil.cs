@@ -28,7 +28,7 @@ namespace Autodesk.AutoCAD.JsonSerializable
                     return null;
                 }
 
-                Type typeArg = FindTypeInLoadedAssemblies(typeParts[1].Remove(0, 1).Trim(new char[] { '[', ']' }));
+                Type typeArg = FindTypeInLoadedAssemblies(typeParts[1].Remove(0, 1).Trim(new char[] { '[', ']' }).Split(',')[0].Trim());
 
                 if (typeArg == null)
                 {
