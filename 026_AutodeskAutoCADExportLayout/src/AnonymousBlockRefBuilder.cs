@@ -51,7 +51,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 
             // Only the first entity's database is compared; entities from another database must
             // not be passed.
-            if (objectsToBlock[0].Database != _targetDb)
+            if (objectsToBlock[0].Database != null && objectsToBlock[0].Database != _targetDb)
             {
                 return false;
             }
