@@ -1001,8 +1001,11 @@ namespace Autodesk.AutoCAD.ExportLayout
 
             foreach (BlockReferenceToBlockTableRecordMap map in _brToBtrIds)
             {
-                // Lookup is used without Contains, which assumes every dependent definition
-                // recorded was cloned by the bind.
+                // Each xref's bind maps only its own definitions, so the others are skipped here.
+                if (!idMap.Contains(map.OldBlockTableRecordId))
+                {
+                    continue;
+                }
                 IdPair btrIdPair = idMap.Lookup(map.OldBlockTableRecordId);
                 map.NewBlockTableRecordId = btrIdPair.Value;
             }
