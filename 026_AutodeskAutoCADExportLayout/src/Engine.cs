@@ -895,13 +895,19 @@ namespace Autodesk.AutoCAD.ExportLayout
         }
 
         LayoutManager layoutman = LayoutManager.Current;
-        string layoutName = layoutman.CurrentLayout;
+        string layoutName;
+        using (Transaction layoutTrans = srcLayoutId.Database.TransactionManager.StartTransaction())
+        {
+          Layout srcLayout = layoutTrans.GetObject(srcLayoutId, OpenMode.ForRead, false) as Layout;
+          layoutName = srcLayout.LayoutName;
+          layoutTrans.Commit();
+        }
 
         // work on the layout that we just created.
         HostApplicationServices.WorkingDatabase = modifiedDB;
 
-        // The layout is found by the name of the current layout, so the export always follows
-        // whichever layout is current, regardless of which database srcLayoutId came from.
+        // The layout is found in the converted database by the name of the layout that srcLayoutId
+        // refers to.
         ObjectId updatedLayoutId = layoutman.GetLayoutId(layoutName);
 
         try
