@@ -72,6 +72,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             {
               break;
             }
+            return properties._PlotStyle.Id;
           }
         }
         // The default entry of the plot style name dictionary is used when nothing on the stack
