@@ -94,7 +94,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 			{
 				// Eye to world, then world to model, using the matrices of the current
 				// ViewportGeometry; it must be assigned before this is read.
-				return (EyeToWorldTransform * ViewportGeometry.WorldToModelTransform);
+				return (ViewportGeometry.WorldToModelTransform * EyeToWorldTransform);
 			}
 		}
 
@@ -156,7 +156,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 		{
 			get
 			{
-				return (ViewportGeometry.ModelToWorldTransform * WorldToEyeTransform);
+				return (WorldToEyeTransform * ViewportGeometry.ModelToWorldTransform);
 			}
 		}
 
