@@ -732,6 +732,11 @@ namespace Autodesk.AutoCAD.ExportLayout
             // Local helper: resolve the textstyle name, creating the record when it is missing.
             Func<string> FindTextStyleName = () =>
             {
+                if (_worldDraw.SourceEntity == null)
+                {
+                    return textStyle.StyleName;
+                }
+
                 TextStyleTableRecord record = DatabaseUtilities.FindCorrespondingTextStyleTableRecord(textStyle,
                                                                                         _worldDraw.SourceEntity.Database);
                 if (record == null)
