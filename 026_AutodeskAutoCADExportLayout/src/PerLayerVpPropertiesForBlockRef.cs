@@ -105,6 +105,7 @@ namespace Autodesk.AutoCAD.ExportLayout
 
           _dstTrans.AddNewlyCreatedDBObject(newBtr, true);
           newBtr.Annotative = origBtr.Annotative;
+          newBtr.Origin = origBtr.Origin;
 
           ObjectIdCollection entsToClone = new ObjectIdCollection();
           foreach (ObjectId entId in origBtr)
