@@ -1,3 +1,4 @@
+using System;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 
@@ -108,8 +109,8 @@ internal sealed class PerVpLayerProps
                     // and cannot be set.
                     if (!srcDb.PlotStyleMode)
                     {
-                        // only set those that are not ByLayer or null, i.e. index type.
-                        if (clonedEnt.PlotStyleNameId.Type == PlotStyleNameType.IndexType &&
+                        // only set those that are ByLayer.
+                        if (string.Equals(clonedEnt.PlotStyleName, "ByLayer", StringComparison.OrdinalIgnoreCase) &&
                             properties.IsPlotStyleOverridden)
                         {
                             clonedEnt.PlotStyleName = properties.PlotStyleName;
