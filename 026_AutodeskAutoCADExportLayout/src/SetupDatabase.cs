@@ -1170,7 +1170,7 @@ namespace Autodesk.AutoCAD.ExportLayout
                 return;
 
             var ts = dstTrans.GetObject(tsId, OpenMode.ForRead) as TextStyleTableRecord;
-            if (ts.TextSize == 0) return;
+            if (ts.TextSize != 0) return;
 
             var ds = dstTrans.GetObject(clonedDim.DimensionStyle, OpenMode.ForRead) as DimStyleTableRecord;
             if (null == ds)
