@@ -42,7 +42,7 @@ namespace Autodesk.RasterDesign.Ribbon
             AeciRibbonEventManager.addListener(this, REFRESH_INSERTIONS_FOR_ERASE);
             // Setting Images clears the active insertion, and the Current assignment below then
             // restores the first entry. This order matters.
-            Images = InsertionManage.GetInsertions(false);
+            Images = InsertionManage.GetInsertions(false) ?? new ArrayList();
             if (Images.Count > 0)
             {
                 Current = Images[0] as ImageInsertion;
@@ -61,7 +61,7 @@ namespace Autodesk.RasterDesign.Ribbon
             AeciRibbonEventManager.addListener(this, REFRESH_INSERTIONS);
             AeciRibbonEventManager.addListener(this, EMPTY_INSERTIONS);
             AeciRibbonEventManager.addListener(this, REFRESH_INSERTIONS_FOR_ERASE);
-            Images = InsertionManage.GetInsertions(false);
+            Images = InsertionManage.GetInsertions(false) ?? new ArrayList();
             if (Images.Count > 0)
             {
                 Current = Images[0] as ImageInsertion;
