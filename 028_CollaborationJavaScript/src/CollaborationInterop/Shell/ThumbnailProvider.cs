@@ -66,7 +66,7 @@ namespace CollaborationInterop.Shell
                     using (MemoryStream ms = new MemoryStream())
                     {
                         thumbnail.Bitmap.Save(ms, ImageFormat.Png);
-                        base64String = Convert.ToBase64String(ms.GetBuffer());
+                        base64String = Convert.ToBase64String(ms.GetBuffer(), 0, (int)ms.Length);
                     }
                 }
 
