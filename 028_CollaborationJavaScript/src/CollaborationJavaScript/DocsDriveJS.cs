@@ -360,11 +360,12 @@ namespace CollaborationJavaScript
             var lockItemDict1 = new List<Tuple<JSItem, ItemId>>();
             foreach (var i in itemsNeedLoadProperties)
             {
+                // Files for which GetProperties returned nothing are skipped, as in the folder
+                // loop below.
+                if (!propertyValuesDict.ContainsKey(i.RelativePath))
+                    continue;
                 var jsItem = i.ToJSObject();
 
-                // Indexing throws KeyNotFoundException if GetProperties returned nothing for a
-                // file on the server; Execute then reports it as a generic API error and the whole
-                // listing fails, unlike the folder loop below, which skips such items.
                 jsItem.Properties = propertyValuesDict[i.RelativePath]
                     .ToJSObjects();
 
