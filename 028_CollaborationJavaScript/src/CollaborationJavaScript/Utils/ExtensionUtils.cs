@@ -136,9 +136,9 @@ namespace CollaborationJavaScript.Utils
             else
             {
                 jsObject.Value = propertyValue.Value;
-                // When DisplayValue is null the raw value's text is used, and this throws if Value
+                // When DisplayValue is null the raw value's text is used, and this is empty if Value
                 // is also null.
-                jsObject.DisplayValue = propertyValue.DisplayValue != null ? propertyValue.DisplayValue.ToString() : jsObject.Value.ToString();
+                jsObject.DisplayValue = propertyValue.DisplayValue != null ? propertyValue.DisplayValue.ToString() : (jsObject.Value?.ToString() ?? "");
             }
 
             return jsObject;
