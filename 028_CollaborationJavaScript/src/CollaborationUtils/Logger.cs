@@ -25,6 +25,7 @@ namespace CollaborationUtils {
             // to one file, and events reach disk at most two seconds after being written. The cap
             // is 1024³ = 1,073,741,824 bytes per file, and at most 31 files are kept.
             _logger = new global::Serilog.LoggerConfiguration()
+               .MinimumLevel.Verbose()
                .Enrich.WithProperty("ThreadId", "-1", false)
                .WriteTo.File(
                 // The JSON formatter allows one to specify the formatting of the logging event timestamps.
