@@ -180,13 +180,13 @@ namespace Galtarix.VRS.Administration.Console
 			try
 			{
 				// Waits up to four seconds for another console to release the named mutex. An
-				// abandoned mutex is handled as if another instance held it, so the run ends with
-				// ERROR_ALREADYRUNNING.
+				// abandoned mutex passes ownership to this thread, so the run continues as the
+				// single instance.
 				exclusive = _singleAdminConsoleInstanceMutex.WaitOne(TimeSpan.FromSeconds(4), false);
 			}
 			catch (AbandonedMutexException)
 			{
-				exclusive = false;
+				exclusive = true;
 			}
 			if (exclusive)
 			{
@@ -305,6 +305,7 @@ namespace Galtarix.VRS.Administration.Console
 
 							// The silent operation's own status code is returned as the process
 							// result. It is not mapped through Exit.
+							this.Exit(null);
 							return result;
 						}
 						else
@@ -314,7 +315,9 @@ namespace Galtarix.VRS.Administration.Console
 							// an integer rather than SUCCESS.
 							if (aso.Register)
 							{
-								return (int)KAdminServices.GetOEMState();
+								int oemState = (int)KAdminServices.GetOEMState();
+								this.Exit(null);
+								return oemState;
 							}
 						}
 					}

@@ -318,6 +318,17 @@ namespace AdministrationConsole.Tests
             Assert.Contains("Another instance of Administration Console is already running", Assert.Single(messages));
         }
 
+        [Fact]
+        public void ASilentRunEndsAsNotRunningAndLeavesTheNextRunFree()
+        {
+            var messages = new List<string>();
+            // Each run on a thread of its own, which ends after it: what the first keeps is left behind.
+            Assert.Equal(3, Run(() => VACInvoker.GetInstance().Run(new AppStartupOptions(new[] { "console", "/deactivate" })), d => { }, messages));
+            Assert.Equal(0, Utilities.GetAppState());
+            Assert.Equal(3, Run(() => VACInvoker.GetInstance().Run(new AppStartupOptions(new[] { "console", "/deactivate" })), d => { }, messages));
+            Assert.Empty(messages);
+        }
+
         static string Controls(Control control)
         {
             return string.Join("\n", control.Controls.Cast<Control>().Select(c => c.Text + "\n" + Controls(c)));
