@@ -82,7 +82,7 @@ namespace Galtarix.SAL.Inf
             m_oaMessageArguments = oArgArray;
         }
 
-        public SAException(string strModuleID, SAException oExc) : base(oExc.Message, oExc)
+        public SAException(string strModuleID, SAException oExc) : base(oExc.MessageUnformatted, oExc)
         {
             m_strModuleID = strModuleID;
             m_nError = oExc.Error;
