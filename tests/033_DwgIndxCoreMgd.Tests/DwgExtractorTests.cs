@@ -152,6 +152,18 @@ namespace DwgIndxCoreMgd.Tests
         }
 
         [Fact]
+        public void CreateBubblePackage_TakesTheShownResultFolderOnEnter()
+        {
+            Job();
+
+            // Enter at the result folder's prompt: the Result folder beside the source folder.
+            string output = Run("site.dwg.txt", Path.Combine(work, "output") + "\n\n\n\n", "CREATEBUBBLEPACKAGE");
+
+            Assert.Contains("files are copied to result folder", output);
+            Assert.True(File.Exists(Path.Combine(work, "Result", "bubble.json")));
+        }
+
+        [Fact]
         public void CreateSimpleSharePackage_ZipsTheFolder()
         {
             Job();

@@ -195,7 +195,7 @@ namespace DwgIndxCoreMgd
                 var pr = ed.GetString(prompt);
                 if (pr.Status == PromptStatus.OK)
                 {
-                    resultString = pr.StringResult;
+                    resultString = string.IsNullOrEmpty(pr.StringResult) ? defaultString : pr.StringResult;
                     break;
                 }
                 else if (pr.Status == PromptStatus.Cancel)
