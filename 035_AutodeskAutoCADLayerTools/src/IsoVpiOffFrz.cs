@@ -671,7 +671,7 @@ namespace Autodesk.AutoCAD.LayerTools
                 // The xdata holds code 1001 with the application name, followed by two 1000
                 // strings: the current layout handle, then the current viewport handle or "0".
                 acDict.XData = new ResultBuffer(new TypedValue(1001, RegAppName),
-                                                new TypedValue(1000, currLayoutObj.Handle),
+                                                new TypedValue(1000, currLayoutObj.Handle.ToString()),
                                                 new TypedValue(1000, strCurrVpHandle));
                 myT.Commit();
 
