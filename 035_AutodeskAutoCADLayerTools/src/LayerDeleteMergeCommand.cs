@@ -130,7 +130,12 @@ namespace Autodesk.AutoCAD.LayerTools
                                     // layer name, so the exact-name table lookup inside addLayer
                                     // finds it.
                                     if (addLayer(layerTemp, true, tr) == false)
+                                    {
+                                        tr.Dispose();
+                                        m_transStack.Pop();
+                                        m_layerStack.Pop();
                                         continue;
+                                    }
                                     layerAddedFromDialog = new StringCollection();
                                     layerAddedFromDialog.Add(layerTemp);
                                     bValidAddLayer = true;
@@ -211,6 +216,19 @@ namespace Autodesk.AutoCAD.LayerTools
                                     foreach (string itemToBeRemove in slmStringCollection)
                                     {
                                         m_layersSelected.Remove(itemToBeRemove);
+                                    }
+
+                                    // The entities collected for the undone layers leave the
+                                    // running total as well.
+                                    if (slmStringCollection.Count > 0)
+                                    {
+                                        StringCollection undoneBlocks = new StringCollection();
+                                        ArrayList undoneIds = new ArrayList();
+                                        getEntitiesOnLayers(slmStringCollection, ref undoneBlocks, ref undoneIds);
+                                        foreach (db.ObjectId undoneId in undoneIds)
+                                        {
+                                            m_changeEntIds.Remove(undoneId);
+                                        }
                                     }
                                     
                                     //display current list of layers selected for deletion

@@ -187,6 +187,15 @@ namespace LayerTools.Tests
         }
 
         [Fact]
+        public void LaymrgLeavesTheObjectsOfAnUndonePickOnTheirLayer()
+        {
+            var run = Run("22\nU\n23\n\nN\nWalls\nY\n", "-LAYMRG");
+            Assert.Null(Layer(run.drawing, "Notes"));
+            Assert.Equal("Walls", LayerOf(run.drawing, "23"));
+            Assert.Equal("Doors", LayerOf(run.drawing, "22"));
+        }
+
+        [Fact]
         public void ChspaceMovesObjectsFromModelToPaperSpaceThroughTheViewport()
         {
             var run = RunWith("SYSVAR TILEMODE 0\nSYSVAR CTAB Layout1\nSYSVAR CVPORT 2\n", "20 21\n", "CHSPACE");
