@@ -52,8 +52,12 @@ namespace Galtarix.VRS.Administration.Console.Tools
             {
                 fmt = msg;
             }
-            // args are not passed on here; the format receives only the exception message as {0}.
-            return ShowMessage(string.Format(fmt, e.Message), buttons, icon, defaultButton);
+            // The format receives the exception message as {0}, followed by args from {1} on.
+            object[] fmtArgs = new object[(args == null ? 0 : args.Length) + 1];
+            fmtArgs[0] = e.Message;
+            if (args != null)
+                args.CopyTo(fmtArgs, 1);
+            return ShowMessage(string.Format(fmt, fmtArgs), buttons, icon, defaultButton);
         }
 
         public static DialogResult ShowMessage(string msg, params object[] args)
