@@ -299,11 +299,12 @@ namespace Galtarix.VRS.Administration.Console.Tools
         public void ShowHelpWithBookmark(HelpID helpID, string bookMark)
         {
             string help = GetHelpFileUri(helpID);
-            // help is the file URI with a "?cs=" query, not a plain path, so this check is made
-            // against that string rather than the file checked inside GetHelpFileUri.
-            if (!File.Exists(help))
+            // help is the file URI with a "?cs=" query, not a plain path, so the query is removed
+            // and the URI turned back into a local path before the file is checked.
+            string helpPath = new Uri(help.Substring(0, help.IndexOf("?cs=", StringComparison.Ordinal))).LocalPath;
+            if (!File.Exists(helpPath))
             {
-                throw new FileNotFoundException(String.Format(Resources.Ex_FileDoesNotExist, help));
+                throw new FileNotFoundException(String.Format(Resources.Ex_FileDoesNotExist, helpPath));
             }
 
             Process helpProcess = new Process();
