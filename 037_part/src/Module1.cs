@@ -111,10 +111,11 @@ internal unsafe partial class Module1
       nNewRow = nCurRow - 1;
       break;
     case eSelectType.eByNumber:
-      // eByNumber first selects the rows given by the range text, then also runs the lookup on the
-      // same text.
+      // eByNumber first selects the rows given by the range text, and only runs the lookup on the
+      // same text when no row was selected.
       bch(pThis, szRange, nActualRowsSelected);
-      bResult = bcj(pThis, szRange, nActualRowsSelected, nFindExact, nFindAll);
+      if (*nActualRowsSelected == 0)
+        bResult = bcj(pThis, szRange, nActualRowsSelected, nFindExact, nFindAll);
       break;
     case eSelectType.eLookup:
       bResult = bcj(pThis, szRange, nActualRowsSelected, nFindExact, nFindAll);
