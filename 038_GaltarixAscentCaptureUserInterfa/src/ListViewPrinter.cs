@@ -401,7 +401,7 @@ namespace Galtarix.AscentCapture.UserInterface
 		
 			m_nPageNumber++;
 
-			e.HasMorePages = !bDone && (m_nStartRow > 0 && m_nStartRow < nItemsCount) || m_nStartCol > 0;
+			e.HasMorePages = !bDone && ((m_nStartRow > 0 && m_nStartRow < nItemsCount) || m_nStartCol > 0);
 			if (!e.HasMorePages)
 			{
 				// Paging state returns to its start, so the next print or preview begins on page 1

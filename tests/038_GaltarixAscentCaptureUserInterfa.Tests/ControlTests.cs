@@ -104,6 +104,12 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 					Assert.NotEmpty(aoPreview);
 					Assert.True(aoPreview.All(Printing.Drawn));
 				}
+
+				// A second column wider than the table: the pages hold the first column, and the
+				// printing ends there.
+				oList.Columns[1].Width = 900;
+				using (ListViewPrinter oPrinter = new ListViewPrinter(oList, "Items"))
+					Assert.Equal(2, Printing.Pages(oPrinter, new Rectangle(0, 0, 850, 1100), new Rectangle(100, 100, 650, 900)).Length);
 			}
 		}
 
