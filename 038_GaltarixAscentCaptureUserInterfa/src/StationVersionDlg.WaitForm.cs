@@ -30,6 +30,10 @@ namespace Galtarix.AscentCapture.UserInterface
         public WaitForm()
         {
             InitializeComponent();
+            // Making cmdCancel the form's CancelButton gave it DialogResult.Cancel, which would
+            // close the dialog at once on Cancel or Escape while the worker still runs; the
+            // dialog closes only when the worker ends.
+            cmdCancel.DialogResult = DialogResult.None;
             // The cancel-in-progress label sits exactly over the may-take-minutes label; only one
             // of them is visible at a time.
             lblCancelInProgress.Location = lblMayTakeMinutes.Location;

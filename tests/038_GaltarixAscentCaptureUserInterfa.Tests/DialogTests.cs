@@ -63,6 +63,30 @@ namespace Galtarix.AscentCapture.UserInterface.Tests
 		}
 
 		[Fact]
+		public void WaitDialogCancelledStaysOpenUntilTheWorkEnds()
+		{
+			using (WaitForm oWait = new WaitForm())
+			{
+				ManualResetEvent oCancelled = new ManualResetEvent(false);
+				bool bWorkEnded = false, bCancelInProgressShown = false;
+				oWait.CancelEvent += (s, e) => oCancelled.Set();
+				oWait.Shown += (s, e) =>
+				{
+					Install.Find<Button>(oWait, "cmdCancel").PerformClick();
+					bCancelInProgressShown = Install.Find<Label>(oWait, "lblCancelInProgress").Visible;
+				};
+				oWait.ShowDialog(null, () =>
+				{
+					oCancelled.WaitOne(10000);
+					Thread.Sleep(300);
+					bWorkEnded = true;
+				});
+				Assert.True(bWorkEnded);
+				Assert.True(bCancelInProgressShown);
+			}
+		}
+
+		[Fact]
 		public void WaitDialogWithoutACancelHandlerShowsTheTimeButNoCancel()
 		{
 			using (WaitForm oWait = new WaitForm())
