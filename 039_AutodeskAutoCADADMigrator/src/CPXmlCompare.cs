@@ -186,6 +186,7 @@ namespace Autodesk.AutoCAD.ADMigrator
                         break;
                     // these node types we are not handle it.
                     case XmlNodeType.Attribute:
+                    case XmlNodeType.Comment:
                     case XmlNodeType.ProcessingInstruction:
                     case XmlNodeType.Whitespace:
                     case XmlNodeType.SignificantWhitespace:

@@ -116,6 +116,13 @@ namespace ADMigrator.Tests
         }
 
         [Fact]
+        public void XmlFilesWithACommentAreCompared()
+        {
+            var report = Report(Write("a.aws", "<!-- Drafting workspace -->" + BaseAws), Write("b.aws", RefAws), false);
+            Assert.Equal("Toolbar", report.SelectSingleNode("/XMLCompareRoot/AddedElements/Elements").InnerText);
+        }
+
+        [Fact]
         public void SameInputsAreReportedSame()
         {
             MakePackages();
