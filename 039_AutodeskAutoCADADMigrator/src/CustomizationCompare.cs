@@ -43,9 +43,13 @@ namespace Autodesk.AutoCAD.ADMigrator
       {
         PropertyValuePair basePair = basePairs[i];
         PropertyValuePair refPair = refPairs[i];
-        // Properties whose base value is null are skipped, so a null base against a non-null
-        // reference value is not reported here.
-        if (basePair.PropertyInfo.TheObject != null)
+        // Properties whose base value is null are not walked; a null base against a non-null
+        // reference value marks the objects as different.
+        if (basePair.PropertyInfo.TheObject == null && refPair.PropertyInfo.TheObject != null)
+        {
+          this.m_result.m_isSame = false;
+        }
+        else if (basePair.PropertyInfo.TheObject != null)
         {
           ICompareResult subResult = CompareObjectGenerator.GetCompareObject(basePair.PropertyInfo, refPair.PropertyInfo).Compare();
           if (!subResult.IsSame())

@@ -152,5 +152,12 @@ namespace ADMigrator.Tests
             // Tabs of menu groups other than the main one are left out of the comparison.
             Assert.Null(report.SelectSingleNode("//DifferentValue[@Name='TabId']"));
         }
+
+        [Fact]
+        public void ACustomizationValueSetOnlyInTheReferenceIsADifference()
+        {
+            const string Base = "<CustomizationSection MenuGroupName=\"ACAD\"><PopMenuItem ElementID=\"PMI_1\" /></CustomizationSection>";
+            Report(Write("a.cui", Base), Write("b.cui", Base.Replace("/>", "Name=\"New\" />")), false);
+        }
     }
 }
