@@ -86,8 +86,8 @@ public class JSONProperty
                 else if (value is System.Drawing.Bitmap)
                 {
                     byte[] bitMapData = Connect.Extraction.Extractors.AutoCADExtractor.Utility.ExtractBitmap((System.Drawing.Bitmap)value);
-                    // ToString on a byte array gives the type name, not the image bytes.
-                    rWriter.Write("\"" + JSONEncode(bitMapData.ToString()) + "\"");
+                    // The image bytes are written as a Base64 string.
+                    rWriter.Write("\"" + JSONEncode(System.Convert.ToBase64String(bitMapData)) + "\"");
                 }
                 else
                 {
@@ -474,9 +474,9 @@ public class JSONProperty
                         try
                         {
                             string[] fields = propVal.Split(new char[] { ',' });
-                            lat = System.Convert.ToDouble(fields[0]);
-                            lon = System.Convert.ToDouble(fields[1]);
-                            alt = System.Convert.ToDouble(fields[2]);
+                            lat = System.Convert.ToDouble(fields[0], System.Globalization.CultureInfo.InvariantCulture);
+                            lon = System.Convert.ToDouble(fields[1], System.Globalization.CultureInfo.InvariantCulture);
+                            alt = System.Convert.ToDouble(fields[2], System.Globalization.CultureInfo.InvariantCulture);
                         }
                         catch (System.FormatException)
                         {
