@@ -146,8 +146,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       // Convert the SDK propeties into our own payload properties
       List<global::Autodesk.AutoCAD.DwgIndx.Property> convertedProps = new List<global::Autodesk.AutoCAD.DwgIndx.Property>();
 
-      // Builds the payload from every indexer property one-to-one, with values passed through as
-      // they are.
+      // Copies every indexer property one-to-one, with values passed through as they are.
       foreach (IndexObjectProperty prop in props)
       {
         global::Autodesk.AutoCAD.DwgIndx.Property newProp = new global::Autodesk.AutoCAD.DwgIndx.Property();
@@ -168,7 +167,7 @@ namespace Connect.Extraction.Extractors.AutoCADExtractor
       {
         Path = filePath,
         Thumbnail = thumbnail,
-        Properties = convertedProps.ToArray()
+        Properties = properties.ToArray()
       };
     }
 
