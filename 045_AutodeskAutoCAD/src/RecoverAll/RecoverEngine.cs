@@ -301,9 +301,10 @@ namespace Autodesk.AutoCAD.RecoverAll
             try
             {
                 // A session command must lock a document before writing its database.
-                doc.LockDocument();
-
-                doc.Database.SaveAs(filename, true, DwgVersion.Current, null);
+                using (doc.LockDocument())
+                {
+                    doc.Database.SaveAs(filename, true, DwgVersion.Current, null);
+                }
             }
             catch (Exception)
             {
