@@ -752,7 +752,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     }
       
                     IUiNode node = null;
-                    if (uiDocData.DisplayState != null)
+                    if (uiDocData != null && uiDocData.DisplayState != null)
                     {
                         node = uiDocData.DisplayState.SelectedNode;
                     }
@@ -1044,7 +1044,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     }
 
                     IUiNode node = null;
-                    if (uiDocData.DisplayState != null)
+                    if (uiDocData != null && uiDocData.DisplayState != null)
                     {
                         node = uiDocData.DisplayState.SelectedNode;
                     }
