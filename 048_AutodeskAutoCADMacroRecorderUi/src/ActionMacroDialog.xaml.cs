@@ -190,7 +190,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                         // pick another name.
                         if (m_bForProperties)
                         {
-                            var fileInf = new FileInfo(macroProxyForName.PathName);
+                            var fileInf = new FileInfo(macroProxyForName != null ? macroProxyForName.PathName : MacroManager.GetDefaultSavePath(m_tbName.Text));
                             recService.TaskDialogUtilities.FileNameAlreadyExists(true, this, fileInf.Name, fileInf.FullName);
                             FocusName();
                             break;
