@@ -384,7 +384,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                 string pNode = m_macrolist[i] as string;
                 if ((pNode != null) && (string.Compare(pNode, strMacroName, StringComparison.OrdinalIgnoreCase) == 0))
                 {
-                    m_macrolist.Remove(pNode);
+                    m_macrolist.RemoveAt(i);
                     // Removing an entry doesn't clear the selection. A default is picked only when
                     // nothing is selected already.
                     if (SelectedMacro == null)
