@@ -283,6 +283,9 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
             switch (e.Key)
             {
                 case Key.Escape:
+                    // Escape puts the bound name back into the box first, so the source update
+                    // when the box loses focus writes the old name back.
+                    BindingOperations.GetBindingExpression(txt, TextBox.TextProperty)?.UpdateTarget();
                     EndEdit(txt);
                     break;
                 case Key.Enter:
