@@ -359,6 +359,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                 {
                     proc.StartInfo = startProc;
                     proc.Start();
+                    proc.StandardOutput.ReadToEnd();
                     // Blocks the caller until the migrator exits. Success is exit code 0; any
                     // exception, such as a missing executable, gives false.
                     proc.WaitForExit();
