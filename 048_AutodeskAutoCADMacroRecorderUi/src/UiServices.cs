@@ -418,7 +418,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     }
                     // A match is moved to the new name and displayed; if there is no match, any
                     // state removed under the old name is discarded.
-                    if (state != null)
+                    if (oldMacroName != null)
                     {
                         m_idleDisplayStates.Remove(oldMacroName);
                         m_idleDisplayStates[oldName] = state;
