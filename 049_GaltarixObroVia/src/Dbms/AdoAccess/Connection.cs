@@ -255,8 +255,10 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 					m_oConnection.Close();
 				}
 
+				string strConnectionString = m_oConnection.ConnectionString;
 				// Necessary to have the garbage collector release the DB file.
 				m_oConnection.Dispose();
+				m_oConnection = new OleDbConnection(strConnectionString);
 				// Releasing the pool and forcing a collection frees any lingering handles, so the
 				// file can be moved or deleted right after Close.
 				OleDbConnection.ReleaseObjectPool();
@@ -726,8 +728,8 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 		{
 			if (! IsOpen())
 			{
-				// Execution reopens the connection on demand, but the only retained object may
-				// already have been disposed by Close.
+				// Execution reopens the connection on demand; Close leaves a fresh connection
+				// object with the same connection string.
 				Open(); // Reopen (net object threads, etc.) if necessary
 			}
 
