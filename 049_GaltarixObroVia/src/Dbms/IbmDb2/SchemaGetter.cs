@@ -92,7 +92,7 @@ namespace Galtarix.ObroVia.Dbms.IbmDb2
 		protected override string SqlSelectIndices {
 			get {
 				// DISTINCT removes duplicates from the joins. The primary key join matches only
-				// single-column indexes and only on schema and column name, not on table name.
+				// single-column indexes and only on schema, table and column name.
 				return "SELECT DISTINCT "
 					+ "t.table_catalog,"				// catalog
 					+ "t.table_schema,"
@@ -111,7 +111,7 @@ namespace Galtarix.ObroVia.Dbms.IbmDb2
 					+ "FROM sysCat.indexes i JOIN sysCat.indexColUse ic ON i.indSchema=ic.indSchema AND i.indName=ic.indName "
 					+ "JOIN sysIbm.tables t  ON i.tabSchema=t.table_schema AND i.tabName=t.table_name "
 					+ "JOIN sysIbm.columns c ON i.tabSchema=c.table_schema AND i.tabName=c.table_name AND ic.colName=c.column_name "
-					+ "LEFT JOIN sysIbm.sqlPrimaryKeys pk ON i.tabSchema=pk.table_schem AND i.colCount=1 AND ic.colName=pk.column_name "
+					+ "LEFT JOIN sysIbm.sqlPrimaryKeys pk ON i.tabSchema=pk.table_schem AND i.tabName=pk.table_name AND i.colCount=1 AND ic.colName=pk.column_name "
 					+ "WHERE i.tabSchema=CURRENT SCHEMA "
 					+ "ORDER BY table_name, index_name, number";
 			}
