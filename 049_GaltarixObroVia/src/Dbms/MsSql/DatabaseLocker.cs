@@ -125,6 +125,9 @@ namespace Galtarix.ObroVia.Dbms.MsSql
             }
             catch (Exception e)
             {
+                // Ends the transaction (and drops it), so a later Lock or Unlock does not meet it.
+                Unlock();
+
                 bool bIsLockingException = this.IsLockingException(e);
 
                 if (bIsLockingException)
