@@ -207,7 +207,7 @@ namespace SqlServer
             switch (name)
             {
                 case "DB_NAME": return Quote(m_oSession.Database);
-                case "USER_NAME": return "'dbo'";
+                case "SCHEMA_NAME": return "'dbo'";
                 case "PERMISSIONS": return "1";
                 case "OBJECT_NAME":
                     a = Args(t, open, close);
