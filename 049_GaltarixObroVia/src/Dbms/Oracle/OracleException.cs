@@ -190,8 +190,8 @@ namespace Galtarix.ObroVia.Dbms.Oracle
                      strError.IndexOf("ORA-12537") >= 0 ||
                      strError.IndexOf("ORA-12545") >= 0 ||
                      strError.IndexOf("ORA-12571") >= 0 ||
-                     strError.IndexOf(Errors.OracleConnectionRequestTimeout, StringComparison.InvariantCultureIgnoreCase) >= 0 ||
-                     strError.IndexOf("ORA--1000:") >= 0 ||
+                     oException.Message.IndexOf(Errors.OracleConnectionRequestTimeout, StringComparison.InvariantCultureIgnoreCase) >= 0 ||
+                     strError.IndexOf("ORA--1000:") >= 0 || strError.IndexOf("ORA--01000:") >= 0 ||
                      strError.IndexOf("ORA-01012") >= 0 ||
                      strError.IndexOf("ORA-02396") >= 0 )
             {
