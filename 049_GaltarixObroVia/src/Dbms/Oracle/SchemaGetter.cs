@@ -141,9 +141,9 @@ namespace Galtarix.ObroVia.Dbms.Oracle
                         "ai.index_name," +
                         "ai.index_type," +
                         "SYS_CONTEXT('USERENV','CURRENT_USER') index_schema," +
-                        "DECODE(ai.index_type, 'NONUNIQUE','FALSE', 'See Constraints') primary_key," +
+                        "DECODE(ai.uniqueness, 'NONUNIQUE','FALSE', 'See Constraints') primary_key," +
                         "aic.column_name," +
-                        "DECODE(ai.index_type, 'NONUNIQUE','FALSE', 'TRUE') \"UNIQUE\"," +
+                        "DECODE(ai.uniqueness, 'NONUNIQUE','FALSE', 'TRUE') \"UNIQUE\"," +
                         "DECODE(ai.clustering_factor, 0,'FALSE', 'TRUE') clustered," +
                         "100-ai.pct_free fill_factor," +
                         "aic.column_position ordinal_position," +
