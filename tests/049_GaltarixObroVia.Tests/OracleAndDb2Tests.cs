@@ -53,6 +53,20 @@ namespace Galtarix.ObroVia.Tests
         }
 
         [Fact]
+        public void OracleTextOutput_WritesEachParameterValueInPlaceOfItsOwnName()
+        {
+            TestEnvironment.WriteConfig("Database/DBMS", "Oracle", "Oracle/ServiceName", "ORCL", "Oracle/UserID", "capture", "Oracle/Password", "secret");
+            string strScript = Path.Combine(TestEnvironment.ServerPath, TestEnvironment.UniqueName("PatchDB") + ".sql");
+            var oWorkspace = new Dbms.Oracle.AcSystemWorkspace { OutputCommandToText = true, OutputCommandTextFile = strScript };
+            IDorvolinConnection oConnection = oWorkspace.CreateConnection();
+            DorvolinParameterList oParameters = new DorvolinParameterList();
+            oParameters.Add(new DorvolinParameter(":p1", 5, ObroViaDataTypeEnum.dorvolinInt32, DorvolinParameterDirection.DorvolinParamInput, 0));
+            oParameters.Add(new DorvolinParameter(":p10", 7, ObroViaDataTypeEnum.dorvolinInt32, DorvolinParameterDirection.DorvolinParamInput, 0));
+            oConnection.ExecuteStoredProc("MoveBatch(:p1, :p10)", oParameters, false, false);
+            Assert.Contains("MoveBatch(5, 7);", File.ReadAllText(strScript));
+        }
+
+        [Fact]
         public void Oracle_TakesTheClientOfTheNewestOdpNetInstallation_WithItsDependencies()
         {
             // A program folder without the client; the client and what it needs in the ODP.NET installation

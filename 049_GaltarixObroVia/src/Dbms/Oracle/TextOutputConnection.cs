@@ -2,6 +2,7 @@ using Galtarix.IObroVia;
 using System;
 using System.Data;
 using System.IO;
+using System.Text.RegularExpressions;
 
 namespace Galtarix.ObroVia.Dbms.Oracle
 {
@@ -135,10 +136,10 @@ namespace Galtarix.ObroVia.Dbms.Oracle
         {
             for (Int32 i = 0; i < oParameterList.Count; i++)
             {
-                // Parameter names are replaced textually in list order, so a name that is a prefix
-                // of another, such as :p1 and :p10, can corrupt the longer one. A null Value
-                // throws here.
-                strSQL = strSQL.Replace(oParameterList[i].Name, oParameterList[i].Value.ToString());
+                // Parameter names are replaced only where no word character follows, so a name that
+                // is a prefix of another, such as :p1 and :p10, leaves the longer one intact. A null
+                // Value throws here.
+                strSQL = Regex.Replace(strSQL, Regex.Escape(oParameterList[i].Name) + @"(?!\w)", oParameterList[i].Value.ToString().Replace("$", "$$"));
             }
 
             // Strings that are process by ConnectionExecuteStoredProcedure are valid to be added to the text output.
