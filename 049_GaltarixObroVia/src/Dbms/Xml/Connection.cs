@@ -2151,6 +2151,8 @@ namespace Galtarix.ObroVia.Dbms.Xml
                                 colsToRemove.Add(strColumnNameCurrent);
                             }
                         }
+                        // The copy's key is not needed by the reader and would block removing a key column.
+                        m_oDataSetSelectResults.Tables[m_oSymbolTable.TableName].PrimaryKey = null;
                         int nColsToRemoveCount = colsToRemove.Count;
                         for (int i = 0; i < nColsToRemoveCount; i++)
                         {
@@ -2247,13 +2249,16 @@ namespace Galtarix.ObroVia.Dbms.Xml
                     MemoryStream sSchemaStream = new System.IO.MemoryStream(Encoding.Unicode.GetBytes(m_oDataSet.GetXmlSchema()));
                     m_oDataSetSelectResults.ReadXmlSchema(sSchemaStream);
                     // Merging rows brings them in with their row state. The final Select returns
-                    // the copy's rows in the copy table's own order.
+                    // the copy's rows in the requested sort order.
                     m_oDataSetSelectResults.Merge(oSelectedRows);
+                    // The copy is sorted before pruning, since the sort column may not be selected.
+                    DataRow[] oResultRows = m_oDataSetSelectResults.Tables[m_oSymbolTable.TableName].Select(
+                        null,
+                        m_oSymbolTable.SelectStmtAttributes.SortExpression);
                     // This must run after m_oDataSetSelectResults is assigned, because the column
                     // pruning works on the copy and throws if the copy is missing.
                     m_oSelectListColumns = GetSelectedDataColumnCollection();
-                    // Select with no arguments returns every current row of the copied table.
-                    return m_oDataSetSelectResults.Tables[m_oSymbolTable.TableName].Select();
+                    return oResultRows;
                 }
                 public void UpdateDataSet()
                 {
@@ -2310,10 +2315,11 @@ namespace Galtarix.ObroVia.Dbms.Xml
                             }
                             dataTableDstAry.PrimaryKey = dataColumnKey;
                         }
-                        // An existing key must have the same number of columns as the WHERE
-                        // clause. Values are matched to key columns by position, not by name, so
-                        // WHERE columns must follow the key's column order.
-                        if (nPriCount != dataTableDstAry.PrimaryKey.Length)
+                        // An existing key must have the same columns as the WHERE clause. Values
+                        // are matched to key columns by position, so WHERE columns must follow
+                        // the key's column order.
+                        if (nPriCount != dataTableDstAry.PrimaryKey.Length ||
+                            !KeyColumnsMatch(dataTableDstAry, m_oSymbolTable.UpdateStmtAttributes.PrimaryKeyColumnNames))
                         {
                             Exception e = new Exception();
                             throw new ObroViaException(
@@ -2356,6 +2362,8 @@ namespace Galtarix.ObroVia.Dbms.Xml
                         for (int j = 0; j < dataTableDstAry.Rows.Count; j++)
                         {
                             DataRow dataRowDst = dataTableDstAry.Rows[j];
+                            if (DataRowState.Deleted == dataRowDst.RowState)
+                                continue;
                             char[] bracesToTrim = { '[', ']' };
                             string oColumnName = null;
                             for (int i = 0; i < m_oSymbolTable.ColumnNames.Count; i++)
@@ -2390,7 +2398,7 @@ namespace Galtarix.ObroVia.Dbms.Xml
                 e.StackTrace);
                     }
                     // DELETE follows the same key rules as UPDATE: it sets up the key when none
-                    // exists, requires the counts to match, takes values by position, and does
+                    // exists, requires the key columns to match, takes values by position, and does
                     // nothing when no row matches.
                     if (m_oSymbolTable.DeleteStmtAttributes.WhereEncountered)
                     {
@@ -2415,7 +2423,8 @@ namespace Galtarix.ObroVia.Dbms.Xml
                             }
                             curTable.PrimaryKey = dataColumnKey;
                         }
-                        if (nPriCount != curTable.PrimaryKey.Length)
+                        if (nPriCount != curTable.PrimaryKey.Length ||
+                            !KeyColumnsMatch(curTable, m_oSymbolTable.DeleteStmtAttributes.PrimaryKeyColumnNames))
                         {
                             Exception e = new Exception();
                             throw new ObroViaException(
@@ -2444,7 +2453,12 @@ namespace Galtarix.ObroVia.Dbms.Xml
                     else
                     {
                         /* delete of the whole table contents */
-                        m_oDataSet.Tables[m_oSymbolTable.TableName].Clear();
+                        DataTable oTable = m_oDataSet.Tables[m_oSymbolTable.TableName];
+                        for (int i = oTable.Rows.Count - 1; i >= 0; i--)
+                        {
+                            if (DataRowState.Deleted != oTable.Rows[i].RowState)
+                                oTable.Rows[i].Delete();
+                        }
                     }
                 }
                 public void InsertRowIntoDataSet()
@@ -2536,6 +2550,16 @@ namespace Galtarix.ObroVia.Dbms.Xml
                     e.StackTrace);
                     }
                     return retInt;
+                }
+                private static bool KeyColumnsMatch(DataTable oTable, ArrayList oKeyColumnNames)
+                {
+                    DataColumn[] aKey = oTable.PrimaryKey;
+                    for (int i = 0; i < oKeyColumnNames.Count; i++)
+                    {
+                        if (oTable.Columns[((string)oKeyColumnNames[i]).Trim('[', ']')] != aKey[i])
+                            return false;
+                    }
+                    return true;
                 }
                 /// <summary>
                 /// Removes the outer quotes and collapses each doubled quote to one. For 'it''s'
