@@ -82,7 +82,7 @@ namespace Galtarix.SAL.Common
         {
             string strRetVal = GetString(nResId);
 
-            if (oaParameters == null)
+            if (oaParameters == null || strRetVal == null)
                 return strRetVal;
 
             return new StringBuilder().AppendFormat(strRetVal, oaParameters).ToString();
