@@ -284,7 +284,7 @@ namespace Galtarix.McVrsIPHndlr.IPC.NpServer
                             // Values are bound to keys by placeholder index, so reordering the
                             // argument list changes which value appears under which key.
                             return string.Format("ERRORCODE={0}\nMASTERFRONTFILENAME={1}\nMASTERBACKFILENAME={2}\nFRONTFILENAME={3}\nBACKFILENAME={4}\nFRONTRESULTS={5}\nBACKRESULTS={6}\nRESULTCODE={7}\nCLASSIFIERFRONTFILENAME={8}\nCLASSIFIERBACKFILENAME={9}\nCLASSIFIERFRONTSCORE={10}\nCLASSIFIERBACKSCORE={11}\nCLASSIFIERFRONTCLASS={12}\nCLASSIFIERBACKCLASS={13}",
-                            ERR, frontFile, backFile, masterFrontFile, masterBackFile, classifierFrontClass, classifierBackClass, RESULTCODE, classifierFrontFile, classifierBackFile, frontResults, backResults, classifierFrontScore, classifierBackScore);
+                            ERR, masterFrontFile, masterBackFile, frontFile, backFile, frontResults, backResults, RESULTCODE, classifierFrontFile, classifierBackFile, classifierFrontScore, classifierBackScore, classifierFrontClass, classifierBackClass);
                         }
                         else
                         {
@@ -480,7 +480,7 @@ namespace Galtarix.McVrsIPHndlr.IPC.NpServer
             try
             {
                 //Now just connect and don't do anything to force an abandoned connect exception on the client that is waiting
-                ClientPipeConnection pipe = new ClientPipeConnection(PipeName);
+                ClientPipeConnection pipe = new ClientPipeConnection(PipeName + ClientProcessID);
                 // The connection is closed only if it succeeded; any failure is ignored.
                 if (pipe.TryConnect())
                 {
