@@ -94,7 +94,7 @@ namespace Galtarix.AscentCapture.Scripting.NetScript
         /// <summary>
         /// To be disposed later.
         /// </summary>
-        static List<IFieldWrapper> m_oIndexFieldsCacheToBeDisposedLater = new List<IFieldWrapper>();
+        List<IFieldWrapper> m_oIndexFieldsCacheToBeDisposedLater = new List<IFieldWrapper>();
 
         /// <summary>
         /// This maps the hash code of an assembly path to whether the script uses the managed API.
@@ -580,10 +580,8 @@ typeof(Galtarix.AscentCapture.NetScripting.FolderValidationScript),
                 }
                 finally
                 {
-                    // Released on a pool thread after the unload event, whether it succeeded or
-                    // threw. A new load on this instance before that work runs can have its state
-                    // cleared by it.
-                    System.Threading.ThreadPool.QueueUserWorkItem((x) => { this.ReleaseCOMObjects(); });
+                    // Released after the unload event, whether it succeeded or threw.
+                    this.ReleaseCOMObjects();
                 }
             }
         }
@@ -1062,9 +1060,9 @@ typeof(Galtarix.AscentCapture.NetScripting.FolderValidationScript),
                 try
                 {
                     object[] eventArgs = { oIndexFieldObj.Field, strEnteredValue };
-                    // For post-processing, the managed or unmanaged base type comes from the field
-                    // wrapper rather than from the script object.
-                    Type baseType = oIndexFieldObj.IsManagedScripting ?
+                    // For post-processing, the managed or unmanaged base type comes from the script
+                    // object that is invoked.
+                    Type baseType = IsManagedApiObject(oFieldScriptObject) ?
                          typeof(Galtarix.AscentCapture.NetScripting.FieldScript) :
                          typeof(Galtarix.AscentCapture.Scripting.FieldScript);
                     InvokeScriptMethod(
@@ -1584,8 +1582,7 @@ typeof(Galtarix.AscentCapture.NetScripting.FolderValidationScript),
                 {
                     // Removed wrappers are not disposed here. They are kept until
                     // ReleaseCOMObjects, so a wrapper the script may still hold for the old row
-                    // count is not released under it. The list is static and is not locked, so it
-                    // is shared across all instances.
+                    // count is not released under it. The list belongs to this instance.
                     m_oIndexFieldsCacheToBeDisposedLater.Add(obj);
                 }
             }

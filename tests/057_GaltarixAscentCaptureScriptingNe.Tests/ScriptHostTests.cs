@@ -117,6 +117,19 @@ namespace NetScript.Tests
         }
 
         [Fact]
+        public void TheNextBatchLoadedAfterAnUnloadKeepsItsScript()
+        {
+            var oScript = Load(Invoice(out _, out _));
+            oScript.TriggerBatchLoad();
+            oScript.TriggerBatchUnload();
+            oScript.LoadDocumentScript(Invoice(out _, out _), ScriptPath, ApplicationEnum.Forlux, "jane");
+            Thread.Sleep(500);
+            string strDisplay = "1234.5";
+            oScript.TriggerFieldFormatting("Amount", ref strDisplay);
+            Assert.Equal("1234.50", strDisplay);
+        }
+
+        [Fact]
         public void TableCellsAreReadAndWrittenByRowAndDroppedWhenTheRowsChange()
         {
             var oScript = Load(Invoice(out _, out Table oItems));
