@@ -156,9 +156,15 @@ namespace Galtarix.AscentCapture.ReportViewer
     {
       // The typed text is parsed rather than using Value, so the entry as typed is what gets
       // range-checked.
-      decimal oValue = decimal.Parse(ctlValue.Text);
+      decimal oValue;
+      if (!decimal.TryParse(ctlValue.Text, out oValue))
+      {
+         ReportViewerRes.ShowInvalidValueError(ctlValue.Minimum, ctlValue.Maximum);
+         ctlValue.Focus();
+         return;
+      }
       // When ForceInvalidValue is set, any number that parses is accepted, even outside Minimum
-      // and Maximum.
+      // and Maximum; Value then gives it clamped to that range, as the zoom needs.
       if (!m_bForceInvalidValue)
       {
          if (oValue > ctlValue.Maximum || oValue < ctlValue.Minimum)

@@ -65,9 +65,12 @@ namespace ReportViewer.Tests
 				})
 				.When("SetValueForm", f =>
 				{
-					// Page 9 of 3 is refused and the dialog stays; page 3 is shown.
-					// Typed into its box, as a user types it.
-					Viewer.Find<NumericUpDown>(f, "ctlValue").Controls.OfType<TextBox>().First().Text = "9";
+					// An empty page number and page 9 of 3 are refused and the dialog stays; page 3 is
+					// shown. Typed into its box, as a user types it.
+					TextBox txtValue = Viewer.Find<NumericUpDown>(f, "ctlValue").Controls.OfType<TextBox>().First();
+					txtValue.Text = "";
+					Viewer.Find<Button>(f, "cmdOK").PerformClick();
+					txtValue.Text = "9";
 					Viewer.Find<Button>(f, "cmdOK").PerformClick();
 					Viewer.Find<NumericUpDown>(f, "ctlValue").Value = 3;
 					Viewer.Find<Button>(f, "cmdOK").PerformClick();
@@ -107,7 +110,7 @@ namespace ReportViewer.Tests
 				});
 			oViewer.Run();
 			Assert.Equal(new[] { "1+", "2+-", "3-", "2+-", "1+", "3-", "200%", "50%", "Whole Page", "GroupTree:Export@1,Scan@1,Validation@2", "found on 2", "1 of 1" }, oSeen);
-			Assert.Equal(new[] { "Enter a number from 1 to 3.", "The text was not found." }, oViewer.Messages);
+			Assert.Equal(new[] { "Enter a number from 1 to 3.", "Enter a number from 1 to 3.", "The text was not found." }, oViewer.Messages);
 		}
 
 		[Fact]
