@@ -63,6 +63,13 @@ namespace VrsServer
 			this.m_Server.TerminateVrsCmd();
 		}
 
+		private void buttonKill_Click(object sender, System.EventArgs e)
+		{
+			this.m_Server.TerminateVrsCmd();
+			// The processing thread would go on with the terminated engine, so the worker ends here.
+			System.Diagnostics.Process.GetCurrentProcess().Kill();
+		}
+
 		/// <summary>
 		/// Clean up any resources being used.
 		/// </summary>
@@ -125,6 +132,7 @@ namespace VrsServer
 			this.buttonKill.TabIndex = 2;
 			this.buttonKill.Text = "Kill";
 			this.buttonKill.UseVisualStyleBackColor = true;
+			this.buttonKill.Click += new System.EventHandler(this.buttonKill_Click);
 			// 
 			// panelButtons
 			// 
