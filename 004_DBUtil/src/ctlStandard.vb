@@ -35,9 +35,10 @@ Friend Class ctlStandard
                 Using oCleaner As New ComDisposer(oMoveTransaction)
                     oMoveTransaction.InitializeACSystem()
 
-                    Dim frmDataArchitecture As New frmDataArchitecture()
-                    frmDataArchitecture.ChangeAuthentication(True, Nothing, Nothing)
-                    frmDataArchitecture.DoMove(oMoveTransaction)
+                    Using frmDataArchitecture As New frmDataArchitecture()
+                        frmDataArchitecture.ChangeAuthentication(True, Nothing, Nothing)
+                        frmDataArchitecture.DoMove(oMoveTransaction)
+                    End Using
                 End Using
                 Return True
             End If
