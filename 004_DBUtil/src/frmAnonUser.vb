@@ -51,7 +51,7 @@ Partial Friend Class frmAnonUser
             ' Reverts to the last server that loaded. If that is the current index, no reload
             ' happens and the list stays empty.
             If colNames.Count = 0 Then
-                ShowMsgBox(My.Resources.ErrCantGetUsers, MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.MsgBoxSetForeground)
+                ShowMsgBox(My.Resources.ErrCantGetUsers, MsgBoxStyle.Critical Or MsgBoxStyle.MsgBoxSetForeground)
                 cboServers.SelectedIndex = m_lLastSelected
                 Exit Sub
             End If
