@@ -78,12 +78,13 @@ Friend Class frmBIEEdit
 		'Returns True if
 		'     1) There are no changes 
 		'  or 2) User did not save the changes
-		'Returns False if the changes were saved.
+		'  or 3) The changes were saved
+		'Returns False if the save was blocked.
 		If g_bChangesMade Then
             Select Case MsgBox(My.Resources.Resources.SaveChangesPrompt, MsgBoxStyle.Question + MsgBoxStyle.YesNo, My.Resources.Resources.SaveChangesDlg)
                 Case MsgBoxResult.Yes
                     SaveChanges(nDocIdx)
-                    SaveChangesPrompt = False
+                    SaveChangesPrompt = Not g_bChangesMade
                 Case Else
                     SaveChangesPrompt = True
             End Select
@@ -200,11 +201,11 @@ Friend Class frmBIEEdit
             ' The old index is passed so that saved values are written to the document class they
             ' were typed for, not to the newly selected one.
             If SaveChangesPrompt(g_nComboIndex) Then
-                'No changes were saved
+                'No changes pending, or they were saved or discarded
                 DisplayCurrValues()
                 g_nComboIndex = DCCombo.SelectedIndex
             Else
-                'Changes were saved
+                'The save was blocked
                 DCCombo.SelectedIndex = g_nComboIndex
             End If
         End If

@@ -309,6 +309,34 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub BatchInfoEditSavesOnAnotherDocumentClassAndShowsThatClass()
+        InstallDatabase()
+        AddBatch(7, "Monday", 2)
+        Execute("INSERT INTO DocumentDef (DocumentDefID, BatchDefID, Name) VALUES (2, 1, 'Receipt')")
+        Execute("INSERT INTO ReleaseSetup (ReleaseSetupID, DocumentDefID, ConnectString, ReleaseDir, TextFileDir, PDFDir) VALUES (2, 2, 'receipts', '', '', '')")
+        Using oAnswer As New DialogAnswerer, oMain As frmMain = OpenMain(oAnswer)
+            oMain.tabMain.SelectedTab = oMain._tabMain_TabPage3
+            Dim strShown As String = Nothing
+            oAnswer.Handle = Sub(oForm As Form)
+                                 Dim oEdit As frmBIEEdit = TryCast(oForm, frmBIEEdit)
+                                 If oEdit IsNot Nothing AndAlso oEdit.txtConnStr.Text = "old" Then
+                                     oEdit.txtConnStr.Text = "DSN=Invoices"
+                                     ' Picking the other class asks to save the changes (Yes), once this tick is over.
+                                     oEdit.BeginInvoke(New Action(Sub()
+                                                                      oEdit.DCCombo.SelectedIndex = 1
+                                                                      strShown = oEdit.DCCombo.Text & ": " & oEdit.txtConnStr.Text
+                                                                      oEdit.btnCancel.PerformClick()
+                                                                  End Sub))
+                                 End If
+                             End Sub
+            oMain.btnEdit.PerformClick()
+            Assert.Equal(Res.SaveChangesPrompt, oAnswer.Messages.Single())
+            Assert.Equal("DSN=Invoices", CStr(QueryValue("SELECT ConnectString FROM ReleaseSetup WHERE ReleaseSetupID = 1")))
+            Assert.Equal("Receipt: receipts", strShown)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RepairAndCompactTabListsTheDatabasesByTypeAndWorksOnTheSelection()
         Dim strDatabase As String = InstallDatabase()
         AddBatch(3, "Tuesday", 2)
