@@ -120,9 +120,9 @@ Module Globals_Renamed
 
     Public Property MainProcessHandle As System.IntPtr
         Get
-            ' Zero also serves as "not parsed". In the main process the handle stays zero, so
-            ' every read parses again and resets the other three fields.
-            If m_hMainProcessHandle = IntPtr.Zero Then
+            ' A zero handle parses only while the child flag is still unset, so a main process
+            ' keeps its zero handle without parsing again.
+            If m_hMainProcessHandle = IntPtr.Zero AndAlso Not m_bIsChildProcess.HasValue Then
                 ParseParam()
             End If
             Return m_hMainProcessHandle
