@@ -86,8 +86,10 @@ Partial Public Class ACITaskMgr
     ' hex-encoded.
     luprocStartInfo.Arguments = "-task:" + ConvertString2HexString(EncryptDecrypt(String.Format("d{0}_{1}", MainProcessHandle, MainProcessId), True))
     Dim downloadProc As System.Diagnostics.Process = Process.Start(luprocStartInfo)
+    downloadProc.Dispose()
     luprocStartInfo.Arguments = "-task:" + ConvertString2HexString(EncryptDecrypt(String.Format("u{0}_{1}", MainProcessHandle, MainProcessId), True))
     Dim uploadProc As System.Diagnostics.Process = Process.Start(luprocStartInfo)
+    uploadProc.Dispose()
   End Sub
 
   Public Sub InitSlaveTask()
@@ -137,10 +139,12 @@ Partial Public Class ACITaskMgr
     Dim bRet As Boolean = True
     Try
       Dim bCreatedNew = False
-      ' If the name already exists, another process holds it; a mutex created here is closed by
-      ' Using, and any failure counts as not alive.
+      ' If the name already exists, another process holds it; a mutex created here is released
+      ' at once (under Mono an owned one keeps its name) and closed by Using, and any failure
+      ' counts as not alive.
       Using procMutex As New Mutex(True, sMutexName, bCreatedNew)
         bRet = Not bCreatedNew
+        If bCreatedNew Then procMutex.ReleaseMutex()
       End Using
       Dim strLock = IO.Path.Combine(IO.Path.GetTempPath(), sMutexName)
       If Not bRet AndAlso IO.File.Exists(strLock) Then
@@ -176,7 +180,7 @@ Partial Public Class ACITaskMgr
   Public Shared Function GetMessageData(lParam As Object) As String
     Dim encoding = New UTF8Encoding
     Dim copyDataS = CType(lParam, COPYDATASTRUCT)
-    Dim strBytes = New Byte(copyDataS.cbData) {}
+    Dim strBytes = New Byte(copyDataS.cbData - 1) {}
     Marshal.Copy(copyDataS.lpData, strBytes, 0, copyDataS.cbData)
     Return encoding.GetString(strBytes)
   End Function

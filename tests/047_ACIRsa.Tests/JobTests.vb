@@ -77,6 +77,20 @@ Public Class JobTests
         Assert.Equal(0, RunAgent("-task:" & strToken, 30))
         Assert.True(oWatch.Elapsed.TotalSeconds >= 4)
     End Sub
+
+    <Fact>
+    Public Sub WorkersReportArrivesAsItWasSent()
+        ' The upload worker's busy report, as the main window reads it from WM_COPYDATA's data.
+        Dim oData = ACITaskMgr.GenerateMessageParam(String.Format("{0},{1},1", CInt(ACITaskType.UploadingProcess), CInt(EventTypeEnum.ACIRsaTransferedExt)))
+        Try
+            Dim nTask As ACITaskType, nEvent As EventTypeEnum, strValue As String = Nothing
+            Assert.True(ACITaskMgr.ParseMessage(ACITaskMgr.GetMessageData(oData), nTask, nEvent, strValue))
+            Assert.Equal(EventTypeEnum.ACIRsaTransferedExt, nEvent)
+            Assert.Equal("1", strValue)
+        Finally
+            System.Runtime.InteropServices.Marshal.FreeHGlobal(oData.lpData)
+        End Try
+    End Sub
 End Class
 
 ''' <summary>The client's rules that the synchronization rests on, against the capture server's stand-in.</summary>
