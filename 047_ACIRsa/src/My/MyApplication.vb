@@ -177,6 +177,9 @@ Namespace My
                         m_oProfile.AuditLogon("", "", False)
                         MessageBox.Show(My.Resources.HideRSADialogMessage, My.Resources.HideRSADialogTitle,
                                         MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        m_oProfile.Logout()
+                        m_oProfile.Dispose()
+                        m_oProfile = Nothing
                         Return False
                     Else
                         m_oProfile.AuditLogon("", "", True)
@@ -370,9 +373,9 @@ Namespace My
                 logger.LogFilePath = AscentInfo.ServerPath + "\\Logs"
                 logger.UserLogWriteString(absErrorRunRSAOnCentralSite, $"{My.Resources.WarningLogMessage} {My.Computer.Name}.")
 
-                ' /s or /silent hides only the dialog. The warning is still written to the server
-                ' log.
-                Dim showMessage = Not Regex.IsMatch(Command(), "[/-](s|silent)\b", RegexOptions.IgnoreCase)
+                ' /s, /silent or a service run hides only the dialog. The warning is still written
+                ' to the server log.
+                Dim showMessage = Not ApplicationState.Instance.Service AndAlso Not Regex.IsMatch(Command(), "[/-](s|silent)\b", RegexOptions.IgnoreCase)
                 If showMessage Then
                     MessageBox.Show(My.Resources.WarningDialogText, My.Resources.WarningDialogTitle,
                                     MessageBoxButtons.OK, MessageBoxIcon.Warning)
