@@ -32,7 +32,7 @@ Public Class ShellNotify
             Dim b = Encoding.Unicode.GetBytes(m_toolTip)
             ' The tip text is placed right after the fixed fields, in the space that cbSize
             ' reserves for it.
-            Dim p = New IntPtr(tray.ToInt32() + Marshal.SizeOf(m_notifyIconData))
+            Dim p = New IntPtr(tray.ToIntPtr().ToInt64() + Marshal.SizeOf(m_notifyIconData))
             ' With a 2-byte char size, at most 127 bytes are copied, so a 100-character tip of 200
             ' bytes is cut to 127.
             Marshal.Copy(b, 0, p, Math.Min(b.Length, c_maxToolTipLen * Marshal.SystemDefaultCharSize - 1))
