@@ -824,7 +824,7 @@ Friend Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Any exception from marshalling or handling the update is discarded here.
+    ''' Any exception from marshalling or handling the update is logged here.
     ''' </summary>
     Protected Sub OnUpdateUI(args As UpdateUIEventArgs) Handles m_serverConnect.UpdateUIEvent
         Try
@@ -834,7 +834,12 @@ Friend Class frmMain
             Else
                 UpdateUIEventHandling(args)
             End If
-        Catch
+        Catch ex As Exception
+            If m_serverConnect IsNot Nothing Then
+                LogUnexpectedError(ex)
+            Else
+                LogMessage(ex.ToString())
+            End If
         End Try
     End Sub
 
