@@ -124,8 +124,8 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
 
             // The fallback colour object goes through the same ConvertFrom call as the stored
             // string, so the converter must accept both.
-            mcbParamColor.CurrentColor = (AcCo.Color)converter.ConvertFrom(GetSysVarSafe("BPARAMETERCOLOR", Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByColor, (short)170)));
-            mcbGripColor.CurrentColor  = (AcCo.Color)converter.ConvertFrom(GetSysVarSafe("BGRIPOBJCOLOR", Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByColor, (short)141)));
+            mcbParamColor.CurrentColor = (AcCo.Color)converter.ConvertFrom(GetSysVarSafe("BPARAMETERCOLOR", Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByAci, (short)170)));
+            mcbGripColor.CurrentColor  = (AcCo.Color)converter.ConvertFrom(GetSysVarSafe("BGRIPOBJCOLOR", Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByAci, (short)141)));
 
             mcbUnConst.CurrentColor = Autodesk.AutoCAD.Internal.AcAeUtilities.GetBeditConstraintColor(AcAeUtilities.ConstraintType.Undefined);
             mcbFullyConst.CurrentColor = Autodesk.AutoCAD.Internal.AcAeUtilities.GetBeditConstraintColor(AcAeUtilities.ConstraintType.Full);
@@ -301,18 +301,18 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
             // These reset values match the fallbacks used in LoadSettings: 170 for parameters, 141
             // for grips, 12 and 8 for the sizes.
             mcbParamColor.CurrentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(
-                ColorMethod.ByColor, (short)170);
+                ColorMethod.ByAci, (short)170);
             mcbGripColor.CurrentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(
-               ColorMethod.ByColor, (short)141);
+               ColorMethod.ByAci, (short)141);
 
             mcbUnConst.CurrentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(
-               ColorMethod.ByColor, (short)7);
+               ColorMethod.ByAci, (short)7);
             mcbFullyConst.CurrentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(
-               ColorMethod.ByColor, (short)6);
+               ColorMethod.ByAci, (short)6);
             mcbPartConst.CurrentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(
-               ColorMethod.ByColor, (short)5);
+               ColorMethod.ByAci, (short)5);
             mcbOverConst.CurrentColor = Autodesk.AutoCAD.Colors.Color.FromColorIndex(
-               ColorMethod.ByColor, (short)1);
+               ColorMethod.ByAci, (short)1);
 
             mcbTextAlignment.SelectedIndex = 0;
 
