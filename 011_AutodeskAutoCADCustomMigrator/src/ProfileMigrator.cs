@@ -227,8 +227,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
             m_srcProdInfo = srcInfo;
 
             string sTemp;
-            string sBadString = m_destProdInfo.m_product;
-            string sBadVersion = m_destProdInfo.m_version;
+            string sDestProduct = m_destProdInfo.m_product;
 
             // get the new products to migrate to name
             RegistryKey destKey = Registry.LocalMachine.OpenSubKey(DestRootKey);
@@ -280,7 +279,7 @@ namespace Autodesk.AutoCAD.CustomMigrator
                 sTemp = LocalResources.GetString("LOG_HEADER1");
 
 
-            sTemp = string.Format(sTemp, sBadString);
+            sTemp = string.Format(sTemp, sDestProduct);
             Logger.Log2File(sTemp);
             Logger.LogXMLElement(LogOperation.Message, LogCategory.GeneralInfo, sTemp);
 
@@ -579,11 +578,11 @@ namespace Autodesk.AutoCAD.CustomMigrator
                 // get sub key of default profile
 
                 // open the Autodesk key
-                RegistryKey srcKey = Registry.LocalMachine.OpenSubKey(DestRootKey);
-                string sBadString = srcKey.GetValue("ProductName").ToString();
-                srcKey.Close();
+                RegistryKey destKey = Registry.LocalMachine.OpenSubKey(DestRootKey);
+                string sNewProduct = destKey.GetValue("ProductName").ToString();
+                destKey.Close();
 
-                string sLMKey = DestRootKey + "\\Profiles\\<<" + sBadString + " " + sUnnamed + ">>";
+                string sLMKey = DestRootKey + "\\Profiles\\<<" + sNewProduct + " " + sUnnamed + ">>";
 
                 // get the value that we are looking for
                 string sVal = Key.NodeName.Substring(Key.NodeName.LastIndexOf("\\", StringComparison.Ordinal) + 1);
