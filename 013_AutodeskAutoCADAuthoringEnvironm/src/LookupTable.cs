@@ -675,9 +675,7 @@ namespace Autodesk.AutoCAD.AuthoringEnvironment
                     string sColName = LookupColumn.FormatColumnName(colDesc);
                     string sVal = (string)table.GetValue(i * nCols + j);
 
-                    DwgDataType dwgType = (DwgDataType)colDesc.PropertyType;
-                    string tmp = sVal;
-                    dr[sColName] = tmp;
+                    dr[sColName] = sVal;
                 }
 
                 // Rows read from the drawing get weights 1..nRows in drawing order. AddNewRow
