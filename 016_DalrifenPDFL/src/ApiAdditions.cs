@@ -87,7 +87,7 @@ namespace Dalrifen.PDFL
                   swigCPtr = new HandleRef(null, IntPtr.Zero);
                   swigCMemOwn = false;
           } else {
-                  swigCPtr = rhs.swigCPtr;
+                  swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
                   swigCMemOwn = rhs.swigCMemOwn;
                   rhs.swigCMemOwn = false;
           }
@@ -229,7 +229,7 @@ namespace Dalrifen.PDFL
                   swigCPtr = new HandleRef(null, IntPtr.Zero);
                   swigCMemOwn = false;
           } else {
-                  swigCPtr = rhs.swigCPtr;
+                  swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
                   swigCMemOwn = rhs.swigCMemOwn;
                   rhs.swigCMemOwn = false;
           }

@@ -29,7 +29,7 @@ public class CalRGBColorSpace : ColorSpace {
   }
 
   internal CalRGBColorSpace(CalRGBColorSpace rhs, ColorSpace.InternalConstruct signifier) : base(rhs, signifier) {
-    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : rhs.swigCPtr;
+    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
   }
 
 }

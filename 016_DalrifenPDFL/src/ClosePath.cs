@@ -44,7 +44,7 @@ public class ClosePath : Segment {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

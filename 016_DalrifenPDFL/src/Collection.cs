@@ -53,7 +53,7 @@ public partial class Collection : global::System.IDisposable {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
       swigCMemOwn = false;
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     }

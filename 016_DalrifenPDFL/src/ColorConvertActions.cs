@@ -90,7 +90,7 @@ namespace Dalrifen.PDFL {
         swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
         swigCMemOwn = false;
       } else {
-        swigCPtr = rhs.swigCPtr;
+        swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
         swigCMemOwn = rhs.swigCMemOwn;
         rhs.swigCMemOwn = false;
       }

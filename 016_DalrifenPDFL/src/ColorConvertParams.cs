@@ -85,7 +85,7 @@ public class ColorConvertParams : global::System.IDisposable {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
       swigCMemOwn = false;
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       // rhs keeps the same pointer but loses ownership. Its Dispose then only zeroes its handle,
       // and the native object is deleted once, by the new wrapper.

@@ -62,7 +62,7 @@ public class Container : Element {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
 // Ownership is moved from rhs to lhs by the base class constructor.
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

@@ -56,7 +56,7 @@ public partial class DocTextFinderConfig : IDisposable {
         swigCPtr = new HandleRef(null, IntPtr.Zero);
         swigCMemOwn = false;
       } else {
-        swigCPtr = rhs.swigCPtr;
+        swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
         swigCMemOwn = rhs.swigCMemOwn;
         // Ownership moves to this wrapper; clearing it on rhs keeps the native object from being
         // deleted twice.

@@ -72,7 +72,7 @@ public partial class DocTextFinderMatch : IDisposable {
     if(rhs != null) {
       // Takes over the handle and ownership of rhs and strips rhs of ownership, so only one
       // wrapper deletes the native object.
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     } else {

@@ -62,7 +62,7 @@ public partial class DocTextFinderQuadInfo : IDisposable {
       InternalConstruct signifier) {
     if(rhs != null) {
       // Moves ownership from rhs so the native object is deleted once.
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     } else {

@@ -68,7 +68,7 @@ public partial class Element : IDisposable {
       swigCMemOwn = false;
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }

@@ -68,7 +68,7 @@ public partial class EncodingInfo : IDisposable {
   internal EncodingInfo(EncodingInfo rhs, InternalConstruct signifier) {
     if (rhs == null)
     { swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero); swigCMemOwn = false; return; }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }

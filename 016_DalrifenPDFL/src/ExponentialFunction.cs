@@ -47,7 +47,7 @@ public class ExponentialFunction : Function {
   internal ExponentialFunction(ExponentialFunction rhs, Function.InternalConstruct signifier) : base(rhs, signifier) {
     if (rhs == null)
     { swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero); return; }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
   }
 
   /// <summary>

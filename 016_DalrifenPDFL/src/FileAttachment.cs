@@ -71,7 +71,7 @@ public partial class FileAttachment : IDisposable {
   internal FileAttachment(FileAttachment rhs, InternalConstruct signifier) {
     if (rhs == null)
     { swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero); swigCMemOwn = false; return; }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }

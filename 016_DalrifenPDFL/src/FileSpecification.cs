@@ -61,7 +61,7 @@ public partial class FileSpecification : global::System.IDisposable {
       swigCMemOwn = false;
     }
     else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     }

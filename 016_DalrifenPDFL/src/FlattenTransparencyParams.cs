@@ -66,7 +66,7 @@ public partial class FlattenTransparencyParams : global::System.IDisposable {
       swigCMemOwn = false;
     }
     else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     }

@@ -51,7 +51,7 @@ public class FreeTextAnnotation : Annotation {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

@@ -57,7 +57,7 @@ public class GoToAction : Action {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

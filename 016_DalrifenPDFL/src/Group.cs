@@ -71,7 +71,7 @@ public class Group : Element {
     if (rhs == null) {
       swigCPtr = new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

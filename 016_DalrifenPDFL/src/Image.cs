@@ -167,7 +167,7 @@ public SKBitmap SKBitmap { // property
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

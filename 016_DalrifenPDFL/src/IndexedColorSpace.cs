@@ -49,7 +49,7 @@ public class IndexedColorSpace : ColorSpace {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
   /// <summary>

@@ -44,7 +44,7 @@ public class InkAnnotation : Annotation {
     if (rhs == null) {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
   public InkAnnotation(Page page, Rect initialRect) : this(ConstructorRetrieve(PDFLPINVOKE.new_InkAnnotation__SWIG_0(Page.getCPtr(page), Rect.getCPtr(initialRect))), new Annotation.InternalConstruct()) {

@@ -67,7 +67,7 @@ public partial class LanguageSetting : IDisposable {
       swigCMemOwn = false;
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }

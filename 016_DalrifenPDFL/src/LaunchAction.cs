@@ -53,7 +53,7 @@ public class LaunchAction : Action {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
   }
 
   /// <summary>

@@ -29,7 +29,7 @@ public class NamedColorSpace : ColorSpace {
   }
 
   internal NamedColorSpace(NamedColorSpace rhs, ColorSpace.InternalConstruct signifier) : base(rhs, signifier) {
-    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : rhs.swigCPtr;
+    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
   }
 
   public NamedColorSpace(string arg0, bool arg1) : this(ConstructorRetrieve(PDFLPINVOKE.new_NamedColorSpace(arg0, arg1)), ColorSpace.InternalConstruct.Signifier) {

@@ -29,7 +29,7 @@ public class NamedFunction : Function {
   }
 
   internal NamedFunction(NamedFunction rhs, Function.InternalConstruct signifier) : base(rhs, signifier) {
-    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : rhs.swigCPtr;
+    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
   }
 
   public NamedFunction(string arg0) : this(ConstructorRetrieve(PDFLPINVOKE.new_NamedFunction(arg0)), Function.InternalConstruct.Signifier) {

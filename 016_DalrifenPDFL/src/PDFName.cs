@@ -57,7 +57,7 @@ public class PDFName : PDFObject {
   /// </summary>
   internal PDFName(PDFName rhs, PDFObject.InternalConstruct signifier) : base(rhs, signifier) {
     if (rhs != null) {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     } else {
       swigCPtr = new HandleRef(null, IntPtr.Zero);
     }

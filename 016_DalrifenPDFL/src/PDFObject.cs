@@ -69,7 +69,7 @@ public partial class PDFObject : IDisposable {
 
   internal PDFObject(PDFObject rhs, InternalConstruct signifier) {
     if (rhs != null) {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     } else {

@@ -58,7 +58,7 @@ public partial class PDFObjectEnumProc : IDisposable {
 
   internal PDFObjectEnumProc(PDFObjectEnumProc rhs, InternalConstruct signifier) {
     if (rhs != null) {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     } else {

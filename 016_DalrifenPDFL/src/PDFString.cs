@@ -29,7 +29,7 @@ public class PDFString : PDFObject {
   }
 
   internal PDFString(PDFString rhs, PDFObject.InternalConstruct signifier) : base(rhs, signifier) {
-    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : rhs.swigCPtr;
+    swigCPtr = (rhs == null) ? new global::System.Runtime.InteropServices.HandleRef(null, global::System.IntPtr.Zero) : new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
   }
 
   public PDFString(string arg0, Document arg1, bool arg2, bool arg3) : this(ConstructorRetrieve(PDFLPINVOKE.new_PDFString(arg0, Document.getCPtr(arg1), arg2, arg3)), PDFObject.InternalConstruct.Signifier) {

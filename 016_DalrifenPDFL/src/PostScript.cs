@@ -62,7 +62,7 @@ public class PostScript : Element {
     if (rhs == null) {
 	  swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

@@ -64,7 +64,7 @@ public class PostScriptCalculatorFunction : Function {
     if (rhs == null) {
 	  swigCPtr = new HandleRef(null, IntPtr.Zero);
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
     }
   }
 

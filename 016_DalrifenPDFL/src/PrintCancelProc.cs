@@ -74,7 +74,7 @@ public partial class PrintCancelProc : global::System.IDisposable {
 	  swigCPtr = new HandleRef(null, IntPtr.Zero);
       swigCMemOwn = false;
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       rhs.swigCMemOwn = false;
     }

@@ -102,7 +102,7 @@ public partial class PrintParams : IDisposable {
         swigCPtr = new HandleRef(null, IntPtr.Zero);
         swigCMemOwn = false;
       } else {
-        swigCPtr = rhs.swigCPtr;
+        swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
         swigCMemOwn = rhs.swigCMemOwn;
         // Make the rhs forget about its C++ pointer.
         rhs.swigCMemOwn = false;

@@ -131,7 +131,7 @@ public partial class PrintProgressProc : global::System.IDisposable {
       swigCMemOwn = false;
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     // rhs keeps the pointer but loses ownership, so exactly one wrapper deletes the native object.
     rhs.swigCMemOwn = false;

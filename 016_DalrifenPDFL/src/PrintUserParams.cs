@@ -145,7 +145,7 @@ public partial class PrintUserParams : global::System.IDisposable {
       swigCMemOwn = false;
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     // rhs keeps the pointer but not the ownership, so when it is disposed or finalized it only
     // zeroes its own handle.

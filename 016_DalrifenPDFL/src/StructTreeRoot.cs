@@ -74,7 +74,7 @@ public partial class StructTreeRoot : global::System.IDisposable {
       swigCMemOwn = false;
       return;
     }
-    swigCPtr = rhs.swigCPtr;
+    swigCPtr = new global::System.Runtime.InteropServices.HandleRef(this, rhs.swigCPtr.Handle);
     swigCMemOwn = rhs.swigCMemOwn;
     rhs.swigCMemOwn = false;
   }

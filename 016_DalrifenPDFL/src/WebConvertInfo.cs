@@ -65,7 +65,7 @@ public partial class WebConvertInfo : IDisposable {
        swigCPtr = new HandleRef(null, IntPtr.Zero);
        swigCMemOwn = false;
     } else {
-      swigCPtr = rhs.swigCPtr;
+      swigCPtr = new HandleRef(this, rhs.swigCPtr.Handle);
       swigCMemOwn = rhs.swigCMemOwn;
       // Ownership moves to the new wrapper, so the object handed back by the factory will not free
       // the native object a second time.
