@@ -1,7 +1,6 @@
 using System.Collections.Concurrent;
 using System.Runtime.CompilerServices;
 using System.Text.Json;
-using System.Collections.Concurrent;
 
 namespace DasClientLibrary
 {
@@ -51,10 +50,9 @@ public class DasClientContext: IDasClientContext, IDisposable
     {
         if (workItem == null)
             return false;
-        DasWorkItem tmp;
         // Cancel is only sent for items still tracked. Unknown or finished items return true
         // without a request.
-        if (WorkItemDict.TryRemove(workItem.ConversationId, out tmp))
+        if (WorkItemDict.TryRemove(workItem.ConversationId, out _))
         {
             DasClientHost.Instance.Cancel(workItem);
         }
@@ -98,7 +96,7 @@ public class DasClientContext: IDasClientContext, IDisposable
     public void Polling(IDasClientContext context)
     {
         // The context must be a DasClientContext, or the cast throws.
-        DasClientContext clientContext = (DasClientContext)(object)context;
+        DasClientContext clientContext = (DasClientContext)context;
 
         // Only one Polling call drains the queue at a time; an overlapping call leaves it to the
         // running one and later ticks.
@@ -152,8 +150,7 @@ public class DasClientContext: IDasClientContext, IDisposable
                         //done!
                         wi.OnComplete();
                         //clean map
-                        DasWorkItem tmp;
-                        dict.TryRemove(wi.ConversationId, out tmp);
+                        dict.TryRemove(wi.ConversationId, out _);
                     }
                 }                
             }
