@@ -47,7 +47,7 @@ namespace DasClientLibrary
             ScheduleTimer.AutoReset = true;
             WSClient = new();
             // Verbose logging is on only when DasLocalLogging is exactly "1".
-            Logger.Verb = Environment.GetEnvironmentVariable("DasLocalLogging") == "1" ? true : false;
+            Logger.Verb = Environment.GetEnvironmentVariable("DasLocalLogging") == "1";
         }
 
         ~DasLocalServiceProvider()

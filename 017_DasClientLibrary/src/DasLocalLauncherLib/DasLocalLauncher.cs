@@ -541,7 +541,7 @@ public class DasLocalLauncher
         {
             var logfile = Path.Combine(Path.GetTempPath(), $"das.launcher-{mDasLocalProcess.Id}.log");
             mLogger = new Logger(logfile);
-            mLogger.Verb = Environment.GetEnvironmentVariable("DasLocalLogging") == "1" ? true : false;
+            mLogger.Verb = Environment.GetEnvironmentVariable("DasLocalLogging") == "1";
         }
 
         mLogger.Log(e.Data);
