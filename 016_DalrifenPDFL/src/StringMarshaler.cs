@@ -96,7 +96,7 @@ namespace Dalrifen.PDFL {
 
       byte[] strbytes  = new byte[len];
       System.Runtime.InteropServices.Marshal.Copy(pNativeData, strbytes, 0, len);
-      string nString = (string)enc.GetString(strbytes);
+      string nString = enc.GetString(strbytes);
       // The native buffer is released here after copying.
       PDFLPINVOKE.SWIGFreeMallocdData_PDFL(pNativeData);
 
