@@ -1238,7 +1238,7 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 			}
 			TextAndMultiImageHeaderCell cell = ((TextAndMultiImageHeaderCell)col.HeaderCell);
 			cell.AddImage(ImageIndex, img);
-			cell.Value = strDisp;;
+			cell.Value = strDisp;
 		}
 
         /// <summary>
