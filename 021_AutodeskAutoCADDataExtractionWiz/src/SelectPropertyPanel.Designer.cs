@@ -418,15 +418,15 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
                 // only do something when user clicks on one of selected rows.
                 if (selectedRows.Contains(rowClicked))
                 {
-                    bool flag = (bool)rowClicked.Cells[columnCheckBox.Index].Value;
+                    bool wasChecked = (bool)rowClicked.Cells[columnCheckBox.Index].Value;
 
                     // Invert value
-                    rowClicked.Cells[columnCheckBox.Index].Value = !flag;
+                    rowClicked.Cells[columnCheckBox.Index].Value = !wasChecked;
 
                     // Other select rows are also effected.
-                    foreach (System.Windows.Forms.DataGridViewRow tit in selectedRows)
+                    foreach (System.Windows.Forms.DataGridViewRow selectedRow in selectedRows)
                     {
-                        (tit.Cells[columnCheckBox.Index] as System.Windows.Forms.DataGridViewCheckBoxCell).Value = (bool)(rowClicked.Cells[columnCheckBox.Index].Value);
+                        (selectedRow.Cells[columnCheckBox.Index] as System.Windows.Forms.DataGridViewCheckBoxCell).Value = (bool)(rowClicked.Cells[columnCheckBox.Index].Value);
                     }
                     // Do not rebuild the selection collection. 
                     bUpdateSelectRows = false;
@@ -1054,10 +1054,10 @@ namespace Autodesk.AutoCAD.DataExtractionWizard
 
                     System.Windows.Forms.DataGridViewCheckBoxColumn columnCheckBox = dataGridView.Columns["CheckBox"] as System.Windows.Forms.DataGridViewCheckBoxColumn;
 
-                    bool flag = (bool)rowHighlighted.Cells[columnCheckBox.Index].Value;
+                    bool wasChecked = (bool)rowHighlighted.Cells[columnCheckBox.Index].Value;
 
                     // Invert value
-                    rowHighlighted.Cells[columnCheckBox.Index].Value = !flag;
+                    rowHighlighted.Cells[columnCheckBox.Index].Value = !wasChecked;
 
                     // Other select rows are also effected.
                     foreach (System.Windows.Forms.DataGridViewRow row in dataGridView.SelectedRows)
