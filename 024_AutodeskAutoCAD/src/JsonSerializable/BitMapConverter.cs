@@ -23,9 +23,8 @@ namespace Autodesk.AutoCAD.JsonSerializable
 
         public override void Write(Utf8JsonWriter writer, Bitmap obj, JsonSerializerOptions options)
         {
-            using (MemoryStream memory = new MemoryStream())
+            using (MemoryStream ms = new MemoryStream())
             {
-                MemoryStream ms = new MemoryStream();
                 obj.Save(ms, ImageFormat.Png);
                 writer.WriteStringValue(Convert.ToBase64String(ms.ToArray()));
             }
