@@ -190,10 +190,10 @@ namespace PerfMonAgent.Command
         request.Headers.Add(HttpRequestHeader.Authorization, "Bearer " + authorizationToken);
 
         // The JSON body is sent as UTF-8 so non-ASCII characters are preserved.
-        byte[] byte1 = new UTF8Encoding(false).GetBytes(parameters);
-        request.ContentLength = byte1.Length;
+        byte[] body = new UTF8Encoding(false).GetBytes(parameters);
+        request.ContentLength = body.Length;
         Stream newStream = request.GetRequestStream();
-        newStream.Write(byte1, 0, byte1.Length);
+        newStream.Write(body, 0, body.Length);
         newStream.Close();
 
         // Get the response.
