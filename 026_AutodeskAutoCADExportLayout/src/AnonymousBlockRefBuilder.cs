@@ -73,7 +73,7 @@ namespace Autodesk.AutoCAD.ExportLayout
             // Grab the bounding box of the input entity set
             // Create a list for entities which already have an owner
             Extents3d extents = new Extents3d();
-            ObjectIdCollection entsWithoutOwner = new ObjectIdCollection();
+            ObjectIdCollection entsWithOwner = new ObjectIdCollection();
             foreach (DBObject dboj in objectsToBlock)
             {
                 Entity entity = dboj as Entity;
@@ -116,16 +116,15 @@ namespace Autodesk.AutoCAD.ExportLayout
                         // reference.
                         ownerId = entity.OwnerId;
                     }
-                    // Despite the list's name, these ids are the ones that already have an owner.
-                    entsWithoutOwner.Add(entity.ObjectId);
+                    entsWithOwner.Add(entity.ObjectId);
                 }
             }
-            if (entsWithoutOwner.Count > 0)
+            if (entsWithOwner.Count > 0)
             {
                 // At this point the ownership for all objects in the set is still NOT 
                 // in the anonymous block definition
                 // AssumeOwnership will mark this btr as owner and set modified
-                btr.AssumeOwnershipOf(entsWithoutOwner);
+                btr.AssumeOwnershipOf(entsWithOwner);
             }
 
             // move the entities so that the lower left corner of their extents lies on the block base point
