@@ -150,10 +150,10 @@ namespace Autodesk.AutoCAD.ExportLayout
                 ownerId = SymbolUtilityServices.GetBlockModelSpaceId(_targetDb);
             }
 
-            BlockTableRecord btrBlkDef = trans.GetObject(ownerId, OpenMode.ForWrite) as BlockTableRecord;
-            if (btrBlkDef != null)
+            BlockTableRecord ownerBtr = trans.GetObject(ownerId, OpenMode.ForWrite) as BlockTableRecord;
+            if (ownerBtr != null)
             {
-                _newBlockRefId = btrBlkDef.AppendEntity(blkRef);
+                _newBlockRefId = ownerBtr.AppendEntity(blkRef);
                 trans.AddNewlyCreatedDBObject(blkRef, true);
             }
             // Returns true even when the owner could not be opened; NewBlockRefId is then still
