@@ -1186,11 +1186,11 @@ namespace Autodesk.AutoCAD.ExportLayout
                 if (blkTableId.IsNull || blkTableId.IsErased || blkTableId.IsEffectivelyErased)
                     return;
 
-                BlockTableRecord btrSrcId = srcTrans.GetObject(blkTableId, OpenMode.ForRead, false, true) as BlockTableRecord;
-                if (btrSrcId == null)
+                BlockTableRecord srcDimBlock = srcTrans.GetObject(blkTableId, OpenMode.ForRead, false, true) as BlockTableRecord;
+                if (srcDimBlock == null)
                     return;
 
-                foreach (ObjectId id in btrSrcId)
+                foreach (ObjectId id in srcDimBlock)
                 {
                     if (id.IsNull || id.IsErased || id.IsEffectivelyErased)
                         continue;
