@@ -71,7 +71,7 @@ namespace Autodesk.AutoCAD.ExportLayout
       // Trim the geometry to the boundary and store the results
       _newObjects = new DBObjectCollection();
       // Stays true only while every piece is kept unchanged; any erase or trim clears it.
-      bool unalteredTrues = true;
+      bool allUnaltered = true;
       foreach (ObjectId explodedObjId in explodeResultIds)
       {
         DBObject newDbObj = trans.GetObject(explodedObjId, OpenMode.ForWrite, false, true);
@@ -96,11 +96,11 @@ namespace Autodesk.AutoCAD.ExportLayout
           }
           else if (trimmedObject.Erased)
           {
-            unalteredTrues = false;
+            allUnaltered = false;
           }
           else
           {
-            unalteredTrues = false;
+            allUnaltered = false;
             foreach (DBObject obj in trimmedObject.NewObjects)
             {
               _newObjects.Add(obj);
@@ -118,7 +118,7 @@ namespace Autodesk.AutoCAD.ExportLayout
           if (simpleTrimmer.HasAccurateResults && simpleTrimmer.EntityCompletelyOutside)
           {
             newEnt.Erase();
-            unalteredTrues = false;
+            allUnaltered = false;
           }
           else
           {
@@ -133,7 +133,7 @@ namespace Autodesk.AutoCAD.ExportLayout
         _status = ExplodeStatus.NoObjects;
         return;
       }
-      else if (unalteredTrues)
+      else if (allUnaltered)
       {
         _status = ExplodeStatus.AllObjectsRetained;
         return;
