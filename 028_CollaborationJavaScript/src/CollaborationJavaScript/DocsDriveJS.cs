@@ -357,7 +357,7 @@ namespace CollaborationJavaScript
 
             // Holds only items whose IsLocked property is true, so the extra GetLockStatus call is
             // made once, for locked items alone, instead of for the whole listing.
-            var lockItemDict1 = new List<Tuple<JSItem, ItemId>>();
+            var lockedItems = new List<Tuple<JSItem, ItemId>>();
             foreach (var i in itemsNeedLoadProperties)
             {
                 // Files for which GetProperties returned nothing are skipped, as in the folder
@@ -381,7 +381,7 @@ namespace CollaborationJavaScript
                 {
                     if ((jsItem.Properties["IsLocked"].Value as bool? == true))
                     {
-                        lockItemDict1.Add(Tuple.Create(jsItem, i.Id));
+                        lockedItems.Add(Tuple.Create(jsItem, i.Id));
                         jsItem.LockStatus.State = "LockedWithNoInformation";
                     }
                 }
@@ -401,10 +401,10 @@ namespace CollaborationJavaScript
                 }
             }
             //Get correct LockStatus for those return LockedWithNoInformation
-            if (lockItemDict1.Count > 0 && (cancelTaskToken.IsCancellationRequested == false))
+            if (lockedItems.Count > 0 && (cancelTaskToken.IsCancellationRequested == false))
             {
-                var lockStatuses = dc.GetLockStatus(lockItemDict1.Select(s => s.Item2).AsEnumerable());
-                foreach (var lockedItem in lockItemDict1)
+                var lockStatuses = dc.GetLockStatus(lockedItems.Select(s => s.Item2).AsEnumerable());
+                foreach (var lockedItem in lockedItems)
                 {
                     if (isESCPressed())
                     {
