@@ -295,25 +295,23 @@ internal sealed class GiViewportGeometry : ViewportGeometry
 
     public override bool PolygonEye(Point3dCollection points)
     {
-        // The loop writes through tmp into the caller's collection, so the caller's points are
-        // left in world coordinates after this call returns.
-        var tmp = points;
-        for (int i = 0; i < tmp.Count; i++)
-            tmp[i] = tmp[i].TransformBy(_giViewport.EyeToWorldTransform);
+        // The loop writes into the caller's collection, so the caller's points are left in world
+        // coordinates after this call returns.
+        for (int i = 0; i < points.Count; i++)
+            points[i] = points[i].TransformBy(_giViewport.EyeToWorldTransform);
 
-        return _worldGeometry.Polygon(tmp);
+        return _worldGeometry.Polygon(points);
     }
 
     public override bool PolylineEye(Point3dCollection points)
     {
         // As in PolygonEye, the caller's collection is rewritten in place with world coordinates
         // before being forwarded.
-        var tmp = points;
-        for (int i = 0; i < tmp.Count; i++)
-            tmp[i] = tmp[i].TransformBy(_giViewport.EyeToWorldTransform);
+        for (int i = 0; i < points.Count; i++)
+            points[i] = points[i].TransformBy(_giViewport.EyeToWorldTransform);
 
         // The normal is the negated view direction, so the world polyline faces back toward the
         // viewer.
-        return _worldGeometry.Polyline(tmp, -(_giViewport.ViewDirection), IntPtr.Zero);
+        return _worldGeometry.Polyline(points, -(_giViewport.ViewDirection), IntPtr.Zero);
     }
 }
