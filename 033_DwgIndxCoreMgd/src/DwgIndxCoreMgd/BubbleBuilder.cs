@@ -120,9 +120,8 @@ namespace DwgIndxCoreMgd {
                     for (int j = 0; j < arrList.Count; j++) {
                         var item = arrList[j];
                         if (item is string str) {
-                            string item2 = arrList[j] as string;
-                            if (ProcessSingleElement(key, ref item2)) {
-                                arrList[j] = item2;
+                            if (ProcessSingleElement(key, ref str)) {
+                                arrList[j] = str;
                             }
                         } else if (item is Dictionary<string, object> dicti) {
                             ProcessDictionary(dicti);
