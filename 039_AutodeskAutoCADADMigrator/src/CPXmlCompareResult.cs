@@ -85,8 +85,8 @@ namespace Autodesk.AutoCAD.ADMigrator
                 {
                     double number1;
                     double number2;
-                    bool isANumber1 = double.TryParse(element1, out number1);
-                    bool isANumber2 = double.TryParse(element2, out number2);
+                    bool isANumber1 = double.TryParse(element1, System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, out number1);
+                    bool isANumber2 = double.TryParse(element2, System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, out number2);
                     // A number on one side and text on the other is a real change.
                     if (isANumber1 != isANumber2)
                     {
