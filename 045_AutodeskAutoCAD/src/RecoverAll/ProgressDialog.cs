@@ -22,8 +22,6 @@ namespace Autodesk.AutoCAD.RecoverAll
         /// </summary>
         public void UpdateProgress(int i, int j, string str)
         {
-            ComponentResourceManager resources = new ComponentResourceManager(typeof(ProgressDialog));
-
             // eg I /Y files
             string sText = LocalResources.ProgressFormatText;
             drawingProgress.Text = string.Format(sText, i, j);
