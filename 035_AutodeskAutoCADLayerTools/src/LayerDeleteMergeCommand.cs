@@ -117,7 +117,7 @@ namespace Autodesk.AutoCAD.LayerTools
                                     //user pressed escape
                                     if (istat == ed.PromptStatus.Cancel)
                                     {
-                                        abortCurrentTansactions();
+                                        abortCurrentTransactions();
                                         return false;
                                     }
                                     //user pressed Enter without a layer name
@@ -162,7 +162,7 @@ namespace Autodesk.AutoCAD.LayerTools
                                     else
                                     {
                                         AcCmApp.ShowAlertDialog(LocalResources.GetString("IDS_DEL_NO_LAYERS_FOUND"));
-                                        abortCurrentTansactions();
+                                        abortCurrentTransactions();
                                         return false;
                                     }
                                 }                                
@@ -271,7 +271,7 @@ namespace Autodesk.AutoCAD.LayerTools
                     }
                     else if (per.Status == ed.PromptStatus.Cancel)
                     {
-                        abortCurrentTansactions();
+                        abortCurrentTransactions();
                         return false;
                     }
                     //Enter pressed case - 
@@ -285,13 +285,13 @@ namespace Autodesk.AutoCAD.LayerTools
                         }
                         else
                         {
-                            abortCurrentTansactions();
+                            abortCurrentTransactions();
                             return false;
                         }
                     }
                     else
                     {
-                        abortCurrentTansactions();
+                        abortCurrentTransactions();
                         return false;
                     }
 
@@ -305,7 +305,7 @@ namespace Autodesk.AutoCAD.LayerTools
                 // This also catches a state left by Undo, where every pick was rolled back.
                 if (m_transStack.Count <= 0)
                 {
-                    abortCurrentTansactions();
+                    abortCurrentTransactions();
                     return false;
                 }
 
@@ -323,7 +323,7 @@ namespace Autodesk.AutoCAD.LayerTools
                         // pending transaction is rolled back.
                         if (istat != ed.PromptStatus.OK)
                         {
-                            abortCurrentTansactions();
+                            abortCurrentTransactions();
                             return false;
                         }
 
@@ -340,7 +340,7 @@ namespace Autodesk.AutoCAD.LayerTools
                 }
                 else if (m_layersSelected.Count == 0)    //user hit the Enter without
                 {
-                    abortCurrentTansactions();
+                    abortCurrentTransactions();
                     return false;
                 }
 
@@ -434,7 +434,7 @@ namespace Autodesk.AutoCAD.LayerTools
                     // undoes everything done in all picks.
                     if (m_layerUtil.getUserResponse("\n" + LocalResources.GetString("IDS_DEL_USER_CONF"), 0) == false)
                     {
-                        abortCurrentTansactions();
+                        abortCurrentTransactions();
                         m_ed.WriteMessage("\n" + LocalResources.GetString("IDS_OPERATION_ABORTED"));
                         //hide the text screen if just opened
                         if (bResetScreen == true)
@@ -504,7 +504,7 @@ namespace Autodesk.AutoCAD.LayerTools
                     // affected. Declining still rolls back everything.
                     if (m_layerUtil.getUserResponse("\n" + LocalResources.GetString("IDS_DEL_USER_CONF"), 0) == false)
                     {
-                        abortCurrentTansactions();
+                        abortCurrentTransactions();
                         m_ed.WriteMessage("\n" + LocalResources.GetString("IDS_OPERATION_ABORTED"));
                         return false;
                     }
@@ -558,7 +558,7 @@ namespace Autodesk.AutoCAD.LayerTools
             }
             catch
             {
-                abortCurrentTansactions();
+                abortCurrentTransactions();
                 return false;
             }
         }
@@ -1041,7 +1041,7 @@ namespace Autodesk.AutoCAD.LayerTools
         /// The stacks are set to null, so this object cannot run again after an abort. Each run
         /// needs a new instance.
         /// </summary>
-        private void abortCurrentTansactions()
+        private void abortCurrentTransactions()
         {
             while (m_transStack.Count > 0)
             {
