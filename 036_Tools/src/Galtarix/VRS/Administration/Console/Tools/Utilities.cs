@@ -567,8 +567,8 @@ namespace Galtarix.VRS.Administration.Console.Tools
                 {
                     if (registryParentKey != null)
                     {
-                        string properyValue = registryParentKey.GetValue(c_kcCurrentVersion) as string;
-                        if (! string.IsNullOrEmpty(properyValue))
+                        string propertyValue = registryParentKey.GetValue(c_kcCurrentVersion) as string;
+                        if (! string.IsNullOrEmpty(propertyValue))
                         {
                             decimal majorVer;
                             string decimalStop = String.Intern(".");
@@ -577,7 +577,7 @@ namespace Galtarix.VRS.Administration.Console.Tools
                             // Only the text before the first dot is parsed. For example, "10.0.1"
                             // gives a major version of 10, and "0.9" gives 0, which counts as not
                             // installed.
-                            ver = properyValue.Split(decimalSep, 2);
+                            ver = propertyValue.Split(decimalSep, 2);
                             String strMajorVer = ver.Length > 0 ? ver[0] : "0";
                             m_KCInstalled = (decimal.TryParse(strMajorVer, out majorVer) && majorVer > 0);
                         }
