@@ -51,8 +51,8 @@ namespace Autodesk.AutoCAD.ADMigrator
       // This only records the counts; it does not return early, so item matching still runs after
       // a count mismatch.
       checkIsListNumberSame(baseList, refList);
-      Object[] baseArray = CustomizationUtility.CopyCollctionToArray(baseList);
-      Object[] refArray = CustomizationUtility.CopyCollctionToArray(refList);
+      Object[] baseArray = CustomizationUtility.CopyCollectionToArray(baseList);
+      Object[] refArray = CustomizationUtility.CopyCollectionToArray(refList);
 
       // The usage flags keep one item from matching twice, so duplicates are counted one by one.
       List<bool> baseUsage = CustomizationUtility.MakeBoolList(baseList.Count, false);

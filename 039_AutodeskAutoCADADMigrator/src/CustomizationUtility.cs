@@ -24,7 +24,7 @@ namespace Autodesk.AutoCAD.ADMigrator
             }
             return null;
         }
-        internal static object[] CopyCollctionToArray(ICollection collection)
+        internal static object[] CopyCollectionToArray(ICollection collection)
         {
             object[] array = new object[collection.Count];
             collection.CopyTo(array, 0);
