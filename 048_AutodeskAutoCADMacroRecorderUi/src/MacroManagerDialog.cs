@@ -948,7 +948,7 @@ namespace Autodesk.AutoCAD.MacroRecorderUi
                     return false;
 
                 case MacroNameStatus.NameAlreadyInUse:
-                    FileInfo existingFile = new FileInfo(uiServices.Macros.GetProxy(newName).PathName);
+                    FileInfo existingFile = new FileInfo(uiServices.Macros.GetProxy(newName)?.PathName ?? MacroManager.GetDefaultSavePath(newName));
                     uiServices.TaskDialogUtilities.FileNameAlreadyExists(true, this, existingFile.Name, existingFile.FullName);
                     return false;
 
