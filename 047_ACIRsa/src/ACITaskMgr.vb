@@ -213,13 +213,12 @@ Partial Public Class ACITaskMgr
     ptr_InMsg = Marshal.AllocHGlobal(Marshal.SizeOf(psInmsg))
     Marshal.StructureToPtr(psInmsg, ptr_InMsg, False)
     Do
-      Const ERROR_INVALID_PARAMETER_87 = 87
       ' Cleared so a stale code is not read as this call's failure.
       SetLastError(0)
       SendMessageTimeout(Handle(oTaskType), WM_COPYDATA, hWnd, ptr_InMsg, SendMessageTimeoutFlags.SMTO_NORMAL, m_nMessageTimeout, sResult)
       nLastError = Marshal.GetLastWin32Error
       ' Error 87 gets one immediate extra attempt not counted against nRetry.
-      If nLastError = ERROR_INVALID_PARAMETER_87 Then
+      If nLastError = ERROR_INVALID_PARAMETER Then
         SendMessageTimeout(Handle(oTaskType), WM_COPYDATA, hWnd, ptr_InMsg, SendMessageTimeoutFlags.SMTO_NORMAL, m_nMessageTimeout, sResult)
         nLastError = Marshal.GetLastWin32Error
       End If
