@@ -374,9 +374,7 @@ namespace Galtarix.ObroVia.Dbms.Oracle
             // The number is padded to five digits with a trailing colon. For example, 1 becomes
             // "ORA-00001:" and 12154 becomes "ORA-12154:", which matches the padded literals in
             // GetObroViaErrorEnum.
-            String strMessage = "ORA-" + String.Format("{0:00000}:", oracleError);
-
-            return strMessage;
+            return "ORA-" + String.Format("{0:00000}:", oracleError);
         }
     }
 }
