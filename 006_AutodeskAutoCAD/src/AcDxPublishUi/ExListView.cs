@@ -176,7 +176,7 @@ public class ExListView : System.Windows.Forms.ListView {
 		public int dwDrawStage;
 		public IntPtr hdc;
 		public RECT rc;
-		public int dwItemSpec;
+		public IntPtr dwItemSpec;
 		public int uItemState;
 		public IntPtr lItemlParam;
 	}
@@ -922,9 +922,9 @@ bool NotifyListCustomDraw(ref Message m) {
 		NMLVCUSTOMDRAW lcd = (NMLVCUSTOMDRAW) m.GetLParam (typeof (NMLVCUSTOMDRAW));
 
 		// dwItemSpec is the row index and is checked against the item count before use.
-		if ( lcd.nmcd.dwItemSpec < this.Items.Count ) {
+		if ( (int) lcd.nmcd.dwItemSpec < this.Items.Count ) {
 
-			ListViewItem item = Items[lcd.nmcd.dwItemSpec];
+			ListViewItem item = Items[(int) lcd.nmcd.dwItemSpec];
 
 			if ( lcd.iSubItem == 0 ) {
 
