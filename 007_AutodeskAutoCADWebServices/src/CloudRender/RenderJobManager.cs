@@ -369,7 +369,10 @@ namespace Autodesk.AutoCAD.WebServices.CloudRender
         {
             // We only want to turn the timer on when we have rendering jobs, so it goes
             // off every 10s to pull their status from the server.
-            mStatusPullTimer.Enabled = null != mRenderJobs.FirstOrDefault(j => j.Status == RenderJobStatus.Rendering);   
+            lock (mRenderJobs)
+            {
+                mStatusPullTimer.Enabled = null != mRenderJobs.FirstOrDefault(j => j.Status == RenderJobStatus.Rendering);   
+            }
         }
 
         #endregion
@@ -437,8 +440,12 @@ namespace Autodesk.AutoCAD.WebServices.CloudRender
             
             if (!isLoggedIn)
             {
-                var renderingJobs = mRenderJobs.Where(r => (r.Status == RenderJobStatus.Converting) ||
-                    (r.Status == RenderJobStatus.Rendering) || (r.Status == RenderJobStatus.Uploading)).ToList();
+                List<RenderJob> renderingJobs;
+                lock (mRenderJobs)
+                {
+                    renderingJobs = mRenderJobs.Where(r => (r.Status == RenderJobStatus.Converting) ||
+                        (r.Status == RenderJobStatus.Rendering) || (r.Status == RenderJobStatus.Uploading)).ToList();
+                }
 
                 foreach (RenderJob job in renderingJobs)
                 {
