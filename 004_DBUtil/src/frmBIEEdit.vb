@@ -109,9 +109,9 @@ Friend Class frmBIEEdit
 		Try
 			Cursor = Cursors.WaitCursor
 			
-			'DORVOLIN 726: only do the relative dir checks for batch ver. 3 and UP
+			'Only do the relative dir checks for batch ver. 3 and UP
 			If m_oBIE.GetSelBatchRelVer <> 2 Then
-				'DORVOLIN 616: if the directory doesn't exist, ask if it should be created
+				'If the directory doesn't exist, ask if it should be created
 				bUserOK = CheckCreateDir(txtRelDir.Text) AndAlso CheckCreateDir(txtTxtDir.Text) AndAlso CheckCreateDir(txtPDFDir.Text)
 				
 				' Declining to create a folder still lets the save go ahead. Only a failed
@@ -226,7 +226,7 @@ Friend Class frmBIEEdit
             If lstDocClasses.Count < 1 Then
                 ' The placeholder keeps index 0 valid for the selection and the read below.
                 DCCombo.Items.Add(My.Resources.Resources.None)
-                'DORVOLIN 616: disable buttons
+                'Disable buttons
                 btnOK.Enabled = False
                 btnApply.Enabled = False
                 lblConnStr.Enabled = False
