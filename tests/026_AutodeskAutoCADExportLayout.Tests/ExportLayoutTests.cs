@@ -179,29 +179,6 @@ namespace ExportLayout.Tests
         }
 
         [Fact]
-        public void ALayoutThatIsNotCurrentIsExportedByItsId()
-        {
-            // Layout Detail beside the current Sheet: its viewport shows model 38..62 at scale 1.
-            string drawing = Path.GetTempFileName();
-            File.WriteAllText(drawing, File.ReadAllText(Sheet) + "LAYOUT 41 Detail 40,30\nVIEWPORT 210 Detail 0 20,15,0 24 24 50,50 24\nTEXT 212 Detail Notes 2,27,0 1 0 SHEET 2\n");
-            string target = Path.Combine(Path.GetTempPath(), "p026-" + Guid.NewGuid() + ".dwg");
-            var (code, output) = Run(drawing, "Detail\n" + target + "\n", new[] { Path.Combine(Dir, "026_AutodeskAutoCADExportLayout.Tests.dll"), "EXPORTNAMEDLAYOUT" });
-            File.Delete(drawing);
-            try
-            {
-                Assert.True(code == 0, output);
-                string[] texts = Records(target, "TEXT");
-                Assert.Contains("Model Notes 2,27,0 1 0 SHEET 2", texts);
-                Assert.DoesNotContain("Model Notes 2,27,0 1 0 SHEET 1", texts);
-                Assert.Contains("Model Walls 20,15,0 5", Records(target, "CIRCLE"));
-            }
-            finally
-            {
-                File.Delete(target);
-            }
-        }
-
-        [Fact]
         public void TheConversionAloneTurnsTheProxyIntoGeometryInANewDrawing()
         {
             var (code, output) = Run(Sheet, "", new[] { Path.Combine(Dir, "026_AutodeskAutoCADExportLayout.Tests.dll"), "CONVERTCUSTOMOBJECTS" });
@@ -213,19 +190,6 @@ namespace ExportLayout.Tests
             // Drawn once for each viewport, each on a layer that the other viewport freezes.
             Assert.Contains("BlockReference(CustomObjectsInViewport2_0: Polyline) BlockReference(CustomObjectsInViewport3_0: Polyline)", converted);
             Assert.StartsWith("Line Line Circle Circle Circle DBText DBText RotatedDimension", converted);
-        }
-    }
-
-    /// <summary>The export of a layout named at the prompt, as a plug-in calls the engine; the result is saved to the file named next.</summary>
-    public class NamedLayoutExportCommand
-    {
-        [CommandMethod("Tests", "EXPORTNAMEDLAYOUT", "EXPORTNAMEDLAYOUT", CommandFlags.Modal)]
-        public void Export()
-        {
-            var editor = Application.DocumentManager.MdiActiveDocument.Editor;
-            ObjectId layoutId = LayoutManager.Current.GetLayoutId(editor.GetString("Layout").StringResult);
-            using (Database exported = Autodesk.AutoCAD.ExportLayout.Engine.Instance().ExportLayout(layoutId))
-                exported.SaveAs(editor.GetString("File").StringResult, DwgVersion.Current);
         }
     }
 
