@@ -83,6 +83,19 @@ namespace Galtarix.Tests
         }
 
         [Fact]
+        public void FindByAttributeValueWithAnApostrophe()
+        {
+            var oDoc = Load(Write("names.xml", "<Catalog><Item Id=\"Smith\">Ann</Item><Item Id=\"O'Brien\">Pat</Item>" +
+                "<Item Id=\"O'Brien\">Kim</Item><Item Id=\"5'10&quot;\">tall</Item></Catalog>"));
+            Assert.Equal("Pat", oDoc.FindChildElementByAttribute("Item", "Id", "O'Brien").ElementText);
+            Assert.Equal("tall", oDoc.FindChildElementByAttribute("Item", "Id", "5'10\"").ElementText);
+            var oItems = oDoc.FindChildElementsByAttribute("Item", "Id", "O'Brien");
+            int nCount = 0;
+            while (oItems.MoveNext()) nCount++;
+            Assert.Equal(2, nCount);
+        }
+
+        [Fact]
         public void MissingRequiredChildThrowsWithItsName()
         {
             var oDoc = new DataElement("Catalog");

@@ -954,7 +954,7 @@ namespace Galtarix.RENLETEC.Xml {
                                                                string strValue,
                                                                bool bChildRequired)
         {
-            string strSearch = "descendant::" + strElementName + "[@" + strAttributeName + "='" + strValue+ "']";
+            string strSearch = "descendant::" + strElementName + "[@" + strAttributeName + "=" + XPathLiteral(strValue) + "]";
             XmlNode oNode = m_oXmlElement.SelectSingleNode(strSearch);
             if ((oNode != null) && (oNode.NodeType == XmlNodeType.Element))
             {
@@ -984,7 +984,7 @@ namespace Galtarix.RENLETEC.Xml {
         {
             ArrayList oList = new ArrayList();
             string strSearch = "descendant::" + strElementName + "[@" + strAttributeName +
-                "='" + strValue + "']";
+                "=" + XPathLiteral(strValue) + "]";
             try
             {
                 IEnumerator oEnumerator = m_oXmlElement.SelectNodes(strSearch).GetEnumerator();
@@ -996,6 +996,29 @@ namespace Galtarix.RENLETEC.Xml {
             }
             catch (Exception) { }
             return oList.GetEnumerator();
+        }
+
+        /// <summary>
+        /// This method returns the given value as an XPath string literal: quoted with
+        /// apostrophes, with quotation marks if it holds an apostrophe, and joined with
+        /// concat() if it holds both.
+        /// </summary>
+        /// <param name="strValue">The value to quote.</param>
+        /// <returns>The XPath literal.</returns>
+        private static string XPathLiteral(string strValue)
+        {
+            if ((strValue == null) || (strValue.IndexOf('\'') < 0))
+            {
+                return "'" + strValue + "'";
+            }
+            else if (strValue.IndexOf('"') < 0)
+            {
+                return "\"" + strValue + "\"";
+            }
+            else
+            {
+                return "concat('" + strValue.Replace("'", "', \"'\", '") + "')";
+            }
         }
 
         /// <summary>
