@@ -96,6 +96,19 @@ namespace Galtarix.Tests
         }
 
         [Fact]
+        public void CopyAndCloneAChildOfAValidatedDocument()
+        {
+            var oDoc = Load(Write("copy.xml", "<Catalog><Item Id=\"a\">first</Item><Item Id=\"b\" Count=\"2\">second</Item></Catalog>"));
+            DataElement oCopy = oDoc.FindChildElementByAttribute("Item", "Id", "b").CopyElement();
+            Assert.Equal("Item", oCopy.GetElementName());
+            Assert.Equal(2, oCopy.GetIntAttribute("Count"));
+            Assert.Equal("second", oCopy.ElementText);
+            var oClone = (DataElement)oDoc.FindChildElementByAttribute("Item", "Id", "a").Clone();
+            Assert.Equal("first", oClone.ElementText);
+            Assert.Equal("Catalog", oDoc.CopyElement().GetElementName());
+        }
+
+        [Fact]
         public void MissingRequiredChildThrowsWithItsName()
         {
             var oDoc = new DataElement("Catalog");

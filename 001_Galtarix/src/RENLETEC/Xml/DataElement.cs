@@ -376,7 +376,8 @@ namespace Galtarix.RENLETEC.Xml {
                 sbDocument.Append("<?xml version=\"1.0\" standalone=");
                 XmlDocumentType docType = m_oXmlElement.OwnerDocument.DocumentType;
 
-                if (docType != null)
+                // The doctype names the document element, so only that element's string carries it.
+                if ((docType != null) && (m_oXmlElement == m_oXmlElement.OwnerDocument.DocumentElement))
                 {
                     if (docType.SystemId != null || docType.PublicId != null)
                     {
@@ -1118,7 +1119,8 @@ namespace Galtarix.RENLETEC.Xml {
         public virtual DataElement CopyElement()
         {
             DataElement copyElement = new DataElement();
-            copyElement.SetXmlString(GetXmlString(), m_strDtdPath);
+            // A child element's string has no doctype, so only a copy of the document element is validated.
+            copyElement.SetXmlString(GetXmlString(), (m_oXmlElement == m_oXmlDoc.DocumentElement) ? m_strDtdPath : "");
             return copyElement;
         }
 
