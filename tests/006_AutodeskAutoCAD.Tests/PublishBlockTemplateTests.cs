@@ -320,6 +320,29 @@ namespace AcDxPublishUi.Tests
         }
 
         [Fact]
+        public void TheOptionsHelpWorksWithoutSettings()
+        {
+            Exception error = null;
+            string output = Run(new[] { Call(template, false, site) },
+                f =>
+                {
+                    try
+                    {
+                        using (var options = new PublishBlockTemplateOptionsDialog(null, false))
+                            typeof(Button).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                                .Invoke(Find<Button>(options, "BlkTmplOptsHelpButton"), new object[] { EventArgs.Empty });
+                    }
+                    catch (Exception e)
+                    {
+                        error = e.InnerException ?? e;
+                    }
+                    Click(f, "BlkTmplCancelButton");
+                });
+            Assert.Null(error);
+            Assert.Contains("Help: #BLOCKTEMPLATEOPTIONSdialog", output);
+        }
+
+        [Fact]
         public void DrawingNamesAndTheTemplatesFolder()
         {
             Assert.True(BlockTemplateDialogMgr.isDwgName(site));

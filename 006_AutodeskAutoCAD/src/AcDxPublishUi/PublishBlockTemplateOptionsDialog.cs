@@ -33,10 +33,6 @@ public class PublishBlockTemplateOptionsDialog : Form
     public PublishBlockTemplateOptionsDialog(DxExtractionSettings dxsettings, bool bInit)
     {
         InitializeComponent();
-        // Without settings the list stays empty and OK only closes the dialog with
-        // DialogResult.OK.
-        if (dxsettings is null)
-            return;
 
         m_DxSettings = dxsettings;
 
@@ -48,6 +44,11 @@ public class PublishBlockTemplateOptionsDialog : Form
         mHelpProvider.Add(BlkTmplOptsOkButton, HIDC_BLK_TMPL_OPTS_OK_BTN);
         mHelpProvider.Add(BlkTmplOptsCancelButton, HIDC_BLK_TMPL_OPTS_CANCEL_BTN);
         mHelpProvider.Add(BlkTmplOptsHelpButton, HIDC_BLK_TMPL_OPTS_HELP_BTN);
+
+        // Without settings the list stays empty and OK only closes the dialog with
+        // DialogResult.OK.
+        if (dxsettings is null)
+            return;
 
         // Both options start checked unless bInit asks for the values already in the settings.
         ExtractFlags eFlags = ExtractFlags.None | ExtractFlags.ExtractNestedBlocks |
