@@ -94,6 +94,33 @@ namespace AutodeskWindows.Tests
         }
 
         [Fact]
+        public void ScalingEndsOnceWhenTheCompletedHandlerLaysOutTheSplitter()
+        {
+            using (var form = new DialogForm())
+            {
+                var split = new SplitContainer { Bounds = new Rectangle(8, 8, 200, 100), Panel1MinSize = 40, Panel2MinSize = 40 };
+                form.Controls.Add(split);
+                split.EnableAutoScaleMinSize(form);
+                form.Show();
+
+                var completed = 0;
+                form.AutoScaleCompletedRegister((s, e) =>
+                {
+                    completed++;
+                    // What a dialog does once it has scaled: give the splitter half its width.
+                    split.Width = form.ClientSize.Width / 2;
+                });
+                // A second scale before the form's layout ends the first pass while the splitter
+                // still waits; the handler's resize then completes the splitter.
+                form.OnScaleControl(new SizeF(1.25f, 1.25f));
+                form.OnScaleControl(new SizeF(1.5f, 1.5f));
+                Assert.Equal(1, completed);
+                LayoutAsWindowsDoes(form);
+                Assert.Equal(2, completed);
+            }
+        }
+
+        [Fact]
         public void DisposedContainerIsForgottenAndBadFactorsRefused()
         {
             var form = new DialogForm();

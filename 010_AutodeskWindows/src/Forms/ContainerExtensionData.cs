@@ -90,10 +90,10 @@ namespace Autodesk.Windows.Forms
                 if (!_scaling)
                     return;
 
-                _container.AutoScaleCompleted?.Invoke(_container.Component, EventArgs.Empty);
-                // Cleared after the handlers run, so a TryEnd or End raised from a handler still
-                // sees the pass open.
+                // Cleared before the handlers run, so a TryEnd or End raised from a handler sees
+                // the pass closed and does not raise AutoScaleCompleted again.
                 _scaling = false;
+                _container.AutoScaleCompleted?.Invoke(_container.Component, EventArgs.Empty);
             }
         }
         public ControlAutoScaleCompletedCollection ControlAutoScaleCompleted { get; }
