@@ -100,6 +100,7 @@ public partial class  AttributeEditor : Form
             {
                 DataGridViewTextBoxCell nameCell = new DataGridViewTextBoxCell();
                 nameCell.Value = ConnectorUtils.GetPropertyNameDisplayName(kvp.Key);
+                nameCell.Tag = kvp.Key;
 
                 DataGridViewComboBoxCell valueCell = new DataGridViewComboBoxCell();
                 valueCell.DataSource = GetBindingSource(kvp.Key);
@@ -133,6 +134,7 @@ public partial class  AttributeEditor : Form
             else
             {
                 var rowIndex = _myDataGridView.Rows.Add(ConnectorUtils.GetPropertyNameDisplayName(kvp.Key), kvp.Value);
+                _myDataGridView.Rows[rowIndex].Cells[0].Tag = kvp.Key;
                 if (kvp.Key == DOMAIN)
                 {
                     // Domain is shown but never editable, even when the grid itself is editable.
@@ -209,7 +211,9 @@ public partial class  AttributeEditor : Form
                     continue;
                 }
 
-                var name = row.Cells[0].Value as string;
+                // The name cell shows the display name; a stored property keeps its key in the Tag,
+                // and a row the user added is saved under the name typed.
+                var name = row.Cells[0].Tag as string ?? row.Cells[0].Value as string;
                 if (!string.IsNullOrEmpty(name))
                 {
                     // A null cell value is saved as an empty string rather than skipped.

@@ -147,6 +147,31 @@ namespace ConnectionPoint.Tests
         }
 
         [Fact]
+        public void EditSavesAPropertyShownUnderAnotherDisplayNameUnderItsOwnName()
+        {
+            // The display names as a translated resource set gives them: Facing is shown as "Flange facing".
+            var table = typeof(Autodesk.Interop.ConnectionPoint.ConnectorUtils).GetField("propertyNameGTL", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+            typeof(Autodesk.Interop.ConnectionPoint.ConnectorUtils).GetMethod("GetPropertyNameDisplayName", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).Invoke(null, new object[] { "Facing" });
+            var names = (Dictionary<string, string>)table.GetValue(null);
+            names["Facing"] = "Flange facing";
+            try
+            {
+                var (_, drawing) = Run(Plant, new[] { Cmd }, "Edit\n50\n", f =>
+                {
+                    var grid = Find<DataGridView>(f, "_myDataGridView");
+                    grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == "Flange facing").Cells[1].Value = "FF";
+                    Find<Button>(f, "buttonOK").PerformClick();
+                });
+                Assert.Equal("FF", Property(drawing, "50", "Facing"));
+                Assert.Null(Property(drawing, "50", "Flange facing"));
+            }
+            finally
+            {
+                names["Facing"] = "Facing";
+            }
+        }
+
+        [Fact]
         public void EditOfAConnectionPointFromAnExternalReferenceIsReadOnlyWithMetricSizes()
         {
             bool readOnly = false;
