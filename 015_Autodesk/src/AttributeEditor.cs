@@ -258,7 +258,8 @@ public partial class  AttributeEditor : Form
         // rebind pipe size
         _unit = ((BindingObject)cb.SelectedItem).ValueMember.ToString();
         var dataSource = GetBindingSource(PIPE_SIZE);
-        DataGridViewComboBoxCell sizeCell = _myDataGridView.Rows[_pipeSizeRowIndex].Cells[1] as DataGridViewComboBoxCell;
+        // Without a Pipe Size row (index -1) there is no size cell to rebind.
+        DataGridViewComboBoxCell sizeCell = _pipeSizeRowIndex < 0 ? null : _myDataGridView.Rows[_pipeSizeRowIndex].Cells[1] as DataGridViewComboBoxCell;
         if (sizeCell != null && dataSource != null)
         {
             sizeCell.DataSource = dataSource;

@@ -172,6 +172,21 @@ namespace ConnectionPoint.Tests
         }
 
         [Fact]
+        public void EditChangesThePipeUnitsOfAConnectionPointWithoutAPipeSize()
+        {
+            string dwg = TempDrawing("REGAPP JALRANIX_CONNECTION_POINT\nBLOCK 30 PUMP\nBLOCK 32 JALRANIX_CONNECTION_POINT\nINSERT 40 PUMP 0,0,0\nINSERT 50 JALRANIX_CONNECTION_POINT 10,0,0 0 1,0,0\n"
+                + "XDATA 50 1001 JALRANIX_CONNECTION_POINT\nXDATA 50 1000 GUID\nXDATA 50 1000 11111111-1111-1111-1111-111111111111\nXDATA 50 1000 DWG Handle\nXDATA 50 1000 40\nXDATA 50 1000 Pipe Units\nXDATA 50 1000 Imperial\n");
+            var (_, drawing) = Run(dwg, new[] { Cmd }, "Edit\n50\n", f =>
+            {
+                Pick(Find<DataGridView>(f, "_myDataGridView"), "Pipe Units", "Metric");
+                Find<Button>(f, "buttonOK").PerformClick();
+            });
+            File.Delete(dwg);
+            Assert.Equal("Metric", Property(drawing, "50", "Pipe Units"));
+            Assert.Null(Property(drawing, "50", "Pipe Size"));
+        }
+
+        [Fact]
         public void EditOfAConnectionPointFromAnExternalReferenceIsReadOnlyWithMetricSizes()
         {
             bool readOnly = false;
