@@ -397,7 +397,7 @@ public class FilterOptionsDialog : Form
         operators = new List<string>();
         operands = new List<string>();
         values = new List<string>();
-        string pattern = "(?<part1>\\[{0}\\](?<op1>[^']+)'(?<value1>[^']*)'(?<2>(?<conj>[^']+)\\[{0}\\](?<op2>[^']+)'(?<value2>[^']*)')?)?";
+        string pattern = "(?<part1>\\[{0}\\](?<op1>[^']+)'(?<value1>[^']*)'(?<2>(?<conj>[^'\\(]+)\\[{0}\\](?<op2>[^']+)'(?<value2>[^']*)')?)?";
         // The pattern's own {0} survive the first Format, because the pattern is inserted as an
         // argument; the second Format then puts strCol in every {0}.
         Regex regex = new Regex(string.Format(string.Format("\\({0}([^\\(]*\\((?<part2>.*)\\))?\\)", pattern), strCol));

@@ -339,6 +339,51 @@ namespace DataExtractionWizard.Tests
             Assert.Equal(before, File.ReadAllText(edited));
         }
 
+        /// <summary>
+        /// Edits the template in the wizard: on the Refine Data page the filter of the column opens (the
+        /// filter action takes it), then Finish writes out.csv.
+        /// </summary>
+        (int code, string output, string drawing, int unused) EditFilter(string template, string column, Action<Form> filter)
+        {
+            Action<Form> wizard = f =>
+            {
+                Named<RadioButton>(f, "editButton").Checked = true;
+                Named<Button>(f, "editBrowseButton").PerformClick();
+                for (int page = 0; page < 8 && !f.Text.Contains("Refine"); page++)
+                    Button(f, "Next >").PerformClick();
+                var grid = All(f).OfType<DataGridView>().First(g => g.Visible);
+                int index = grid.Columns.Cast<DataGridViewColumn>().First(c => c.HeaderText == column).Index;
+                typeof(DataGridView).GetMethod("OnCellMouseDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                    .Invoke(grid, new object[] { new DataGridViewCellMouseEventArgs(index, 0, 0, 0, new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)) });
+                grid.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Name == "filterOptionsMenuItem").PerformClick();
+                for (int page = 0; page < 8 && !Button(f, "Finish").Visible; page++)
+                    Button(f, "Next >").PerformClick();
+                Button(f, "Finish").PerformClick();
+            };
+            return HostRun.Run(new[] { "--drawing", Path.Combine(work, "host.dwg"), Plugin, "DATAEXTRACTION" }, "", false, wizard, Open(template), filter);
+        }
+
+        const string Columns = "RAGGREGATE 1\nRCOLUMN AcDxCount\t0\t0\t0\tCount\nRCOLUMN AcDxObjectTypeName\t0\t0\t0\tName\n";
+
+        [Fact]
+        public void FilterWithAConditionAndOneUntickedValueOpensAsSaved()
+        {
+            string template = Template("doors.dxex", extra: Columns + "RCOLUMN WIDTH\t0\t0\t0\tWIDTH\t([WIDTH] = '900' AND ([WIDTH]<>'800'))\nRCOLUMN MAKER\t0\t0\t0\tMAKER\n");
+            string condition = null, value = null;
+
+            var run = EditFilter(template, "WIDTH", f =>
+            {
+                condition = Named<ComboBox>(f, "conditionComboBox").Text;
+                value = Named<ComboBox>(f, "firstValueComboBox").Text;
+                Click("OK")(f);
+            });
+
+            Assert.True(run.code == 0 && run.unused == 0, run.output);
+            Assert.Equal("equal to", condition);
+            Assert.Equal("900", value);
+            Assert.Equal("Count,Name,WIDTH,MAKER\n2,DOOR,900,Acme\n", Csv);
+        }
+
         [Fact]
         public void EditOfAnExtractionTableUpdatesItThroughItsTemplate()
         {
