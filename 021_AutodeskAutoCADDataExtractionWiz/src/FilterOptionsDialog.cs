@@ -351,7 +351,7 @@ public class FilterOptionsDialog : Form
                 stringBuilder.Append("{0}");
                 stringBuilder.Append("<>");
                 stringBuilder.Append("'");
-                stringBuilder.Append(item.Text);
+                stringBuilder.Append(item.Text.Replace("{", "{{").Replace("}", "}}"));
                 stringBuilder.Append("'");
             }
         }

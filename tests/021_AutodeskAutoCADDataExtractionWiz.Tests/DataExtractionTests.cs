@@ -385,6 +385,23 @@ namespace DataExtractionWizard.Tests
         }
 
         [Fact]
+        public void UntickedValueWithBracesIsFilteredOut()
+        {
+            File.WriteAllText(Path.Combine(work, "dwgs", "b.dwg"), File.ReadAllText(Path.Combine(work, "dwgs", "b.dwg")).Replace("MAKER Bolt", "MAKER {Bolt}"));
+            string template = Template("doors.dxex", extra: Columns + "RCOLUMN WIDTH\t0\t0\t0\tWIDTH\nRCOLUMN MAKER\t0\t0\t0\tMAKER\n");
+
+            var run = EditFilter(template, "MAKER", f =>
+            {
+                All(f).OfType<ListView>().First().Items.Cast<ListViewItem>().First(i => i.Text == "{Bolt}").Checked = false;
+                Click("OK")(f);
+            });
+
+            Assert.True(run.code == 0 && run.unused == 0, run.output);
+            Assert.Contains("([MAKER]<>'{Bolt}')", File.ReadAllText(template));
+            Assert.DoesNotContain("Bolt", Csv);
+        }
+
+        [Fact]
         public void EditOfAnExtractionTableUpdatesItThroughItsTemplate()
         {
             string drawing = Path.Combine(work, "placed.dwg");
