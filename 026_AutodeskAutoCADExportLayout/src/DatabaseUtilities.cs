@@ -63,9 +63,9 @@ namespace Autodesk.AutoCAD.ExportLayout
                     // Only these two error codes are mapped to status values; any other failure is
                     // rethrown to the caller.
                     if (ex.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.XRefId)
-                        return BindXrefStatus.BindNotAllowed;
-                    else if (ex.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.XRefNotAllowed)
                         return BindXrefStatus.BindVetoed;
+                    else if (ex.ErrorStatus == Autodesk.AutoCAD.Runtime.ErrorStatus.XRefNotAllowed)
+                        return BindXrefStatus.BindNotAllowed;
                     else
                         throw ex;
                 }
