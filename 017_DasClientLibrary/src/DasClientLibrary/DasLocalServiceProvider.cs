@@ -142,10 +142,11 @@ namespace DasClientLibrary
                     notSubmittedWorkItems.ForEach(i => i.Value.Status = WorkItemStatus.eNotSubmitted);
                     return;
                 }
-                // List.ForEach does not await these async lambdas, so the receive loop below
-                // starts while sends may still be in flight. eSubmitted is set only after a send
-                // finishes.
-                notSubmittedWorkItems.ForEach(async i => {
+                // A WebSocket allows one outstanding send at a time, so each send is awaited before
+                // the next, and the receive loop below starts once all are sent. eSubmitted is set
+                // only after a send finishes.
+                foreach (var i in notSubmittedWorkItems)
+                {
                     var payload = i.Value.Payload;
                     Logger.Log($"{DateTime.Now}: send payload: {payload}\n");
                     // The current ApiKey is written into the payload's headers.Authorization
@@ -155,7 +156,7 @@ namespace DasClientLibrary
 
                     await client.SendAsync(buffer, WebSocketMessageType.Text, true, CancellationToken.None);
                     i.Value.Status = WorkItemStatus.eSubmitted;
-                });
+                }
 
                 // Returning true makes the receive loop close this connection.
                 Task receiving = StartReceivingAsync(client, (string conversationId, WorkItemStatus status, string res) =>
