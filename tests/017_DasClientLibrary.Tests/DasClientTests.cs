@@ -5,6 +5,7 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Runtime.CompilerServices;
 using System.Text.Json.Nodes;
 using System.Text.RegularExpressions;
 using Xunit;
@@ -112,6 +113,24 @@ namespace DasClientLibrary.Tests
             Assert.Equal(2, Regex.Matches(output, "^a OnPending", RegexOptions.Multiline).Count);
             Assert.Contains("a OnComplete", output);
             Assert.Equal("drawing a", File.ReadAllText(Path.Combine(dir, "a.pdf")));
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        static WeakReference UsedAndDisposed()
+        {
+            var context = new DasClientContext();
+            context.Push("x", WorkItemStatus.ePending, "{}");
+            context.Dispose();
+            return new WeakReference(context);
+        }
+
+        [Fact]
+        public void ADisposedContextIsNoLongerHeldByTheHost()
+        {
+            WeakReference context = UsedAndDisposed();
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
+            Assert.False(context.IsAlive);
         }
 
         class Limited : DasLocalWorkItem

@@ -165,10 +165,12 @@ public class DasClientContext: IDasClientContext, IDisposable
     }
 
     /// <summary>
-    /// Stops polling and drops tracked items and queued messages, so no callbacks follow.
+    /// Stops polling, leaves the host's notifiers and drops tracked items and queued messages, so no
+    /// callbacks follow.
     /// </summary>
     public void Dispose()
     {
+        DasClientHost.Instance.UnregisterNotifier(Push);
         if( PollingStrategyObject != null)
         {
             PollingStrategyObject.stopPolling(this);

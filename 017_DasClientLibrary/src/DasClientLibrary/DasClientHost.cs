@@ -63,6 +63,12 @@ namespace DasClientLibrary
             instance.Notifier += notifier;
         }
 
+        internal void UnregisterNotifier(NotifyWorkItemDelegate notifier)
+        {
+            var instance = Instance.Provider;
+            instance.Notifier -= notifier;
+        }
+
         internal void CancelWorkItem(string cId) => Provider?.CancelWorkItem(cId);
     }
 }
