@@ -133,6 +133,23 @@ namespace DasClientLibrary.Tests
             Assert.False(context.IsAlive);
         }
 
+        [Fact]
+        public void DisposingALoggerWritesTheMessagesStillQueued()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "das-" + Guid.NewGuid().ToString("N")), file = Path.Combine(root, "das.log");
+            roots.Add(root);
+            Directory.CreateDirectory(root);
+            // The provider's and the launcher's logger; the engine's exit disposes the launcher's.
+            Type type = typeof(DasClientContext).Assembly.GetType("DasClientLibrary.Logger");
+            using (var logger = (IDisposable)Activator.CreateInstance(type, file, true))
+            {
+                type.GetProperty("Verb").SetValue(logger, true);
+                for (int i = 0; i < 1000; i++)
+                    type.GetMethod("Log").Invoke(logger, new object[] { "line " + i });
+            }
+            Assert.Equal(Enumerable.Range(0, 1000).Select(i => "DasService: line " + i), File.ReadAllLines(file));
+        }
+
         class Limited : DasLocalWorkItem
         {
             public override int Timeout() => 90;

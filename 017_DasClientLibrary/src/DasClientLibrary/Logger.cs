@@ -89,15 +89,14 @@ internal class Logger : IDisposable
     {
         if (disposing)
         {
-            // Signal the background task to stop accepting new items.
-            cancellationTokenSource.Cancel();
+            // Signal the background task to stop accepting new items; it writes those still queued.
             logQueue.CompleteAdding();
 
             // Wait for the background task to complete.
             try
             {
-                // Wait wraps the task's exceptions in an AggregateException, including the
-                // cancellation signalled above. They are printed, not rethrown.
+                // Wait wraps the task's exceptions in an AggregateException. They are printed, not
+                // rethrown.
                 logTask.Wait();
             }
             catch (AggregateException ex)
@@ -107,6 +106,8 @@ internal class Logger : IDisposable
                     Console.WriteLine("Logging task error: " + innerException.Message);
                 }
             }
+            // Cancelled only once the task has ended, so the queued entries are not cut short.
+            cancellationTokenSource.Cancel();
 
             // Closed only after the task has ended, so no write can race the close.
             if (logFileStream != null)
