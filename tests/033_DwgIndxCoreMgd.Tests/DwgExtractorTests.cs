@@ -208,6 +208,23 @@ namespace DwgIndxCoreMgd.Tests
         }
 
         [Fact]
+        public void DwgExtractorScripted_RestoresFiledia()
+        {
+            string old = Environment.CurrentDirectory;
+            Environment.CurrentDirectory = work;
+            try
+            {
+                // FILEDIA is 1 by default; the command turns it off while it sends the script, then back on.
+                string drawing = HostRun.Run(new[] { "--drawing", "site.dwg.txt", Plugin, "DWGEXTRACTORSCRIPTED" }, Index + "\n", true).drawing;
+                Assert.Contains("SYSVAR FILEDIA 1", drawing);
+            }
+            finally
+            {
+                Environment.CurrentDirectory = old;
+            }
+        }
+
+        [Fact]
         public void CollectF2dMetadata_ListsTheGraphicsFiles()
         {
             Job();

@@ -511,6 +511,7 @@ namespace DwgIndxCoreMgd
                 if (oldFiledia == 1)
                 {
                     Application.SetSystemVariable("FILEDIA", 0);
+                    newFiledia = 0;
                 }
 
                 string cmd = "_SCRIPT ";
