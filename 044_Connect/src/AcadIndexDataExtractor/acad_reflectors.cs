@@ -284,14 +284,14 @@ namespace AcadIndexDataExtractor
                 if (!found)
                 {
                     folderName = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out filePart) != 0;
+                    found = SearchPath(folderName, fileName, searchExtension, 260, buffer, out filePart) != 0;
                 }
 
                 // 2. try to find it in the application's root folder
                 if (!found)
                 {
                     folderName = LocalRootFolder;
-                    found = SearchPath(folderName, fileNameSearch, searchExtension, 260, buffer, out filePart) != 0;
+                    found = SearchPath(folderName, fileName, searchExtension, 260, buffer, out filePart) != 0;
                 }
 
                 if (!found)
