@@ -71,7 +71,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 				// Secure the application before the UI is displayed
 				oBoost = new CBstClass();
 				// oBoost.Init and Boost run before any UI is shown. If the constructor throws,
-				// oBoost is still null when the finally block calls Cleanup on it.
+				// oBoost is still null and the finally block skips Cleanup.
 				oBoost.Init(ref sm_strBoostPwd);
 				oBoost.Boost();
 
@@ -212,8 +212,8 @@ namespace Galtarix.AscentCapture.ReportViewer
 			}
 			finally
 			{
-				oBoost.Cleanup();
-				if (Marshal.IsComObject(oBoost))
+				oBoost?.Cleanup();
+				if (oBoost != null && Marshal.IsComObject(oBoost))
 				{
 					Marshal.ReleaseComObject(oBoost);
 				}
