@@ -129,5 +129,23 @@ namespace Galtarix.ObroVia.Tests
             Assert.Equal(ObroViaErrorEnum.OBROVIA_E_DUPLICATE_PRIMARY_KEY, oDuplicate.ObroViaError);
             oConnection.Close();
         }
+
+        [Fact]
+        public void Db2SchemaDump_ReportsOrdinaryIndexesAsNonClustered()
+        {
+            string strDatabase = SqlServerConnectionTests.CreateDatabase();
+            TestEnvironment.WriteConfig("Database/DBMS", "IBM-DB2", "IbmDb2/Server", "db2host:50000", "IbmDb2/Database", strDatabase,
+                "IbmDb2/UserID", "capture", "IbmDb2/Password", "secret");
+            IDorvolinConnection oConnection = new DorvolinWorkspace().GetACSystemConnection();
+            oConnection.Execute("CREATE INDEX IX_Batch_Name ON Batch (Name)", false);
+            oConnection.Execute("CREATE INDEX IX_Batch_IdName ON Batch (BatchID, Name)", false);
+            oConnection.Close();
+
+            string[] astrSchema = oConnection.GetSchema();
+            Assert.Contains("index_name: IX_Batch_Name", astrSchema);
+            Assert.Contains("index_name: IX_Batch_IdName", astrSchema);
+            Assert.Contains("type: 2", astrSchema);
+            Assert.DoesNotContain("type: 3", astrSchema);
+        }
     }
 }

@@ -99,7 +99,7 @@ namespace Galtarix.ObroVia.Dbms.IbmDb2
 					+ "t.table_name,"
 					+ "t.table_catalog index_catalog,"	// index_catalog
 					+ "i.indName index_name,"			//index_name
-					+ "CASE WHEN i.iid>1 THEN 3 ELSE 1 END type,"// 1 clustered, 2 non-clustered, 3 XML
+					+ "CASE WHEN i.iid>1 THEN 2 ELSE 1 END type,"// 1 clustered, 2 non-clustered, 3 XML
 					+ "i.indSchema index_schema,"
 					+ "CASE WHEN pk.key_seq IS NULL THEN 'FALSE' ELSE 'TRUE' END primary_key,"
 					+ "c.column_name,"					// column_name
