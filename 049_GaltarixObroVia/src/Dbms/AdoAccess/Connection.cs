@@ -935,10 +935,11 @@ namespace Galtarix.ObroVia.Dbms.AdoAccess
 						oInputParameter.Size = oParameter.Length;
 					}
 
-					// Char and Memo parameters always get Size 38, which overrides any Length set
-					// just above.
-					if ((oParameter.DataType == ObroViaDataTypeEnum.DorvolinTypeChar)
+					// Char and Memo parameters get at least Size 38; a longer Length set just above,
+					// or else a longer value (whose length Size gives), is kept whole.
+					if (((oParameter.DataType == ObroViaDataTypeEnum.DorvolinTypeChar)
 					 || (oParameter.DataType == ObroViaDataTypeEnum.DorvolinTypeMemo))
+					 && (oInputParameter.Size < 38))
 					{
 						// Set to 38 to be comparable to the other DBMS types
 						oInputParameter.Size = 38;
