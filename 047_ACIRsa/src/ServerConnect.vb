@@ -493,6 +493,8 @@ Friend Class ServerConnect
     Catch invalOpex As InvalidOperationException
       If GetAuthenticationAfterError() Then
         Return m_oACIClient.CheckStatus(lBatchID)
+      Else
+        Throw
       End If
     End Try
   End Function
@@ -526,6 +528,8 @@ Friend Class ServerConnect
     Catch invalOpex As InvalidOperationException
       If GetAuthenticationAfterError() Then
         Return m_oACIClient.GetClasses()
+      Else
+        Throw
       End If
     End Try
   End Function

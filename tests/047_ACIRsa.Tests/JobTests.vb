@@ -170,4 +170,18 @@ Public Class ClientTests
             File.Delete(Path.Combine(Outbox, "16.xml"))
         End Try
     End Sub
+
+    <Fact>
+    Public Sub RefusedStatusCheckOrClassesReachTheCaller()
+        ' Refused, with no credentials dialog (a status check after the dialog has been shown): the
+        ' error reaches the caller, not a status of 0 (the server holds the batch) or no new class.
+        SetCredentials("admin", "wrong")
+        Try
+            Dim oConnect As New ServerConnect()
+            Assert.Throws(Of InvalidOperationException)(Function() oConnect.ACIClientCheckStatus(17))
+            Assert.Throws(Of InvalidOperationException)(Function() oConnect.ACIClientGetClasses())
+        Finally
+            SetCredentials("admin", Password)
+        End Try
+    End Sub
 End Class
