@@ -436,9 +436,9 @@ Friend Class ServerConnect
       While nRes = Galtarix.ACIClient.AuthDialogResult.AuthDialogNewCredentialsNeeded
         nRes = ShowCredentialsDialog(frmMain.g_oMainForm.Handle.ToInt32)
       End While
-      ' Returns True only for AuthDialogCanceledByUser. The wrappers repeat their client call
-      ' exactly once in that case and otherwise fall through.
-      If nRes = Galtarix.ACIClient.AuthDialogResult.AuthDialogCanceledByUser Then
+      ' Returns True only for AuthDialogOK. The wrappers repeat their client call exactly once in
+      ' that case and otherwise do not repeat it.
+      If nRes = Galtarix.ACIClient.AuthDialogResult.AuthDialogOK Then
         Return True
       End If
     End If

@@ -48,6 +48,22 @@ Public Class WindowTests
         Assert.True(File.Exists(Path.Combine(ServerPath, "ACIClient", "BatchClasses", "Receipts.xml")))
     End Sub
 
+    <Fact>
+    Public Sub CancelEndsTheRefusedCallWithoutMakingItAgain()
+        Dim strLog = Path.Combine(ServerPath, "Logs", "ACIClient.log")
+        SetCredentials("admin", "old")
+        Try
+            Using oForm As New frmMain()
+                Dim nRefused = If(File.Exists(strLog), File.ReadAllLines(strLog).Count(Function(s) s.Contains(" 401 ")), 0)
+                ' No password left: the dialog is cancelled, and the refusal reaches the caller.
+                AnswerCredentials(New Queue(Of String)(), Sub() Assert.Throws(Of InvalidOperationException)(Sub() Call New ServerConnect().GetClasses()))
+                Assert.Equal(nRefused + 1, File.ReadAllLines(strLog).Count(Function(s) s.Contains(" 401 ")))
+            End Using
+        Finally
+            SetCredentials("admin", Password)
+        End Try
+    End Sub
+
     ''' <summary>Runs the job and answers each credentials dialog that it opens with the next password.</summary>
     Private Shared Sub AnswerCredentials(oPasswords As Queue(Of String), oJob As Action)
         Using oTimer As New Timer With {.Interval = 50}

@@ -186,9 +186,9 @@ Namespace Galtarix.ACIClient
 
         ''' <summary>
         ''' Asks for the user and password and tries them on the server: AuthDialogNewCredentialsNeeded
-        ''' (the callers ask again) when it refuses them or the user is empty, AuthDialogCanceledByUser
-        ''' when the user ends the dialog, on Cancel or with credentials that the server takes (the
-        ''' refused call is then made again), AuthDialogError when the server can't be asked.
+        ''' (the callers ask again) when it refuses them or the user is empty, AuthDialogOK when it takes
+        ''' them (the refused call is then made again), AuthDialogCanceledByUser on Cancel,
+        ''' AuthDialogError when the server can't be asked.
         ''' </summary>
         Public Function ShowCredentialsDialog(nHwndParent As Integer, strUser As String) As AuthDialogResult
             Dim strPassword As String = Nothing
@@ -202,7 +202,7 @@ Namespace Galtarix.ACIClient
             End Using
             Try
                 Request("GET", "polling", Nothing)
-                Return AuthDialogResult.AuthDialogCanceledByUser
+                Return AuthDialogResult.AuthDialogOK
             Catch ex As InvalidOperationException When m_bLastUnauthorized
                 Return AuthDialogResult.AuthDialogNewCredentialsNeeded
             Catch ex As Exception
