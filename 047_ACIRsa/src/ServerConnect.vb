@@ -477,7 +477,7 @@ Friend Class ServerConnect
       Else
         ' Without a repeated call this returns False and sets g_bCheckLater. SendBatch2 then
         ' leaves its polling loop at the next countdown step and records success.
-        frmMain.g_bCheckLater = True
+        frmMain.g_oMainForm.g_bCheckLater = True
       End If
     End Try
   End Function

@@ -22,6 +22,21 @@ Public Class JobTests
         Assert.True(File.Exists(Path.Combine(Outbox, "8.xml")))
     End Sub
 
+    <Fact>
+    Public Sub RefusedSendWithoutADialogIsLeftForLater()
+        ' Silent (no credentials dialog), with a wrong stored password: the batch stays in the outbox and
+        ' the agent ends at once, as with Check later.
+        File.WriteAllText(Path.Combine(Outbox, "14.xml"), "<Batch Id=""14"" />")
+        SetCredentials("admin", "wrong")
+        Try
+            Assert.Equal(0, RunAgent("/b:14 /s", 30))
+            Assert.True(File.Exists(Path.Combine(Outbox, "14.xml")))
+        Finally
+            SetCredentials("admin", Password)
+            File.Delete(Path.Combine(Outbox, "14.xml"))
+        End Try
+    End Sub
+
     ''' <summary>The window of the program that starts the agent with /b and waits for its message.</summary>
     Private Class CallerWindow
         Inherits System.Windows.Forms.Form
