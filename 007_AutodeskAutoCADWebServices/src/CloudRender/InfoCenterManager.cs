@@ -146,14 +146,16 @@ namespace Autodesk.AutoCAD.WebServices.CloudRender
             if (mRenderJobManager != null)
             {
                 // The animation runs while any job is rendering or uploading, not just the job in
-                // this event.
+                // this event. The jobs are read here, on the thread that changes and removes them,
+                // and only the answer goes to the button's thread.
                 Dispatcher buttonDispatcher = ComponentManager.InfoCenterToolBar.Dispatcher;
+                bool enabled = mRenderJobManager.RenderJobs.FirstOrDefault(j =>
+                    j.Status == RenderJobStatus.Rendering || j.Status == RenderJobStatus.Uploading) != null;
                 Action setAnimation = () =>
                 {
                     if (mIsServiceActive)
                     {
-                        UploadAnimationEnabled = mRenderJobManager.RenderJobs.FirstOrDefault(j =>
-                            j.Status == RenderJobStatus.Rendering || j.Status == RenderJobStatus.Uploading) != null;
+                        UploadAnimationEnabled = enabled;
                     }
                 };
                 if (buttonDispatcher == null)
